@@ -41,7 +41,7 @@ Partial Public Class ClsBan
         Try
             ' The day comes from jgrqi and the time of day from the chosen shift. If the combined
             ' text is not a valid date, jgrqi is used unchanged.
-            getDate = CDate(Year(jgrqi) & "-" & Month(jgrqi) & "-" & Day(jgrqi) & " " & start_time)
+            getDate = CDate(Year(jgrqi) & "-" & Month(jgrqi) & "-" & DateAndTime.Day(jgrqi) & " " & start_time)
         Catch ex As Exception
             getDate = CDate(jgrqi)
         End Try

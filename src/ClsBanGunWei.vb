@@ -664,7 +664,7 @@ Public Class ClsBanGunWei
     Sub updateThd2(ByVal cmd As SqlClient.SqlCommand, ByVal banhao As String, ByVal tongHD As Double, ByVal geHD As Double)
 
         strSql = "update 设置_铜厚度 set 铜厚度=" & tongHD & ",铬厚度=" & geHD & " where 版号='" & banhao & "' "
-        If g_Data.ExecuteNonQuery(cmd, strSql) <> 1 Then
+        If Not g_Data.ExecuteNonQuery(cmd, strSql) Then
             strSql = "insert into 设置_铜厚度(铜厚度,铬厚度,版号)values('" & tongHD & "','" & geHD & "','" & banhao & "')"
             g_Data.ExecuteNonQuery(cmd, strSql)
         End If

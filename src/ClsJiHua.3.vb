@@ -163,11 +163,11 @@ Partial Public Class ClsJiHua
                 If dep(i).departmentName Like "*电分*" Then
                     ' 电分 and 图像 are both measured from jgrqi, not chained. 画稿 adds to the sum but
                     ' gets no plan of its own.
-                    rq = jgrqi.AddHours(DateDiff(DateInterval.Hour, jgrqi, jh.zzbjh) / jiagongShiChang * dep(i).jiagongAge)
+                    rq = jgrqi.AddHours(DateDiff(DateInterval.Hour, jgrqi, CDate(jh.zzbjh)) / jiagongShiChang * dep(i).jiagongAge)
                     jh.dfjh = rq
                 End If
                 If dep(i).departmentName Like "*图像*" Then
-                    rq = jgrqi.AddHours(DateDiff(DateInterval.Hour, jgrqi, jh.zzbjh) / jiagongShiChang * dep(i).jiagongAge)
+                    rq = jgrqi.AddHours(DateDiff(DateInterval.Hour, jgrqi, CDate(jh.zzbjh)) / jiagongShiChang * dep(i).jiagongAge)
                     jh.txjh = rq
                 End If
             Next

@@ -38,7 +38,7 @@ Public Class ClsKaiTinZhi
             strDeptName = "isnull([" & g_CurrentCultureName & "],cDeptName) "
            
         End If
-        strDB = getHistoryDBName(banhao)
+        strDB = ClsCommon.getHistoryDBName(banhao)
          strTPDeptName = "(select " & strDeptName & " from sb_Department where cDeptCode=a.停制部门 and cFeeType<>'LB0005') as 停制部门"
         strSql = "select a.版号,a.停制日期,a.开制日期," & strTPDeptName & ",a.停制原因," & _
                   "(select cPerFeature2 from sb_Person where cPerFeature1 = a.开制人) as 操作人," & _
@@ -46,7 +46,7 @@ Public Class ClsKaiTinZhi
                   ",a.开制原因, " & _
                   "a.停制片位置,a.停制辊位置,a.开制片位置,a.开制辊位置" & _
                    ",isnull(b.片停标志,0) as 片停,isnull(b.辊停标志,0) as 辊停 " & _
-                   "from " & strDB & ".dbo.生产_开停制 a inner join " & HasDBTable(strDB, "生产_生产进度表") & ".dbo.生产_生产进度表 b on a.版号=b.版号" & _
+                   "from " & strDB & ".dbo.生产_开停制 a inner join " & ClsCommon.HasDBTable(strDB, "生产_生产进度表") & ".dbo.生产_生产进度表 b on a.版号=b.版号" & _
                    " where (a.[State] =0 or a.[State] is null) and " & _
                    " a.版号='" & SqlLiteral(banhao) & "' order by a.id "
 
@@ -63,7 +63,7 @@ Public Class ClsKaiTinZhi
                    ",(select top 1 isnull([" & g_CurrentCultureName & "],cDeptName) as cDeptName from sb_Department where cDeptCode=a.开制片位置) as 开制片位置" & _
                    ",(select top 1 isnull([" & g_CurrentCultureName & "],cDeptName) as cDeptName from sb_Department where cDeptCode=a.开制辊位置) as 开制辊位置" & _
                         ",isnull(b.片停标志,0) as 片停,isnull(b.辊停标志,0) as 辊停 " & _
-                        "from " & strDB & ".dbo.生产_开停制 a inner join " & HasDBTable(strDB, "生产_生产进度表") & ".dbo.生产_生产进度表 b on a.版号=b.版号" & _
+                        "from " & strDB & ".dbo.生产_开停制 a inner join " & ClsCommon.HasDBTable(strDB, "生产_生产进度表") & ".dbo.生产_生产进度表 b on a.版号=b.版号" & _
                         " where (a.[State] =0 or a.[State] is null) and " & _
                         " a.版号='" & SqlLiteral(banhao) & "' order by a.id "
         End If

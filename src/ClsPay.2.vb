@@ -185,8 +185,8 @@ Partial Public Class ClsPay
         Dim tempAl As New ArrayList
         Dim startDate, endDate As Date
         ' Work counts, quality and performance all use these same machining-month bounds.
-        startDate = get_SingleMonthMachiningBeginDate(strDate)
-        endDate = get_SingleMonthMachiningEndDate(strDate)
+        startDate = SingleMonthMachiningBeginDate(strDate)
+        endDate = SingleMonthMachiningEndDate(strDate)
         '*****对于入库保险数据的计算****************************************
         computeBaoxian(currentTbl)
 

@@ -25,8 +25,8 @@ Partial Public Class ClsPay
         Dim fldr As String
         Dim beginDate As DateTime
         Dim endDate As DateTime
-        beginDate = get_SingleMonthMachiningBeginDate(strdate)
-        endDate = get_SingleMonthMachiningEndDate(strdate)
+        beginDate = SingleMonthMachiningBeginDate(strdate)
+        endDate = SingleMonthMachiningEndDate(strdate)
         Dim isher As Integer = 0
         Dim s As String = "select * from 参数表 where 参数名称='是否将料库从机加工中分离'"
         Dim tdt As DataTable = g_Data.GetDataTable(s)
