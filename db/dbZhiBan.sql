@@ -848,7 +848,7 @@ GO
 
 CREATE TABLE [参数表] (
     [参数名称] nvarchar(100) NULL,
-    [参数] int NULL,
+    [参数] nvarchar(500) NULL,
     [id] int IDENTITY(1,1) NOT NULL PRIMARY KEY
 )
 GO
@@ -1101,7 +1101,7 @@ CREATE TABLE [成本_材料定额] (
 GO
 
 CREATE TABLE [日志表] (
-    [日期] nvarchar(100) NULL,
+    [日期] datetime NULL,
     [部门] nvarchar(100) NULL,
     [人员编号] nvarchar(100) NULL,
     [日志] nvarchar(500) NULL,
@@ -1137,7 +1137,7 @@ CREATE TABLE [权限_业务员留言表] (
     [conent] nvarchar(100) NULL,
     [writetime] datetime NULL,
     [hf] nvarchar(100) NULL,
-    [oid] nvarchar(100) NULL,
+    [oid] int IDENTITY(1,1) NOT NULL,
     [hfr] nvarchar(100) NULL,
     [hftime] datetime NULL
 )
@@ -1733,12 +1733,12 @@ CREATE TABLE [生产_版号规则] (
     [新制周期] int NULL,
     [改版周期] int NULL,
     [版号长度] decimal(18,4) NULL,
-    [生成方式] int NULL,
+    [生成方式] bit NULL,
     [备注] nvarchar(500) NULL,
     [分摊比例] decimal(18,4) NULL,
     [计算方式] int NULL,
     [生产能力] int NULL,
-    [运输时间] datetime NULL,
+    [运输时间] decimal(18,4) NULL,
     [重制周期] decimal(18,4) NULL,
     [配版周期] int NULL,
     [外返周期] int NULL,
@@ -2258,7 +2258,7 @@ CREATE TABLE [设置_列宽表] (
     [窗体名称] nvarchar(100) NULL,
     [控件名] nvarchar(100) NULL,
     [标识] nvarchar(100) NULL,
-    [列序号] nvarchar(100) NULL,
+    [列序号] int NULL,
     [列名] nvarchar(100) NULL,
     [列宽度] decimal(18,4) NULL,
     [修改时间] datetime NULL
