@@ -64,7 +64,7 @@ Public Class ClsLiuCheng
         If Not cmd Is Nothing Then
             Return g_Data.GetDataTable(cmd, strSql)
         Else
-            Return g_Data.GetDataTable(cmd, strSql)
+            Return g_Data.GetDataTable(strSql)
         End If
 
     End Function
