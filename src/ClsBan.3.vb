@@ -355,10 +355,10 @@ Partial Public Class ClsBan
             ' drops its entry. The flag below is then recomputed so it stays 1 only while the list
             ' is non-empty.
             strSql = "Update 生产_辊位置表 SET 报返工序 = replace(报返工序,','+ '" & EscapeSqlLiteral(logchejian) & "','') " & _
-                    " WHERE (版号 = '" & EscapeSqlLiteral(banhao) & "') AND (序号 = '" & EscapeSqlLiteral(nextChejian(i)) & "')"
+                    " WHERE (版号 = '" & EscapeSqlLiteral(banhao) & "') AND (序号 in ('" & EscapeSqlLiteral(nextChejian(i)).Replace(",", "','") & "'))"
             g_Data.ExecuteNonQuery(cmd, strSql)
             strSql = "Update 生产_辊位置表 SET 返工标志 = case when isnull(报返工序,'')='' then 0 else 1 end " & _
-                    "  WHERE (版号 = '" & EscapeSqlLiteral(banhao) & "') AND (序号 = '" & EscapeSqlLiteral(nextChejian(i)) & "')"
+                    "  WHERE (版号 = '" & EscapeSqlLiteral(banhao) & "') AND (序号 in ('" & EscapeSqlLiteral(nextChejian(i)).Replace(",", "','") & "'))"
             g_Data.ExecuteNonQuery(cmd, strSql)
         Next
         ' This must run after the per-roll flags above. The plate flag is 1 while any active roll
