@@ -140,7 +140,8 @@ CREATE TABLE [旧料登记表] (
     [bDel] bit NULL,
     [堵孔外径] decimal(18,4) NULL,
     [dModifyDate] datetime NULL,
-    [材料编号] nvarchar(100) NULL
+    [材料编号] nvarchar(100) NULL,
+    [iGG] int NULL
 )
 GO
 

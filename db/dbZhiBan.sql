@@ -145,7 +145,8 @@ CREATE TABLE [PRDIFD] (
     [IFD11] int NULL,
     [IFD12] int NULL,
     [IFD15] int NULL,
-    [IFD14] nvarchar(100) NULL
+    [IFD14] nvarchar(100) NULL,
+    [IFD16] nvarchar(100) NULL
 )
 GO
 
@@ -419,7 +420,9 @@ CREATE TABLE [PRD_shut_improve_Record] (
     [cPCMax] nvarchar(100) NULL,
     [cPerson] nvarchar(100) NULL,
     [cReason] nvarchar(100) NULL,
-    [dMinDate_Recovery] datetime NULL
+    [dMinDate_Recovery] datetime NULL,
+    [dOperateDate] datetime NULL,
+    [cPersonHF] nvarchar(100) NULL
 )
 GO
 
@@ -454,10 +457,10 @@ CREATE TABLE [WorkSystem] (
     [danyuancc] nvarchar(100) NULL,
     [makexian] nvarchar(100) NULL,
     [zhibanziliao] nvarchar(100) NULL,
-    [bchang] int NULL,
-    [zhchang] int NULL,
-    [dizeng] int NULL,
-    [zhjing] int NULL,
+    [bchang] decimal(18,4) NULL,
+    [zhchang] decimal(18,4) NULL,
+    [dizeng] decimal(18,4) NULL,
+    [zhjing] decimal(18,4) NULL,
     [bangunly] nvarchar(100) NULL,
     [zidailiaozs] nvarchar(100) NULL,
     [zidailiaoxh] nvarchar(100) NULL,
@@ -628,20 +631,25 @@ CREATE TABLE [sb_ChengYinWu] (
 GO
 
 CREATE TABLE [sb_CompInfo] (
-    [CIN02] nvarchar(100) NULL,
+    [CIN02] int NULL,
     [CIN31] nvarchar(50) NULL,
     [CIN12] nvarchar(100) NULL,
     [CIN43] nvarchar(100) NULL,
     [CIN51] nvarchar(100) NULL,
     [CIN42] nvarchar(100) NULL,
-    [CIN20] nvarchar(100) NULL
+    [CIN20] nvarchar(100) NULL,
+    [CIN07] nvarchar(100) NULL,
+    [CIN13] int NULL,
+    [CIN46] int NULL,
+    [CIN47] nvarchar(100) NULL
 )
 GO
 
 CREATE TABLE [sb_Company] (
     [sysCompID] int NULL,
     [cCompName] nvarchar(100) NULL,
-    [bdel] bit NULL
+    [bdel] bit NULL,
+    [sysTypeCode] int NULL
 )
 GO
 
@@ -720,7 +728,11 @@ CREATE TABLE [sb_Person] (
     [cPerFeature16] nvarchar(100) NULL,
     [cPerFeature3] nvarchar(100) NULL,
     [cDeptCode] nvarchar(100) NULL,
-    [cPerFeature29] nvarchar(100) NULL
+    [cPerFeature29] nvarchar(100) NULL,
+    [cPerFeature27] nvarchar(100) NULL,
+    [cPerFeature37] decimal(18,4) NULL,
+    [cPerFeature38] decimal(18,4) NULL,
+    [cPerFeature48] decimal(18,4) NULL
 )
 GO
 
@@ -798,7 +810,7 @@ CREATE TABLE [优惠表] (
     [优惠金额] decimal(18,4) NULL,
     [版号] nvarchar(100) NULL,
     [业务员] nvarchar(100) NULL,
-    [客户名称] nvarchar(100) NULL,
+    [客户名称] int NULL,
     [发版日期] datetime NULL,
     [备注] nvarchar(500) NULL,
     [办事处] nvarchar(100) NULL,
@@ -831,7 +843,7 @@ CREATE TABLE [减免表] (
     [减免类别] nvarchar(100) NULL,
     [版号] nvarchar(100) NULL,
     [品名] nvarchar(100) NULL,
-    [客户名称] nvarchar(100) NULL,
+    [客户名称] int NULL,
     [业务员] nvarchar(100) NULL,
     [印版品种] nvarchar(100) NULL,
     [版辊类别] nvarchar(100) NULL,
@@ -880,7 +892,7 @@ GO
 CREATE TABLE [发票表] (
     [开票号码] nvarchar(100) NULL,
     [开票日期] nvarchar(100) NULL,
-    [客户名称] nvarchar(100) NULL,
+    [客户名称] int NULL,
     [业务员] nvarchar(100) NULL,
     [办事处] nvarchar(100) NULL,
     [开票单位] nvarchar(100) NULL,
@@ -907,11 +919,11 @@ GO
 CREATE TABLE [回款表] (
     [回款金额] decimal(18,4) NULL,
     [回款日期] datetime NULL,
-    [客户名称] nvarchar(100) NULL,
+    [客户名称] int NULL,
     [业务员] nvarchar(100) NULL,
     [回款方式] nvarchar(100) NULL,
     [办事处] nvarchar(100) NULL,
-    [剩余] int NULL,
+    [剩余] decimal(18,4) NULL,
     [cYSKMode] nvarchar(100) NULL,
     [ID] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [版类] nvarchar(100) NULL,
@@ -948,7 +960,9 @@ GO
 CREATE TABLE [工资_绩效表] (
     [月] datetime NULL,
     [车间] nvarchar(100) NULL,
-    [职务] nvarchar(100) NULL
+    [职务] nvarchar(100) NULL,
+    [工序] nvarchar(100) NULL,
+    [员工编号] nvarchar(100) NULL
 )
 GO
 
@@ -1050,7 +1064,31 @@ GO
 CREATE TABLE [工资折算规则表] (
     [车间] nvarchar(100) NULL,
     [首字符] nvarchar(100) NULL,
-    [id] int IDENTITY(1,1) NOT NULL PRIMARY KEY
+    [id] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [周长下限] nvarchar(50) NULL,
+    [周长上限] nvarchar(50) NULL,
+    [版长下限] nvarchar(50) NULL,
+    [版长上限] nvarchar(50) NULL,
+    [多品种下限] nvarchar(50) NULL,
+    [多品种上限] nvarchar(50) NULL,
+    [支数下限] nvarchar(50) NULL,
+    [支数上限] nvarchar(50) NULL,
+    [比较1] nvarchar(10) NULL,
+    [比较2] nvarchar(10) NULL,
+    [比较3] nvarchar(10) NULL,
+    [比较4] nvarchar(10) NULL,
+    [比较5] nvarchar(10) NULL,
+    [比较6] nvarchar(10) NULL,
+    [比较7] nvarchar(10) NULL,
+    [比较8] nvarchar(10) NULL,
+    [折算表达式] nvarchar(500) NULL,
+    [折算方式] nvarchar(50) NULL,
+    [包含字符] nvarchar(100) NULL,
+    [客户名] nvarchar(100) NULL,
+    [版辊来源] nvarchar(100) NULL,
+    [版辊结构] nvarchar(100) NULL,
+    [菜种版] nvarchar(10) NULL,
+    [配版] nvarchar(10) NULL
 )
 GO
 
@@ -1113,7 +1151,7 @@ GO
 CREATE TABLE [月结算] (
     [结算日期] datetime NULL,
     [业务员] nvarchar(100) NULL,
-    [客户名称] nvarchar(100) NULL,
+    [客户名称] int NULL,
     [累计欠款] decimal(18,4) NULL,
     [月初欠款] decimal(18,4) NULL,
     [本月版费] decimal(18,4) NULL,
@@ -1223,7 +1261,7 @@ CREATE TABLE [档案_工作站] (
     [版号] nvarchar(100) NULL,
     [支数] nvarchar(100) NULL,
     [品名] nvarchar(100) NULL,
-    [客户名称] nvarchar(100) NULL,
+    [客户名称] int NULL,
     [画稿人] nvarchar(100) NULL,
     [硬盘编号] nvarchar(100) NULL,
     [存档时间] datetime NULL,
@@ -1236,7 +1274,7 @@ GO
 CREATE TABLE [档案_档案袋] (
     [版号] nvarchar(100) NULL,
     [品名] nvarchar(100) NULL,
-    [客户名称] nvarchar(100) NULL,
+    [客户名称] int NULL,
     [入档时间] datetime NULL,
     [State] bit NULL,
     [是否在档] bit NULL,
@@ -1253,7 +1291,7 @@ CREATE TABLE [档案_烟版] (
     [版号] nvarchar(100) NULL,
     [支数] nvarchar(100) NULL,
     [品名] nvarchar(100) NULL,
-    [客户名称] nvarchar(100) NULL,
+    [客户名称] int NULL,
     [色数] nvarchar(100) NULL,
     [文件个数] nvarchar(500) NULL,
     [画稿人] nvarchar(100) NULL,
@@ -1269,7 +1307,7 @@ CREATE TABLE [档案_画稿] (
     [版号] nvarchar(100) NULL,
     [支数] nvarchar(100) NULL,
     [品名] nvarchar(100) NULL,
-    [客户名称] nvarchar(100) NULL,
+    [客户名称] int NULL,
     [画稿人] nvarchar(100) NULL,
     [硬盘编号] nvarchar(100) NULL,
     [存档时间] datetime NULL,
@@ -1312,7 +1350,7 @@ CREATE TABLE [版号表] (
     [版类] nvarchar(100) NULL,
     [办事处] nvarchar(100) NULL,
     [业务员] nvarchar(100) NULL,
-    [客户名称] nvarchar(100) NULL,
+    [客户名称] int NULL,
     [品名] nvarchar(100) NULL,
     [接稿时间] datetime NULL,
     [版长] decimal(18,4) NULL,
@@ -1340,7 +1378,7 @@ CREATE TABLE [版费规则表] (
     [制袋类型] nvarchar(100) NULL,
     [图案类型] nvarchar(500) NULL,
     [图案品种数] nvarchar(500) NULL,
-    [客户名称] nvarchar(100) NULL,
+    [客户名称] int NULL,
     [品种类别] nvarchar(100) NULL,
     [品种名称] nvarchar(100) NULL,
     [版长下限] nvarchar(100) NULL,
@@ -1397,7 +1435,7 @@ CREATE TABLE [生产_产品资料主表] (
     [序号] nvarchar(100) NULL,
     [发版时间] datetime NULL,
     [品名] nvarchar(100) NULL,
-    [客户名称] nvarchar(100) NULL,
+    [客户名称] int NULL,
     [版类顺序] int NULL,
     [市场部] nvarchar(100) NULL,
     [版辊结构] nvarchar(100) NULL,
@@ -1544,7 +1582,7 @@ CREATE TABLE [生产_产品资料表] (
     [总检工艺] nvarchar(500) NULL,
     [折合支数] decimal(18,4) NULL,
     [品名] nvarchar(100) NULL,
-    [客户名称] nvarchar(100) NULL,
+    [客户名称] int NULL,
     [市场部] nvarchar(100) NULL,
     [办事处] nvarchar(100) NULL,
     [业务员编号] nvarchar(100) NULL,
@@ -1676,7 +1714,13 @@ CREATE TABLE [生产_开停制] (
 GO
 
 CREATE TABLE [生产_折算规则表] (
-    [是否启用] bit NULL
+    [是否启用] bit NULL,
+    [产品品种] nvarchar(100) NULL,
+    [版辊类别] nvarchar(100) NULL,
+    [归类] nvarchar(50) NULL,
+    [版长范围] nvarchar(100) NULL,
+    [周长范围] nvarchar(100) NULL,
+    [折算支数] decimal(18,4) NULL
 )
 GO
 
@@ -1690,7 +1734,15 @@ GO
 
 CREATE TABLE [生产_槽号设置] (
     [车间] nvarchar(100) NULL,
-    [设备号] nvarchar(100) NULL
+    [设备号] nvarchar(100) NULL,
+    [系数] decimal(18,4) NULL,
+    [研磨余量] decimal(18,4) NULL,
+    [镀镍厚度] decimal(18,4) NULL,
+    [电流密度] decimal(18,4) NULL,
+    [镀铬时间] decimal(18,4) NULL,
+    [添加剂消耗] decimal(18,4) NULL,
+    [槽输出电压] decimal(18,4) NULL,
+    [槽输入电压] decimal(18,4) NULL
 )
 GO
 
@@ -1860,7 +1912,7 @@ CREATE TABLE [生产_生产进度表] (
     [进挂胶时间] datetime NULL,
     [进修版时间] datetime NULL,
     [进片检时间] datetime NULL,
-    [片难干] nvarchar(50) NULL,
+    [片难干] int NULL,
     [进铜抛时间] datetime NULL,
     [进铬抛时间] datetime NULL,
     [进卷版时间] datetime NULL,
@@ -2079,7 +2131,7 @@ GO
 
 CREATE TABLE [系统参数] (
     [参数值] nvarchar(50) NULL,
-    [id] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [id] int NOT NULL PRIMARY KEY,
     [参数名称] nvarchar(100) NULL
 )
 GO
@@ -2296,11 +2348,11 @@ CREATE TABLE [财务表] (
     [版号] nvarchar(100) NULL,
     [输入日期] datetime NULL,
     [总价] decimal(18,4) NULL,
-    [客户名称] nvarchar(50) NULL,
+    [客户名称] int NULL,
     [业务员] nvarchar(50) NULL,
     [加工支数] decimal(18,4) NULL,
     [State] bit NULL,
-    [优惠] int NULL,
+    [优惠] decimal(18,4) NULL,
     [周长] decimal(18,4) NULL,
     [版长] decimal(18,4) NULL,
     [登记日期] datetime NULL,
@@ -2336,7 +2388,7 @@ CREATE TABLE [财务表] (
     [审核时间] datetime NULL,
     [死帐] nvarchar(50) NULL,
     [计算类别] nvarchar(100) NULL,
-    [LLBF] int NULL,
+    [LLBF] decimal(18,4) NULL,
     [客户级别] int NULL,
     [死帐审核] nvarchar(100) NULL,
     [结算方式] nvarchar(100) NULL,
