@@ -1533,7 +1533,7 @@ CREATE TABLE [生产_产品资料主表] (
     [铬抛工艺] nvarchar(500) NULL,
     [电雕工艺2] nvarchar(500) NULL,
     [是否过光雕] bit NULL,
-    [停制时间] int NULL,
+    [停制时间] decimal(18,4) NULL,
     [是否有图像] bit NULL,
     [辊流程] nvarchar(100) NULL,
     [激光序号] nvarchar(100) NULL,
@@ -1662,7 +1662,7 @@ CREATE TABLE [生产_产品资料表] (
     [铬抛工艺] nvarchar(500) NULL,
     [是否过光雕] bit NULL,
     [c] nvarchar(100) NULL,
-    [停制时间] int NULL,
+    [停制时间] decimal(18,4) NULL,
     [业务提交时间] datetime NULL,
     [试雕块位置] nvarchar(100) NULL,
     [备注] nvarchar(500) NULL,
@@ -1709,7 +1709,7 @@ CREATE TABLE [生产_开停制] (
     [开制片位置] nvarchar(100) NULL,
     [开制辊位置] nvarchar(100) NULL,
     [开制部门] nvarchar(100) NULL,
-    [类型] nvarchar(100) NULL
+    [类型] int NULL
 )
 GO
 
@@ -2048,8 +2048,8 @@ CREATE TABLE [生产_车间完成记录表] (
     [看样标志] bit NULL,
     [特急] nvarchar(100) NULL,
     [进车间时间] datetime NULL,
-    [累计时间] int NULL,
-    [误时] int NULL,
+    [累计时间] decimal(18,2) NULL,
+    [误时] decimal(18,2) NULL,
     [原因] nvarchar(500) NULL,
     [小组] nvarchar(100) NULL,
     [电雕工艺] nvarchar(500) NULL,
