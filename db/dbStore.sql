@@ -132,7 +132,7 @@ GO
 
 CREATE TABLE [旧料登记表] (
     [直径] decimal(18,4) NULL,
-    [支数] decimal(18,4) NULL,
+    [支数] int NULL,
     [版长] decimal(18,4) NULL,
     [iCK] int NULL,
     [iHW] int NULL,

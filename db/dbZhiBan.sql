@@ -1046,7 +1046,8 @@ CREATE TABLE [工资业务提成规则表] (
     [下限] decimal(18,4) NULL,
     [上限] decimal(18,4) NULL,
     [百分比] decimal(18,4) NULL,
-    [人员编号] nvarchar(100) NULL
+    [人员编号] nvarchar(100) NULL,
+    [客户编号] int NULL
 )
 GO
 
@@ -1057,7 +1058,8 @@ CREATE TABLE [工资业务欠款罚款规则表] (
     [下限] nvarchar(100) NULL,
     [上限] nvarchar(100) NULL,
     [百分比] nvarchar(100) NULL,
-    [人员编号] nvarchar(100) NULL
+    [人员编号] nvarchar(100) NULL,
+    [客户编号] int NULL
 )
 GO
 
@@ -1346,7 +1348,7 @@ GO
 
 CREATE TABLE [版号表] (
     [版号] nvarchar(100) NULL,
-    [支数] decimal(18,4) NULL,
+    [支数] int NULL,
     [版类] nvarchar(100) NULL,
     [办事处] nvarchar(100) NULL,
     [业务员] nvarchar(100) NULL,
@@ -1364,7 +1366,7 @@ CREATE TABLE [版费明细表] (
     [版号] nvarchar(100) NULL,
     [项目] nvarchar(100) NULL,
     [序号] nvarchar(100) NULL,
-    [支数] decimal(18,4) NULL,
+    [支数] int NULL,
     [单价] decimal(18,4) NULL,
     [金额] decimal(18,4) NULL,
     [备注] nvarchar(500) NULL,
@@ -1426,7 +1428,7 @@ CREATE TABLE [生产_产品资料主表] (
     [归类] nvarchar(50) NULL,
     [版类] nvarchar(100) NULL,
     [接稿日期] datetime NULL,
-    [支数] decimal(18,4) NULL,
+    [支数] int NULL,
     [颜色] nvarchar(100) NULL,
     [预付日期] datetime NULL,
     [分类] nvarchar(100) NULL,
@@ -1452,11 +1454,11 @@ CREATE TABLE [生产_产品资料主表] (
     [总检工艺] nvarchar(500) NULL,
     [业务员] nvarchar(100) NULL,
     [印版类别] nvarchar(100) NULL,
-    [配版] int NULL,
-    [菜种版] int NULL,
-    [重制] decimal(18,4) NULL,
+    [配版] bit NULL,
+    [菜种版] bit NULL,
+    [重制] bit NULL,
     [系列类别] nvarchar(100) NULL,
-    [接轴] int NULL,
+    [接轴] bit NULL,
     [雕刻深度] nvarchar(100) NULL,
     [系列活版号] nvarchar(100) NULL,
     [起始颜色] nvarchar(100) NULL,
@@ -1474,7 +1476,7 @@ CREATE TABLE [生产_产品资料主表] (
     [透明边尺寸] nvarchar(100) NULL,
     [马克线] nvarchar(100) NULL,
     [制版资料] nvarchar(100) NULL,
-    [递增] int NULL,
+    [递增] decimal(18,4) NULL,
     [直径] decimal(18,4) NULL,
     [版辊来源] nvarchar(100) NULL,
     [自带料支数] nvarchar(100) NULL,
@@ -1556,7 +1558,7 @@ CREATE TABLE [生产_产品资料表] (
     [版类] nvarchar(100) NULL,
     [版号] nvarchar(100) NULL,
     [归类] nvarchar(50) NULL,
-    [支数] decimal(18,4) NULL,
+    [支数] int NULL,
     [状态] nvarchar(100) NULL,
     [版长] decimal(18,4) NULL,
     [周长] decimal(18,4) NULL,
@@ -1566,12 +1568,12 @@ CREATE TABLE [生产_产品资料表] (
     [颜色] nvarchar(100) NULL,
     [版类顺序] int NULL,
     [接稿日期] datetime NULL,
-    [配版] int NULL,
-    [菜种版] int NULL,
-    [重制] decimal(18,4) NULL,
+    [配版] bit NULL,
+    [菜种版] bit NULL,
+    [重制] bit NULL,
     [多品种] int NULL,
     [系列类别] nvarchar(100) NULL,
-    [接轴] int NULL,
+    [接轴] bit NULL,
     [入库时间] datetime NULL,
     [画稿工艺] nvarchar(500) NULL,
     [机加工艺] nvarchar(500) NULL,
@@ -1602,7 +1604,7 @@ CREATE TABLE [生产_产品资料表] (
     [透明边尺寸] nvarchar(100) NULL,
     [马克线] nvarchar(100) NULL,
     [制版资料] nvarchar(100) NULL,
-    [递增] int NULL,
+    [递增] decimal(18,4) NULL,
     [直径] decimal(18,4) NULL,
     [版辊来源] nvarchar(100) NULL,
     [自带料支数] nvarchar(100) NULL,
@@ -2036,7 +2038,7 @@ CREATE TABLE [生产_车间完成记录表] (
     [版号] nvarchar(100) NULL,
     [分类] nvarchar(100) NULL,
     [版类] nvarchar(100) NULL,
-    [支数] decimal(18,4) NULL,
+    [支数] int NULL,
     [计划时间] datetime NULL,
     [序号] nvarchar(100) NULL,
     [重打样] decimal(18,4) NULL,
@@ -2350,7 +2352,7 @@ CREATE TABLE [财务表] (
     [总价] decimal(18,4) NULL,
     [客户名称] int NULL,
     [业务员] nvarchar(50) NULL,
-    [加工支数] decimal(18,4) NULL,
+    [加工支数] int NULL,
     [State] bit NULL,
     [优惠] decimal(18,4) NULL,
     [周长] decimal(18,4) NULL,
@@ -2421,17 +2423,17 @@ CREATE TABLE [质管] (
     [版号] nvarchar(100) NULL,
     [部门编号] nvarchar(100) NULL,
     [返工方式] nvarchar(100) NULL,
-    [车间出错支数] decimal(18,4) NULL,
+    [车间出错支数] int NULL,
     [输入部门] int NULL,
     [责任车间] int NULL,
     [责任人] nvarchar(100) NULL,
-    [支数] decimal(18,4) NULL,
+    [支数] int NULL,
     [制单人] nvarchar(100) NULL,
     [责任工序] nvarchar(100) NULL,
     [wtlxing] nvarchar(100) NULL,
     [版长] decimal(18,4) NULL,
     [版类] nvarchar(100) NULL,
-    [出错支数] decimal(18,4) NULL,
+    [出错支数] int NULL,
     [递增] nvarchar(100) NULL,
     [电雕机号] nvarchar(100) NULL,
     [罚款] decimal(18,4) NULL,
@@ -2444,7 +2446,8 @@ CREATE TABLE [质管] (
     [序号] nvarchar(100) NULL,
     [直径] decimal(18,4) NULL,
     [周长] decimal(18,4) NULL,
-    [总检责任人] nvarchar(100) NULL
+    [总检责任人] nvarchar(100) NULL,
+    [市场部] nvarchar(100) NULL
 )
 GO
 
