@@ -80,7 +80,7 @@ Partial Public Class ClsBan
         ' Outside zh-CN, the culture name is used as a column of 生产_品种版类, so that column must
         ' exist. A null translation falls back to the Chinese name.
         If (ModCommonVariable.g_CurrentCultureName <> "zh-CN") Then
-            sql = " SELECT a.产品品种 as 品种编号, (select top 1 isnull([" & ModCommonVariable.g_CurrentCultureName & "],[产品品种]) from 生产_品种版类 where 类别编号 = a.产品品种) as 产品品种 " & _
+            sql = " SELECT a.产品品种 as 品种编号, (select top 1 isnull([" & ModCommonVariable.g_CurrentCultureName & "],[类别名称]) from 生产_品种版类 where 类别编号 = a.产品品种) as 产品品种 " & _
                   ", a.版辊类别 as 版辊编号, (select top 1 isnull([" & ModCommonVariable.g_CurrentCultureName & "],[类别名称]) from 生产_品种版类 where 类别编号 = a.版辊类别) as 版辊类别 " & _
                   ", a.首字符, a.版号长度, a.备注, " & _
                   "  isnull(a.生成方式,0) as 生成方式, a.新制周期, a.改版周期,a.重制周期,a.配版周期,a.外返周期,a.退镀周期, a.分摊比例, a.生产能力, a.运输时间, isnull(a.计算方式,1) as 计算方式, a.id,isnull(a.是否隐藏,0) as 是否隐藏," & _

@@ -108,7 +108,7 @@ Public Module ModWBZZB
             cplist.GenerateExecutable = False
             cplist.GenerateInMemory = True
             cplist.ReferencedAssemblies.Add("System.dll")
-            cplist.ReferencedAssemblies.Add("System.XML.dll")
+            cplist.ReferencedAssemblies.Add("System.Xml.dll")
             cplist.ReferencedAssemblies.Add("System.Web.Services.dll")
             cplist.ReferencedAssemblies.Add("System.Data.dll")
             Dim cr As System.CodeDom.Compiler.CompilerResults = Icc.CompileAssemblyFromDom(cplist, ccu)

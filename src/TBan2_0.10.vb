@@ -344,7 +344,7 @@ Partial Public Class TBan2_0
             banhao = dr("版号").ToString()
 
             '思路 截取 版号 没有 G的 版号 就是第一版 不用 拼接 G1
-            If guilei = "1" Then
+            If guilei = "1" OrElse guilei = "2" Then
                 G_index = banhao.LastIndexOf("G")
             End If
 
