@@ -141,7 +141,9 @@ CREATE TABLE [旧料登记表] (
     [堵孔外径] decimal(18,4) NULL,
     [dModifyDate] datetime NULL,
     [材料编号] nvarchar(100) NULL,
-    [iGG] int NULL
+    [iGG] int NULL,
+    [周长] decimal(18,4) NULL,
+    [单价] decimal(18,4) NULL
 )
 GO
 
