@@ -1404,7 +1404,7 @@ CREATE TABLE [版费规则表] (
     [车磨加收] nvarchar(100) NULL,
     [光雕加收] nvarchar(100) NULL,
     [改版加收] nvarchar(100) NULL,
-    [逻辑删除] int NULL,
+    [逻辑删除] int NULL DEFAULT 0,
     [限价（支）] nvarchar(100) NULL,
     [限价（CM）] nvarchar(100) NULL,
     [ID] int IDENTITY(1,1) NOT NULL PRIMARY KEY
