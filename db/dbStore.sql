@@ -102,10 +102,10 @@ CREATE TABLE [库房入库表] (
     [金额] decimal(18,4) NULL,
     [单价] decimal(18,4) NULL,
     [加权均价] decimal(18,4) NULL,
-    [当前库存] int NULL,
+    [当前库存] decimal(18,4) NULL,
     [当前金额] decimal(18,4) NULL,
     [当前均价] decimal(18,4) NULL,
-    [入后库存] int NULL,
+    [入后库存] decimal(18,4) NULL,
     [入后金额] decimal(18,4) NULL,
     [id] int IDENTITY(1,1) NOT NULL PRIMARY KEY
 )
@@ -136,7 +136,7 @@ CREATE TABLE [旧料登记表] (
     [版长] decimal(18,4) NULL,
     [iCK] int NULL,
     [iHW] int NULL,
-    [材料名称] int NULL,
+    [材料名称] nvarchar(100) NULL,
     [bDel] bit NULL,
     [堵孔外径] decimal(18,4) NULL,
     [dModifyDate] datetime NULL,

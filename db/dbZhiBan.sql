@@ -798,7 +798,7 @@ GO
 
 CREATE TABLE [业务目标] (
     [项目名称] nvarchar(100) NULL,
-    [目标范围] datetime NULL,
+    [目标范围] nvarchar(50) NULL,
     [目标] decimal(18,4) NULL
 )
 GO
@@ -1055,9 +1055,9 @@ CREATE TABLE [工资业务欠款罚款规则表] (
     [业务员] nvarchar(100) NULL,
     [客户名称] nvarchar(100) NULL,
     [ID] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [下限] nvarchar(100) NULL,
-    [上限] nvarchar(100) NULL,
-    [百分比] nvarchar(100) NULL,
+    [下限] decimal(18,4) NULL,
+    [上限] decimal(18,4) NULL,
+    [百分比] decimal(18,4) NULL,
     [人员编号] nvarchar(100) NULL,
     [客户编号] int NULL
 )
@@ -1130,7 +1130,7 @@ GO
 CREATE TABLE [成本_材料定额] (
     [车间工序] nvarchar(100) NULL,
     [材料名称] nvarchar(100) NULL,
-    [值] datetime NULL,
+    [值] decimal(18,4) NULL,
     [单位] nvarchar(100) NULL,
     [id] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [方式] nvarchar(100) NULL,
@@ -1548,7 +1548,7 @@ CREATE TABLE [生产_产品资料主表] (
     [是否东莞排版图] bit NULL,
     [东莞排版图] image NULL,
     [做稿方式] nvarchar(100) NULL,
-    [做图方式] nvarchar(100) NULL,
+    [做图方式] int NULL,
     [id] int IDENTITY(1,1) NOT NULL PRIMARY KEY
 )
 GO
@@ -1663,13 +1663,12 @@ CREATE TABLE [生产_产品资料表] (
     [铜抛工艺] nvarchar(500) NULL,
     [铬抛工艺] nvarchar(500) NULL,
     [是否过光雕] bit NULL,
-    [c] nvarchar(100) NULL,
     [停制时间] decimal(18,4) NULL,
     [业务提交时间] datetime NULL,
     [试雕块位置] nvarchar(100) NULL,
     [备注] nvarchar(500) NULL,
     [做稿方式] nvarchar(100) NULL,
-    [做图方式] decimal(18,4) NULL,
+    [做图方式] int NULL,
     [单支显示标志] int NULL,
     [激光序号] nvarchar(100) NULL,
     [激光支数] decimal(18,4) NULL,
@@ -1978,39 +1977,39 @@ CREATE TABLE [生产_生产进度表] (
 GO
 
 CREATE TABLE [生产_生产进度表2] (
-    [画稿计划] nvarchar(100) NULL,
-    [图像计划] nvarchar(500) NULL,
-    [电分计划] nvarchar(100) NULL,
-    [片检计划] nvarchar(100) NULL,
-    [制作部计划] nvarchar(100) NULL,
-    [拼版计划] nvarchar(100) NULL,
-    [镀铜计划] nvarchar(100) NULL,
-    [镀铜工序计划] nvarchar(100) NULL,
-    [研磨计划] nvarchar(100) NULL,
-    [铜抛计划] nvarchar(100) NULL,
-    [镀铬计划] nvarchar(100) NULL,
-    [镀铬工序计划] nvarchar(100) NULL,
-    [退计划] nvarchar(100) NULL,
-    [修计划] nvarchar(100) NULL,
-    [铬抛计划] nvarchar(100) NULL,
-    [电雕计划] nvarchar(100) NULL,
-    [光雕计划] nvarchar(100) NULL,
-    [挂胶计划] nvarchar(100) NULL,
-    [光刻计划] nvarchar(100) NULL,
-    [腐蚀计划] nvarchar(100) NULL,
-    [凹样计划] nvarchar(100) NULL,
-    [总检计划] nvarchar(100) NULL,
-    [机加计划] nvarchar(100) NULL,
-    [料库计划] nvarchar(100) NULL,
-    [机加下料计划] nvarchar(100) NULL,
-    [机加卷版计划] nvarchar(100) NULL,
-    [机加配堵计划] nvarchar(100) NULL,
-    [机加精车计划] nvarchar(100) NULL,
-    [机加磨床计划] nvarchar(100) NULL,
-    [机加辊检计划] nvarchar(100) NULL,
-    [包装发版计划] nvarchar(100) NULL,
-    [包装计划] nvarchar(100) NULL,
-    [发版计划] nvarchar(100) NULL,
+    [画稿计划] datetime NULL,
+    [图像计划] datetime NULL,
+    [电分计划] datetime NULL,
+    [片检计划] datetime NULL,
+    [制作部计划] datetime NULL,
+    [拼版计划] datetime NULL,
+    [镀铜计划] datetime NULL,
+    [镀铜工序计划] datetime NULL,
+    [研磨计划] datetime NULL,
+    [铜抛计划] datetime NULL,
+    [镀铬计划] datetime NULL,
+    [镀铬工序计划] datetime NULL,
+    [退计划] datetime NULL,
+    [修计划] datetime NULL,
+    [铬抛计划] datetime NULL,
+    [电雕计划] datetime NULL,
+    [光雕计划] datetime NULL,
+    [挂胶计划] datetime NULL,
+    [光刻计划] datetime NULL,
+    [腐蚀计划] datetime NULL,
+    [凹样计划] datetime NULL,
+    [总检计划] datetime NULL,
+    [机加计划] datetime NULL,
+    [料库计划] datetime NULL,
+    [机加下料计划] datetime NULL,
+    [机加卷版计划] datetime NULL,
+    [机加配堵计划] datetime NULL,
+    [机加精车计划] datetime NULL,
+    [机加磨床计划] datetime NULL,
+    [机加辊检计划] datetime NULL,
+    [包装发版计划] datetime NULL,
+    [包装计划] datetime NULL,
+    [发版计划] datetime NULL,
     [版号] nvarchar(100) NULL,
     [序号] nvarchar(100) NULL
 )
@@ -2091,10 +2090,9 @@ CREATE TABLE [生产_辊位置表] (
 GO
 
 CREATE TABLE [生产目标] (
-    [目标范围] datetime NULL,
+    [目标范围] nvarchar(50) NULL,
     [车间名称] nvarchar(100) NULL,
-    [目标] decimal(18,4) NULL,
-    [fn] nvarchar(100) NULL
+    [目标] decimal(18,4) NULL
 )
 GO
 
@@ -2270,7 +2268,7 @@ CREATE TABLE [设备表] (
     [使用车间] nvarchar(100) NULL,
     [厂内编号] nvarchar(100) NULL,
     [入厂时间] datetime NULL,
-    [设备状态] datetime NULL,
+    [设备状态] nvarchar(100) NULL,
     [型号] nvarchar(100) NULL,
     [经手人] nvarchar(100) NULL,
     [验收人] nvarchar(100) NULL,
@@ -2372,7 +2370,7 @@ CREATE TABLE [财务表] (
     [激光支数] nvarchar(100) NULL,
     [自带料支数] nvarchar(100) NULL,
     [类别] nvarchar(100) NULL,
-    [cJMTotal] int NULL,
+    [cJMTotal] decimal(18,4) NULL,
     [备注] nvarchar(500) NULL,
     [市场部] nvarchar(100) NULL,
     [合同号] nvarchar(100) NULL,
@@ -2408,8 +2406,8 @@ CREATE TABLE [财务表] (
     [dAdvancesReceivedTime] datetime NULL,
     [结算周期] int NULL,
     [cJSLB] nvarchar(100) NULL,
-    [iYHTax] int NULL,
-    [iJMTax] int NULL,
+    [iYHTax] decimal(18,4) NULL,
+    [iJMTax] decimal(18,4) NULL,
     [cTaxCode] nvarchar(100) NULL,
     [审核人] nvarchar(100) NULL,
     [待审批金额] decimal(18,4) NULL
@@ -2424,8 +2422,8 @@ CREATE TABLE [质管] (
     [部门编号] nvarchar(100) NULL,
     [返工方式] nvarchar(100) NULL,
     [车间出错支数] int NULL,
-    [输入部门] int NULL,
-    [责任车间] int NULL,
+    [输入部门] nvarchar(100) NULL,
+    [责任车间] nvarchar(100) NULL,
     [责任人] nvarchar(100) NULL,
     [支数] int NULL,
     [制单人] nvarchar(100) NULL,
