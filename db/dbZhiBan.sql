@@ -612,7 +612,7 @@ GO
 
 CREATE TABLE [sb_Bank] (
     [cBank] nvarchar(100) NULL,
-    [cAccount] int NULL,
+    [cAccount] nvarchar(100) NULL,
     [ID] int IDENTITY(1,1) NOT NULL PRIMARY KEY
 )
 GO
@@ -928,7 +928,7 @@ CREATE TABLE [回款表] (
     [ID] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [版类] nvarchar(100) NULL,
     [备注] nvarchar(500) NULL,
-    [cBank] nvarchar(100) NULL,
+    [cBank] int NULL,
     [cCDHM] nvarchar(100) NULL,
     [iInvoiceType] int NULL
 )
