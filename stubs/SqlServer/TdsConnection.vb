@@ -28,6 +28,7 @@ Public Class TdsConnection
                 Dim type, status As Integer
                 Dim msg = _io.ReadMessage(type, status)
                 If msg Is Nothing Then Exit Do
+                If Trace Then Console.Error.WriteLine("[{0}] message type {1} status {2} length {3}", _io.Spid, type, status, msg.Length)
                 Select Case type
                     Case PktPrelogin : Prelogin()
                     Case PktLogin7 : If Not Login(msg) Then Exit Do
@@ -294,8 +295,10 @@ Public Class TdsConnection
                                                   End Sub)
     End Sub
 
+    Private Shared ReadOnly Trace As Boolean = Environment.GetEnvironmentVariable("SQLSTANDIN_TRACE") IsNot Nothing
+
     Private Sub LogError(ex As Exception, what As String)
-        If Environment.GetEnvironmentVariable("SQLSTANDIN_TRACE") IsNot Nothing Then
+        If Trace Then
             Console.Error.WriteLine("[{0}] {1}{2}  -> {3}", _io.Spid, what, Environment.NewLine, ex)
         End If
     End Sub

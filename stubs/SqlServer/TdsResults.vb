@@ -143,7 +143,7 @@ Public Class TdsSink
         Public Chars As Integer           ' NVARCHAR length; -1 = MAX
         Public Nullable As Boolean = True
         Public Identity As Boolean
-        Public Updatable As Integer = 2   ' 0 read only, 1 read/write, 2 unknown
+        Public Updatable As Integer = 2   ' 0 read only, 2 read/write unknown (SqlClient reads only bit 3)
         ' browse mode
         Public TableNum As Integer
         Public BaseName As String
@@ -185,7 +185,7 @@ Public Class TdsSink
     Private Shared Function ReadValue(reader As NpgsqlDataReader, i As Integer) As Object
         If reader.IsDBNull(i) Then Return DBNull.Value
         Try
-            Return reader.GetValue(i)
+            Return If(reader.GetValue(i), DBNull.Value)   ' void gives Nothing
         Catch ex As InvalidCastException
             Return reader.GetFieldValue(Of String)(i)   ' e.g. numeric beyond System.Decimal
         Catch ex As OverflowException
@@ -397,7 +397,7 @@ Public Class TdsSink
                 .IsKey = b.IsKey
                 .Nullable = Not b.NotNull
                 .Identity = b.Identity
-                .Updatable = If(b.Identity, 0, 1)
+                .Updatable = If(b.Identity, 0, 2)
             End With
         Next
         Return tables
