@@ -694,7 +694,8 @@ GO
 CREATE TABLE [sb_Help] (
     [HEL02] nvarchar(100) NULL,
     [HEL03] nvarchar(100) NULL,
-    [HEL04] nvarchar(100) NULL
+    [HEL04] nvarchar(100) NULL,
+    [en-US] nvarchar(100) NULL
 )
 GO
 
