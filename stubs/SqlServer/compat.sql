@@ -170,3 +170,24 @@ begin
       from pg_attribute a join pg_class c on c.oid = a.attrelid join pg_namespace n on n.oid = c.relnamespace
      where n.nspname = %L and c.relkind in ('r', 'p', 'v') and a.attnum > 0 and not a.attisdropped$v$, sch, sch, sch);
 end $$;
+
+-- text written into number / datetime columns (INSERT … SELECT, UPDATE … SET with text expressions): SQL Server converts
+create or replace function public.ts_int(text) returns integer language sql immutable as $$ select trunc(public.ts_num($1))::integer $$;
+create or replace function public.ts_smallint(text) returns smallint language sql immutable as $$ select trunc(public.ts_num($1))::smallint $$;
+create or replace function public.ts_bigint(text) returns bigint language sql immutable as $$ select trunc(public.ts_num($1))::bigint $$;
+create or replace function public.ts_float(text) returns double precision language sql immutable as $$ select public.ts_num($1)::double precision $$;
+create or replace function public.ts_real(text) returns real language sql immutable as $$ select public.ts_num($1)::real $$;
+create cast (text as numeric) with function public.ts_num(text) as assignment;
+create cast (text as integer) with function public.ts_int(text) as assignment;
+create cast (text as smallint) with function public.ts_smallint(text) as assignment;
+create cast (text as bigint) with function public.ts_bigint(text) as assignment;
+create cast (text as double precision) with function public.ts_float(text) as assignment;
+create cast (text as real) with function public.ts_real(text) as assignment;
+create cast (text as timestamp) with function public.ts_date(text) as assignment;
+create cast (varchar as numeric) with function public.ts_num(text) as assignment;
+create cast (varchar as integer) with function public.ts_int(text) as assignment;
+create cast (varchar as smallint) with function public.ts_smallint(text) as assignment;
+create cast (varchar as bigint) with function public.ts_bigint(text) as assignment;
+create cast (varchar as double precision) with function public.ts_float(text) as assignment;
+create cast (varchar as real) with function public.ts_real(text) as assignment;
+create cast (varchar as timestamp) with function public.ts_date(text) as assignment;
