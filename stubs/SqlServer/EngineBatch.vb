@@ -155,6 +155,8 @@ Public Class StmtParser
 End Class
 
 Public Module EngineBatch
+    Private ReadOnly TraceSql As Boolean = Environment.GetEnvironmentVariable("STANDIN_TRACE_SQL") = "1"
+
     ''' <summary>A value as SQL text for the translated statement: strings as untyped literals (PostgreSQL infers the
     ''' column's type), numbers and dates cast to the declared type, binary data as a parameter.</summary>
     Public Function Literal(v As SqlVar, params As List(Of NpgsqlParameter)) As String
@@ -241,6 +243,7 @@ Public Module EngineBatch
     End Function
 
     Private Function NewCommand(ctx As ExecCtx, sql As String) As NpgsqlCommand
+        If TraceSql Then Console.Error.WriteLine("pg> " & sql)
         Dim cmd As New NpgsqlCommand(sql, ctx.S.Connection, ctx.S.Transaction)
         cmd.CommandTimeout = 300
         For Each prm In ctx.Params : cmd.Parameters.Add(prm) : Next

@@ -9,9 +9,9 @@ create table if not exists public.ts_params (routine_id int not null, ordinal in
 create or replace function public.ts_num(text) returns numeric language sql immutable as $$
   select case when $1 is null then null
               when btrim($1) = '' then 0
-              when btrim($1) ~ '^[-+]?(\d+\.?\d*|\.\d+)([eE][-+]?\d+)?$' then btrim($1)::numeric end $$;
+              when btrim($1) ~ '^[-+]?(\d+\.?\d*|\.\d+)([eE][-+]?\d+)?$' then numeric_in(textout(btrim($1)), 0, -1) end $$;
 create or replace function public.ts_date(text) returns timestamp language sql stable as $$
-  select case when $1 is null then null when btrim($1) = '' then timestamp '1900-01-01' else $1::timestamp end $$;
+  select case when $1 is null then null when btrim($1) = '' then timestamp '1900-01-01' else timestamp_in(textout($1), 0, -1) end $$;
 
 create or replace function public.getdate() returns timestamp language sql volatile as $$ select clock_timestamp()::timestamp(3) $$;
 
