@@ -96,7 +96,13 @@ Public Module Engine
             If CLng(exists) > 0 AndAlso Not recreate Then
                 Using c As New NpgsqlConnection(ConnString)
                     c.Open()
-                    complete = CLng(Scalar(c, "select count(*) from pg_tables where schemaname = 'public' and tablename = 'ts_loaded'")) > 0
+                    If CLng(Scalar(c, "select count(*) from pg_tables where schemaname = 'public' and tablename = 'ts_loaded'")) > 0 Then
+                        Try
+                            complete = String.Equals(TryCast(Scalar(c, "select max(hash) from public.ts_loaded"), String), SourceHash(root))
+                        Catch ex As PostgresException
+                            complete = False
+                        End Try
+                    End If
                 End Using
             End If
             If Not complete Then
@@ -112,6 +118,19 @@ Public Module Engine
             EngineRoutines.LoadAll(c)
         End Using
     End Sub
+
+    ''' <summary>A fingerprint of db/*.sql and compat.sql: the database is made anew when they change.</summary>
+    Private Function SourceHash(root As String) As String
+        Using sha = Security.Cryptography.SHA256.Create()
+            Dim all As New List(Of Byte)
+            For Each f In Directory.GetFiles(Path.Combine(root, "db"), "*.sql").OrderBy(Function(x) x, StringComparer.Ordinal).
+                    Append(Path.Combine(root, "stubs", "SqlServer", "compat.sql"))
+                all.AddRange(Text.Encoding.UTF8.GetBytes(Path.GetFileName(f)))
+                all.AddRange(File.ReadAllBytes(f))
+            Next
+            Return Convert.ToHexString(sha.ComputeHash(all.ToArray()))
+        End Using
+    End Function
 
     Private Sub Load(root As String)
         Using c As New NpgsqlConnection(ConnString)
@@ -137,7 +156,8 @@ Public Module Engine
             For Each sch In Scalar(c, "select string_agg(nspname, ',') from pg_namespace where nspname in ('dbzhiban','dbstore','人事管理') or nspname in (select distinct schema_name from public.ts_routines)").ToString().Split(","c)
                 Exec(c, "select public.ts_catalog_views('" & sch.Replace("'", "''") & "')")
             Next
-            Exec(c, "create table public.ts_loaded(at timestamp default now())")
+            Exec(c, "create table public.ts_loaded(at timestamp default now(), hash text)")
+            Exec(c, "insert into public.ts_loaded(hash) values ('" & SourceHash(root) & "')")
         End Using
         Console.Error.WriteLine("database " & DbName & " loaded from db/ (" & errors & " statement(s) failed)")
     End Sub

@@ -594,6 +594,12 @@ Public Module EngineTranslate
         For k = 0 To seq.Count - 1
             Dim t = seq(k)
             If t.Kind = TokKind.Group Then FixComparisons(t.Items, ctx, tables) : Continue For
+            If t.IsWord("between") AndAlso k > 0 AndAlso k + 3 < seq.Count AndAlso IsColumnRef(seq(k - 1)) AndAlso seq(k + 2).IsWord("and") Then
+                Dim ty = ColType(ctx, tables, seq(k - 1))
+                seq(k + 1) = FixLiteral(seq(k + 1), ty)
+                seq(k + 3) = FixLiteral(seq(k + 3), ty)
+                Continue For
+            End If
             If t.Kind <> TokKind.Op OrElse Not (t.Text = "=" OrElse t.Text = "<>" OrElse t.Text = "!=" OrElse t.Text = ">" OrElse t.Text = "<" OrElse t.Text = ">=" OrElse t.Text = "<=") Then Continue For
             If k = 0 OrElse k + 1 >= seq.Count Then Continue For
             Dim a = seq(k - 1), b = seq(k + 1)
