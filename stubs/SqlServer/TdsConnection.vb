@@ -93,7 +93,7 @@ Public Class TdsConnection
         If database = "" Then database = "dbZhiBan"
         Dim w = _io.Out
         Try
-            _session = Engine.OpenSession(database)
+            _session = OpenSession(database)
         Catch ex As Exception
             TdsSink.WriteMessage(w, TdsSink.TokError, 4060, 11, "Cannot open database """ & database & """ requested by the login. " & Message(ex))
             TdsSink.WriteDone(w, TdsSink.TokDone, TdsSink.DoneError, 0, 0)
@@ -125,6 +125,17 @@ Public Class TdsConnection
         Return True
     End Function
 
+    ''' <summary>Engine.OpenSession, once more after emptying Npgsql's pools when PostgreSQL dropped their connections
+    ''' (e.g. the database was recreated while the stand-in ran).</summary>
+    Private Shared Function OpenSession(database As String) As Session
+        Try
+            Return Engine.OpenSession(database)
+        Catch ex As Exception When TypeOf ex Is NpgsqlException OrElse TypeOf ex.InnerException Is NpgsqlException
+            NpgsqlConnection.ClearAllPools()
+            Return Engine.OpenSession(database)
+        End Try
+    End Function
+
     Private Sub EnvChange(type As Integer, newValue As String, oldValue As String)
         _io.Out.LengthToken(TdsSink.TokEnvChange, Sub(b)
                                                       b.U8(type) : b.BVarChar(newValue) : b.BVarChar(oldValue)
@@ -135,7 +146,7 @@ Public Class TdsConnection
     Private Sub ResetSession()
         _transactionId = 0
         Engine.CloseSession(_session)
-        _session = Engine.OpenSession(_loginDatabase)
+        _session = OpenSession(_loginDatabase)
         _reportedDatabase = _session.Database
     End Sub
 
