@@ -19,6 +19,23 @@ Public Module Engine
         End Sub
     End Class
 
+    ' Bumped when the engine's own tables in public change, so that an older database is made anew.
+    Private Const LoadVersion As String = "engine-2"
+    Private ReadOnly Names As New Concurrent.ConcurrentDictionary(Of String, String)
+
+    ''' <summary>Remembers a column name as db/ spells it (PostgreSQL keeps it lower case).</summary>
+    Public Sub RecordName(original As String)
+        Dim l = AsciiLower(original)
+        If l <> original Then Names.TryAdd(l, original)
+    End Sub
+
+    ''' <summary>A result column name as SQL Server would give it: the spelling of db/ for a folded table column.</summary>
+    Public Function DisplayName(pgName As String) As String
+        Dim o As String = Nothing
+        If pgName IsNot Nothing AndAlso Names.TryGetValue(pgName, o) Then Return o
+        Return pgName
+    End Function
+
     ''' <summary>T-SQL database name -> PostgreSQL schema.</summary>
     Public Function SchemaFor(database As String) As String
         Dim d = If(database, "dbZhiBan").Trim().Trim("["c, "]"c)
@@ -116,13 +133,21 @@ Public Module Engine
         Using c As New NpgsqlConnection(ConnString)
             c.Open()
             EngineRoutines.LoadAll(c)
+            Try
+                Using cmd As New NpgsqlCommand("select lower, original from public.ts_names", c)
+                    Using rd = cmd.ExecuteReader()
+                        While rd.Read() : Names.TryAdd(rd.GetString(0), rd.GetString(1)) : End While
+                    End Using
+                End Using
+            Catch ex As PostgresException
+            End Try
         End Using
     End Sub
 
     ''' <summary>A fingerprint of db/*.sql and compat.sql: the database is made anew when they change.</summary>
     Private Function SourceHash(root As String) As String
         Using sha = Security.Cryptography.SHA256.Create()
-            Dim all As New List(Of Byte)
+            Dim all As New List(Of Byte)(Text.Encoding.UTF8.GetBytes(LoadVersion))
             For Each f In Directory.GetFiles(Path.Combine(root, "db"), "*.sql").OrderBy(Function(x) x, StringComparer.Ordinal).
                     Append(Path.Combine(root, "stubs", "SqlServer", "compat.sql"))
                 all.AddRange(Text.Encoding.UTF8.GetBytes(Path.GetFileName(f)))
@@ -155,6 +180,14 @@ Public Module Engine
             c.Open()
             For Each sch In Scalar(c, "select string_agg(nspname, ',') from pg_namespace where nspname in ('dbzhiban','dbstore','人事管理') or nspname in (select distinct schema_name from public.ts_routines)").ToString().Split(","c)
                 Exec(c, "select public.ts_catalog_views('" & sch.Replace("'", "''") & "')")
+            Next
+            Exec(c, "create table if not exists public.ts_names(lower text primary key, original text)")
+            For Each kv In Names
+                Using cmd As New NpgsqlCommand("insert into public.ts_names values ($1, $2) on conflict do nothing", c)
+                    cmd.Parameters.Add(New NpgsqlParameter With {.Value = kv.Key})
+                    cmd.Parameters.Add(New NpgsqlParameter With {.Value = kv.Value})
+                    cmd.ExecuteNonQuery()
+                End Using
             Next
             Exec(c, "create table public.ts_loaded(at timestamp default now(), hash text)")
             Exec(c, "insert into public.ts_loaded(hash) values ('" & SourceHash(root) & "')")

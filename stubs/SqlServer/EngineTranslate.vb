@@ -684,6 +684,7 @@ Public Module EngineTranslate
     End Function
 
     Private Function TranslateColumnDef(def As List(Of Tok), ctx As TransContext) As String
+        Engine.RecordName(FirstIdent(def).IdentName)
         Dim sb As New StringBuilder(EmitIdent(FirstIdent(def)))
         Dim k = 1
         Dim typeToks As New List(Of Tok)
