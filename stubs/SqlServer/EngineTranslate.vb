@@ -400,6 +400,10 @@ Public Module EngineTranslate
                 End If
                 i += 1 : Continue While
             End If
+            ' SQL Server sorts NULL lowest: last when descending, first when ascending
+            If t.IsWord("desc") OrElse t.IsWord("asc") Then
+                r.Add(t) : r.Add(Raw(If(t.IsWord("desc"), "nulls last", "nulls first"))) : i += 1 : Continue While
+            End If
             ' as 'alias'
             If t.IsWord("as") AndAlso nxt IsNot Nothing AndAlso nxt.Kind = TokKind.Str Then
                 r.Add(t) : r.Add(New Tok(TokKind.QIdent, Nothing, nxt.Value))
