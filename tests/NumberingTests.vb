@@ -110,8 +110,8 @@ Public Class NumberingTests
     <Fact>
     Public Sub J03_RuleInParameterTableSetsTheSuffix()
         TestDb.Init()
-        Dim u As String = Uniq(), p As String = "P" & u, bl As String = "B" & u & "_" & u, n As String = u & "00001"
-        AddKind(u, 1)
+        ' An all-digit original number: the rule's lookup compares it lower-cased with '=' (the stand-in's '=' is case-sensitive).
+        Dim n As String = New Random(Guid.NewGuid().GetHashCode()).Next(100000000, 999999999).ToString(), p As String = "P" & Uniq(), bl As String = "B_A"
         Exec("insert into 生产_产品资料主表 (版号) values (@p0)", n)
         Exec("insert into 参数表 (参数名称,参数) values ('改版','G|0|1')")
         Try

@@ -231,7 +231,8 @@ Public Module Engine
         Dim s As New Session With {.Database = If(database, "dbZhiBan")}
         s.Connection = New NpgsqlConnection(ConnString)
         s.Connection.Open()
-        Using cmd As New NpgsqlCommand("set search_path to """ & SchemaFor(s.Database).Replace("""", """""") & """, public", s.Connection)
+        ' 人事管理 last: clsSms.vb:15 names its table unqualified, with [人事管理].[dbo] only on the column.
+        Using cmd As New NpgsqlCommand("set search_path to """ & SchemaFor(s.Database).Replace("""", """""") & """, public, ""人事管理""", s.Connection)
             cmd.ExecuteNonQuery()
         End Using
         Return s
