@@ -254,18 +254,18 @@ CREATE PROCEDURE dbo.HD_sp_SaveBan
 AS
 BEGIN
     EXEC dbo.TELLEVAN_sp_SaveBan
-        @p_lb, @p_djbm, @p_zhehezhishu, 4), @p_guilei, @p_libian, @p_diaokeshendu, @p_diaokekuandu, @p_llcc, @p_chcc,
+        @p_lb, @p_djbm, @p_zhehezhishu, @p_guilei, @p_libian, @p_diaokeshendu, @p_diaokekuandu, @p_llcc, @p_chcc,
         @p_ddgy, @p_thd, @p_ghd, @p_sysTime, @p_bhscfs, @p_kybzhi, @p_scb, @p_bsc, @p_ywybh, @p_ywy, @p_hetongbh,
         @p_fenlei, @p_banlei, @p_banhao, @p_yuanbanhao, @p_khming, @p_lianxiren, @p_dianhua, @p_pming, @p_jgrqi,
-        @p_jiaohuofs, @p_yfrqi, @p_zhshu, 4), @p_xiliehuo, @p_yinshualb, @p_duopinzhong, 4), @p_daixing, @p_xilieLb,
+        @p_jiaohuofs, @p_yfrqi, @p_zhshu, @p_xiliehuo, @p_yinshualb, @p_duopinzhong, @p_daixing, @p_xilieLb,
         @p_danyuancc, @p_toumingbian, @p_zhangli, @p_chongzhi, @p_yanse, @p_xh, @p_qsys, @p_yinshufs, @p_chengyinwu,
         @p_youme, @p_zhibanziliao, @p_shejilx, @p_shejiren, @p_tiaomabh, @p_zhenghao, @p_jiancexianwz, @p_jiancexian,
         @p_jcxkuandu, @p_makexian, @p_makexianjl, @p_hengpai, @p_shupai, @p_paibancx, @p_paibancx1, @p_chuxueyanse,
-        @p_wufengsm, @p_paibanneicx, @p_guangdian, @p_guangdian1, @p_shidiaokuai, @p_paibantu, @p_bchang, 4),
-        @p_zhchang, 4), @p_dizeng, 4), @p_bangunly, @p_zidailiaozs, @p_zidailiaoxh, @p_zidailiaowz, @p_dutou,
-        @p_jiancao, @p_bihouyq, @p_dongpinghengyq, @p_zhjing, 4), @p_banleibie, @p_tuzhihao, @p_shgr, @p_pb, @p_czb,
-        @p_zuogaoyq, @p_diaokeyq, @p_jijiayq, @p_dutongyq, @p_dugeyq, @p_dayangyq, @p_fabanyq, @p_ztfs, @p_zgfs,
-        @p_dgPbt, @p_ptbtz, @p_dgCdm, @p_dgHtm, @p_dgPdf, @p_CarveWidth, @p_EngraveRemark, @p_ColorInfo
+        @p_wufengsm, @p_paibanneicx, @p_guangdian, @p_guangdian1, @p_shidiaokuai, @p_paibantu, @p_bchang, @p_zhchang,
+        @p_dizeng, @p_bangunly, @p_zidailiaozs, @p_zidailiaoxh, @p_zidailiaowz, @p_dutou, @p_jiancao, @p_bihouyq,
+        @p_dongpinghengyq, @p_zhjing, @p_banleibie, @p_tuzhihao, @p_shgr, @p_pb, @p_czb, @p_zuogaoyq, @p_diaokeyq,
+        @p_jijiayq, @p_dutongyq, @p_dugeyq, @p_dayangyq, @p_fabanyq, @p_ztfs, @p_zgfs, @p_dgPbt, @p_ptbtz, @p_dgCdm,
+        @p_dgHtm, @p_dgPdf, @p_CarveWidth, @p_EngraveRemark, @p_ColorInfo
     RETURN 1
 END
 GO

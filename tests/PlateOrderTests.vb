@@ -53,8 +53,8 @@ Public Class PlateOrderTests
         w.banhao = bh : w.pming = "网上品" : w.khming = "客户乙" : w.zhshu = 3 : w.gunzs = 3
         w.fenleiCode = "F1" : w.banleiCode = "B1" : w.bchang = 800 : w.zhchang = 400 : w.zhijing = 100
         w.jgrqi = "2024-01-02 08:00:00" : w.yfrqi = "2024-01-09 08:00:00" : w.djTime = "2024-01-02 08:00:00"
-        w.SeXu = {New SeXu With {.sexu = "1", .yanse = "红", .yansecode = "0", .xh = "1;2", .bs = "1"},
-                  New SeXu With {.sexu = "2", .yanse = "蓝", .yansecode = "0", .xh = "3", .bs = "1"}}
+        w.SeXu = {New SeXu With {.sexu = "1", .yanse = "红", .yansecode = "0", .xh = "1;2", .bs = "1", .gybh = "", .yinshuafsh = ""},
+                  New SeXu With {.sexu = "2", .yanse = "蓝", .yansecode = "0", .xh = "3", .bs = "1", .gybh = "", .yinshuafsh = ""}}
         w.chicun = {New chicun With {.llcc = 100, .chcc = 200}, New chicun With {.llcc = 101, .chcc = 201},
                     New chicun With {.llcc = 102, .chcc = 202}}
         w.dy = {New dy With {.unitX = 10, .unitY = 20, .zb = 1, .breedName = "1"},
@@ -169,6 +169,7 @@ Public Class PlateOrderTests
         Dim sql As String = ""
         InTx(Sub(cmd)
                  Dim b As struBan = NewOrder(bh, "")
+                 b.khming = "1"
                  ClsBan.getDefInstance().save(cmd, b)
                  sql = ClsBan.getDefInstance().getInsertSql(cmd, b, "张三")
                  Db().ExecuteNonQuery(cmd, sql)
