@@ -232,6 +232,9 @@ Public Class OfficeTests
             dir = IO.Path.GetDirectoryName(dir.TrimEnd(IO.Path.DirectorySeparatorChar))
         End While
         Dim exe As String = IO.Path.Combine(dir, "stubs", "LicenceServer", "bin", "Release", "net48", "LicenceServer.exe")
+        If Not IO.File.Exists(exe) Then
+            Process.Start(New ProcessStartInfo("dotnet", "build -c Release """ & IO.Path.Combine(dir, "stubs", "LicenceServer") & """") With {.UseShellExecute = False}).WaitForExit()
+        End If
         Dim server As Process = Process.Start(New ProcessStartInfo("mono", """" & exe & """") With {.UseShellExecute = False, .RedirectStandardOutput = True})
         Try
             server.StandardOutput.ReadLine()   ' it prints one line once it listens
