@@ -120,6 +120,23 @@ Public Class ProductionFlowTests
         ' Roller 2 got its own route, engraving replaced by laser.
         Assert.Equal("0110,014,014,016", One("select 流程 from 生产_流程 where 版号='" & bh & "' and 序号='2' and 类别='辊流程' and 车间=''"))
         Assert.Equal("1", One("select count(*) from 日志表 where 日志=N'工艺审核中修改流程,版号" & bh & "序号2电雕改光雕'"))
+
+        ' Templates of a plate category, and machining steps rebuilt per roller from its material.
+        Dim cat As String = "C" & bh
+        Exec("insert into 生产_流程(版号,类别,序号,车间,流程,State) values('基本流程,," & cat & "','片流程','','','009,010',0)")
+        Exec("insert into 生产_流程(版号,类别,序号,车间,流程,State) values('基本流程,," & cat & "','辊流程','','011','0111,0113',0)")
+        Exec("insert into 生产_流程(版号,类别,序号,车间,流程,State) values('" & bh & "','辊流程','','011','0111,0112,0113',0)")
+        Exec("insert into 生产_机加流程(版类别,材料,流程,工序) values('" & cat & "','1','基本流程','0113')")
+        Exec("insert into 生产_机加流程(版类别,材料,流程,工序) values('" & cat & "','1','基本流程','0115,0111')")
+        Dim plc As String = "", glc As String = ""
+        InTx(Sub(cmd)
+                 plc = lc.getPlc(cmd, cat, "")
+                 glc = lc.getGlc(cmd, cat, "", "011")
+                 lc.ResetJijiaGx(cmd, bh, cat)
+             End Sub)
+        Assert.Equal("009,010", plc)
+        Assert.Equal("0111,0113", glc)
+        Assert.Equal("0113,0111", One("select 流程 from 生产_流程 where 版号='" & bh & "' and 序号='2' and 类别='辊流程' and 车间='011'"))
     End Sub
 
     <Fact>
@@ -179,12 +196,19 @@ Public Class ProductionFlowTests
         InTx(Sub(cmd)
                  b.Cjscrecord(cmd, bh, 2, "1,2", "013", "2024-03-01 08:00", "", "2024-03-01 14:30", "张三", s, "停电", False, 0, hd)
                  b.Cjscrecord(cmd, bh, 1, "1", "013", "", "", "2024-03-01 15:00", "张三", s, "一组", False, "1", 0, Nothing)
+                 b.Cjscrecord(cmd, bh, 1, "2", "013", "", "", "2024-03-01 15:10", "张三", s, "一组", False, "1", "01301", 0, Nothing)
              End Sub)
+        Assert.Equal("01301", One("select 工序 from 生产_车间完成记录表 where 版号='" & bh & "' and 序号='2'"))
         Dim id As String = One("select min(id) from 生产_车间完成记录表 where 版号='" & bh & "'")
         Assert.Equal("6.5", CDec(One("select 累计时间 from 生产_车间完成记录表 where id=" & id)).ToString("0.#"))
         Assert.Equal(id, One("select HPD02 from PRDHPD where HPD04='" & bh & "'"))
         Assert.Equal("3", One("select itype from MES_DC_XFLog where cbanhao='" & bh & "'"))
         Assert.Equal("1", One("select count(*) from MES_DC_EQUIPMENT where equipment_code='EQ-" & bh & "' and cbanhao=''"))
+        ' Holiday hours within a workshop stay: 08:00-12:00 of a holiday gives 4 hours.
+        Dim day As Date = New Date(1990, 1, 1).AddDays(New Random().Next(3000))
+        Exec("insert into sb_HolidaySet(假期,begintime,endtime,bDel) values('" & day.ToString("yyyy-MM-dd") & "',8,12,0)")
+        Dim h As DataTable = b.GetHDTime(day.ToString("yyyy-MM-dd"), day.AddDays(1).ToString("yyyy-MM-dd"))
+        Assert.Equal("4", CStr(h.Rows(0)("num")))
     End Sub
 
     <Fact>
@@ -317,6 +341,8 @@ Public Class ProductionFlowTests
     <Fact>
     Public Sub CompletingOutOfOrderNamesThePlateToCompleteFirst()
         Dim first As String = NewPlate("013"), second As String = NewPlate("013")
+        ' Plates an earlier run of this test left in the workshop (arrived in 2000) are taken out of it.
+        Exec("update 生产_产品资料表 set 状态='入库' where 版号 in (select 版号 from 生产_生产记录表 where 接活部门='013' and 日期<'2000-01-03')")
         Dim unit As Integer = New Random().Next(100000, 999999)
         Exec("insert into sa_PRD_UnitSProSet(UnitID,Enabled,CompeleteInOrder) values(" & unit & ",1,1)")
         Exec("update sb_Department set IsFinishOrder=1 where cDeptCode='013'")
