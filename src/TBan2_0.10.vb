@@ -455,7 +455,7 @@ Partial Public Class TBan2_0
 
                 End If
             End If
-            If Integer.Parse(newhz) > Integer.Parse(hz) Then
+            If rule(2) <> "1" AndAlso newhz > hz Then
                 hz = newhz
             End If
         Next

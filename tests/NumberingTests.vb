@@ -122,8 +122,16 @@ Public Class NumberingTests
             Exec("insert into 版号表 (版号) values (@p0),(@p1)", n, n & "G1")
             Assert.Equal(n & "G2", TBan2_0.BuildBanHao(bl, "1", n, p))
             Assert.Equal(n & "G2", ban.getbanhao(bl, "1", n, p))
+            ' Mode 0 counts with letters.
+            Exec("update 参数表 set 参数='G|0|0' where 参数名称='改版' and 参数='G|0|1'")
+            Assert.Equal(n & "GA", TBan2_0.BuildBanHao(bl, "2", n, p))
+            Assert.Equal(n & "GA", ban.getbanhao(bl, "1", n, p))
+            Exec("insert into 生产_产品资料主表 (版号) values (@p0)", n & "GA")
+            Exec("insert into 版号表 (版号) values (@p0)", n & "GA")
+            Assert.Equal(n & "GB", TBan2_0.BuildBanHao(bl, "2", n, p))
+            Assert.Equal(n & "GB", ban.getbanhao(bl, "1", n, p))
         Finally
-            Exec("delete from 参数表 where 参数名称='改版' and 参数='G|0|1'")
+            Exec("delete from 参数表 where 参数名称='改版' and 参数 in ('G|0|1','G|0|0')")
         End Try
     End Sub
 
