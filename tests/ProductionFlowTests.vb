@@ -271,6 +271,15 @@ Public Class ProductionFlowTests
         Assert.Equal("发版", One("select 状态 from 生产_产品资料表 where 版号='" & bh & "'"))
         Assert.Equal("发版", RollerAt(bh, "2"))
         Assert.Equal("发版", Progress(bh, "片位置"))
+
+        ' Settlement "pick-up plus days" (f7): due at the end of the day the interval parameter later, and logged.
+        If One("select count(*) from 参数表 where 参数名称='入库与发版间隔天数'") = "0" Then Exec("insert into 参数表(参数名称,参数) values('入库与发版间隔天数','2')")
+        Dim days As Integer = CInt(One("select cast(isnull(参数,0) as int) from 参数表 where 参数名称='入库与发版间隔天数'"))
+        Dim bh7 As String = NewPlate("016", kh)
+        Exec("insert into 财务表(版号,客户名称,总价,尾款,结算方式,State) values('" & bh7 & "','" & kh & "',100,0,'f7',0)")
+        InTx(Sub(cmd) Call New ClsFinance().Updaterktime(cmd, bh7, Now, kh))
+        Assert.Equal(Now.AddDays(days).ToString("yyyy-MM-dd") & " 23:59:59", CDate(One("select 应回款时间 from 财务表 where 版号='" & bh7 & "'")).ToString("yyyy-MM-dd HH:mm:ss"))
+        Assert.Equal("1", One("select count(*) from 财务日志表 where 操作内容 like N'%版号：" & bh7 & "'"))
     End Sub
 
     <Fact>
