@@ -204,7 +204,7 @@ Public Class ProductionFlowTests
         Assert.Equal(id, One("select HPD02 from PRDHPD where HPD04='" & bh & "'"))
         Assert.Equal("3", One("select itype from MES_DC_XFLog where cbanhao='" & bh & "'"))
         Assert.Equal("1", One("select count(*) from MES_DC_EQUIPMENT where equipment_code='EQ-" & bh & "' and cbanhao=''"))
-        ' Holiday hours within a workshop stay: 08:00-12:00 of a holiday gives 4 hours.
+        ' Holidays within a workshop stay count by their hours: 08:00-12:00 gives 4.
         Dim day As Date = New Date(1990, 1, 1).AddDays(New Random().Next(3000))
         Exec("insert into sb_HolidaySet(假期,begintime,endtime,bDel) values('" & day.ToString("yyyy-MM-dd") & "',8,12,0)")
         Dim h As DataTable = b.GetHDTime(day.ToString("yyyy-MM-dd"), day.AddDays(1).ToString("yyyy-MM-dd"))
