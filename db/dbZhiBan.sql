@@ -2410,8 +2410,7 @@ CREATE TABLE [财务表] (
     [iYHTax] decimal(18,4) NULL,
     [iJMTax] decimal(18,4) NULL,
     [cTaxCode] nvarchar(100) NULL,
-    [审核人] nvarchar(100) NULL,
-    [待审批金额] decimal(18,4) NULL
+    [审核人] nvarchar(100) NULL
 )
 GO
 
