@@ -1270,6 +1270,8 @@ CREATE TABLE [档案_工作站] (
     [存档时间] datetime NULL,
     [存档人] nvarchar(100) NULL,
     [备注] nvarchar(500) NULL,
+    [入库时间] datetime NULL,
+    [State] bit NULL,
     [id] int IDENTITY(1,1) NOT NULL PRIMARY KEY
 )
 GO
@@ -1302,6 +1304,8 @@ CREATE TABLE [档案_烟版] (
     [存档时间] datetime NULL,
     [存档人] nvarchar(100) NULL,
     [备注] nvarchar(500) NULL,
+    [入库时间] datetime NULL,
+    [State] bit NULL,
     [id] int IDENTITY(1,1) NOT NULL PRIMARY KEY
 )
 GO
@@ -1316,6 +1320,8 @@ CREATE TABLE [档案_画稿] (
     [存档时间] datetime NULL,
     [存档人] nvarchar(100) NULL,
     [备注] nvarchar(500) NULL,
+    [入库时间] datetime NULL,
+    [State] bit NULL,
     [id] int IDENTITY(1,1) NOT NULL PRIMARY KEY
 )
 GO

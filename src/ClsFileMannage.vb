@@ -93,7 +93,10 @@ Public Class ClsFileMannage
         parendTime.Value = sf.endTime
         sqlComm.Parameters.Add(parendTime)
 
-        Return sqlComm.ExecuteNonQuery        '返回添加记录数
+        Using cn As New SqlConnection(g_Data.ConnectionString)
+            cn.Open() : sqlComm.Connection = cn
+            Return sqlComm.ExecuteNonQuery        '返回添加记录数
+        End Using
     End Function
     Public Function ModFile(ByVal type As SturctFile) As Boolean
 
@@ -232,7 +235,10 @@ Public Class ClsFileMannage
         parrol.Value = ss.rol
         sqlComm.Parameters.Add(parrol)
 
-        Return sqlComm.ExecuteNonQuery        '返回添加记录数
+        Using cn As New SqlConnection(g_Data.ConnectionString)
+            cn.Open() : sqlComm.Connection = cn
+            Return sqlComm.ExecuteNonQuery        '返回添加记录数
+        End Using
     End Function
     '按照条件查询总结
     Public Function SelectSum(tj As String) As DataSet
