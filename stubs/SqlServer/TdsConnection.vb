@@ -181,6 +181,10 @@ Public Class TdsConnection
             sink.Finish(False)
         Catch ex As Exception
             LogError(ex, sql)
+            ' SqlClient ends a KeyInfo/SchemaOnly batch with SET FMTONLY OFF / SET NO_BROWSETABLE OFF; SQL Server
+            ' still runs those after a failed statement, so the session must not stay in those modes.
+            If sql.IndexOf("SET FMTONLY OFF", StringComparison.OrdinalIgnoreCase) >= 0 Then _session.FmtOnly = False
+            If sql.IndexOf("SET NO_BROWSETABLE OFF", StringComparison.OrdinalIgnoreCase) >= 0 Then _session.BrowseMode = False
             sink.Fail(ex, False)
         End Try
         _io.Flush(True)
