@@ -311,9 +311,15 @@ Public Module EngineTranslate
     Public Function Transform(seq As List(Of Tok), ctx As TransContext, top As Boolean) As List(Of Tok)
         Dim r As New List(Of Tok)
         Dim i = 0
+        Dim inOrder = False
         While i < seq.Count
             Dim t = seq(i)
             Dim nxt = If(i + 1 < seq.Count, seq(i + 1), Nothing)
+            ' an ORDER BY item without a direction is ascending: NULL first, as SQL Server sorts it
+            If t.IsWord("order") AndAlso nxt IsNot Nothing AndAlso nxt.IsWord("by") Then inOrder = True
+            If inOrder AndAlso (t.IsOp(",") OrElse t.IsWord("union")) Then
+                NullsFirstUnlessDirected(r) : inOrder = t.IsOp(",")
+            End If
             ' function calls
             If (t.Kind = TokKind.Word OrElse (t.Kind = TokKind.Name AndAlso t.Parts.Count >= 1)) AndAlso nxt IsNot Nothing AndAlso nxt.Kind = TokKind.Group Then
                 Dim fname = If(t.Kind = TokKind.Word, t.Text, t.Parts.Last().IdentName)
@@ -411,9 +417,15 @@ Public Module EngineTranslate
             End If
             r.Add(t) : i += 1
         End While
+        If inOrder Then NullsFirstUnlessDirected(r)
         r = ApplyTopAndUnion(r, top)
         Return r
     End Function
+
+    Private Sub NullsFirstUnlessDirected(r As List(Of Tok))
+        Dim last = If(r.Count > 0, r.Last(), Nothing)
+        If last IsNot Nothing AndAlso Not (last.Kind = TokKind.Op AndAlso last.Text.StartsWith("nulls ")) Then r.Add(Raw("nulls first"))
+    End Sub
 
     Private ReadOnly Builtins As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
         "isnull", "len", "left", "right", "sum", "count", "max", "min", "avg", "substring", "replace", "upper", "lower",
