@@ -14,6 +14,33 @@ Public Class PlanTests
         ModCommonVariable.g_Data.ExecuteNonQuery(sql)
     End Sub
 
+    ''' <summary>Runs work on a command in one transaction of its own connection, as the forms do, and commits.</summary>
+    Private Shared Sub InTx(ByVal work As Action(Of SqlCommand))
+        Using cn As New SqlConnection(ModCommonVariable.g_Data.ConnectionString)
+            cn.Open()
+            Using tx As SqlTransaction = cn.BeginTransaction(), cmd As SqlCommand = cn.CreateCommand()
+                cmd.Transaction = tx
+                work(cmd)
+                tx.Commit()
+            End Using
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Workshops 011 机加工, 0121 镀铜, 013 电雕 and 0122 镀铬 with plan hours (iZhQA) 4, 4, 8, 2 and replan
+    ''' hours (iZhQB) 1, 2, 3, 1; the other numbers a department record holds are filled when empty.
+    ''' </summary>
+    Private Shared Sub Departments()
+        For Each d As String In New String() {"011:机加工:4:1", "0121:镀铜:4:2", "013:电雕:8:3", "0122:镀铬:2:1"}
+            Dim p() As String = d.Split(":"c)
+            If One("select count(*) from sb_Department where cDeptCode='" & p(0) & "'") = "0" Then
+                Exec("insert into sb_Department(cDeptCode,cDeptName,cFeeType,cFaCode) values('" & p(0) & "',N'" & p(1) & "','LB0004','')")
+            End If
+            Exec("update sb_Department set iZhQA=" & p(2) & ",iZhQB=" & p(3) & ",iEmployeeQty=isnull(iEmployeeQty,0),iLimit=isnull(iLimit,0)," &
+                 "cFaCode=isnull(cFaCode,''),cFeeType=isnull(cFeeType,'LB0004') where cDeptCode='" & p(0) & "'")
+        Next
+    End Sub
+
     ''' <summary>A plate-number rule of kind pz, category B, first character A, with both cycles in hours.</summary>
     Private Shared Sub Rule(ByVal pz As String, ByVal xz As Integer, ByVal gb As Integer)
         Exec("insert into 生产_版号规则(产品品种,版辊类别,首字符,新制周期,改版周期) values('" & pz & "','B','A'," & xz & "," & gb & ")")
@@ -51,6 +78,73 @@ Public Class PlanTests
         Assert.Equal(#3/3/2024 11:30:00 PM#, New ClsBan().GetYFRQ("0", "PZ" & u, "B_A", "0", "2024-03-01 01:30", {""}))
         ' The shared form without a slot starts at midnight of the receipt day: 00:00 + 48 h -> 22:00.
         Assert.Equal(#3/3/2024 10:00:00 PM#, TBan2_0.GetYFRQ("0", "PZ" & u, "B_A", "0", "2024-03-01 01:30", {""}))
+    End Sub
+
+    <Fact>
+    Public Sub J22_PlanTimesSplitTheSpanByWorkshopHoursAndAreSaved()
+        TestDb.Init()
+        Departments()
+        Dim bh As String = "PL" & Uid()
+        Exec("insert into 生产_生产进度表(版号,料库计划,State) values('" & bh & "','2024-02-28 08:00',0)")
+        Dim p As New ClsJiHua, jh As New ClsBan.struBanJh
+        ' 48 h from receipt to delivery, split 4:4:8 along the route and chained.
+        InTx(Sub(cmd)
+                 p.getJh(cmd, bh, "011,0121,013", "", "2024-03-01 08:00", "2024-03-03 08:00", jh)
+                 p.saveJh(bh, jh, cmd)
+             End Sub)
+        Assert.Equal(#3/1/2024 8:00:00 PM#, CDate(jh.jjjh))
+        Assert.Equal(#3/2/2024 8:00:00 AM#, CDate(jh.dtjh))
+        Assert.Equal(#3/3/2024 8:00:00 AM#, CDate(jh.ddjh))
+        Assert.Equal("", jh.zzbjh)
+        ' Saved: every plan column is written, so the old stores plan is cleared.
+        Dim saved As ClsBan.struBanJh = p.queryBanJh(bh)
+        Assert.Equal(#3/1/2024 8:00:00 PM#, CDate(saved.jjjh))
+        Assert.Equal(#3/3/2024 8:00:00 AM#, CDate(saved.ddjh))
+        Assert.Null(saved.lkjh)
+    End Sub
+
+    <Fact>
+    Public Sub J22_NamedFormsChainTheRouteAndTiePrepressToCopper()
+        TestDb.Init()
+        Departments()
+        Dim p As New ClsJiHua, a As New ClsBan.struBanJh, b As New ClsBan.struBanJh, c As New ClsBan.struBanJh
+        p.getJh("X", "011,0121,013", "x", #3/1/2024 8:00:00 AM#, #3/3/2024 8:00:00 AM#, a)
+        Assert.Equal(#3/1/2024 8:00:00 PM#, CDate(a.jjjh))
+        Assert.Equal(#3/3/2024 8:00:00 AM#, CDate(a.ddjh))
+        Assert.Equal("", a.zzbjh)
+        ' Without a delivery time each workshop takes its own hours; another plate's plan at the same
+        ' time moves this one by 10 ms only.
+        Exec("insert into 生产_生产进度表(版号,机加工计划,State) values('PL" & Uid() & "','2024-03-01 12:00',0)")
+        p.getJh1("X", "011,0121,013", "", "2024-03-01 08:00", "", b)
+        Assert.Equal(#3/1/2024 12:00:00 PM#, CDate(b.jjjh))
+        Assert.Equal(#3/1/2024 4:00:00 PM#, CDate(b.dtjh))
+        Assert.Equal(#3/2/2024#, CDate(b.ddjh))
+        ' Prepress (010) on a route with copper plating ends with copper plating.
+        p.getJh("X", "011,0121,013", ",010,", "2024-03-01 08:00", "2024-03-03 08:00", c)
+        Assert.Equal(#3/2/2024 8:00:00 AM#, CDate(c.dtjh))
+        Assert.Equal(c.dtjh, c.zzbjh)
+        Assert.Equal(c.dtjh, c.hgjh)
+    End Sub
+
+    <Fact>
+    Public Sub J22_ReplanResumesAfterTheFinishedWorkshopAndKeepsLaterBasePlans()
+        TestDb.Init()
+        Departments()
+        Dim p As New ClsJiHua, jh As New ClsBan.struBanJh, jhBase As New ClsBan.struBanJh, all As New ClsBan.struBanJh
+        jh.jjjh = "2024-03-01 20:00"
+        jhBase.dtjh = "2024-03-02 10:00"
+        InTx(Sub(cmd)
+                 ' Machining done: copper from 20:00 (+2 h) but not before its base plan, engraving +3 h, chrome +1 h.
+                 p.getJhfg(cmd, "X", "011,0121,013,0122", "", "", "", jhBase, jh, "011", False)
+                 ' A workshop off the route: the whole route from the server time.
+                 p.getJhfg(cmd, "X", "011,0121,013,0122", "", "", "", New ClsBan.struBanJh, all, "", False)
+             End Sub)
+        Assert.Equal("2024-03-01 20:00", jh.jjjh)
+        Assert.Equal(#3/2/2024 10:00:00 AM#, CDate(jh.dtjh))
+        Assert.Equal(#3/2/2024 1:00:00 PM#, CDate(jh.ddjh))
+        Assert.Equal(#3/2/2024 2:00:00 PM#, CDate(jh.dljh))
+        Assert.InRange(CDate(all.jjjh), Now.AddMinutes(50), Now.AddMinutes(70))
+        Assert.Equal(2.0, (CDate(all.dtjh) - CDate(all.jjjh)).TotalHours)
     End Sub
 
     <Fact>
