@@ -147,6 +147,80 @@ Public Class PlanTests
         Assert.Equal(2.0, (CDate(all.dtjh) - CDate(all.jjjh)).TotalHours)
     End Sub
 
+    ''' <summary>A far-future 15 January 08:00 that no other test's dates reach, for reports over all plates.</summary>
+    Private Shared Function Window() As Date
+        Return New Date(2200 + New Random().Next(700), 1, 15, 8, 0, 0)
+    End Function
+
+    Private Shared Function Sql(ByVal d As Date) As String
+        Return "'" & d.ToString("yyyy-MM-dd HH:mm:ss") & "'"
+    End Function
+
+    ''' <summary>An in-production plate (product table) of kind bl with zs rollers due yf, and its progress row with the given plan columns.</summary>
+    Private Shared Function WipPlate(ByVal bl As String, ByVal zs As Integer, ByVal yf As Date, ByVal cols As String, ByVal vals As String) As String
+        Dim bh As String = "PL" & Uid()
+        Exec("insert into 生产_产品资料表(版号,版类,支数,状态,预付日期,State) values('" & bh & "','" & bl & "'," & zs & ",'在制'," & Sql(yf) & ",0)")
+        Exec("insert into 生产_生产进度表(版号,State" & cols & ") values('" & bh & "',0" & vals & ")")
+        Return bh
+    End Function
+
+    <Fact>
+    Public Sub J23_PlanLoadPerWorkshopAndWorkingDayCountsSmallPlatesHalf()
+        TestDb.Init()
+        ModCommon.strFinanceBeginDate = "26 08:00:00"
+        Dim d As Date = Window()
+        ' A working day starts at 08:00: 02:00 belongs to the day before.
+        Dim rq As Date = d.AddHours(18)
+        Assert.Equal(d, New ClsJiHua().NowToStandard(rq))
+        Assert.Equal(d, rq)
+        WipPlate("BZ00001", 4, d.AddHours(4), ",机加工计划", "," & Sql(d.AddHours(18)))
+        WipPlate("BL", 3, d.AddDays(1), ",机加工计划,电雕计划", "," & Sql(d.AddHours(25)) & "," & Sql(d.AddHours(12)))
+        WipPlate("BL", 5, d.AddDays(5), "", "")
+        ' Plans inside the day after strq: machining 4/2, engraving 3; the plate with no plan adds nothing.
+        Dim p As New ClsJiHua, zs() As Double = {0, 0}, zs2() As Double = {0, 0}, fb As Double
+        p.queryCjjh(d, {"011", "013"}, zs)
+        Assert.Equal(New Double() {2, 3}, zs)
+        p.queryJjJh(d, {"011", "013"}, zs2)
+        Assert.Equal(zs, zs2)
+        ' Due within the day, both ends included: 4/2 + 3.
+        p.queryCjjh(d, fb)
+        Assert.Equal(5.0, fb)
+        ' Machining load per working day from strq to edrq.
+        Dim day(2) As String, jj(2) As Double
+        p.queryJjJh(d, d.AddDays(2), day, jj)
+        Assert.Equal(New String() {CStr(d.Day), CStr(d.Day + 1), CStr(d.Day + 2)}, day)
+        Assert.Equal(New Double() {2, 3, 0}, jj)
+    End Sub
+
+    <Fact>
+    Public Sub J23_PlanVersusDoneFillsMonthAndDayBuckets()
+        TestDb.Init()
+        Dim d As Date = Window().Date
+        For Each r As String In New String() {"小版:10:5:36", "BL:7:10:64", "BL:3:54:"}
+            Dim f() As String = r.Split(":"c)
+            Exec("insert into 生产_产品资料主表(版号,版类,支数,预付日期,入库时间,State) values('PL" & Uid() & "','" & f(0) & "'," & f(1) & "," &
+                 Sql(d.AddDays(CInt(f(2)))) & "," & If(f(3) = "", "null", Sql(d.AddDays(CInt(f(3))))) & ",0)")
+        Next
+        ' Company: planned by due date, done by stock-in, 小版 half; month buckets labelled by their end month.
+        Dim p As New ClsJiHua, m(2) As String, jh(2) As Double, wc(2) As Double
+        p.queryCjJihua_Month({"公司"}, d, d.AddMonths(3), m, jh, wc)
+        Assert.Equal(New String() {"2", "3", "4"}, m)
+        Assert.Equal(New Double() {12, 3, 0}, jh)
+        Assert.Equal(New Double() {0, 5, 7}, wc)
+        ' One workshop: planned and done times of its completion records, day buckets labelled by their day.
+        Dim cj As String = "CJ" & Uid()
+        For Each r As String In New String() {"小版:4:10:33", "BL:3:34:36", "BL:9:90:"}
+            Dim f() As String = r.Split(":"c)
+            Exec("insert into 生产_车间完成记录表(车间,版号,版类,支数,计划时间,完成时间,State) values('" & cj & "','PL" & Uid() & "','" & f(0) & "'," & f(1) & "," &
+                 Sql(d.AddHours(CInt(f(2)))) & "," & If(f(3) = "", "null", Sql(d.AddHours(CInt(f(3))))) & ",0)")
+        Next
+        Dim dy(2) As String
+        p.queryCjJihua_Day({cj}, d, d.AddDays(3), dy, jh, wc)
+        Assert.Equal(New String() {"15", "16", "17"}, dy)
+        Assert.Equal(New Double() {2, 3, 0}, jh)
+        Assert.Equal(New Double() {0, 5, 0}, wc)
+    End Sub
+
     <Fact>
     Public Sub J24_TargetsAreAddedOnceAndUpdatedByWorkshopOrItemAndRange()
         TestDb.Init()
