@@ -245,9 +245,12 @@ Public Module EngineTranslate
     End Function
 
     Private Sub LowerLiterals(seq As List(Of Tok))
-        For Each t In seq
+        For i = 0 To seq.Count - 1
+            Dim t = seq(i)
             If t.Kind = TokKind.Str Then t.Value = AsciiLower(t.Value).TrimEnd(" "c)
             If t.Kind = TokKind.Group Then LowerLiterals(t.Items)
+            ' a parameter (name=@p) is lowered on the server side, as literals are here
+            If t.Kind = TokKind.Var Then seq(i) = New Tok(TokKind.Group, "") With {.Items = New List(Of Tok) From {New Tok(TokKind.Word, "lower"), New Tok(TokKind.Group, "") With {.Items = New List(Of Tok) From {t}}}}
         Next
     End Sub
 
