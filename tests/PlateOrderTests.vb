@@ -42,7 +42,7 @@ Public Class PlateOrderTests
         Dim b As struBan = ClsBan.getDefInstance().newBan(Nothing)
         b.banhao = bh : b.fenlei = fenlei : b.banlei = "BL-1" : b.guilei = "0" : b.zhshu = 3
         b.xh = "1;2，3" : b.yanse = "红,蓝" : b.llcc = "100,101,102" : b.chcc = "200,201,202"
-        b.pming = "测试品" : b.khming = "客户甲" : b.bchang = 600 : b.zhchang = 400 : b.libian = "5"
+        b.pming = "测试品" : b.khming = "1001" : b.bchang = 600 : b.zhchang = 400 : b.libian = "5"
         b.zuogaoqy = "做稿要求" : b.jgrqi = "2024-01-02 08:00:00" : b.sysTime = "2024-01-02 08:00:00"
         Return b
     End Function
@@ -124,7 +124,7 @@ Public Class PlateOrderTests
         Assert.Equal(3, q.zhshu)
         Assert.Equal(600.0, q.bchang)
         Assert.Equal("做稿要求", q.bangongyi.hg)
-        Assert.Equal("客户甲", cls.queryBanBasicInfo(bh).khming)
+        Assert.Equal("1001", cls.queryBanBasicInfo(bh).khming)
         Assert.Equal("1;2,3", cls.queryBanQc(bh).xh)
 
         Dim dept As String = NewKey("D")
@@ -169,7 +169,6 @@ Public Class PlateOrderTests
         Dim sql As String = ""
         InTx(Sub(cmd)
                  Dim b As struBan = NewOrder(bh, "")
-                 b.khming = "1"
                  ClsBan.getDefInstance().save(cmd, b)
                  sql = ClsBan.getDefInstance().getInsertSql(cmd, b, "张三")
                  Db().ExecuteNonQuery(cmd, sql)
