@@ -109,7 +109,7 @@ Partial Public Class ClsBan
             If Not IsDBNull(drow!重制) Then banstruct.chongzhi = CBool(drow!重制)
             If Not IsDBNull(drow!配版) Then banstruct.pb = CBool(drow!配版)
             If Not IsDBNull(drow!菜种版) Then banstruct.czb = CBool(drow!菜种版)
-            If Not IsDBNull(drow!接轴) Then banstruct.czb = CBool(drow!接轴)
+            If Not IsDBNull(drow!接轴) Then banstruct.jiezhou = CBool(drow!接轴)
             banstruct.djbm = Tools.GetTxt(drow!登记部门)
 
             banstruct.tdyy = Tools.GetTxt(drow!退镀原因)

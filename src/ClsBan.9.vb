@@ -138,7 +138,7 @@ Partial Public Class ClsBan
                 SBan.czb = CBool(drow("菜种版"))
             End If
             If Not IsDBNull(drow("接轴")) Then
-                SBan.czb = CBool(drow("接轴"))
+                SBan.jiezhou = CBool(drow("接轴"))
             End If
             SBan.djbm = DataBase.Tools.GetTxt(drow("登记部门"))
             SBan.tdyy = DataBase.Tools.GetTxt(drow("退镀原因"))

@@ -916,6 +916,7 @@ Partial Public Class TBan2_0
         Else
             strlist = "update sa_BanJPG set iJpgID = 1  where iBanID='" & QuoteSqlText(ban.banhao) & "'"
         End If
+        array.Add(strlist)
 
 
         conn = New SqlClient.SqlConnection

@@ -43,7 +43,7 @@ Public Class PlateOrderTests
         b.banhao = bh : b.fenlei = fenlei : b.banlei = "BL-1" : b.guilei = "0" : b.zhshu = 3
         b.xh = "1;2，3" : b.yanse = "红,蓝" : b.llcc = "100,101,102" : b.chcc = "200,201,202"
         b.pming = "测试品" : b.khming = "1001" : b.bchang = 600 : b.zhchang = 400 : b.libian = "5"
-        b.zuogaoqy = "做稿要求" : b.jgrqi = "2024-01-02 08:00:00" : b.sysTime = "2024-01-02 08:00:00"
+        b.zuogaoqy = "做稿要求" : b.czb = True : b.jgrqi = "2024-01-02 08:00:00" : b.sysTime = "2024-01-02 08:00:00"
         Return b
     End Function
 
@@ -107,8 +107,9 @@ Public Class PlateOrderTests
         Dim wb As String = NewKey("PW")
         Dim w As CBan2_0 = NewWebOrder(wb)
         Call New TBan2_0().saveban(w)
-        w.pming = "网上改" : w.bchang = 820
+        w.pming = "网上改" : w.bchang = 820 : w.tuzhi = "pics/000123.jpg"
         Assert.Equal(1, New TBan2_0().EditBan(w))
+        Assert.Equal("123", One("select iJpgID from sa_BanJPG where iBanID='" & wb & "'"))
         Dim wback As CBan2_0 = TBan2_0.GetBan(wb, "zh-CN")
         Assert.Equal(820.0, wback.bchang)
         Assert.Equal("网上改", One("select 品名 from 生产_产品资料表 where 版号='" & wb & "'"))
@@ -124,6 +125,7 @@ Public Class PlateOrderTests
         Assert.Equal(3, q.zhshu)
         Assert.Equal(600.0, q.bchang)
         Assert.Equal("做稿要求", q.bangongyi.hg)
+        Assert.True(q.czb)
         Assert.Equal("1001", cls.queryBanBasicInfo(bh).khming)
         Assert.Equal("1;2,3", cls.queryBanQc(bh).xh)
 
