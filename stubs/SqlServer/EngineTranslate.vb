@@ -622,6 +622,8 @@ Public Module EngineTranslate
             If t.Kind <> TokKind.Op OrElse Not (t.Text = "=" OrElse t.Text = "<>" OrElse t.Text = "!=" OrElse t.Text = ">" OrElse t.Text = "<" OrElse t.Text = ">=" OrElse t.Text = "<=") Then Continue For
             If k = 0 OrElse k + 1 >= seq.Count Then Continue For
             Dim a = seq(k - 1), b = seq(k + 1)
+            ' = and <> ignore trailing blanks (版号 = 'A1 ' finds A1)
+            If (t.Text = "=" OrElse t.Text = "<>") AndAlso b.Kind = TokKind.Str AndAlso b.Value IsNot Nothing AndAlso IsColumnRef(a) Then b = New Tok(TokKind.Str, b.Text, b.Value.TrimEnd(" "c)) : seq(k + 1) = b
             If b.Kind = TokKind.Str AndAlso IsColumnRef(a) AndAlso (k + 2 >= seq.Count OrElse Not IsArith(seq(k + 2))) Then
                 seq(k + 1) = FixLiteral(b, ColType(ctx, tables, a))
             ElseIf a.Kind = TokKind.Str AndAlso IsColumnRef(b) AndAlso (k < 2 OrElse Not IsArith(seq(k - 2))) Then
