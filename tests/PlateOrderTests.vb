@@ -85,6 +85,7 @@ Public Class PlateOrderTests
         Assert.Equal(1, New TBan2_0().saveban(NewWebOrder(wb)))
         Assert.Equal(3, Count("PRDIFD", wb, "IFD02"))
         Assert.Equal("网上品", One("select 品名 from 生产_产品资料主表 where 版号='" & wb & "'"))
+        Assert.Equal(1, ClsBan.getDefInstance().queryBan(wb).BanType)
     End Sub
 
     <Fact>
