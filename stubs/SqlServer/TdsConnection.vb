@@ -2,6 +2,7 @@
 ' RPCs, transaction-manager requests and attention, handed to the engine through the seam in Contract.vb.
 Imports System.Net.Sockets
 Imports System.Threading
+Imports System.Threading.Tasks
 
 Public Class TdsConnection
     Private Const PktBatch = 1, PktRpc = 3, PktAttention = 6, PktTransaction = 14, PktLogin7 = 16, PktPrelogin = 18
@@ -14,6 +15,11 @@ Public Class TdsConnection
     Private _loginDatabase As String
     Private _reportedDatabase As String
     Private _transactionId As Long
+    ' Messages read by ReadLoop; attention state shared with it.
+    Private ReadOnly _inbox As New System.Collections.Concurrent.BlockingCollection(Of Object())
+    Private ReadOnly _gate As New Object
+    Private _executing, _attention As Boolean
+    Private _cancel As Task
     Private Shared _transactionCounter As Long
 
     Public Sub New(client As TcpClient)
@@ -22,13 +28,64 @@ Public Class TdsConnection
         _io = New TdsPacketStream(client.GetStream()) With {.Spid = Interlocked.Increment(_nextSpid)}
     End Sub
 
-    Public Sub Run()
+    ''' <summary>Reads the client's messages on its own thread, so that an attention (cancel) is seen while a request runs.</summary>
+    Private Sub ReadLoop()
         Try
             Do
                 Dim type, status As Integer
                 Dim msg = _io.ReadMessage(type, status)
                 If msg Is Nothing Then Exit Do
-                If Trace Then Console.Error.WriteLine("[{0}] message type {1} status {2} length {3}", _io.Spid, type, status, msg.Length)
+                If type = PktAttention Then
+                    If Trace Then Console.Error.WriteLine("[{0}] attention at {1:HH:mm:ss.fff}, executing {2}", _io.Spid, Now, _executing)
+                    SyncLock _gate
+                        If _executing Then
+                            ' Stop the running statement; the request then ends with the attention acknowledgement.
+                            If Not _attention Then _attention = True : _cancel = Task.Run(AddressOf CancelStatement)
+                            Continue Do
+                        End If
+                    End SyncLock
+                End If
+                _inbox.Add(New Object() {type, status, msg})
+            Loop
+        Catch ex As Exception
+        Finally
+            _inbox.CompleteAdding()
+        End Try
+    End Sub
+
+    Private Sub CancelStatement()
+        Try
+            Using cn = DirectCast(DirectCast(_session.Connection, ICloneable).Clone(), NpgsqlConnection)
+                cn.Open()
+                Using cmd As New NpgsqlCommand("select pg_cancel_backend(@pid)", cn)
+                    cmd.Parameters.AddWithValue("pid", _session.Connection.ProcessID)
+                    Dim done = cmd.ExecuteScalar()
+                    If Trace Then Console.Error.WriteLine("[{0}] cancel backend {1}: {2}", _io.Spid, _session.Connection.ProcessID, done)
+                End Using
+            End Using
+        Catch ex As Exception
+            LogError(ex, "cancel")
+        End Try
+    End Sub
+
+    Private ReadOnly Property AttentionSeen As Boolean
+        Get
+            SyncLock _gate
+                Return _attention
+            End SyncLock
+        End Get
+    End Property
+
+    Public Sub Run()
+        Dim reader As New Thread(AddressOf ReadLoop) With {.IsBackground = True}
+        reader.Start()
+        Try
+            Do
+                Dim item As Object() = Nothing
+                If Not _inbox.TryTake(item, Timeout.Infinite) Then Exit Do
+                Dim type = CInt(item(0)), status = CInt(item(1))
+                Dim msg = DirectCast(item(2), Byte())
+                If Trace Then Console.Error.WriteLine("[{0}] message type {1} status {2} length {3} at {4:HH:mm:ss.fff}", _io.Spid, type, status, msg.Length, Now)
                 Select Case type
                     Case PktPrelogin : Prelogin()
                     Case PktLogin7 : If Not Login(msg) Then Exit Do
@@ -41,6 +98,9 @@ Public Class TdsConnection
                         If (status And TdsPacketStream.StatusResetSkipTran) <> 0 Then _session.BrowseMode = False : _session.FmtOnly = False
                         Dim r As New TdsReader(msg)
                         SkipAllHeaders(r)
+                        SyncLock _gate
+                            _executing = True
+                        End SyncLock
                         If type = PktBatch Then
                             Batch(r)
                         ElseIf type = PktRpc Then
@@ -48,6 +108,15 @@ Public Class TdsConnection
                         Else
                             TransactionRequest(r)
                         End If
+                        Dim attention As Boolean
+                        SyncLock _gate
+                            _executing = False : attention = _attention : _attention = False
+                        End SyncLock
+                        If attention Then
+                            _cancel?.Wait(5000)
+                            TdsSink.WriteDone(_io.Out, TdsSink.TokDone, TdsSink.DoneAttn, 0, 0)
+                        End If
+                        _io.Flush(True)
                     Case Else
                         Exit Do
                 End Select
@@ -185,9 +254,8 @@ Public Class TdsConnection
             ' still runs those after a failed statement, so the session must not stay in those modes.
             If sql.IndexOf("SET FMTONLY OFF", StringComparison.OrdinalIgnoreCase) >= 0 Then _session.FmtOnly = False
             If sql.IndexOf("SET NO_BROWSETABLE OFF", StringComparison.OrdinalIgnoreCase) >= 0 Then _session.BrowseMode = False
-            sink.Fail(ex, False)
+            sink.Fail(ex, False, AttentionSeen)
         End Try
-        _io.Flush(True)
     End Sub
 
     Private Sub Rpc(r As TdsReader)
@@ -227,12 +295,11 @@ Public Class TdsConnection
                 sink.Finish(more)
             Catch ex As Exception
                 LogError(ex, name)
-                sink.Fail(ex, False)
+                sink.Fail(ex, False, AttentionSeen)
                 Exit Do
             End Try
             If Not more Then Exit Do
         Loop
-        _io.Flush(True)
     End Sub
 
     ''' <summary>sp_executesql: the statement, the declarations (@a int, @b nvarchar(50) output, ...), then the values.</summary>
@@ -299,7 +366,6 @@ Public Class TdsConnection
             TdsSink.WriteError(w, ex)
             TdsSink.WriteDone(w, TdsSink.TokDone, TdsSink.DoneError, 0, 0)
         End Try
-        _io.Flush(True)
     End Sub
 
     Private Sub Begin()

@@ -85,9 +85,9 @@ Public Class TdsSink
     End Sub
 
     ''' <summary>Ends the reply with an error: ERROR, then DONE/DONEPROC with the error bit.</summary>
-    Public Sub Fail(ex As Exception, more As Boolean)
+    Public Sub Fail(ex As Exception, more As Boolean, Optional cancelled As Boolean = False)
         FlushPending()
-        WriteError(W, ex)
+        If Not cancelled Then WriteError(W, ex) ' a statement stopped by an attention reports no error
         WriteDone(W, If(_inRpc, TokDoneProc, TokDone), DoneError Or If(more, DoneMore, 0), 0, 0)
     End Sub
 
