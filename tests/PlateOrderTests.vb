@@ -81,8 +81,12 @@ Public Class PlateOrderTests
         Assert.Equal(3, Count("生产_辊位置表", bh))
         Assert.Equal(1, Count("版号表", bh) * Count("生产_生产进度表", bh))
 
-        Dim wb As String = NewKey("PW")
-        Assert.Equal(1, New TBan2_0().saveban(NewWebOrder(wb)))
+        Dim wb As String = NewKey("PW"), design As String = NewKey("SJ")
+        Exec("insert into PRD_SheJi(SheJi001,SheJi004) values('" & design & "','')")
+        Dim w As CBan2_0 = NewWebOrder(wb)
+        w.shejiName = design
+        Assert.Equal(1, New TBan2_0().saveban(w))
+        Assert.Equal(wb, One("select SheJi004 from PRD_SheJi where SheJi001='" & design & "'"))
         Assert.Equal(3, Count("PRDIFD", wb, "IFD02"))
         Assert.Equal("网上品", One("select 品名 from 生产_产品资料主表 where 版号='" & wb & "'"))
         Assert.Equal(1, ClsBan.getDefInstance().queryBan(wb).BanType)
