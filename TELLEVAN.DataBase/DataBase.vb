@@ -70,7 +70,7 @@ Public Class DataBase
     End Function
 
     Public Function GetDataTable(ByVal cmd As SqlCommand, ByVal sql As String) As DataTable
-        Dim dt As New DataTable
+        Dim dt As New DataTable("Table") ' named as Fill names a DataSet's first table: a DataView binds only a named table
         Using da As New SqlDataAdapter(Prepare(cmd, sql))
             da.Fill(dt)
         End Using

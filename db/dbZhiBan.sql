@@ -1340,8 +1340,6 @@ GO
 
 CREATE TABLE [片线发活规则表] (
     [姓名] nvarchar(100) NULL,
-    [系数合计] decimal(18,4) NULL,
-    [套数] int NULL,
     [出勤] int NULL,
     [类别] nvarchar(100) NULL,
     [版号] nvarchar(100) NULL
@@ -1778,8 +1776,6 @@ GO
 
 CREATE TABLE [生产_片线发活规则表] (
     [姓名] nvarchar(100) NULL,
-    [系数合计] decimal(18,4) NULL,
-    [套数] int NULL,
     [出勤] int NULL,
     [类别] nvarchar(100) NULL
 )
@@ -2223,7 +2219,12 @@ CREATE TABLE [记工_机加工] (
     [周长] decimal(18,4) NULL,
     [折算支数] decimal(18,4) NULL,
     [返工标志] int NULL,
-    [EqCode] nvarchar(100) NULL
+    [EqCode] nvarchar(100) NULL,
+    [版类] nvarchar(100) NULL,
+    [材料] nvarchar(100) NULL,
+    [定额] decimal(18,4) NULL,
+    [工资] decimal(18,4) NULL,
+    [id] int IDENTITY(1,1) NOT NULL PRIMARY KEY
 )
 GO
 
@@ -2266,7 +2267,10 @@ CREATE TABLE [记工表] (
     [小组] nvarchar(100) NULL,
     [多品种] int NULL,
     [槽号] nvarchar(100) NULL,
-    [EqCode] nvarchar(100) NULL
+    [EqCode] nvarchar(100) NULL,
+    [返工支数] decimal(18,4) NULL,
+    [提档次数] int NULL,
+    [id] int IDENTITY(1,1) NOT NULL PRIMARY KEY
 )
 GO
 
