@@ -82,7 +82,7 @@ Partial Public Class ClsBan
         dt = g_Data.GetDataTable(strSql)
         For i As Integer = 0 To dt.Rows.Count - 1
             Dim StrName As String = ClsEmployee.getBanGeWenNameByNum(GetTxt(dt.Rows(i)("版类")), "类别名称", Nothing)
-            If StrName = "BZ00001" Then
+            If StrName = "小版" Then
                 xiaoshu += GetNum(dt.Rows(i)("支数"))
             Else
                 daishu += GetNum(dt.Rows(i)("支数"))
@@ -103,7 +103,7 @@ Partial Public Class ClsBan
         dt = g_Data.GetDataTable(strSql)
         For i As Integer = 0 To dt.Rows.Count - 1
             Dim StrName As String = ClsEmployee.getBanGeWenNameByNum(GetTxt(dt.Rows(i)("版类")), "类别名称", Nothing)
-            If StrName = "BZ00001" Then
+            If StrName = "小版" Then
                 xiaoshu += GetNum(dt.Rows(i)("支数"))
             Else
                 daishu += GetNum(dt.Rows(i)("支数"))

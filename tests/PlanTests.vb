@@ -221,6 +221,97 @@ Public Class PlanTests
         Assert.Equal(New Double() {0, 5, 0}, wc)
     End Sub
 
+    ''' <summary>
+    ''' An in-production plate of category fl, class gl, kind bl with zs rollers 1100 x 500 due yf: its
+    ''' film at pw, and n rollers at gw (second position gw2).
+    ''' </summary>
+    Private Shared Function BoardPlate(ByVal fl As String, ByVal gl As String, ByVal bl As String, ByVal zs As Integer, ByVal yf As Date,
+                                       ByVal pw As String, ByVal gw As String, ByVal gw2 As String, ByVal n As Integer) As String
+        Dim bh As String = "PL" & Uid()
+        Exec("insert into 生产_产品资料表(版号,分类,归类,版类,支数,版长,周长,状态,预付日期,接稿日期,State) values('" & bh & "','" & fl & "','" & gl & "','" &
+             bl & "'," & zs & ",1100,500,'在制'," & Sql(yf) & ",getdate(),0)")
+        Exec("insert into 生产_生产进度表(版号,片位置,辊位置,State) values('" & bh & "','" & pw & "','" & gw & "',0)")
+        For i As Integer = 1 To n
+            Exec("insert into 生产_辊位置表(版号,序号,辊位置,辊位置2,State) values('" & bh & "','" & i & "','" & gw & "','" & gw2 & "',0)")
+        Next
+        Return bh
+    End Function
+
+    Private Shared Function Dazs(ByVal board() As ClsBan.StruscTj, ByVal xiangmu As String) As Double
+        Dim s As Double
+        For Each e As ClsBan.StruscTj In board
+            If e.xiangmu = xiangmu Then s += e.dazs
+        Next
+        Return s
+    End Function
+
+    <Fact>
+    Public Sub J25_BoardCountsRollersPerWorkshopAndFilmsPerPlaceSmallPlatesHalf()
+        TestDb.Init()
+        Dim fl As String = "FL" & Uid(), due As Date = Now.AddDays(2)
+        BoardPlate(fl, "0", "BL", 2, due, "009", "011", "", 2)
+        BoardPlate(fl, "1", "BZ00001", 2, due, "009", "011", "", 2)
+        BoardPlate(fl, "0", "BL", 3, due, "010", "", "", 0)
+        Dim cb As New ClsBan, board() As ClsBan.StruscTj = New ClsJiHua().tjQueryChejian(fl)
+        ' Rollers at 011: 2 large + 2 small count 3; converted 1100*500*4/5500.
+        Dim e As ClsBan.StruscTj = cb.getStruscTj(board, "011")
+        Assert.Equal({2.0, 2.0, 3.0, 400.0}, {e.dazs, e.xiaozs, e.zhzs, e.zhzs5500})
+        ' Films by place count the plate's rollers; the plate without rollers shows only there and in the total.
+        e = cb.getStruscTj(board, "009")
+        Assert.Equal({2.0, 2.0}, {e.dazs, e.xiaozs})
+        Assert.Equal(3.0, cb.getStruscTj(board, "010").dazs)
+        Assert.Equal(3.0, cb.getStruscTj(board, "雕前").zhzs)
+        Assert.Equal(6.0, cb.getStruscTj(board, "合计").zhzs)
+        Assert.Equal(0.0, cb.getStruscTj(board, "凹样辊").zhzs)
+        Assert.Equal("结束", board(Array.FindIndex(board, Function(x) x.xiangmu = "特急") + 1).xiangmu)
+
+        ' The rework board (class 2) by second position, workshop and place.
+        Dim fw As String = "FW" & Uid()
+        BoardPlate(fw, "2", "BL", 2, due, "016", "0110", "01212", 2)
+        board = New ClsJiHua().tjQueryChejianWF(fw)
+        Assert.Equal({2.0, 2.0, 2.0}, {cb.getStruscTj(board, "01212").dazs, cb.getStruscTj(board, "0110").dazs, cb.getStruscTj(board, "016").dazs})
+
+        ' The overdue board takes every category: a plate past its due time adds its 支数 at its workshop and place.
+        Dim before() As ClsBan.StruscTj = New ClsJiHua().tjQueryCjws("")
+        BoardPlate("FO" & Uid(), "0", "BL", 2, Now.AddDays(-1), "016", "0121", "", 2)
+        board = New ClsJiHua().tjQueryCjws("")
+        Assert.Equal(2.0, Dazs(board, "0121") - Dazs(before, "0121"))
+        Assert.Equal(2.0, Dazs(board, "016") - Dazs(before, "016"))
+    End Sub
+
+    <Fact>
+    Public Sub J26_OrdersReceivedFinishedAndLate()
+        TestDb.Init()
+        Dim u As String = Uid(), fl As String = "FL" & u, d As Date = Window().Date
+        Exec("insert into 生产_品种版类(类别编号,类别名称) values('XB" & u & "',N'小版')")
+        Exec("insert into sb_Department(cDeptCode,cDeptName,cFeeType,cFaCode) values('M" & u & "',N'市场" & u & "','LB0004',''),('O" & u & "',N'办事处" & u & "','LB0004','M" & u & "')")
+        ' kind, rollers, class, state, category, received, due, stocked (days after d)
+        For Each r As String In New String() {"XB" & u & ":4:0:入库:" & fl & ":1:5:7.5", "BL:2:1:在制:" & fl & ":2:9:", "BL:3:0:业务:" & fl & ":2:9:",
+                                              "BL:1:3:入库:" & fl & ":2:9:3", "BL:5:0:入库:FX:0:4:3", "BL:6:0:入库:FX:0::3"}
+            Dim f() As String = r.Split(":"c)
+            Exec("insert into 生产_产品资料主表(版号,版类,支数,归类,状态,分类,接稿日期,预付日期,入库时间,市场部,办事处,版长,周长,State) values('PL" & Uid() & "','" &
+                 f(0) & "'," & f(1) & ",'" & f(2) & "',N'" & f(3) & "','" & f(4) & "'," & Sql(d.AddDays(CDbl(f(5)))) & "," &
+                 If(f(6) = "", "null", Sql(d.AddDays(CDbl(f(6))))) & "," & If(f(7) = "", "null", Sql(d.AddDays(CDbl(f(7))))) & ",'M" & u & "','O" & u & "',1100,500,0)")
+        Next
+        ' Received (class 0/1, not 业务): 4 small + 2 large = 4; stocked: the 4 small = 2; days from
+        ' receipt to stock of plates stocked 4 to 1 days before the end: 6.5.
+        Dim sc() As ClsBan.StruscTj = New ClsBan().TjquerySc(d, d.AddDays(10), fl)
+        Assert.Equal({"接活", "入库", "周期"}, {sc(0).xiangmu, sc(1).xiangmu, sc(2).xiangmu})
+        Assert.Equal({2.0, 4.0, 4.0, 600.0}, {sc(0).dazs, sc(0).xiaozs, sc(0).hjzs, sc(0).zhzs5500})
+        Assert.Equal({0.0, 4.0, 2.0}, {sc(1).dazs, sc(1).xiaozs, sc(1).hjzs})
+        Assert.Equal(6.5, sc(2).hjzs)
+        ' Received per market department (class 3 left out): 9 rollers, 1100*500*9 mm2 = 4.95 m2.
+        Dim t As DataTable = New ClsJiHua().queryYeWuLh(d, d.AddDays(10), "分类='" & fl & "'", "市场部")
+        Assert.Equal(1, t.Rows.Count)
+        Assert.Equal({"市场" & u, "9", "4.95", "9.00"}, {CStr(t.Rows(0)("市场部")), CStr(t.Rows(0)("接版数")), CStr(t.Rows(0)("接版面积")), CStr(t.Rows(0)("标准版支数"))})
+        ' Late: stocked after the due time or without one; by market department, then by its offices.
+        For Each t In {New ClsJiHua().ShowYewuWq(1, "", d, d.AddDays(10)), New ClsJiHua().ShowYewuWq(2, "市场" & u, d, d.AddDays(10))}
+            Assert.Equal(1, t.Rows.Count)
+            Assert.Equal({"4", "2"}, {CStr(t.Rows(0)("总套数")), CStr(t.Rows(0)("误期数"))})
+        Next
+        Assert.Equal("办事处" & u, New ClsJiHua().ShowYewuWq(2, "市场" & u, d, d.AddDays(10)).Rows(0)("办事处"))
+    End Sub
+
     <Fact>
     Public Sub J24_TargetsAreAddedOnceAndUpdatedByWorkshopOrItemAndRange()
         TestDb.Init()
