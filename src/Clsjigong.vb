@@ -623,7 +623,7 @@ ByVal subcj As String) As Boolean
     Sub getTxpjxs(ByVal lb As String, ByRef Psum As Integer, ByRef xs As Double, ByRef Pj As Double)
         If lb = "上班" Then
             dt = g_Data.GetDataTable(" select 姓名,系数合计,套数 from 片线发活规则表 a left join " & _
-            " (select 图像,sum(图像系数) as 系数合计,count(*) as 套数 from   生产_产品资料表 left join 生产_生产进度表 b on " & _
+            " (select 图像,sum(图像系数) as 系数合计,count(*) as 套数 from   生产_产品资料表 a left join 生产_生产进度表 b on " & _
             " a.版号=b.版号 where 状态='在制' and b.片位置='制作部' and 图像系数>0   group by 图像 ) b on a.姓名=b.图像" & _
             " where 出勤=1 and 类别='图像'  order by 系数合计 desc ")
         ElseIf lb = "所有" Then

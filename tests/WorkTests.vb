@@ -135,6 +135,29 @@ Public Class WorkTests
     End Sub
 
     <Fact>
+    Public Sub Rises_CompanyWorkshopAndRushRatesInForceAreFoundForTheStepOrItsWorkshop()
+        Dim bh As String = NewPlate()
+        Dim gx As String = "G" & Uid()
+        Exec("insert into 记工_上浮设置表(工序,工序名称,上浮类别,上浮比例,状态,开始时间,结束时间) values('" & gx & "','" & gx & "','1',10,1,dateadd(day,-1,getdate()),dateadd(day,1,getdate()))")
+        Exec("insert into 记工_上浮设置表(工序,工序名称,上浮类别,上浮比例,状态,开始时间,结束时间) values('" & gx & "','" & gx & "','2',5,1,dateadd(day,-1,getdate()),dateadd(day,1,getdate()))")
+        Exec("insert into 记工_上浮设置表(工序,工序名称,上浮类别,上浮比例,状态,开始时间,结束时间) values('" & gx & "','" & gx & "','3',20,1,dateadd(day,-1,getdate()),dateadd(day,1,getdate()))")
+        Dim j As New Clsjigong
+        Dim own, viaCj, none As Clsjigong.struShangfu, tj0, tj1 As Double
+        InTx(Sub(cmd)
+                 j.ShangfuQuery(cmd, own, gx, Now)
+                 j.ShangfuQuery(cmd, viaCj, "X" & gx, Now, gx)
+                 j.ShangfuQuery(cmd, none, gx, Now.AddDays(2))
+                 j.ShowTejiSFbh(cmd, bh, gx, Now, tj0)
+                 cmd.CommandText = "update 生产_生产进度表 set 特急='1' where 版号='" & bh & "'" : cmd.ExecuteNonQuery()
+                 j.ShowTejiSFbh(cmd, bh, "X" & gx, Now, tj1, gx)
+             End Sub)
+        Assert.Equal({0.1D, 0.05D}, {own.gsshangfu, own.cjshangfu})
+        Assert.Equal({0.1D, 0.05D}, {viaCj.gsshangfu, viaCj.cjshangfu})
+        Assert.False(none.flage)
+        Assert.Equal({0.0, 0.2}, {tj0, tj1})
+    End Sub
+
+    <Fact>
     Public Sub PxGxValide_TellMissingStoppedMisplacedAndPresentPlates()
         Dim bh As String = NewPlate("013", "014")
         Dim j As New Clsjigong
@@ -202,21 +225,24 @@ Public Class WorkTests
     End Sub
 
     <Fact>
-    Public Sub GetHgpjxs_AddsADrafterOnDutyWithTheCoefficientsOfHisPlates()
+    Public Sub DrafterAndImageLoad_AddAWorkerOnDutyWithTheCoefficientsOfHisPlates()
         TestDb.Init()
         Dim j As New Clsjigong
-        Dim n0, n1 As Integer, xs0, xs1, pj As Double
-        j.getHgpjxs("上班", n0, xs0, pj)
-        Dim name As String = "H" & Uid()
-        Exec("insert into 生产_片线发活规则表(姓名,出勤,类别) values('" & name & "',1,'画稿')")
-        For Each x As String In New String() {"1.5", "2"}
-            Dim bh As String = NewPlate()
-            Exec("update 生产_生产进度表 set 片位置='片子线',画稿='" & name & "',画稿系数=" & x & " where 版号='" & bh & "'")
+        ' 画稿: plates on the film line (片子线); 图像: plates at 制作部
+        For Each k As String() In New String()() {New String() {"生产_片线发活规则表", "画稿", "片子线"}, New String() {"片线发活规则表", "图像", "制作部"}}
+            Dim n0, n1 As Integer, xs0, xs1, pj As Double
+            If k(1) = "画稿" Then j.getHgpjxs("上班", n0, xs0, pj) Else j.getTxpjxs("上班", n0, xs0, pj)
+            Dim name As String = "H" & Uid()
+            Exec("insert into " & k(0) & "(姓名,出勤,类别) values('" & name & "',1,'" & k(1) & "')")
+            For Each x As String In New String() {"1.5", "2"}
+                Dim bh As String = NewPlate()
+                Exec("update 生产_生产进度表 set 片位置='" & k(2) & "'," & k(1) & "='" & name & "'," & k(1) & "系数=" & x & " where 版号='" & bh & "'")
+            Next
+            If k(1) = "画稿" Then j.getHgpjxs("上班", n1, xs1, pj) Else j.getTxpjxs("上班", n1, xs1, pj)
+            Assert.Equal(n0 + 1, n1)
+            Assert.Equal(3.5, xs1 - xs0, 6)
+            Assert.Equal(Int(xs1 / n1 * 100) / 100, pj)
         Next
-        j.getHgpjxs("上班", n1, xs1, pj)
-        Assert.Equal(n0 + 1, n1)
-        Assert.Equal(3.5, xs1 - xs0, 6)
-        Assert.Equal(Int(xs1 / n1 * 100) / 100, pj)
     End Sub
 
     ' ---------------- J31 ----------------
