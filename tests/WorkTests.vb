@@ -310,6 +310,24 @@ Public Class WorkTests
     End Sub
 
     <Fact>
+    Public Sub EditAndDeleteRegular_WriteTheChangedRuleTableBack()
+        TestDb.Init()
+        Dim cj As String = "R" & Uid()
+        Exec("insert into 工资折算规则表(车间,首字符,折算表达式) values('" & cj & "','A','1.5')")
+        Exec("insert into 工资折算规则表(车间,首字符,折算表达式) values('" & cj & "','A','2')")
+        Dim r As New ClsRegular(cj)
+        Assert.Equal(2, r.getChildArray("A"))
+        Dim first As DataRow = r.moveFirst(r.subRegularArray)
+        first("折算表达式") = "x"
+        Assert.False(r.editRegular(first, r.theRegularTbl))
+        first("折算表达式") = "3"
+        Assert.True(r.editRegular(first, r.theRegularTbl))
+        Assert.True(r.deleteRegular(r.nextRow(first, r.subRegularArray), r.subRegularArray, r.theRegularTbl))
+        Assert.Equal("3", One("select string_agg(折算表达式,',') from 工资折算规则表 where 车间='" & cj & "'"))
+        Assert.Equal(1, r.subRegularArray.Count)
+    End Sub
+
+    <Fact>
     Public Sub ExecuteSql_GivesOneWithoutAMatchingRuleAndZeroWithoutAPlate()
         TestDb.Init()
         Dim cj As String = "R" & Uid()
