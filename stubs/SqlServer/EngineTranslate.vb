@@ -409,6 +409,12 @@ Public Module EngineTranslate
                 End If
                 i += 1 : Continue While
             End If
+            ' agg(x, sep) WITHIN GROUP (ORDER BY y) -> agg(x, sep ORDER BY y)
+            If t.IsWord("within") AndAlso nxt IsNot Nothing AndAlso nxt.IsWord("group") AndAlso i + 2 < seq.Count AndAlso
+                    seq(i + 2).Kind = TokKind.Group AndAlso r.Count > 0 AndAlso r.Last().Kind = TokKind.Group Then
+                r.Last().Items.AddRange(Transform(seq(i + 2).Items, ctx, False))
+                i += 3 : Continue While
+            End If
             ' SQL Server sorts NULL lowest: last when descending, first when ascending
             If t.IsWord("desc") OrElse t.IsWord("asc") Then
                 r.Add(t) : r.Add(Raw(If(t.IsWord("desc"), "nulls last", "nulls first"))) : i += 1 : Continue While

@@ -254,7 +254,7 @@ Public Module TdsTypes
     Public Sub WriteDecimal(w As TdsBuffer, v As Decimal, precision As Integer, scale As Integer)
         Dim scaledValue = Decimal.Round(v, Math.Min(scale, 28), MidpointRounding.AwayFromZero)
         Dim bits = Decimal.GetBits(scaledValue)
-        Dim mant As BigInteger = (New BigInteger(CUInt(bits(2))) << 64) Or (New BigInteger(CUInt(bits(1))) << 32) Or New BigInteger(CUInt(bits(0)))
+        Dim mant As BigInteger = (New BigInteger(CUInt(bits(2) And &HFFFFFFFFL)) << 64) Or (New BigInteger(CUInt(bits(1) And &HFFFFFFFFL)) << 32) Or New BigInteger(CUInt(bits(0) And &HFFFFFFFFL))
         Dim valueScale = (bits(3) >> 16) And &HFF
         mant *= BigInteger.Pow(10, scale - valueScale)
         Dim size = If(precision <= 9, 4, If(precision <= 19, 8, If(precision <= 28, 12, 16)))
