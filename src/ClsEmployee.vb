@@ -132,7 +132,7 @@ Public Class ClsEmployee
 
         ' Returns only people with 在职状态 = 1 and cPerFeature49 = 0, whose department is among those
         ' the function returns for this code.
-        oneString = "SELECT cPerFeature1, cPerFeature2,cPerFeature13,cPerFeature16 as 学历,cPerFeature3 as 性别 ,cPerFeature26 as 在职状态 FROM sb_Person WHERE (cPerFeature28 IN (select [cDeptCode] from dbo.[TELLEVAN_fn_GetChildDepartments]('','" & SqlText(chejianNum) & "',1))) and cPerFeature49=0 and   cPerFeature26=1"
+        oneString = "SELECT cPerFeature1, cPerFeature2,cPerFeature13,cPerFeature16 as 学历,cPerFeature3 as 性别 ,cPerFeature26 as 在职状态,cPerFeature27,cPerFeature28,cPerFeature29 FROM sb_Person WHERE (cPerFeature28 IN (select [cDeptCode] from dbo.[TELLEVAN_fn_GetChildDepartments]('','" & SqlText(chejianNum) & "',1))) and cPerFeature49=0 and   cPerFeature26=1"
 
         theTable = g_Data.GetDataTable(oneString)
         Return theTable
@@ -715,12 +715,12 @@ Public Class ClsEmployee
         For i = 0 To dt.Rows.Count - 1
             Dim theRen As DataRow = dt.Rows(i)
             Dim theAdded As New ClsRenInformation()
-            theAdded.employeeNum = Tools.GetTxt(theRen("员工编号"))
-            theAdded.employeeName = Tools.GetTxt(theRen("员工姓名"))
-            theAdded.employeeTelephone = Tools.GetTxt(theRen("手机号码"))
-            theAdded.bumenName = Tools.GetTxt(theRen("隶属部门"))
-            theAdded.bumenNum = Tools.GetTxt(theRen("部门编号"))
-            theAdded.employeeZhiWu = Tools.GetTxt(theRen("职务"))
+            theAdded.employeeNum = Tools.GetTxt(theRen("cPerFeature1"))
+            theAdded.employeeName = Tools.GetTxt(theRen("cPerFeature2"))
+            theAdded.employeeTelephone = Tools.GetTxt(theRen("cPerFeature13"))
+            theAdded.bumenName = Tools.GetTxt(theRen("cPerFeature27"))
+            theAdded.bumenNum = Tools.GetTxt(theRen("cPerFeature28"))
+            theAdded.employeeZhiWu = Tools.GetTxt(theRen("cPerFeature29"))
             theAdded.employeeState = Tools.GetTxt(theRen("在职状态"))
             oneArray.Add(theAdded)
         Next
