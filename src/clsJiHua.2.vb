@@ -115,7 +115,7 @@ Partial Public Class ClsJiHua
         If cj <> "0091" Then
             ' The column name is the department's name plus 计划, so renaming a department changes
             ' which column is written.
-            Tools.SetTxtValue(getDepCNName(cj) & "计划", getJh(cj, b))
+            Tools.SetTxtValue(getDepCNName(cj) & "计划", getJh(getDepCNName(cj), b))
             strSql = Tools.ComposetoStr("update", "生产_生产进度表", "版号='" & Replace(banhao, "'", "''") & "'")
             cmd.CommandText = strSql
             cmd.ExecuteNonQuery()

@@ -147,6 +147,31 @@ Public Class PlanTests
         Assert.Equal(2.0, (CDate(all.dtjh) - CDate(all.jjjh)).TotalHours)
     End Sub
 
+    <Fact>
+    Public Sub J22_WorkshopLeadTimeFollowsPlateTypeAndKind()
+        TestDb.Init()
+        Departments()
+        Dim bh As String = "PL" & Uid(), p As New ClsJiHua, b As New struBan With {.banlei = "包装版", .guilei = "新制"}
+        Exec("insert into 生产_生产进度表(版号,State) values('" & bh & "',0)")
+        Dim hours As Func(Of Double) = Function() CDate(One("select 镀铜计划 from 生产_生产进度表 where 版号='" & bh & "'")).Subtract(ClsCommon.GetServerTime()).TotalHours
+        ' Copper plating (0121) from now: packaging plates 6 h, revised 5 h, rework 4 h; kinds not listed 4 h.
+        For Each c As String In New String() {"包装版::6", "包装版:改版:5", "包装版:改版:4:fg", "特版::4"}
+            Dim f() As String = c.Split(":"c)
+            b.banlei = f(0)
+            b.guilei = f(1)
+            b.zt.fgbzhi = (f.Length > 3)
+            InTx(Sub(cmd) p.setCjjh(cmd, bh, "0121", b))
+            Assert.InRange(hours(), CDbl(f(2)) - 0.05, CDbl(f(2)) + 0.01)
+        Next
+        ' A given plan time goes to the workshop's column, and prepress (010) keeps its own.
+        InTx(Sub(cmd)
+                 p.setCjjh(cmd, bh, "0121", #3/2/2024 8:00:00 AM#)
+                 p.setCjjh(cmd, bh, "010", #3/1/2024 6:00:00 PM#)
+             End Sub)
+        Assert.Equal(#3/2/2024 8:00:00 AM#, CDate(One("select 镀铜计划 from 生产_生产进度表 where 版号='" & bh & "'")))
+        Assert.Equal(#3/1/2024 6:00:00 PM#, CDate(One("select gzzhjhua from 生产_生产进度表 where 版号='" & bh & "'")))
+    End Sub
+
     ''' <summary>A far-future 15 January 08:00 that no other test's dates reach, for reports over all plates.</summary>
     Private Shared Function Window() As Date
         Return New Date(2200 + New Random().Next(700), 1, 15, 8, 0, 0)
