@@ -174,7 +174,7 @@ Public Class PlanTests
 
     ''' <summary>A far-future 15 January 08:00 that no other test's dates reach, for reports over all plates.</summary>
     Private Shared Function Window() As Date
-        Return New Date(2200 + New Random().Next(700), 1, 15, 8, 0, 0)
+        Return New Date(3000 + New Random(Guid.NewGuid().GetHashCode()).Next(6000), 1, 15, 8, 0, 0)
     End Function
 
     Private Shared Function Sql(ByVal d As Date) As String
