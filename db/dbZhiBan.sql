@@ -722,7 +722,7 @@ GO
 CREATE TABLE [sb_Person] (
     [cPerFeature2] nvarchar(100) NULL,
     [cPerFeature1] nvarchar(100) NULL,
-    [cPerFeature26] int NULL,
+    [cPerFeature26] nvarchar(100) NULL,
     [cPerFeature49] int NULL,
     [cPerFeature28] nvarchar(100) NULL,
     [cPerFeature13] nvarchar(100) NULL,

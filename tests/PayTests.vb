@@ -98,6 +98,29 @@ Public Class PayTests
     End Sub
 
     <Fact>
+    Public Sub J34_WorkshopSheetIsFilledFromWorkQualityAndAppraisals()
+        TestDb.Init()
+        Dim u As String = Uniq(), w As String = "W" & u, m As String = Month(), day1 As Date = CDate(m & "-1")
+        AddTree(u)
+        AddPerson("A" & u, "甲" & u, w, "1", 1)
+        AddPerson("B" & u, "乙" & u, w, "1", 1)
+        Exec("insert into 记工表 (时间,车间,工序,员工编号,姓名,记工合计,支数) values (@p0,@p1,@p1,@p2,@p3,12.5,3)", day1.AddDays(3), w, "A" & u, "甲" & u)
+        Exec("insert into 质管 (版号,责任车间,输入部门,部门编号,责任人,出错支数,罚款,返工类别,返工日期,State) values (@p0,@p1,@p1,@p1,@p2,2,30,'1',@p3,0)", "B" & u, w, "A" & u, day1.AddDays(4))
+        For Each k As Object() In {New Object() {"罚" & u, -50}, New Object() {"奖" & u, 30}, New Object() {"外" & u, 99}}
+            Exec("insert into 考核 (日期,考核类型,被考核人,被考核人编号,被考核人部门,奖罚) values (@p0,@p1,@p2,@p3,@p4,@p5)", day1.AddDays(4), k(0), "甲" & u, "A" & u, w, k(1))
+        Next
+        Exec("insert into 工资考核对应表 (车间,工资考核对应项) values (@p0,@p1)", w, "车间奖罚=罚" & u & "+奖" & u & ";工资系数=无" & u)
+        Dim pay As New ClsPay
+        pay.creatGzBB(w, m)
+        Dim tbl As DataTable = pay.importParameter(pay.showGzBB_ZhiBiao(w, m & "-1"), w, m)
+        Dim a As DataRow = tbl.Select("员工编号='A" & u & "'").Single(), b As DataRow = tbl.Select("员工编号='B" & u & "'").Single()
+        ' work, quality, appraisals mapped by the workshop's setting (type 外 is not mapped); with no appraisal
+        ' of its types the coefficient is 1, any other item 0
+        Assert.Equal("12.5|3|2|30|-20|1", String.Join("|", {"记工数", "生产支数", "返工支数", "返工罚款", "车间奖罚", "工资系数"}.Select(Function(c) CDec(a(c)).ToString("0.##"))))
+        Assert.Equal("0|0|0|1", String.Join("|", {"记工数", "返工支数", "车间奖罚", "工资系数"}.Select(Function(c) CDec(b(c)).ToString("0.##"))))
+    End Sub
+
+    <Fact>
     Public Sub J34_ManagersSheetIsFilledFromBonusAppraisalsAndFormulas()
         TestDb.Init()
         Dim u As String = Uniq(), w As String = "W" & u, m As String = Month(), riqi As String = m & "-1", day1 As Date = CDate(riqi)
