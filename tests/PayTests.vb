@@ -153,20 +153,22 @@ Public Class PayTests
         AddPerson("A" & u, "甲" & u, w, "1", 1)
         AddPerson("B" & u, "乙" & u, w & "1", "1", 1)
         For Each f As String() In {New String() {w, "工资定额", "300*2"}, New String() {w & "1", "工资定额", "100+5"}, New String() {w, "非生产工资", "车间奖罚+补助"},
-                                   New String() {w, "补助", "200"}, New String() {w, "生产工资", "记工数*80"}, New String() {w, "应发工资", "1"}}
+                                   New String() {w, "补助", "200"}, New String() {w, "生产工资", "记工数*80"}, New String() {w, "应发工资", "1"}, New String() {w, "其它工资", "其它工资+1"}}
             Exec("insert into 工资项目公式表 (车间,工资项目,项目公式) values (@p0,@p1,@p2)", f(0), f(1), f(2))
         Next
         Dim pay As New ClsPay
         pay.creatGzBB(w, m)
         Dim tbl As DataTable = pay.showGzBB_ZhiBiao(w, m & "-1")
         Dim a As DataRow = tbl.Select("员工编号='A" & u & "'").Single(), b As DataRow = tbl.Select("员工编号='B" & u & "'").Single()
-        a("记工数") = 12.5 : a("车间奖罚") = -20
+        a("记工数") = 12.5 : a("车间奖罚") = -20 : a("其它工资") = 5
         pay.useFormula(tbl, w)
         ' 工资定额 through the calculator, a sub-department's own formula for its rows; then 生产工资 12.5*80,
         ' 非生产工资 -20+200 and 应发工资, always 生产工资+非生产工资 whatever its own formula says
         Assert.Equal("600|105", CDec(a("工资定额")).ToString("0") & "|" & CDec(b("工资定额")).ToString("0"))
         Assert.Equal("1000|180|1180", String.Join("|", {"生产工资", "非生产工资", "应发工资"}.Select(Function(c) CDec(a(c)).ToString("0"))))
         Assert.Equal("0|200|200", String.Join("|", {"生产工资", "非生产工资", "应发工资"}.Select(Function(c) CDec(b(c)).ToString("0"))))
+        ' an item in its own formula is no dependency: it is worked out once from the value it had
+        Assert.Equal("6|1", CDec(a("其它工资")).ToString("0") & "|" & CDec(b("其它工资")).ToString("0"))
         Assert.False(tbl.Columns.Contains("临时应发工资"))
     End Sub
 
