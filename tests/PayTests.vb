@@ -278,6 +278,21 @@ Public Class PayTests
     End Sub
 
     <Fact>
+    Public Sub J36_GeneralRuleTakesTheBandOfAllCollections()
+        TestDb.Init()
+        Dim u As String = Uniq(), zhou As String = "周" & u, r As New Random(Guid.NewGuid().GetHashCode())
+        Dim s As Date = New Date(2100 + r.Next(800), 1 + r.Next(12), 1), e As Date = s.AddDays(20)
+        Exec("insert into 权限_客户管理表 (客户名称) values (@p0)", "客户" & u)
+        Dim khId As String = One("select max(id) from 权限_客户管理表 where 客户名称=@p0", "客户" & u)
+        Exec("insert into 工资业务提成规则表 (业务员,客户名称,下限,上限,百分比) values (@p0,'',0,5000,1),(@p0,'',5000,50000,3)", zhou)
+        Exec("insert into 回款表 (业务员,客户名称,回款金额,回款日期) values (@p0,@p1,4000,@p2),(@p0,@p3,2000,@p2)", zhou, khId, s.AddDays(2), CStr(CInt(khId) + 1))
+        ' Rules with no customer only: 4000 + 2000 from two customers fall together in the 5000-50000 band, at 3%.
+        Dim funds As DataTable = New ClsPay().getFunds(New ArrayList From {zhou}, s, e)
+        Assert.Equal(6000.0, funds.Rows(0)("回款金额"))
+        Assert.Equal(180.0, CDbl(funds.Rows(0)("回款提成")), 3)
+    End Sub
+
+    <Fact>
     Public Sub J37_AppraisalsAreRecordedSummedAndFoundBySupervisor()
         TestDb.Init()
         Dim u As String = Uniq(), w As String = "W" & u, m As String = Month(), d As Date = CDate(m & "-1").AddDays(3)
