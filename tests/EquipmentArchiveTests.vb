@@ -4,14 +4,6 @@ Imports System.IO
 ' documents and summaries, consumption quotas and plating formulas, users' FTP settings.
 Public Class EquipmentArchiveTests
 
-    Private Shared Function Uniq() As String
-        Return NumberingTests.Uniq()
-    End Function
-
-    Private Shared Sub Exec(ByVal sql As String, ByVal ParamArray values() As Object)
-        NumberingTests.Exec(sql, values)
-    End Sub
-
     Private Shared Function One(ByVal sql As String, ByVal key As String) As Object
         Using cn As New SqlConnection(g_Data.ConnectionString), cmd As New SqlCommand(sql, cn)
             cmd.Parameters.AddWithValue("@p0", key)
@@ -19,18 +11,6 @@ Public Class EquipmentArchiveTests
             Return cmd.ExecuteScalar()
         End Using
     End Function
-
-    ''' <summary>Runs work on a command in a transaction of its own connection, as the forms do, and commits.</summary>
-    Private Shared Sub InTx(ByVal work As Action(Of SqlCommand))
-        Using cn As New SqlConnection(g_Data.ConnectionString)
-            cn.Open()
-            Using tx As SqlTransaction = cn.BeginTransaction(), cmd As SqlCommand = cn.CreateCommand()
-                cmd.Transaction = tx
-                work(cmd)
-                tx.Commit()
-            End Using
-        End Using
-    End Sub
 
     ''' <summary>Two people (codes R/H & u, names 档/稿 & u), a customer and a bag of plate "DA" & u filed at rdsj.</summary>
     Private Shared Function NewBag(ByVal u As String, ByVal rdsj As Date) As struArchives
@@ -55,7 +35,7 @@ Public Class EquipmentArchiveTests
         Exec("insert into 设备表 (厂内编号,设备名称) values (@p0,@p1)", no, name)
         Dim sb As New ClsEqu.SheBei With {.cnbh = no, .name = name, .xh = "CK6140", .rctime = #3/5/2024#, .ksjtsj = #4/1/2024#,
             .usedcj = "C" & u, .sbnow = "1", .yuanzhi = 52000D, .czl = 0.05D}
-        InTx(Sub(cmd) e.UpDateSB(cmd, sb))
+        InTx(g_Data, Sub(cmd) e.UpDateSB(cmd, sb))
         Dim row As DataRow = e.SearchSB("车间", name, "C" & u).Rows.Cast(Of DataRow).Single()
         Assert.Equal("CK6140", row("型号"))
         Assert.Equal(#3/5/2024#, row("入厂时间"))
@@ -79,12 +59,12 @@ Public Class EquipmentArchiveTests
         Exec("insert into sb_Person (cPerFeature1,cPerFeature2) values (@p0,@p1)", "W" & u, "修" & u)
         Dim wx As New ClsEqu.WX With {.name = "车床", .cnbh = no, .usedcj = "C" & u, .wxtime = #3/10/2031 9:00:00 AM#, .rwlx = "1",
             .gzxx = "主轴异响", .bzren = "B" & u, .wxren = "修" & u, .rwapren = "A" & u, .wc = "0", .ys = "0"}
-        InTx(Sub(cmd) e.AddWX(cmd, wx))
+        InTx(g_Data, Sub(cmd) e.AddWX(cmd, wx))
         Dim open As DataRow = e.SearchWX().Select(mine).Single()
         Assert.Equal("修" & u, open("维修人"))
         Assert.Empty(e.SearchCJWXWC("C" & u).Rows)
         wx.ID = CStr(open("ID")) : wx.wc = "1" : wx.wctime = #3/11/2031 3:00:00 PM# : wx.wxjl = "换轴承"
-        InTx(Sub(cmd) e.WXWC(cmd, wx, "1"))
+        InTx(g_Data, Sub(cmd) e.WXWC(cmd, wx, "1"))
         Assert.Empty(e.SearchWX().Select(mine))
         Assert.Equal("换轴承", e.SearchWX(#3/20/2031#).Select(mine).Single()("维修记录"))
         Assert.Empty(e.SearchWX(#4/1/2031#).Select(mine))
@@ -92,7 +72,7 @@ Public Class EquipmentArchiveTests
         ' Completed but not accepted: the workshop's list shows it until 验收 is written.
         Assert.Single(e.SearchCJWXWC("C" & u).Rows)
         wx.ys = "1" : wx.ysjg = "合格" : wx.ystime = "2031-03-12 08:00"
-        InTx(Sub(cmd) e.WXWC(cmd, wx, "2"))
+        InTx(g_Data, Sub(cmd) e.WXWC(cmd, wx, "2"))
         Assert.Empty(e.SearchCJWXWC("C" & u).Rows)
         Assert.Equal("合格", One("select 验收结果 from 维修 where 厂内编号=@p0", no))
         Assert.Equal("换轴承", One("select 维修记录 from 维修 where 厂内编号=@p0", no))
@@ -210,24 +190,24 @@ Public Class EquipmentArchiveTests
         Dim sf As New ClsPopedomManage.SturctFile With {.fileType = "通知", .fileName = "通知" & u, .filecon = {0, 255, 13, 10}, .filetime = "2024-03-05",
             .filedep = "办公室", .zxdw = "一车间", .csdw = "", .bsdw = "", .spr = "王", .zt = "待审", .hz = ".txt", .userName = "u", .qcr = "",
             .shr = "", .pzr = "", .endTime = "2025-03-05"}
-        InTx(Sub(cmd) Assert.Equal(1, pm.AddFile(cmd, sf)))
+        InTx(g_Data, Sub(cmd) Assert.Equal(1, pm.AddFile(cmd, sf)))
         Dim doc As DataRow = pm.SelectFile(mine).Tables(0).Rows(0)
         sf.id = CInt(doc("id")) : sf.zt = "已发布"
-        InTx(Sub(cmd) pm.UpdateFile(cmd, sf))
+        InTx(g_Data, Sub(cmd) pm.UpdateFile(cmd, sf))
         sf.zt = "作废" : sf.zxdw = "二车间" : sf.zxRol = "车间主任" : sf.endTime = "2026-01-01"
-        InTx(Sub(cmd) pm.ModFile(cmd, sf))
+        InTx(g_Data, Sub(cmd) pm.ModFile(cmd, sf))
         doc = pm.SelectFile(mine).Tables(0).Rows(0)
         Assert.Equal("已发布", doc("文件当前状态"))
         Assert.Equal("二车间", doc("执行单位"))
         Assert.Equal(#1/1/2026#, doc("终止日期"))
-        InTx(Sub(cmd) pm.FileDele(cmd, CStr(sf.id)))
+        InTx(g_Data, Sub(cmd) pm.FileDele(cmd, CStr(sf.id)))
         Assert.Empty(pm.SelectFile(mine).Tables(0).Rows)
 
         Exec("insert into sb_NormalType (cCode,cType,cText) values (@p0,'zhongjieType',N'月度总结')", "Z" & u)
         Dim ss As New ClsFileMannage.StructSum With {.Dtime = "2024-03-31", .sumType = "Z" & u, .sumNumber = "S" & u, .sumName = "张",
             .sumM = "三月" & u, .sumCon = {1, 0, 2, 254}, .sumHz = ".doc", .rol = "员工"}
         Assert.Equal(1, fm.AddSum(ss))
-        InTx(Sub(cmd) Assert.Equal(1, pm.AddSum(cmd, New ClsPopedomManage.StructSum With {.Dtime = "2024-04-30", .sumType = "Z" & u,
+        InTx(g_Data, Sub(cmd) Assert.Equal(1, pm.AddSum(cmd, New ClsPopedomManage.StructSum With {.Dtime = "2024-04-30", .sumType = "Z" & u,
             .sumNumber = "S" & u, .sumName = "张", .sumM = "四月" & u, .sumCon = {9}, .sumHz = ".doc", .rol = "员工"})))
         Dim sm As DataRow = pm.SelectSum("总结人编号='S" & u & "'").Tables(0).Rows(0)
         Assert.Equal("月度总结", sm("类型"))
@@ -240,11 +220,11 @@ Public Class EquipmentArchiveTests
         Assert.Equal(ss.sumCon, File.ReadAllBytes(base & "\temp\三月" & u & ".doc"))
         File.Delete(base & "\temp\三月" & u & ".doc")
         Assert.Equal(2, pm.SelectSum("总结人编号='S" & u & "'").Tables(0).Rows.Count)
-        InTx(Sub(cmd) pm.DeleSum(cmd, CStr(sm("ID"))))
+        InTx(g_Data, Sub(cmd) pm.DeleSum(cmd, CStr(sm("ID"))))
         Assert.Equal("四月" & u, pm.SelectSum("总结人编号='S" & u & "'").Tables(0).Rows.Cast(Of DataRow).Single()("总结名称"))
 
         Dim xd As New ClsPopedomManage.xd With {.rq = #3/15/2024 10:00:00 AM#, .xm = "安全培训" & u, .f = "先断电再检修", .name = "张", .number = "S" & u}
-        InTx(Sub(cmd) pm.AddXD(cmd, xd))
+        InTx(g_Data, Sub(cmd) pm.AddXD(cmd, xd))
         Assert.Equal("先断电再检修", pm.SearchXD(#3/15/2024#, #3/16/2024#).Select("培训项目='安全培训" & u & "'").Single()("学习心得"))
     End Sub
 
@@ -257,7 +237,7 @@ Public Class EquipmentArchiveTests
         Exec("insert into sb_NormalType (cCode,cType,cText) values (@p0,'dingeFangShi',N'按面积')", "M" & u)
         Dim q As New ClsPopedomManage.StructCLDE With {.gx = cj, .lh = "L1", .name = "砂纸", .type = "F" & u, .value = 0.25, .dw = "张", .fs = "M" & u, .sm = "每平方米"}
         ' Addclde returns True through an Integer: -1.
-        InTx(Sub(cmd) Assert.Equal(-1, pm.Addclde(cmd, q)))
+        InTx(g_Data, Sub(cmd) Assert.Equal(-1, pm.Addclde(cmd, q)))
         Dim row As DataRow = pm.cldeList(cj).Rows.Cast(Of DataRow).Single()
         Assert.Equal("镀铬" & u, row("车间工序"))
         Assert.Equal("辅料" & u, row("材料类型"))
@@ -285,11 +265,11 @@ Public Class EquipmentArchiveTests
         Exec("insert into 权限_用户表 (用户名称,姓名) values (@p0,N'张')", "zhang" & u)
         Dim usr As New ClsPopedomManage.StructUsersType With {.uName = "zhang" & u, .FTPAddress = "127.0.0.1", .FTPUserName = "u1", .FTPUserPass = "p1"}
         ' The Boolean "rows affected" comes back through an Integer: -1, and 0 for an unknown user.
-        InTx(Sub(cmd) Assert.Equal(-1, pm.ModificationFTP(cmd, usr)))
+        InTx(g_Data, Sub(cmd) Assert.Equal(-1, pm.ModificationFTP(cmd, usr)))
         Assert.Equal("ftp://u1:p1@127.0.0.1", pm.SelectoneFtp("zhang" & u))
         Assert.Equal("u1", pm.SelectFTP("用户名称='zhang" & u & "'").Tables(0).Rows(0)("ftp名称"))
         usr.uName = "nobody" & u
-        InTx(Sub(cmd) Assert.Equal(0, pm.ModificationFTP(cmd, usr)))
+        InTx(g_Data, Sub(cmd) Assert.Equal(0, pm.ModificationFTP(cmd, usr)))
         Assert.Equal("", pm.SelectoneFtp("nobody" & u))
     End Sub
 End Class

@@ -2,10 +2,6 @@
 ' invoices, receivables and monthly settlement, staff loans, accounting periods.
 Public Class FinanceTests
 
-    Private Shared Function One(ByVal sql As String) As String
-        Return ModCommonVariable.g_Data.GetOneResult(sql)
-    End Function
-
     ''' <summary>A value as a Decimal without trailing zeros (1060.0000 -> 1060).</summary>
     Private Shared Function D(ByVal value As Object) As Decimal
         Return CDec(Tools.GetNum(value))
@@ -13,26 +9,6 @@ Public Class FinanceTests
 
     Private Shared Function Num(ByVal sql As String) As Decimal
         Return D(One(sql))
-    End Function
-
-    Private Shared Sub Exec(ByVal sql As String)
-        ModCommonVariable.g_Data.ExecuteNonQuery(sql)
-    End Sub
-
-    ''' <summary>Runs work on a command in one transaction of its own connection, as the forms do, and commits.</summary>
-    Private Shared Sub InTx(ByVal work As Action(Of SqlClient.SqlCommand))
-        Using cn As New SqlClient.SqlConnection(ModCommonVariable.g_Data.ConnectionString)
-            cn.Open()
-            Using tx As SqlClient.SqlTransaction = cn.BeginTransaction(), cmd As SqlClient.SqlCommand = cn.CreateCommand()
-                cmd.Transaction = tx
-                work(cmd)
-                tx.Commit()
-            End Using
-        End Using
-    End Sub
-
-    Private Shared Function Key(ByVal prefix As String) As String
-        Return prefix & Guid.NewGuid().ToString("N").Substring(0, 10)
     End Function
 
     ''' <summary>A new company (sb_Company) with one legacy customer (权限_客户管理表) per name; returns the company id.</summary>
@@ -82,15 +58,15 @@ Public Class FinanceTests
         TestDb.Init()
         Dim fin As New ClsFinance
         Dim cw As New ClsFinance.CW With {.bh = Key("FN"), .djrq = #3/1/2035#, .srrq = #3/2/2035#, .khmc = "1", .jgzs = 4, .bc = 50, .zc = 30, .zj = 1000}
-        InTx(Sub(cmd)
-                 fin.AddCW(cmd, cw)
-                 cw.pm = "品名X" : cw.fphao = "K0"
-                 fin.EditCW(cmd, cw)
-                 fin.AddYH(cmd, New ClsFinance.YH With {.banhao = cw.bh, .yhrq = "2035-03-03", .khname = "1", .yhje = "100"})
-             End Sub)
+        InTx(g_Data, Sub(cmd)
+                         fin.AddCW(cmd, cw)
+                         cw.pm = "品名X" : cw.fphao = "K0"
+                         fin.EditCW(cmd, cw)
+                         fin.AddYH(cmd, New ClsFinance.YH With {.banhao = cw.bh, .yhrq = "2035-03-03", .khname = "1", .yhje = "100"})
+                     End Sub)
         Exec("update 财务表 set cJMTotal=50,到帐金额=600 where 版号='" & cw.bh & "'")
         cw.fpType = 1 : cw.perTax = 0.13D : cw.Tax = 130 : cw.TaxCode = "T01"
-        InTx(Sub(cmd) fin.updateBF(cmd, cw))
+        InTx(g_Data, Sub(cmd) fin.updateBF(cmd, cw))
 
         Assert.Equal("品名X|K0|1|T01", FeeCol(cw.bh, "品名") & "|" & FeeCol(cw.bh, "发票号") & "|" & FeeCol(cw.bh, "审核") & "|" & FeeCol(cw.bh, "cTaxCode"))
         Assert.Equal(100D, Num("select 优惠 from 财务表 where 版号='" & cw.bh & "'"))
@@ -104,7 +80,7 @@ Public Class FinanceTests
         TestDb.Init()
         Dim fin As New ClsFinance
         Dim cw As New ClsFinance.CW With {.bh = Key("FN"), .djrq = #3/1/2035#, .srrq = #3/2/2035#, .zj = 1000}
-        InTx(Sub(cmd) fin.AddCW(cmd, cw))
+        InTx(g_Data, Sub(cmd) fin.AddCW(cmd, cw))
         Assert.Equal(1000D, Num("select 总价 from 财务表 where 版号='" & cw.bh & "'"))
         Exec("update 财务表 set 审核='1' where 版号='" & cw.bh & "'")
         cw.zj = 1200
@@ -127,7 +103,7 @@ Public Class FinanceTests
         Dim own As String = Fee(CustomerId(name), 1000), other As String = Fee("null", 1000)
         Exec("update 财务表 set 审核='0',到帐金额=100 where 版号 in ('" & own & "','" & other & "')")
 
-        InTx(Sub(cmd) Call New ClsFinance().ShenHe_Default(cmd, "版号 in ('" & own & "','" & other & "')"))
+        InTx(g_Data, Sub(cmd) Call New ClsFinance().ShenHe_Default(cmd, "版号 in ('" & own & "','" & other & "')"))
 
         Assert.Equal("1|2|T9", FeeCol(own, "审核") & "|" & FeeCol(own, "iInvoiceType") & "|" & FeeCol(own, "cTaxCode"))
         Assert.Equal(New Decimal() {0.06D, 1060D, 60D, 960D}, New Decimal() {Num("select iTaxRate from 财务表 where 版号='" & own & "'"),
@@ -161,10 +137,10 @@ Public Class FinanceTests
         Dim comp As Integer = Company(n1, n2)
         Dim st() As String = Staff()
         Dim fin As New ClsFinance
-        InTx(Sub(cmd)
-                 fin.AddHK(cmd, New ClsFinance.HK With {.hkrq = #3/5/2035#, .khname = CustomerId(n1), .hkje = "1000", .hkfs = "01", .ywy = st(0), .bsc = st(1), .SY = 1000})
-                 fin.AddHK(cmd, New ClsFinance.HK With {.hkrq = #3/6/2035#, .khname = CustomerId(n2), .hkje = "500", .hkfs = "02", .ywy = st(0), .bsc = st(1), .SY = 0})
-             End Sub)
+        InTx(g_Data, Sub(cmd)
+                         fin.AddHK(cmd, New ClsFinance.HK With {.hkrq = #3/5/2035#, .khname = CustomerId(n1), .hkje = "1000", .hkfs = "01", .ywy = st(0), .bsc = st(1), .SY = 1000})
+                         fin.AddHK(cmd, New ClsFinance.HK With {.hkrq = #3/6/2035#, .khname = CustomerId(n2), .hkje = "500", .hkfs = "02", .ywy = st(0), .bsc = st(1), .SY = 0})
+                     End Sub)
 
         Dim open As DataTable = fin.shk(CStr(comp))
         Assert.Equal(1, open.Rows.Count)
@@ -203,7 +179,7 @@ Public Class FinanceTests
         dt.Rows.Add(a, kh, "", 1000D, 0D, 1000D, #1/1/2035#)
 
         ' The list names b first; a was stocked earlier, so it is paid first and in full.
-        InTx(Sub(cmd) Call New ClsFinance().BHQS(cmd, New ClsFinance.HK With {.hkrq = #3/5/2035#, .hkfs = "01"}, hkid, b & "," & a, 1500D, Now, dt, ""))
+        InTx(g_Data, Sub(cmd) Call New ClsFinance().BHQS(cmd, New ClsFinance.HK With {.hkrq = #3/5/2035#, .hkfs = "01"}, hkid, b & "," & a, 1500D, Now, dt, ""))
 
         Assert.Equal("1000|0|500|300", Num("select 到帐金额 from 财务表 where 版号='" & a & "'") & "|" & Num("select 尾款 from 财务表 where 版号='" & a & "'") & "|" &
                      Num("select 到帐金额 from 财务表 where 版号='" & b & "'") & "|" & Num("select 尾款 from 财务表 where 版号='" & b & "'"))
@@ -233,8 +209,8 @@ Public Class FinanceTests
         Exec("update 财务表 set 结算方式='f6',结算周期=30 where 版号='" & b & "'")
         Dim fin As New ClsFinance
         Dim kp As String = Key("KP")
-        InTx(Sub(cmd) fin.AddFP(cmd, New ClsFinance.FP With {.khname = kh, .ywy = st(0), .bsc = st(1), .kphao = kp, .kpje = "1000",
-                                                             .kprq = "2035-04-01", .BhJinE = a & ",600;" & b & ",400"}))
+        InTx(g_Data, Sub(cmd) fin.AddFP(cmd, New ClsFinance.FP With {.khname = kh, .ywy = st(0), .bsc = st(1), .kphao = kp, .kpje = "1000",
+                                                                     .kprq = "2035-04-01", .BhJinE = a & ",600;" & b & ",400"}))
 
         Assert.Equal("600|K0," & kp & "|400|" & kp, Num("select 开票金额 from 财务表 where 版号='" & a & "'") & "|" & FeeCol(a, "发票号") & "|" &
                      Num("select 开票金额 from 财务表 where 版号='" & b & "'") & "|" & FeeCol(b, "发票号"))
@@ -249,7 +225,7 @@ Public Class FinanceTests
         Assert.Equal(2, fin.Searchfpmx(kp).Rows.Count)
         Assert.Equal(2, fin.Searchcw1(kp).Rows.Count)
 
-        InTx(Sub(cmd) fin.updatafp(cmd, a & "," & b))
+        InTx(g_Data, Sub(cmd) fin.updatafp(cmd, a & "," & b))
         Assert.Equal(2, fin.SearchKHFP(kh).Rows.Count)
     End Sub
 

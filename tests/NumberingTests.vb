@@ -1,22 +1,13 @@
 ' J01-J04: plate-numbering rules, pick-lists, new and derived plate numbers, the roller/colour check.
 Public Class NumberingTests
 
-    ' Five upper-case letters without G, T and F (the letters of the derived-number suffixes).
+    ' TestDb's helpers, kept here while PayTests calls them through this class.
     Friend Shared Function Uniq() As String
-        Const letters As String = "ABCDEHJKLMNPQRSUVWXYZ"
-        Dim r As New Random(Guid.NewGuid().GetHashCode())
-        Return New String(Enumerable.Range(0, 5).Select(Function(i) letters(r.Next(letters.Length))).ToArray())
+        Return TestDb.Uniq()
     End Function
 
-    ' Runs one statement of the test's own with @p0, @p1 ... bound to values.
     Friend Shared Sub Exec(ByVal sql As String, ByVal ParamArray values() As Object)
-        Using cn As New System.Data.SqlClient.SqlConnection(g_Data.ConnectionString), cmd As New System.Data.SqlClient.SqlCommand(sql, cn)
-            For i As Integer = 0 To values.Length - 1
-                cmd.Parameters.AddWithValue("@p" & i, values(i))
-            Next
-            cn.Open()
-            cmd.ExecuteNonQuery()
-        End Using
+        TestDb.Exec(sql, values)
     End Sub
 
     ' Product kind "P"+u with category "B"+u under it (named 类别+u) and, when mode >= 0, its rule:

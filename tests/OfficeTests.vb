@@ -2,10 +2,6 @@
 ' server time, licence check and the SOAP call. Grid and form tests need a display (xvfb-run).
 Public Class OfficeTests
 
-    Private Shared Function Uniq() As String
-        Return NumberingTests.Uniq()
-    End Function
-
     Private Shared Function Rows(ByVal sql As String, ByVal key As String) As DataRow()
         Dim dt As New DataTable
         Using da As New System.Data.SqlClient.SqlDataAdapter(sql, g_Data.ConnectionString)
@@ -49,7 +45,7 @@ Public Class OfficeTests
     Public Sub J62_SmsIsQueuedForARole()
         TestDb.Init()
         Dim u As String = Uniq(), zw As String = "角色" & u, sms As New ClsSms
-        NumberingTests.Exec("insert into 车间短信_权限表 (功能字段,姓名,手机号) values (@p0,@p1,'13800000000'),('经理',@p2,'13900000000')", zw, "王" & u, "经理" & u)
+        Exec("insert into 车间短信_权限表 (功能字段,姓名,手机号) values (@p0,@p1,'13800000000'),('经理',@p2,'13900000000')", zw, "王" & u, "经理" & u)
         Dim roles As Func(Of String, String()) = Function(lb) sms.dxlistzw(lb).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))).ToArray()
         Assert.Contains("经理", roles("1"))
         Assert.Contains(zw, roles("0"))
@@ -66,7 +62,7 @@ Public Class OfficeTests
     Public Sub J62_StaffListReadsThePersonnelDatabase()
         TestDb.Init()
         Dim before As Integer = New ClsSms().dxlistallinfo().Tables(0).Rows.Count
-        NumberingTests.Exec("insert into [人事管理].[dbo].[员工基本信息表] ([在职状态]) values ('在职'),('离职')")
+        Exec("insert into [人事管理].[dbo].[员工基本信息表] ([在职状态]) values ('在职'),('离职')")
         Assert.Equal(before + 1, New ClsSms().dxlistallinfo().Tables(0).Rows.Count)
     End Sub
 
@@ -74,7 +70,7 @@ Public Class OfficeTests
     Public Sub J63_LogIsWrittenAndSearched()
         TestDb.Init()
         Dim u As String = Uniq(), at As Date = New Date(2024, 3, 5, 10, 0, 0)
-        NumberingTests.Exec("insert into sb_Person (cPerFeature1,cPerFeature2) values (@p0,@p1)", "R" & u, "钱" & u)
+        Exec("insert into sb_Person (cPerFeature1,cPerFeature2) values (@p0,@p1)", "R" & u, "钱" & u)
         Dim log As New ClsRiZhi
         log.AddRZ(New rz With {.rq = at, .bm = "D" & u, .ren = "R" & u, .g = "改计划" & u})
         Dim row As DataRow = log.SearchRZ("D" & u).Rows.Cast(Of DataRow).Single()

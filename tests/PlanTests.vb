@@ -2,30 +2,6 @@
 ' production and business targets, the work-in-progress board, orders received/finished/late.
 Public Class PlanTests
 
-    Private Shared Function Uid() As String
-        Return Guid.NewGuid().ToString("N").Substring(0, 8)
-    End Function
-
-    Private Shared Function One(ByVal sql As String) As String
-        Return ModCommonVariable.g_Data.GetOneResult(sql)
-    End Function
-
-    Private Shared Sub Exec(ByVal sql As String)
-        ModCommonVariable.g_Data.ExecuteNonQuery(sql)
-    End Sub
-
-    ''' <summary>Runs work on a command in one transaction of its own connection, as the forms do, and commits.</summary>
-    Private Shared Sub InTx(ByVal work As Action(Of SqlCommand))
-        Using cn As New SqlConnection(ModCommonVariable.g_Data.ConnectionString)
-            cn.Open()
-            Using tx As SqlTransaction = cn.BeginTransaction(), cmd As SqlCommand = cn.CreateCommand()
-                cmd.Transaction = tx
-                work(cmd)
-                tx.Commit()
-            End Using
-        End Using
-    End Sub
-
     ''' <summary>
     ''' Workshops 011 机加工, 0121 镀铜, 013 电雕 and 0122 镀铬 with plan hours (iZhQA) 4, 4, 8, 2 and replan
     ''' hours (iZhQB) 1, 2, 3, 1; the other numbers a department record holds are filled when empty.
@@ -88,10 +64,10 @@ Public Class PlanTests
         Exec("insert into 生产_生产进度表(版号,料库计划,State) values('" & bh & "','2024-02-28 08:00',0)")
         Dim p As New ClsJiHua, jh As New ClsBan.struBanJh
         ' 48 h from receipt to delivery, split 4:4:8 along the route and chained.
-        InTx(Sub(cmd)
-                 p.getJh(cmd, bh, "011,0121,013", "", "2024-03-01 08:00", "2024-03-03 08:00", jh)
-                 p.saveJh(bh, jh, cmd)
-             End Sub)
+        InTx(g_Data, Sub(cmd)
+                         p.getJh(cmd, bh, "011,0121,013", "", "2024-03-01 08:00", "2024-03-03 08:00", jh)
+                         p.saveJh(bh, jh, cmd)
+                     End Sub)
         Assert.Equal(#3/1/2024 8:00:00 PM#, CDate(jh.jjjh))
         Assert.Equal(#3/2/2024 8:00:00 AM#, CDate(jh.dtjh))
         Assert.Equal(#3/3/2024 8:00:00 AM#, CDate(jh.ddjh))
@@ -133,12 +109,12 @@ Public Class PlanTests
         Dim p As New ClsJiHua, jh As New ClsBan.struBanJh, jhBase As New ClsBan.struBanJh, all As New ClsBan.struBanJh
         jh.jjjh = "2024-03-01 20:00"
         jhBase.dtjh = "2024-03-02 10:00"
-        InTx(Sub(cmd)
-                 ' Machining done: copper from 20:00 (+2 h) but not before its base plan, engraving +3 h, chrome +1 h.
-                 p.getJhfg(cmd, "X", "011,0121,013,0122", "", "", "", jhBase, jh, "011", False)
-                 ' A workshop off the route: the whole route from the server time.
-                 p.getJhfg(cmd, "X", "011,0121,013,0122", "", "", "", New ClsBan.struBanJh, all, "", False)
-             End Sub)
+        InTx(g_Data, Sub(cmd)
+                         ' Machining done: copper from 20:00 (+2 h) but not before its base plan, engraving +3 h, chrome +1 h.
+                         p.getJhfg(cmd, "X", "011,0121,013,0122", "", "", "", jhBase, jh, "011", False)
+                         ' A workshop off the route: the whole route from the server time.
+                         p.getJhfg(cmd, "X", "011,0121,013,0122", "", "", "", New ClsBan.struBanJh, all, "", False)
+                     End Sub)
         Assert.Equal("2024-03-01 20:00", jh.jjjh)
         Assert.Equal(#3/2/2024 10:00:00 AM#, CDate(jh.dtjh))
         Assert.Equal(#3/2/2024 1:00:00 PM#, CDate(jh.ddjh))
@@ -160,14 +136,14 @@ Public Class PlanTests
             b.banlei = f(0)
             b.guilei = f(1)
             b.zt.fgbzhi = (f.Length > 3)
-            InTx(Sub(cmd) p.setCjjh(cmd, bh, "0121", b))
+            InTx(g_Data, Sub(cmd) p.setCjjh(cmd, bh, "0121", b))
             Assert.InRange(hours(), CDbl(f(2)) - 0.05, CDbl(f(2)) + 0.01)
         Next
         ' A given plan time goes to the workshop's column, and prepress (010) keeps its own.
-        InTx(Sub(cmd)
-                 p.setCjjh(cmd, bh, "0121", #3/2/2024 8:00:00 AM#)
-                 p.setCjjh(cmd, bh, "010", #3/1/2024 6:00:00 PM#)
-             End Sub)
+        InTx(g_Data, Sub(cmd)
+                         p.setCjjh(cmd, bh, "0121", #3/2/2024 8:00:00 AM#)
+                         p.setCjjh(cmd, bh, "010", #3/1/2024 6:00:00 PM#)
+                     End Sub)
         Assert.Equal(#3/2/2024 8:00:00 AM#, CDate(One("select 镀铜计划 from 生产_生产进度表 where 版号='" & bh & "'")))
         Assert.Equal(#3/1/2024 6:00:00 PM#, CDate(One("select gzzhjhua from 生产_生产进度表 where 版号='" & bh & "'")))
     End Sub

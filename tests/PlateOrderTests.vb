@@ -2,33 +2,8 @@
 ' TBan2_0), plate-making-platform data and old roller stock; then the rules they rest on.
 Public Class PlateOrderTests
 
-    Private Shared Function Db() As TELLEVAN.DataBase.DataBase
-        Return ModCommonVariable.g_Data
-    End Function
-
-    Private Shared Function One(ByVal sql As String) As String
-        Return Db().GetOneResult(sql)
-    End Function
-
-    Private Shared Sub Exec(ByVal sql As String)
-        Db().ExecuteNonQuery(sql)
-    End Sub
-
-    Private Shared Function NewKey(ByVal prefix As String) As String
+    Public Sub New()
         TestDb.Init()
-        Return prefix & Guid.NewGuid().ToString("N").Substring(0, 10)
-    End Function
-
-    ''' <summary>Runs work on a command in one transaction of its own connection, as the forms do, and commits.</summary>
-    Private Shared Sub InTx(ByVal work As Action(Of SqlCommand))
-        Using cn As New SqlConnection(Db().ConnectionString)
-            cn.Open()
-            Using tx As SqlTransaction = cn.BeginTransaction(), cmd As SqlCommand = cn.CreateCommand()
-                cmd.Transaction = tx
-                work(cmd)
-                tx.Commit()
-            End Using
-        End Using
     End Sub
 
     ''' <summary>A conversion rule of product fenlei (rules of other products never match it).</summary>
@@ -73,15 +48,15 @@ Public Class PlateOrderTests
 
     <Fact>
     Public Sub J05_RegisterPlateOrder()
-        Dim bh As String = NewKey("PO"), fl As String = NewKey("F")
+        Dim bh As String = Key("PO"), fl As String = Key("F")
         AddRule(fl, "100<版长<=800", "", 2)
-        InTx(Sub(cmd) ClsBan.getDefInstance().save(cmd, NewOrder(bh, fl)))
+        InTx(g_Data, Sub(cmd) ClsBan.getDefInstance().save(cmd, NewOrder(bh, fl)))
         Assert.Equal("6", One("select cast(折合支数 as int) from 生产_产品资料主表 where 版号='" & bh & "'"))
         Assert.Equal("BL|1;2,3", One("select 版类+'|'+序号 from 生产_产品资料表 where 版号='" & bh & "'"))
         Assert.Equal(3, Count("生产_辊位置表", bh))
         Assert.Equal(1, Count("版号表", bh) * Count("生产_生产进度表", bh))
 
-        Dim wb As String = NewKey("PW"), design As String = NewKey("SJ")
+        Dim wb As String = Key("PW"), design As String = Key("SJ")
         Exec("insert into PRD_SheJi(SheJi001,SheJi004) values('" & design & "','')")
         Dim w As CBan2_0 = NewWebOrder(wb)
         w.shejiName = design
@@ -94,22 +69,22 @@ Public Class PlateOrderTests
 
     <Fact>
     Public Sub J06_ModifyPlateOrder()
-        Dim bh As String = NewKey("PO")
+        Dim bh As String = Key("PO")
         Dim b As struBan = NewOrder(bh, "")
-        InTx(Sub(cmd) ClsBan.getDefInstance().save(cmd, b))
+        InTx(g_Data, Sub(cmd) ClsBan.getDefInstance().save(cmd, b))
         b.lb = "修改" : b.pming = "改后品" : b.zuogaoqy = "新要求" : b.llcc = "110,111,112"
         Dim gy As New ClsBan.struBanGongxi With {.tx = "图像新工艺"}
-        InTx(Sub(cmd)
-                 ClsBan.getDefInstance().save(cmd, b)
-                 ClsBan.getDefInstance().saveGongyi(cmd, bh, gy)
-             End Sub)
+        InTx(g_Data, Sub(cmd)
+                         ClsBan.getDefInstance().save(cmd, b)
+                         ClsBan.getDefInstance().saveGongyi(cmd, bh, gy)
+                     End Sub)
         Dim back As struBan = ClsBan.getDefInstance().queryBan(bh)
         Assert.Equal("改后品", back.pming)
         Assert.Equal("新要求", back.zuogaoqy)
         Assert.Equal("图像新工艺", back.bangongyi.tx)
         Assert.Equal("111", One("select cast(理论尺寸 as int) from 生产_辊位置表 where 版号='" & bh & "' and 序号='2'"))
 
-        Dim wb As String = NewKey("PW")
+        Dim wb As String = Key("PW")
         Dim w As CBan2_0 = NewWebOrder(wb)
         Call New TBan2_0().saveban(w)
         w.pming = "网上改" : w.bchang = 820 : w.tuzhi = "pics/000123.jpg"
@@ -122,8 +97,8 @@ Public Class PlateOrderTests
 
     <Fact>
     Public Sub J07_ReadPlateBack()
-        Dim bh As String = NewKey("PO")
-        InTx(Sub(cmd) ClsBan.getDefInstance().save(cmd, NewOrder(bh, "")))
+        Dim bh As String = Key("PO")
+        InTx(g_Data, Sub(cmd) ClsBan.getDefInstance().save(cmd, NewOrder(bh, "")))
         Dim cls As ClsBan = ClsBan.getDefInstance()
         Dim q As struBan = cls.queryBan(bh)
         Assert.Equal(bh, q.banhao)
@@ -134,13 +109,13 @@ Public Class PlateOrderTests
         Assert.Equal("1001", cls.queryBanBasicInfo(bh).khming)
         Assert.Equal("1;2,3", cls.queryBanQc(bh).xh)
 
-        Dim dept As String = NewKey("D")
+        Dim dept As String = Key("D")
         Exec("insert into sb_Department(cDeptCode,cDeptName) values('" & dept & "',N'出活车间')")
         Exec("insert into 生产_生产记录表(版号,序号,生产支数,出活部门,接活部门,日期,备注) values('" & bh & "','1',1,'" & dept & "','',getdate(),'')")
         Dim scjl As DataTable = cls.queryScjl(bh)
         Assert.Equal("出活车间", scjl.Rows(0)("出活部门"))
 
-        Dim wb As String = NewKey("PW")
+        Dim wb As String = Key("PW")
         Call New TBan2_0().saveban(NewWebOrder(wb))
         Dim w As CBan2_0 = TBan2_0.GetBan(wb, "zh-CN")
         Assert.Equal(wb, w.banhao)
@@ -154,16 +129,16 @@ Public Class PlateOrderTests
 
     <Fact>
     Public Sub J08_DeletePlateOrder()
-        Dim bh As String = NewKey("PO")
-        InTx(Sub(cmd) ClsBan.getDefInstance().save(cmd, NewOrder(bh, "")))
+        Dim bh As String = Key("PO")
+        InTx(g_Data, Sub(cmd) ClsBan.getDefInstance().save(cmd, NewOrder(bh, "")))
         Exec("insert into 财务表(版号) values('" & bh & "')")
         Exec("insert into 财务表(版号) values('" & bh & "_del')")
-        InTx(Sub(cmd) ClsBan.getDefInstance().DeleteBan(cmd, bh))
+        InTx(g_Data, Sub(cmd) ClsBan.getDefInstance().DeleteBan(cmd, bh))
         Assert.Equal("", ClsBan.getDefInstance().queryBan(bh).banhao)
         Assert.Equal(0, Count("生产_辊位置表", bh) + Count("版号表", bh) + Count("生产_生产进度表", bh))
         Assert.Equal(1, Count("财务表", bh & "_del1"))
 
-        Dim wb As String = NewKey("PW")
+        Dim wb As String = Key("PW")
         Call New TBan2_0().saveban(NewWebOrder(wb))
         Assert.Equal(1, New TBan2_0().deleteban(wb))
         Assert.Equal("", TBan2_0.GetBan(wb, "zh-CN").banhao)
@@ -172,23 +147,23 @@ Public Class PlateOrderTests
 
     <Fact>
     Public Sub J09_PlatformData()
-        Dim bh As String = NewKey("PO")
+        Dim bh As String = Key("PO")
         Dim sql As String = ""
-        InTx(Sub(cmd)
-                 Dim b As struBan = NewOrder(bh, "")
-                 ClsBan.getDefInstance().save(cmd, b)
-                 sql = ClsBan.getDefInstance().getInsertSql(cmd, b, "张三")
-                 Db().ExecuteNonQuery(cmd, sql)
-             End Sub)
+        InTx(g_Data, Sub(cmd)
+                         Dim b As struBan = NewOrder(bh, "")
+                         ClsBan.getDefInstance().save(cmd, b)
+                         sql = ClsBan.getDefInstance().getInsertSql(cmd, b, "张三")
+                         g_Data.ExecuteNonQuery(cmd, sql)
+                     End Sub)
         Assert.StartsWith("insert into WorkSystem(", sql)
         Assert.Equal("测试品", One("select pming from WorkSystem where banhao='" & bh & "'"))
 
-        Dim wb As String = NewKey("PW")
+        Dim wb As String = Key("PW")
         Dim w As CBan2_0 = NewWebOrder(wb)
         Call New TBan2_0().saveban(w)
         Exec("delete from 参数表 where 参数名称='制作部画稿公式'")
         Exec("insert into 参数表(参数名称,参数) values('制作部画稿公式','IIF(支数 > 2, 1.5, 1)')")
-        Db().ExecuteNonQuery(New TBan2_0().GetInsertSql(w, "张三", ""))
+        g_Data.ExecuteNonQuery(New TBan2_0().GetInsertSql(w, "张三", ""))
         Assert.Equal("1.5", One("select cast(cast(gongyi as float) as varchar(20)) from WorkSystem where banhao='" & wb & "'"))
         Assert.Equal(wb & "1H," & wb & "1B," & wb & "BJ", ClsBan.GetUnitFile(wb))
         Assert.StartsWith("BanHao=" & wb & ";Unit=", ClsBan.GetBanFile(wb))
@@ -197,7 +172,7 @@ Public Class PlateOrderTests
 
     <Fact>
     Public Sub J10_ReserveOldRollerStock()
-        Dim wb As String = NewKey("PW"), stock As String = NewKey("JL")
+        Dim wb As String = Key("PW"), stock As String = Key("JL")
         Dim w As CBan2_0 = NewWebOrder(wb)
         w.zhijing = New Random().Next(200, 900) : w.bchang = New Random().Next(1000, 3000) : w.dutou_waijing = 50
         Call New TBan2_0().saveban(w)
@@ -206,20 +181,20 @@ Public Class PlateOrderTests
                                                       stock & "',4,2," & w.bchang & ",400," & (w.zhijing + 0.5) & ",10,1,1,1,0,40)")
         Dim todo As ArrayList = ClsBan.getDefInstance().MatchJiuLiao(wb, "1','3")
         Assert.Equal(4, todo.Count)
-        Assert.True(Db().ExecuteNonQueryMulti(todo))
+        Assert.True(g_Data.ExecuteNonQueryMulti(todo))
         Assert.Equal("0", ModCommonVariable.g_DataStore.GetOneResult("select 支数 from 旧料登记表 where 材料编号='" & stock & "'"))
         Assert.Equal("2", ModCommonVariable.g_DataStore.GetOneResult("select count(*) from 旧料待使用表 where 旧料编号='" & stock & "'"))
     End Sub
 
     <Fact>
     Public Sub SaveProcedure_CreatesThenModifies()
-        Dim bh As String = NewKey("PS")
+        Dim bh As String = Key("PS")
         Dim b As struBan = NewOrder(bh, "")
         b.sysTime = "2024-01-02 08:00:00"
         Dim cls As ClsBan = ClsBan.getDefInstance()
-        InTx(Sub(cmd) Assert.Equal(1, cls.compStr(b, cmd)))
+        InTx(g_Data, Sub(cmd) Assert.Equal(1, cls.compStr(b, cmd)))
         b.lb = "修改" : b.pming = "改名" : b.zuogaoqy = "改要求"
-        InTx(Sub(cmd) Assert.Equal(1, cls.compStr(b, cmd)))
+        InTx(g_Data, Sub(cmd) Assert.Equal(1, cls.compStr(b, cmd)))
         Assert.Equal(1, Count("生产_产品资料主表", bh))
         Assert.Equal("改名|做稿要求|改要求", One("select 品名+'|'+画稿工艺+'|'+做稿要求 from 生产_产品资料表 where 版号='" & bh & "'"))
         Assert.Equal("102", One("select cast(理论尺寸 as int) from 生产_辊位置表 where 版号='" & bh & "' and 序号='3'"))
@@ -227,7 +202,7 @@ Public Class PlateOrderTests
 
     <Fact>
     Public Sub ConversionRule_FirstPassingRangeWins()
-        Dim fl As String = NewKey("F")
+        Dim fl As String = Key("F")
         AddRule(fl, "100<版长<=800", "", 2)
         AddRule(fl, "800<版长<=2000", "0<周长<=500", 3)
         Dim cls As ClsBan = ClsBan.getDefInstance()
@@ -238,7 +213,7 @@ Public Class PlateOrderTests
 
     <Fact>
     Public Sub MissingPlate_ReadsEmpty()
-        Dim bh As String = NewKey("PX")
+        Dim bh As String = Key("PX")
         Dim q As struBan = ClsBan.getDefInstance().queryBanBasicInfo(bh)
         Assert.Equal("修改", q.lb)
         Assert.True(q.banhao = "")

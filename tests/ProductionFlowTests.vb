@@ -6,30 +6,6 @@ Public Class ProductionFlowTests
     Private Const PlateRoute As String = "009,010,016"
     Private Const RollerRoute As String = "0110,013,015,016,017"
 
-    Private Shared Function Db() As TELLEVAN.DataBase.DataBase
-        Return ModCommonVariable.g_Data
-    End Function
-
-    Private Shared Function One(ByVal sql As String) As String
-        Return Db().GetOneResult(sql)
-    End Function
-
-    Private Shared Sub Exec(ByVal sql As String)
-        Db().ExecuteNonQuery(sql)
-    End Sub
-
-    ''' <summary>Runs work on a command in one transaction of its own connection, as the forms do, and commits.</summary>
-    Private Shared Sub InTx(ByVal work As Action(Of SqlCommand))
-        Using cn As New SqlConnection(Db().ConnectionString)
-            cn.Open()
-            Using tx As SqlTransaction = cn.BeginTransaction(), cmd As SqlCommand = cn.CreateCommand()
-                cmd.Transaction = tx
-                work(cmd)
-                tx.Commit()
-            End Using
-        End Using
-    End Sub
-
     ''' <summary>The workshops the flow passes, named as the progress table's time columns expect.</summary>
     Private Shared Sub Departments()
         For Each d As String In New String() {"009:生产工艺部:", "010:制作部:", "01011:画稿:010", "0110:机加工:", "013:电雕:",
@@ -74,13 +50,13 @@ Public Class ProductionFlowTests
         Dim bh As String = NewPlate("009")
         Exec("delete from 生产_辊位置表 where 版号='" & bh & "'")
         Dim gw As New ClsBanGunWei
-        InTx(Sub(cmd)
-                 gw.creatGw(cmd, bh, 3, "1;2,3", "红,蓝", "100,100,100", "101,101,101", "009", "", Now)
-                 gw.editGw(cmd, bh, "3", "3", "黄", "009", 2, "1")
-                 gw.movedownXh(cmd, bh, "1")
-                 gw.delGw(cmd, bh, "2")
-                 gw.updateThick(cmd, bh, 0.12, 0.008, "1", "120", "121")
-             End Sub)
+        InTx(g_Data, Sub(cmd)
+                         gw.creatGw(cmd, bh, 3, "1;2,3", "红,蓝", "100,100,100", "101,101,101", "009", "", Now)
+                         gw.editGw(cmd, bh, "3", "3", "黄", "009", 2, "1")
+                         gw.movedownXh(cmd, bh, "1")
+                         gw.delGw(cmd, bh, "2")
+                         gw.updateThick(cmd, bh, 0.12, 0.008, "1", "120", "121")
+                     End Sub)
         ' Colour groups swapped by movedownXh, roller 2 gone, roller 3 recoloured.
         Assert.Equal("3,1", One("select 序号 from 生产_产品资料主表 where 版号='" & bh & "'"))
         Assert.Equal("黄,红", One("select 颜色 from 生产_产品资料表 where 版号='" & bh & "'"))
@@ -92,7 +68,7 @@ Public Class ProductionFlowTests
 
         Dim b As New ClsBan
         Dim thd As Double, ghd As Double
-        InTx(Sub(cmd) b.TongHouDu_save(bh, "", 0.15, 0.009, cmd))
+        InTx(g_Data, Sub(cmd) b.TongHouDu_save(bh, "", 0.15, 0.009, cmd))
         b.TongHouDu_Query(bh, "", thd, ghd)
         Assert.Equal(0.15, thd, 4)
         Assert.Equal(0.009, ghd, 4)
@@ -103,11 +79,11 @@ Public Class ProductionFlowTests
         Dim bh As String = NewPlate("0110")
         Dim lc As New ClsLiuCheng
         Dim steps As DataTable = Nothing
-        InTx(Sub(cmd)
-                 lc.liucheng_save(cmd, bh, "", "", "0110,013,014,016")
-                 steps = lc.liucheng_query_gun(cmd, bh)
-                 Call New ClsFinance().UpdateLiuCheng(1, bh, "2", "013", "tester", "P01", "127.0.0.1", cmd)
-             End Sub)
+        InTx(g_Data, Sub(cmd)
+                         lc.liucheng_save(cmd, bh, "", "", "0110,013,014,016")
+                         steps = lc.liucheng_query_gun(cmd, bh)
+                         Call New ClsFinance().UpdateLiuCheng(1, bh, "2", "013", "tester", "P01", "127.0.0.1", cmd)
+                     End Sub)
         Dim codes As String = ""
         For Each d As DataRow In steps.Rows
             codes &= d("cDeptCode") & " "
@@ -129,11 +105,11 @@ Public Class ProductionFlowTests
         Exec("insert into 生产_机加流程(版类别,材料,流程,工序) values('" & cat & "','1','基本流程','0113')")
         Exec("insert into 生产_机加流程(版类别,材料,流程,工序) values('" & cat & "','1','基本流程','0115,0111')")
         Dim plc As String = "", glc As String = ""
-        InTx(Sub(cmd)
-                 plc = lc.getPlc(cmd, cat, "")
-                 glc = lc.getGlc(cmd, cat, "", "011")
-                 lc.ResetJijiaGx(cmd, bh, cat)
-             End Sub)
+        InTx(g_Data, Sub(cmd)
+                         plc = lc.getPlc(cmd, cat, "")
+                         glc = lc.getGlc(cmd, cat, "", "011")
+                         lc.ResetJijiaGx(cmd, bh, cat)
+                     End Sub)
         Assert.Equal("009,010", plc)
         Assert.Equal("0111,0113", glc)
         Assert.Equal("0113,0111", One("select 流程 from 生产_流程 where 版号='" & bh & "' and 序号='2' and 类别='辊流程' and 车间='011'"))
@@ -142,7 +118,7 @@ Public Class ProductionFlowTests
     <Fact>
     Public Sub J13_ReleaseSendsPieceToPrepressAndRollersToMachining()
         Dim bh As String = NewPlate("009")
-        InTx(Sub(cmd) Call New ClsBan().ywtj(cmd, bh, "0110", "010"))
+        InTx(g_Data, Sub(cmd) Call New ClsBan().ywtj(cmd, bh, "0110", "010"))
         Assert.Equal("在制", One("select 状态 from 生产_产品资料主表 where 版号='" & bh & "'"))
         Assert.Equal("010", Progress(bh, "片位置"))
         Assert.Equal("0110", RollerAt(bh, "2"))
@@ -159,12 +135,12 @@ Public Class ProductionFlowTests
         Exec("update 生产_辊位置表 set 报返工序=',0110',返工标志=1 where 版号='" & bh & "' and 序号='1'")
         Exec("update 生产_生产进度表 set 返工标志=1 where 版号='" & bh & "'")
         Dim b As New ClsBan
-        InTx(Sub(cmd)
-                 b.CjgunWc(bh, "1,2", "0110", "", cmd)
-                 Assert.Equal("013", RollerAtTx(cmd, bh))
-                 Call New ClsBanGunWei().changeGw(cmd, bh, "013", "015")
-                 b.PushCjgunWc(bh, "1,2", "015", "", cmd)
-             End Sub)
+        InTx(g_Data, Sub(cmd)
+                         b.CjgunWc(bh, "1,2", "0110", "", cmd)
+                         Assert.Equal("013", RollerAtTx(cmd, bh))
+                         Call New ClsBanGunWei().changeGw(cmd, bh, "013", "015")
+                         b.PushCjgunWc(bh, "1,2", "015", "", cmd)
+                     End Sub)
         Assert.NotEqual("", Progress(bh, "机加工完成时间"))
         Assert.NotEqual("", Progress(bh, "凹样完成时间"))
         Assert.Equal("1", One("select count(*) from 生产_生产记录表 where 版号='" & bh & "' and 出活部门='0110' and 接活部门='013' and 序号='1,2'"))
@@ -179,7 +155,7 @@ Public Class ProductionFlowTests
     End Sub
 
     Private Shared Function RollerAtTx(ByVal cmd As SqlCommand, ByVal bh As String) As String
-        Return Db().GetOneResult(cmd, "select min(辊位置) from 生产_辊位置表 where 版号='" & bh & "'")
+        Return g_Data.GetOneResult(cmd, "select min(辊位置) from 生产_辊位置表 where 版号='" & bh & "'")
     End Function
 
     <Fact>
@@ -193,11 +169,11 @@ Public Class ProductionFlowTests
         Next
         hd.Rows.Add("2", "2024-03-01 09:00", "2024-03-01 10:30", "1.5")
         Exec("insert into MES_DC_EQUIPMENT(cbanhao,cxuhao,equipment_code,process_code,iJGStatus) values('" & bh & "','1','EQ-" & bh & "','013',1)")
-        InTx(Sub(cmd)
-                 b.Cjscrecord(cmd, bh, 2, "1,2", "013", "2024-03-01 08:00", "", "2024-03-01 14:30", "张三", s, "停电", False, 0, hd)
-                 b.Cjscrecord(cmd, bh, 1, "1", "013", "", "", "2024-03-01 15:00", "张三", s, "一组", False, "1", 0, Nothing)
-                 b.Cjscrecord(cmd, bh, 1, "2", "013", "", "", "2024-03-01 15:10", "张三", s, "一组", False, "1", "01301", 0, Nothing)
-             End Sub)
+        InTx(g_Data, Sub(cmd)
+                         b.Cjscrecord(cmd, bh, 2, "1,2", "013", "2024-03-01 08:00", "", "2024-03-01 14:30", "张三", s, "停电", False, 0, hd)
+                         b.Cjscrecord(cmd, bh, 1, "1", "013", "", "", "2024-03-01 15:00", "张三", s, "一组", False, "1", 0, Nothing)
+                         b.Cjscrecord(cmd, bh, 1, "2", "013", "", "", "2024-03-01 15:10", "张三", s, "一组", False, "1", "01301", 0, Nothing)
+                     End Sub)
         Assert.Equal("01301", One("select 工序 from 生产_车间完成记录表 where 版号='" & bh & "' and 序号='2'"))
         Dim id As String = One("select min(id) from 生产_车间完成记录表 where 版号='" & bh & "'")
         Assert.Equal("6.5", CDec(One("select 累计时间 from 生产_车间完成记录表 where id=" & id)).ToString("0.#"))
@@ -215,7 +191,7 @@ Public Class ProductionFlowTests
     Public Sub J16_StopAndRestartProduction()
         Dim bh As String = NewPlate("013")
         Dim k As New ClsKaiTinZhi(New ClsBan) With {.banhao = bh, .rqi = CStr(Now.AddHours(-2)), .bumen = "013", .yyin = "客户暂停", .pflage = True, .gflage = True}
-        InTx(Sub(cmd) k.tzhi("停制", cmd))
+        InTx(g_Data, Sub(cmd) k.tzhi("停制", cmd))
         Assert.Equal("停制", One("select 状态 from 生产_产品资料表 where 版号='" & bh & "'"))
         Assert.Equal("9", One("select IFO13 from PRDIFO where IFO02='" & bh & "'"))
         Assert.False(New ClsBan().IsAllowComplete(bh))
@@ -232,12 +208,12 @@ Public Class ProductionFlowTests
     <Fact>
     Public Sub J17_ReworkFlagsRollersAndRaisesPriority()
         Dim bh As String = NewPlate("015")
-        InTx(Sub(cmd)
-                 Call New ClsQuality().fangong(cmd, bh, 1, "2", "010", 1, "013", 0, "", "色差", "")
-                 Call New ClsJiHua().fangong(cmd, bh, 1, "1", "", 0, "013", 0, "", "色差")
-                 Call New ClsZt().changeQualityBF(cmd, bh, False)
-                 Call New ClsBan().SetPriority(cmd, bh)
-             End Sub)
+        InTx(g_Data, Sub(cmd)
+                         Call New ClsQuality().fangong(cmd, bh, 1, "2", "010", 1, "013", 0, "", "色差", "")
+                         Call New ClsJiHua().fangong(cmd, bh, 1, "1", "", 0, "013", 0, "", "色差")
+                         Call New ClsZt().changeQualityBF(cmd, bh, False)
+                         Call New ClsBan().SetPriority(cmd, bh)
+                     End Sub)
         Assert.Equal("1", Progress(bh, "cast(返工标志 as int)"))
         Assert.Equal("0", Progress(bh, "cast(画稿系数 as int)"))
         Assert.Equal("010", Progress(bh, "片位置"))
@@ -259,15 +235,15 @@ Public Class ProductionFlowTests
         Exec("insert into 财务表(版号,客户名称,总价,尾款,结算方式,结算周期,State) values('" & bh & "','" & kh & "',8000,8000,'f1',30,0)")
         Exec("insert into 优惠表(版号,客户名称,优惠金额) values('" & bh & "','" & kh & "',500)")
         Exec("insert into 回款表(客户名称,回款金额) values('" & kh & "',3000)")
-        InTx(Sub(cmd)
-                 Call New ClsBan().ruku(cmd, bh)
-                 Call New ClsFinance().Updaterktime(cmd, bh, Now, kh)
-             End Sub)
+        InTx(g_Data, Sub(cmd)
+                         Call New ClsBan().ruku(cmd, bh)
+                         Call New ClsFinance().Updaterktime(cmd, bh, Now, kh)
+                     End Sub)
         Assert.Equal("入库", One("select 状态 from 生产_产品资料主表 where 版号='" & bh & "'"))
         Assert.Equal(Now.AddDays(30).ToString("yyyy-MM-dd") & " 23:59:59", CDate(One("select 应回款时间 from 财务表 where 版号='" & bh & "'")).ToString("yyyy-MM-dd HH:mm:ss"))
         ' Credit customer: owes 8000 - 500 - 3000 = 4500, within the 5000 limit.
         Assert.True(New ClsFinance().isAllowFaban(bh))
-        InTx(Sub(cmd) Call New ClsBan().faban(cmd, bh))
+        InTx(g_Data, Sub(cmd) Call New ClsBan().faban(cmd, bh))
         Assert.Equal("发版", One("select 状态 from 生产_产品资料表 where 版号='" & bh & "'"))
         Assert.Equal("发版", RollerAt(bh, "2"))
         Assert.Equal("发版", Progress(bh, "片位置"))
@@ -277,7 +253,7 @@ Public Class ProductionFlowTests
         Dim days As Integer = CInt(One("select cast(isnull(参数,0) as int) from 参数表 where 参数名称='入库与发版间隔天数'"))
         Dim bh7 As String = NewPlate("016", kh)
         Exec("insert into 财务表(版号,客户名称,总价,尾款,结算方式,State) values('" & bh7 & "','" & kh & "',100,0,'f7',0)")
-        InTx(Sub(cmd) Call New ClsFinance().Updaterktime(cmd, bh7, Now, kh))
+        InTx(g_Data, Sub(cmd) Call New ClsFinance().Updaterktime(cmd, bh7, Now, kh))
         Assert.Equal(Now.AddDays(days).ToString("yyyy-MM-dd") & " 23:59:59", CDate(One("select 应回款时间 from 财务表 where 版号='" & bh7 & "'")).ToString("yyyy-MM-dd HH:mm:ss"))
         Assert.Equal("1", One("select count(*) from 财务日志表 where 操作内容 like N'%版号：" & bh7 & "'"))
     End Sub
@@ -286,20 +262,20 @@ Public Class ProductionFlowTests
     Public Sub J19_StatusFlags()
         Dim bh As String = NewPlate("013")
         Dim b As New ClsBan, z As New ClsZt
-        InTx(Sub(cmd)
-                 b.changState(bh, "在制", cmd)
-                 b.changeJJprint(cmd, bh, True)
-                 b.danzhiShow(cmd, bh, True)
-                 z.changeDy(cmd, bh, True, "客户改色")
-             End Sub)
+        InTx(g_Data, Sub(cmd)
+                         b.changState(bh, "在制", cmd)
+                         b.changeJJprint(cmd, bh, True)
+                         b.danzhiShow(cmd, bh, True)
+                         z.changeDy(cmd, bh, True, "客户改色")
+                     End Sub)
         Assert.Equal("在制", One("select 状态 from 生产_产品资料主表 where 版号='" & bh & "'"))
         Assert.Equal("-1", Progress(bh, "机加是否打印"))
         Assert.Equal("客户改色", Progress(bh, "重打样原因"))
         Assert.Equal("1", One("select 单支显示标志 from 生产_产品资料表 where 版号='" & bh & "'"))
-        InTx(Sub(cmd)
-                 b.changState(cmd, bh, "停制")
-                 z.changeJJprint(bh, False, cmd)
-             End Sub)
+        InTx(g_Data, Sub(cmd)
+                         b.changState(cmd, bh, "停制")
+                         z.changeJJprint(bh, False, cmd)
+                     End Sub)
         Assert.Equal("停制", One("select 状态 from 生产_产品资料表 where 版号='" & bh & "'"))
         Assert.Equal("0", Progress(bh, "机加是否打印"))
     End Sub
@@ -327,7 +303,7 @@ Public Class ProductionFlowTests
     Public Sub NextWorkshopComesFromRollersOwnRouteElsePlateRoute()
         Dim bh As String = NewPlate("0110")
         Exec("insert into 生产_流程(版号,类别,序号,车间,流程,State) values('" & bh & "','辊流程','2','','0110,014,015,016,017',0)")
-        InTx(Sub(cmd) Call New ClsBan().CjgunWc(bh, "1,2", "0110", "", cmd))
+        InTx(g_Data, Sub(cmd) Call New ClsBan().CjgunWc(bh, "1,2", "0110", "", cmd))
         Assert.Equal("013", RollerAt(bh, "1"))
         Assert.Equal("014", RollerAt(bh, "2"))
         Assert.Equal("013:1,014:2", Progress(bh, "辊位信息"))
@@ -339,8 +315,8 @@ Public Class ProductionFlowTests
         Dim bh As String = NewPlate("015")
         Dim b As New ClsBan
         Dim s As struBan = b.queryBan(bh)
-        InTx(Sub(cmd) b.Cjscrecord(cmd, bh, 2, "1,2", "015", "2024-03-01 08:00", "2024-03-01 12:00", "2024-03-01 14:30", "李四", s, "二组", 0, Nothing))
-        Dim r As DataRow = Db().GetDataTable("select 累计时间,误时,计划时间 from 生产_车间完成记录表 where 版号='" & bh & "'").Rows(0)
+        InTx(g_Data, Sub(cmd) b.Cjscrecord(cmd, bh, 2, "1,2", "015", "2024-03-01 08:00", "2024-03-01 12:00", "2024-03-01 14:30", "李四", s, "二组", 0, Nothing))
+        Dim r As DataRow = g_Data.GetDataTable("select 累计时间,误时,计划时间 from 生产_车间完成记录表 where 版号='" & bh & "'").Rows(0)
         Assert.Equal(6.5D, CDec(r("累计时间")))
         Assert.Equal(2.5D, CDec(r("误时")))
     End Sub
@@ -374,7 +350,7 @@ Public Class ProductionFlowTests
         Exec("insert into PRDIFD(IFD02,IFD03) values('" & bh & "','1')")
         Exec("insert into MES_DC_EQUIPMENT(cbanhao,cxuhao,equipment_code,process_code,iJGStatus) values('" & bh & "','1','EQ-" & bh & "','013',1)")
         Dim k As New ClsKaiTinZhi(New ClsBan) With {.banhao = bh, .rqi = "2024-03-01 10:00", .bumen = "013", .yyin = "缺料", .gflage = True, .KTType = 1}
-        InTx(Sub(cmd) k.tzhi(cmd))
+        InTx(g_Data, Sub(cmd) k.tzhi(cmd))
         Assert.Equal("在制", One("select 状态 from 生产_产品资料主表 where 版号='" & bh & "'"))
         Assert.Equal("1", Progress(bh, "cast(辊停标志 as int)"))
         Assert.Equal("3", One("select IFO13 from PRDIFO where IFO02='" & bh & "'"))

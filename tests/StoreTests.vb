@@ -2,10 +2,6 @@
 ' The store lives in dbStore (g_DataStore); the forms hand the store methods a command on a store connection.
 Public Class StoreTests
 
-    Private Shared Function One(ByVal sql As String) As String
-        Return ModCommonVariable.g_DataStore.GetOneResult(sql)
-    End Function
-
     ''' <summary>The values of the first row of a store query, without trailing zeros, joined by |.</summary>
     Private Shared Function Row(ByVal sql As String) As String
         Return Vals(ModCommonVariable.g_DataStore.GetDataTable(sql).Rows(0))
@@ -17,26 +13,6 @@ Public Class StoreTests
 
     Private Shared Function N(ByVal v As Object) As String
         Return CStr(CDec(Tools.GetNum(v)))
-    End Function
-
-    Private Shared Sub Exec(ByVal sql As String)
-        ModCommonVariable.g_DataStore.ExecuteNonQuery(sql)
-    End Sub
-
-    ''' <summary>Runs work on a command in one transaction of a store connection, as the store forms do, and commits.</summary>
-    Private Shared Sub InTx(ByVal work As Action(Of SqlClient.SqlCommand))
-        Using cn As New SqlClient.SqlConnection(ModCommonVariable.g_DataStore.ConnectionString)
-            cn.Open()
-            Using tx As SqlClient.SqlTransaction = cn.BeginTransaction(), cmd As SqlClient.SqlCommand = cn.CreateCommand()
-                cmd.Transaction = tx
-                work(cmd)
-                tx.Commit()
-            End Using
-        End Using
-    End Sub
-
-    Private Shared Function Key(ByVal prefix As String) As String
-        Return prefix & Guid.NewGuid().ToString("N").Substring(0, 10)
     End Function
 
     ''' <summary>A material type (费用名称表 LB0005 and sb_NormalType CaiLiao) named "材" & code; returns the code.</summary>
@@ -51,14 +27,14 @@ Public Class StoreTests
     Private Shared Function Item(ByVal qty As Decimal, ByVal total As Decimal, Optional ByVal type As String = "", Optional ByVal house As String = "一库",
                                  Optional ByVal id As String = Nothing) As String
         If id Is Nothing Then id = Key("M")
-        Exec("insert into 库存表(料号,物品名称,材料类型,实物数量,账面数量,总额,平均单价,库房,单位) values('" & id & "',N'铜球" & id & "','" & type & "'," &
-             qty & "," & qty & "," & total & "," & If(qty = 0, 0, total / qty) & ",N'" & house & "','kg')")
+        Exec(g_DataStore, "insert into 库存表(料号,物品名称,材料类型,实物数量,账面数量,总额,平均单价,库房,单位) values('" & id & "',N'铜球" & id & "','" & type & "'," &
+                          qty & "," & qty & "," & total & "," & If(qty = 0, 0, total / qty) & ",N'" & house & "','kg')")
         Return id
     End Function
 
     Private Shared Function Lot(ByVal id As String, ByVal qty As Decimal, ByVal hw As String) As String
-        Exec("insert into WHSKCC(料号,实物数量,HW,PC,VPC,dLastIn) values('" & id & "'," & qty & ",'" & hw & "','P" & hw & "','V" & hw & "',getdate())")
-        Return One("select max(ID) from WHSKCC where 料号='" & id & "'")
+        Exec(g_DataStore, "insert into WHSKCC(料号,实物数量,HW,PC,VPC,dLastIn) values('" & id & "'," & qty & ",'" & hw & "','P" & hw & "','V" & hw & "',getdate())")
+        Return One(g_DataStore, "select max(ID) from WHSKCC where 料号='" & id & "'")
     End Function
 
     ''' <summary>实物数量|账面数量|总额|平均单价|使用频率 of an item.</summary>
@@ -89,10 +65,10 @@ Public Class StoreTests
         Assert.Equal("10|10|100|10|材" & type & "|" & type & "|一库", goods.physicalQuantity & "|" & goods.inventedQuantity & "|" & goods.totalMoney & "|" &
                      goods.perPrice & "|" & goods.theType & "|" & goods.theTypeCode & "|" & goods.theHouse)
         Assert.False(New ClsGoods().getInformation(Key("M")))
-        InTx(Sub(cmd)
-                 Assert.True(goods.getInformationByWHSKCC(cmd, id, "H2", "PH2", "VH2"))
-                 Assert.False(New ClsGoods().getInformationByWHSKCC(cmd, id, "H9", "", ""))
-             End Sub)
+        InTx(g_DataStore, Sub(cmd)
+                              Assert.True(goods.getInformationByWHSKCC(cmd, id, "H2", "PH2", "VH2"))
+                              Assert.False(New ClsGoods().getInformationByWHSKCC(cmd, id, "H9", "", ""))
+                          End Sub)
         Assert.Equal("4|100|" & lot2, goods.physicalQuantity & "|" & goods.KCmoney & "|" & goods.WHSKCC_ID)
     End Sub
 
@@ -100,11 +76,11 @@ Public Class StoreTests
     Public Sub J50_ReceiveTenAtOnePriceThenIssueFour()
         TestDb.Init()
         Dim id As String = Item(0, 0)
-        Exec("update 库存表 set 账面数量=10 where 料号='" & id & "'")
+        Exec(g_DataStore, "update 库存表 set 账面数量=10 where 料号='" & id & "'")
         Dim ok As Boolean
-        InTx(Sub(cmd) ok = New ClsStore().InStore(cmd, id, 10, "", "", "", "", #3/5/2035#, "", "", "", 100, 10, 10, "", "", "一库", "1", "", "公司A"))
+        InTx(g_DataStore, Sub(cmd) ok = New ClsStore().InStore(cmd, id, 10, "", "", "", "", #3/5/2035#, "", "", "", 100, 10, 10, "", "", "一库", "1", "", "公司A"))
         Assert.True(ok)
-        InTx(Sub(cmd) ok = ClsStore.OutStore(cmd, id, 4, 40, "013", "", "P1", "P2", #3/6/2035#, "公司A"))
+        InTx(g_DataStore, Sub(cmd) ok = ClsStore.OutStore(cmd, id, 4, 40, "013", "", "P1", "P2", #3/6/2035#, "公司A"))
         Assert.True(ok)
         Assert.Equal("6|6|60|10|1", Stock(id))
         Assert.Equal("1|4|40|10|调整", Issued(id))
@@ -115,15 +91,15 @@ Public Class StoreTests
         TestDb.Init()
         Dim type As String = MaterialType()
         Dim id As String = Item(10, 100, type)
-        InTx(Sub(cmd) Call New ClsStore().OutStore1(cmd, id, 4, "013", "P1", "P2", "凹版", "品种", "B01", "", "公司A", ""))
-        Dim rec As String = One("select ID from 车间出库表 where 料号='" & id & "'")
+        InTx(g_DataStore, Sub(cmd) Call New ClsStore().OutStore1(cmd, id, 4, "013", "P1", "P2", "凹版", "品种", "B01", "", "公司A", ""))
+        Dim rec As String = One(g_DataStore, "select ID from 车间出库表 where 料号='" & id & "'")
         Assert.Equal("4|False|铜球" & id & "|" & type, Row("select 数量,是否付货,物品名称,材料类型 from 车间出库表 where ID=" & rec))
 
         Dim ok As Boolean
-        InTx(Sub(cmd) ok = ClsStore.OutStoreWithCheJian(cmd, id, 4, "013", "", "P1", "P2", "", "", "", #3/6/2035#, "公司A", rec))
+        InTx(g_DataStore, Sub(cmd) ok = ClsStore.OutStoreWithCheJian(cmd, id, 4, "013", "", "P1", "P2", "", "", "", #3/6/2035#, "公司A", rec))
         Assert.True(ok)
         Assert.Equal("6|10|60|10|1", Stock(id))
-        Assert.Equal("True", One("select 是否付货 from 车间出库表 where ID=" & rec))
+        Assert.Equal("True", One(g_DataStore, "select 是否付货 from 车间出库表 where ID=" & rec))
         Assert.Equal("4|40|10|B01|" & type & "|P1", Row("select 出库数量,金额,单价,版号,材料类型,提货人 from 出库表 where 料号='" & id & "'"))
     End Sub
 
@@ -133,9 +109,9 @@ Public Class StoreTests
         Dim id As String = Item(10, 100)
         Dim l1 As String = Lot(id, 6, "H1")
         Dim ok As Boolean
-        InTx(Sub(cmd) ok = ClsStore.OutStoreByKHPC(cmd, id, 2, 20, "013", "", "P1", "P2", "", "", "", #3/6/2035#, "公司A", 0, "", "H1", "PH1", "VH1"))
+        InTx(g_DataStore, Sub(cmd) ok = ClsStore.OutStoreByKHPC(cmd, id, 2, 20, "013", "", "P1", "P2", "", "", "", #3/6/2035#, "公司A", 0, "", "H1", "PH1", "VH1"))
         Assert.True(ok)
-        Assert.Equal("4", N(One("select 实物数量 from WHSKCC where ID=" & l1)))
+        Assert.Equal("4", N(One(g_DataStore, "select 实物数量 from WHSKCC where ID=" & l1)))
         Assert.Equal("1|2|20|10|", Issued(id))
         Assert.Equal("H1|PH1|VH1", Row("select HW,PC,VPC from 出库表 where 料号='" & id & "'"))
         ' the item's own stock row is left to the caller
@@ -148,9 +124,9 @@ Public Class StoreTests
         Dim whole As String = Item(4, 40)
         Dim l As String = Lot(whole, 4, "H1")
         Dim bare As String = Item(5, 50)
-        InTx(Sub(cmd) ClsStore.OutStoreByKHPC(cmd, whole, 4, 39, "013", "", "P1", "P2", "", "", "", #3/6/2035#, "公司A", 0, "", "H1", "PH1", "VH1"))
-        InTx(Sub(cmd) ClsStore.OutStoreByKHPC(cmd, bare, 2, 20, "013", "", "P1", "P2", "", "", "", #3/6/2035#, "公司A"))
-        Assert.Equal("0", One("select count(*) from WHSKCC where ID=" & l))
+        InTx(g_DataStore, Sub(cmd) ClsStore.OutStoreByKHPC(cmd, whole, 4, 39, "013", "", "P1", "P2", "", "", "", #3/6/2035#, "公司A", 0, "", "H1", "PH1", "VH1"))
+        InTx(g_DataStore, Sub(cmd) ClsStore.OutStoreByKHPC(cmd, bare, 2, 20, "013", "", "P1", "P2", "", "", "", #3/6/2035#, "公司A"))
+        Assert.Equal("0", One(g_DataStore, "select count(*) from WHSKCC where ID=" & l))
         Assert.Equal("1|4|40|10|", Issued(whole))
         Assert.Equal("1|-2||", Row("select count(*),sum(实物数量),max(HW),max(PC) from WHSKCC where 料号='" & bare & "'"))
     End Sub
@@ -159,14 +135,14 @@ Public Class StoreTests
     Public Sub IssuingAllTakesTheRemainingMoney_IssuingMoreThanInStockIsNotRefused()
         TestDb.Init()
         Dim id As String = Item(10, 100)
-        InTx(Sub(cmd) ClsStore.OutStore(cmd, id, 4, 40, "013", "", "P1", "P2", #3/6/2035#, "公司A"))
-        InTx(Sub(cmd) ClsStore.OutStore(cmd, id, 6, 59, "013", "", "P1", "P2", #3/6/2035#, "公司A"))
+        InTx(g_DataStore, Sub(cmd) ClsStore.OutStore(cmd, id, 4, 40, "013", "", "P1", "P2", #3/6/2035#, "公司A"))
+        InTx(g_DataStore, Sub(cmd) ClsStore.OutStore(cmd, id, 6, 59, "013", "", "P1", "P2", #3/6/2035#, "公司A"))
         Assert.Equal("0|0|0|10|2", Stock(id))
         Assert.Equal("2|10|100|10|调整", Issued(id))
 
         Dim over As String = Item(10, 100)
         Dim ok As Boolean
-        InTx(Sub(cmd) ok = ClsStore.OutStore(cmd, over, 12, "013", "", "P1", "P2", "", "", "", #3/6/2035#, "公司A"))
+        InTx(g_DataStore, Sub(cmd) ok = ClsStore.OutStore(cmd, over, 12, "013", "", "P1", "P2", "", "", "", #3/6/2035#, "公司A"))
         Assert.True(ok)
         Assert.Equal("-2|10|-20|10|1", Stock(over))
         Assert.Equal("1|12|120|10|", Issued(over))
@@ -178,11 +154,11 @@ Public Class StoreTests
         TestDb.Init()
         Dim id As String = Item(10, 100)
         ' the workshop issue with plate data lowers only the real quantity and writes no issue line
-        InTx(Sub(cmd) ClsStore.OutStore(cmd, id, 2, 20, "013", "", "P1", "P2", "凹版", "品种", "B01", #3/6/2035#, "公司A"))
+        InTx(g_DataStore, Sub(cmd) ClsStore.OutStore(cmd, id, 2, 20, "013", "", "P1", "P2", "凹版", "品种", "B01", #3/6/2035#, "公司A"))
         Assert.Equal("8|10|80|10|1", Stock(id))
         Assert.Equal("0||||", Issued(id))
         ' the direct issue lowers both
-        InTx(Sub(cmd) ClsStore.OutStore(cmd, id, 2, 20, "013", "", "P1", "P2", #3/6/2035#, "公司A"))
+        InTx(g_DataStore, Sub(cmd) ClsStore.OutStore(cmd, id, 2, 20, "013", "", "P1", "P2", #3/6/2035#, "公司A"))
         Assert.Equal("6|8|60|10|2", Stock(id))
     End Sub
 
@@ -191,13 +167,13 @@ Public Class StoreTests
         TestDb.Init()
         Dim id As String = Item(10, 100, "", "二库")
         Dim ok As Boolean
-        InTx(Sub(cmd) ok = New ClsStore().InStore(cmd, id, 5, "产地", "供应商", "D01", "P01", #3/5/2035#, "采购", "RK1", "FP1", 80, 16, 12, "经手", "保管", "二库", "1", "", "公司A"))
+        InTx(g_DataStore, Sub(cmd) ok = New ClsStore().InStore(cmd, id, 5, "产地", "供应商", "D01", "P01", #3/5/2035#, "采购", "RK1", "FP1", 80, 16, 12, "经手", "保管", "二库", "1", "", "公司A"))
         Assert.True(ok)
         Assert.Equal("15|10|180|12|0", Stock(id))
         Assert.Equal("正式入库|5|80|10|100|10|15|180", Row("select 入库方式,入库数量,金额,当前库存,当前金额,当前均价,入后库存,入后金额 from 库房入库表 where 料号='" & id & "'"))
 
         ' the plain receipt runs on the caller's store command and adds the quantity only
-        InTx(Sub(cmd) ok = New ClsStore().InStore(cmd, id, 3, "采购", "保管", "供应商", "", #3/6/2035#))
+        InTx(g_DataStore, Sub(cmd) ok = New ClsStore().InStore(cmd, id, 3, "采购", "保管", "供应商", "", #3/6/2035#))
         Assert.True(ok)
         Assert.Equal("18|10|180|12|0", Stock(id))
         Assert.Equal("3|二库", Row("select 入库数量,库房 from 库房入库表 where 料号='" & id & "' and 入库方式 is null"))
@@ -211,16 +187,16 @@ Public Class StoreTests
         Dim Receive = Function(qty As Decimal, money As Decimal, style As String, rec As Integer) store.InStore(Nothing, id, qty, "", "", "", "", #3/5/2035#, "", "", "", money, 10, 10, "", "", "一库", style, "", "公司A", rec)
         Assert.True(Receive(5, 50, "2", 0))
         Assert.Equal("15|10|150|10|0", Stock(id))
-        Dim est As Integer = CInt(One("select id from 库房入库表 where 料号='" & id & "' and 入库方式='暂估入库'"))
+        Dim est As Integer = CInt(One(g_DataStore, "select id from 库房入库表 where 料号='" & id & "' and 入库方式='暂估入库'"))
 
         Assert.False(Receive(-5, -50, "冲账", 0))
         Assert.Equal("15|10|150|10|0", Stock(id))
         Assert.True(Receive(-5, -50, "冲账", est))
         Assert.Equal("10|10|100|10|0", Stock(id))
-        Assert.Equal("已处理", One("select 入库方式 from 库房入库表 where id=" & est))
+        Assert.Equal("已处理", One(g_DataStore, "select 入库方式 from 库房入库表 where id=" & est))
 
         Assert.False(Receive(1, 10, "9", 0))
-        Assert.Equal("3", One("select count(*) from 库房入库表 where 料号='" & id & "'"))
+        Assert.Equal("3", One(g_DataStore, "select count(*) from 库房入库表 where 料号='" & id & "'"))
         Assert.False(store.InStore(Nothing, Key("M"), 1, "", "", "", "", #3/5/2035#, "", "", "", 10, 10, 10, "", "", "一库", "1", "", "公司A"))
     End Sub
 
@@ -233,19 +209,19 @@ Public Class StoreTests
         Dim store As New ClsStore
         Dim Month = Function(m As Date) Row("select count(*),max(实物数量),max(总额) from 库存月份统计表 where 料号='" & id & "' and 月份='" & m.ToString("yyyy-MM-dd") & "'")
 
-        InTx(Sub(cmd) store.settle(cmd, m1))
-        InTx(Sub(cmd) ClsStore.OutStore(cmd, id, 4, 40, "013", "", "P1", "P2", m2, "公司A"))
-        InTx(Sub(cmd) store.settle(cmd, m2))
+        InTx(g_DataStore, Sub(cmd) store.settle(cmd, m1))
+        InTx(g_DataStore, Sub(cmd) ClsStore.OutStore(cmd, id, 4, 40, "013", "", "P1", "P2", m2, "公司A"))
+        InTx(g_DataStore, Sub(cmd) store.settle(cmd, m2))
         Assert.Equal("1|10|100", Month(m1))
         Assert.Equal("1|6|60", Month(m2))
         Assert.Equal(1, store.getRecord(m1).Tables(0).Select("料号='" & id & "'").Length)
 
         Dim gone As Boolean
-        InTx(Sub(cmd) gone = store.deleteRecord(cmd, m1))
+        InTx(g_DataStore, Sub(cmd) gone = store.deleteRecord(cmd, m1))
         Assert.True(gone)
         Assert.Equal("0||", Month(m1))
         Assert.Equal("1|6|60", Month(m2))
-        InTx(Sub(cmd) store.deleteRecord(cmd, m2))
+        InTx(g_DataStore, Sub(cmd) store.deleteRecord(cmd, m2))
     End Sub
 
     <Fact>
@@ -258,9 +234,9 @@ Public Class StoreTests
         ModCommonVariable.g_Data.ExecuteNonQuery("insert into sb_Person(cPerFeature1,cPerFeature2) values('P" & k & "',N'员" & k & "')")
         Dim id As String = Item(10, 100, type, house)
         Dim day As Date = New Date(New Random(Guid.NewGuid().GetHashCode()).Next(2100, 2900), 6, 15)
-        Exec("insert into 财务入库表(料号,入库日期,入库数量,金额) values('" & id & "','" & day.ToString("yyyy-MM-dd") & "',10,100)")
-        InTx(Sub(cmd) ClsStore.OutStore(cmd, id, 4, 40, "D" & k, "", "P" & k, "", day, company))
-        InTx(Sub(cmd) ClsStore.OutStore(cmd, id, 2, 20, "D" & k, "", "P" & k, "", day, company))
+        Exec(g_DataStore, "insert into 财务入库表(料号,入库日期,入库数量,金额) values('" & id & "','" & day.ToString("yyyy-MM-dd") & "',10,100)")
+        InTx(g_DataStore, Sub(cmd) ClsStore.OutStore(cmd, id, 4, 40, "D" & k, "", "P" & k, "", day, company))
+        InTx(g_DataStore, Sub(cmd) ClsStore.OutStore(cmd, id, 2, 20, "D" & k, "", "P" & k, "", day, company))
         Dim store As New ClsStore, d1 As Date = day.AddDays(-1), d2 As Date = day.AddDays(1)
 
         Dim lines As DataTable = store.getInformation(d1, d2, 1, "", company)

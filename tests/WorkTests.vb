@@ -2,30 +2,6 @@
 ' machining grid), piece-work staff and prepress workload, piece-work queries and totals, wage conversion rules.
 Public Class WorkTests
 
-    Private Shared Function One(ByVal sql As String) As String
-        Return ModCommonVariable.g_Data.GetOneResult(sql)
-    End Function
-
-    Private Shared Sub Exec(ByVal sql As String)
-        ModCommonVariable.g_Data.ExecuteNonQuery(sql)
-    End Sub
-
-    Private Shared Function Uid() As String
-        Return Guid.NewGuid().ToString("N").Substring(0, 8)
-    End Function
-
-    ''' <summary>Runs work on a command in one transaction of its own connection, as the forms do, and commits.</summary>
-    Private Shared Sub InTx(ByVal work As Action(Of SqlCommand))
-        Using cn As New SqlConnection(ModCommonVariable.g_Data.ConnectionString)
-            cn.Open()
-            Using tx As SqlTransaction = cn.BeginTransaction(), cmd As SqlCommand = cn.CreateCommand()
-                cmd.Transaction = tx
-                work(cmd)
-                tx.Commit()
-            End Using
-        End Using
-    End Sub
-
     Private Shared Sub Dept(ByVal code As String, ByVal name As String, ByVal parent As String)
         If One("select count(*) from sb_Department where cDeptCode='" & code & "'") = "0" Then
             Exec("insert into sb_Department(cDeptCode,cDeptName,cFeeType,cFaCode) values('" & code & "',N'" & name & "','LB0004','" & parent & "')")
@@ -105,10 +81,10 @@ Public Class WorkTests
         Dim mach As Clsjigong.struJg = Jg(bh, "011")
         mach.gongxu = "0110" : mach.jgxh = "1,2"
         Dim j As New Clsjigong
-        InTx(Sub(cmd)
-                 j.creatJg(plate, cmd)
-                 j.jg_save(cmd, mach)
-             End Sub)
+        InTx(g_Data, Sub(cmd)
+                         j.creatJg(plate, cmd)
+                         j.jg_save(cmd, mach)
+                     End Sub)
         Assert.Equal("0.5000|2.0000", One("select cast(记工系数 as varchar(20))+'|'+cast(支数 as varchar(20)) from 记工表 where 版号='" & bh & "'"))
         Dim dt As DataTable = ModCommonVariable.g_Data.GetDataTable("select 记工序号,折算支数 from 记工_机加工 where 版号='" & bh & "' order by 记工序号")
         Assert.Equal({"1", "2"}, dt.Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))).ToArray())
@@ -125,11 +101,11 @@ Public Class WorkTests
         Dept("010", "制作部", "") : Dept("01011", "画稿", "010")
         Dim bh As String = NewPlate()
         Dim j As New Clsjigong
-        InTx(Sub(cmd)
-                 For Each cj As String In New String() {"010", "01011", "013"}
-                     j.creatJg(Jg(bh, cj), cmd)
-                 Next
-             End Sub)
+        InTx(g_Data, Sub(cmd)
+                         For Each cj As String In New String() {"010", "01011", "013"}
+                             j.creatJg(Jg(bh, cj), cmd)
+                         Next
+                     End Sub)
         Dim dt As DataTable = ModCommonVariable.g_Data.GetDataTable("select 车间,记工系数 from 记工表 where 版号='" & bh & "' order by 车间")
         Assert.Equal({1D, 1D, 0.5D}, dt.Rows.Cast(Of DataRow).Select(Function(r) CDec(r(1))).ToArray())
     End Sub
@@ -143,14 +119,14 @@ Public Class WorkTests
         Exec("insert into 记工_上浮设置表(工序,工序名称,上浮类别,上浮比例,状态,开始时间,结束时间) values('" & gx & "','" & gx & "','3',20,1,dateadd(day,-1,getdate()),dateadd(day,1,getdate()))")
         Dim j As New Clsjigong
         Dim own, viaCj, none As Clsjigong.struShangfu, tj0, tj1 As Double
-        InTx(Sub(cmd)
-                 j.ShangfuQuery(cmd, own, gx, Now)
-                 j.ShangfuQuery(cmd, viaCj, "X" & gx, Now, gx)
-                 j.ShangfuQuery(cmd, none, gx, Now.AddDays(2))
-                 j.ShowTejiSFbh(cmd, bh, gx, Now, tj0)
-                 cmd.CommandText = "update 生产_生产进度表 set 特急='1' where 版号='" & bh & "'" : cmd.ExecuteNonQuery()
-                 j.ShowTejiSFbh(cmd, bh, "X" & gx, Now, tj1, gx)
-             End Sub)
+        InTx(g_Data, Sub(cmd)
+                         j.ShangfuQuery(cmd, own, gx, Now)
+                         j.ShangfuQuery(cmd, viaCj, "X" & gx, Now, gx)
+                         j.ShangfuQuery(cmd, none, gx, Now.AddDays(2))
+                         j.ShowTejiSFbh(cmd, bh, gx, Now, tj0)
+                         cmd.CommandText = "update 生产_生产进度表 set 特急='1' where 版号='" & bh & "'" : cmd.ExecuteNonQuery()
+                         j.ShowTejiSFbh(cmd, bh, "X" & gx, Now, tj1, gx)
+                     End Sub)
         Assert.Equal({0.1D, 0.05D}, {own.gsshangfu, own.cjshangfu})
         Assert.Equal({0.1D, 0.05D}, {viaCj.gsshangfu, viaCj.cjshangfu})
         Assert.False(none.flage)
@@ -196,7 +172,7 @@ Public Class WorkTests
         Dim grid As New ClsJiJiaJiGong.机加记工信息
         Dim jj As New ClsJiJiaJiGong
         jj.initJigongData(bh, "011", New String() {"0110", "01134"}, grid)
-        InTx(Sub(cmd) jj.queryJigongData(cmd, bh, grid))
+        InTx(g_Data, Sub(cmd) jj.queryJigongData(cmd, bh, grid))
         Dim r1 As ClsJiJiaJiGong.序号信息 = jj.getJigongRenyuan("0110", "1", grid)
         Assert.Equal({4.0, 2.0}, {r1.允许记工支数, r1.已记工支数})
         Assert.True(r1.已记工)
