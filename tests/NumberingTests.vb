@@ -1,15 +1,6 @@
 ' J01-J04: plate-numbering rules, pick-lists, new and derived plate numbers, the roller/colour check.
 Public Class NumberingTests
 
-    ' TestDb's helpers, kept here while PayTests calls them through this class.
-    Friend Shared Function Uniq() As String
-        Return TestDb.Uniq()
-    End Function
-
-    Friend Shared Sub Exec(ByVal sql As String, ByVal ParamArray values() As Object)
-        TestDb.Exec(sql, values)
-    End Sub
-
     ' Product kind "P"+u with category "B"+u under it (named 类别+u) and, when mode >= 0, its rule:
     ' prefix u, length 10, 生成方式 mode (1 sequential, 0 random), cycles 72/96.
     Friend Shared Sub AddKind(ByVal u As String, ByVal mode As Integer)

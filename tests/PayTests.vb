@@ -3,14 +3,6 @@
 ' in departments and people of its own (codes with a random suffix).
 Public Class PayTests
 
-    Private Shared Function Uniq() As String
-        Return NumberingTests.Uniq()
-    End Function
-
-    Private Shared Sub Exec(ByVal sql As String, ByVal ParamArray values() As Object)
-        NumberingTests.Exec(sql, values)
-    End Sub
-
     Private Shared Function One(ByVal sql As String, ByVal ParamArray values() As Object) As String
         Using cn As New SqlConnection(g_Data.ConnectionString), cmd As New SqlCommand(sql, cn)
             For i As Integer = 0 To values.Length - 1
