@@ -201,7 +201,7 @@ Public Class TdsSink
     End Function
 
     Private Function Describe(reader As NpgsqlDataReader, info As NpgsqlDbColumn, i As Integer, rows As List(Of Object())) As Column
-        Dim c As New Column With {.Name = reader.GetName(i)}
+        Dim c As New Column With {.Name = Engine.DisplayName(reader.GetName(i))}
         If c.Name = "?column?" Then c.Name = ""
         Dim pgType = BaseType(reader.GetPostgresType(i))
         Select Case pgType
