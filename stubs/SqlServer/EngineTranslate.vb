@@ -315,8 +315,13 @@ Public Module EngineTranslate
         Dim r As New List(Of Tok)
         Dim i = 0
         Dim inOrder = False
+        Dim collateAt = -1
         While i < seq.Count
             Dim t = seq(i)
+            ' a LIKE pattern takes collation "default" (PostgreSQL matches no patterns under public.ci)
+            If collateAt >= 0 AndAlso r.Count > collateAt AndAlso Not (t.Kind = TokKind.Group AndAlso (r.Last().Kind = TokKind.Word OrElse r.Last().Kind = TokKind.Name)) Then
+                r.Add(Raw("collate ""default""")) : collateAt = -1
+            End If
             Dim nxt = If(i + 1 < seq.Count, seq(i + 1), Nothing)
             ' an ORDER BY item without a direction is ascending: NULL first, as SQL Server sorts it
             If t.IsWord("order") AndAlso nxt IsNot Nothing AndAlso nxt.IsWord("by") Then inOrder = True
@@ -369,6 +374,8 @@ Public Module EngineTranslate
                         r.Add(New Tok(TokKind.Word, "chr")) : r.Add(New Tok(TokKind.Group, Nothing) With {.Items = Transform(nxt.Items, ctx, False)})
                     Case "newid"
                         r.Add(Raw("gen_random_uuid()::varchar(36)"))
+                    Case "replace"
+                        r.Add(Raw("public.ts_replace")) : r.Add(New Tok(TokKind.Group, Nothing) With {.Items = Transform(nxt.Items, ctx, False)})
                     Case "replicate"
                         r.Add(New Tok(TokKind.Word, "repeat")) : r.Add(New Tok(TokKind.Group, Nothing) With {.Items = Transform(nxt.Items, ctx, False)})
                     Case Else
@@ -400,13 +407,14 @@ Public Module EngineTranslate
                     Dim negate = r.Count > 0 AndAlso r.Last().IsWord("not")
                     If negate Then r.RemoveAt(r.Count - 1)
                     r.Add(Raw(If(negate, "!~*", "~*")))
-                    r.Add(New Tok(TokKind.Str, Nothing, LikeToRegex(nxt.Value)))
+                    r.Add(New Tok(TokKind.Str, Nothing, LikeToRegex(nxt.Value))) : r.Add(Raw("collate ""default"""))
                     i += 2 : Continue While
                 End If
                 r.Add(Raw("ilike"))
                 If nxt IsNot Nothing AndAlso nxt.Kind = TokKind.Str AndAlso nxt.Value.Contains("\"c) Then
-                    r.Add(nxt) : r.Add(Raw("escape ''")) : i += 2 : Continue While
+                    r.Add(nxt) : r.Add(Raw("collate ""default"" escape ''")) : i += 2 : Continue While
                 End If
+                collateAt = r.Count
                 i += 1 : Continue While
             End If
             ' agg(x, sep) WITHIN GROUP (ORDER BY y) -> agg(x, sep ORDER BY y)
@@ -426,6 +434,7 @@ Public Module EngineTranslate
             End If
             r.Add(t) : i += 1
         End While
+        If collateAt >= 0 AndAlso r.Count > collateAt Then r.Add(Raw("collate ""default"""))
         If inOrder Then NullsFirstUnlessDirected(r)
         r = ApplyTopAndUnion(r, top)
         Return r
@@ -717,7 +726,10 @@ Public Module EngineTranslate
         Dim typeToks As New List(Of Tok)
         If k < def.Count Then typeToks.Add(def(k)) : k += 1
         If k < def.Count AndAlso def(k).Kind = TokKind.Group Then typeToks.Add(def(k)) : k += 1
-        sb.Append(" ").Append(MapType(typeToks, False))
+        Dim pgType = MapType(typeToks, False)
+        sb.Append(" ").Append(pgType)
+        ' text compares as the library's CI collation does (compat.sql's public.ci)
+        If pgType = "text" OrElse pgType.StartsWith("varchar") Then sb.Append(" collate public.ci")
         While k < def.Count
             Dim t = def(k)
             If t.IsWord("identity") Then

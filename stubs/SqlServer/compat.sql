@@ -5,11 +5,15 @@
 create table if not exists public.ts_routines (id serial primary key, schema_name text not null, name text not null, kind text not null, source text not null);
 create table if not exists public.ts_params (routine_id int not null, ordinal int not null, name text not null, type text);
 
+-- the library's collation (Chinese_PRC_CI_AS): text columns compare ignoring case (and width). PostgreSQL matches no
+-- patterns (LIKE, regular expressions, strpos, replace) under it, so such calls here take collation "default".
+create collation if not exists public.ci (provider = icu, locale = 'und-u-ks-level2', deterministic = false);
+
 -- lenient text -> number / datetime, as SQL Server converts '' and quoted numbers
 create or replace function public.ts_num(text) returns numeric language sql immutable as $$
   select case when $1 is null then null
               when btrim($1) = '' then 0
-              when btrim($1) ~ '^[-+]?(\d+\.?\d*|\.\d+)([eE][-+]?\d+)?$' then numeric_in(textout(btrim($1)), 0, -1) end $$;
+              when btrim($1) collate "default" ~ '^[-+]?(\d+\.?\d*|\.\d+)([eE][-+]?\d+)?$' then numeric_in(textout(btrim($1)), 0, -1) end $$;
 create or replace function public.ts_date(text) returns timestamp language sql stable as $$
   select case when $1 is null then null when btrim($1) = '' then timestamp '1900-01-01' else timestamp_in(textout($1), 0, -1) end $$;
 
@@ -36,11 +40,16 @@ create or replace function public.len(numeric) returns integer language sql immu
 create or replace function public.datalength(text) returns integer language sql immutable as $$ select octet_length($1) $$;
 create or replace function public.datalength(bytea) returns integer language sql immutable as $$ select octet_length($1) $$;
 create or replace function public.isnumeric(text) returns integer language sql immutable as $$
-  select case when $1 ~ '^\s*[-+]?(\d+\.?\d*|\.\d+)([eE][-+]?\d+)?\s*$' then 1 else 0 end $$;
+  select case when $1 collate "default" ~ '^\s*[-+]?(\d+\.?\d*|\.\d+)([eE][-+]?\d+)?\s*$' then 1 else 0 end $$;
 create or replace function public.isnumeric(numeric) returns integer language sql immutable as $$ select case when $1 is null then 0 else 1 end $$;
-create or replace function public.charindex(text, text) returns integer language sql immutable as $$ select strpos($2, $1) $$;
+-- charindex and replace find their text ignoring case, as under the CI collation
+create or replace function public.charindex(text, text) returns integer language sql immutable as $$
+  select strpos(lower($2 collate "default"), lower($1 collate "default")) $$;
 create or replace function public.charindex(text, text, integer) returns integer language sql immutable as $$
-  select case when strpos(substr($2, greatest($3, 1)), $1) = 0 then 0 else strpos(substr($2, greatest($3, 1)), $1) + greatest($3, 1) - 1 end $$;
+  select case when public.charindex($1, substr($2, greatest($3, 1))) = 0 then 0 else public.charindex($1, substr($2, greatest($3, 1))) + greatest($3, 1) - 1 end $$;
+create or replace function public.ts_replace(text, text, text) returns text language sql immutable as $$
+  select case when lower($2 collate "default") = upper($2 collate "default") then replace($1 collate "default", $2 collate "default", $3 collate "default")
+    else regexp_replace($1 collate "default", regexp_replace($2 collate "default", '([^[:alnum:]_])', '\\\1', 'g'), replace($3 collate "default", '\', '\\'), 'gi') end $$;
 create or replace function public.space(integer) returns text language sql immutable as $$ select repeat(' ', $1) $$;
 create or replace function public.round(double precision, integer) returns double precision language sql immutable as $$ select round($1::numeric, $2)::double precision $$;
 
