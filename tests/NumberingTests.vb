@@ -92,8 +92,8 @@ Public Class NumberingTests
     <Fact>
     Public Sub J03_RuleInParameterTableSetsTheSuffix()
         TestDb.Init()
-        ' An all-digit original number: the rule's lookup compares it lower-cased with '=' (the stand-in's '=' is case-sensitive).
-        Dim n As String = New Random(Guid.NewGuid().GetHashCode()).Next(100000000, 999999999).ToString(), p As String = "P" & Uniq(), bl As String = "B_A"
+        ' A letter-prefixed original number: the rule's lookup compares it lower-cased with '=', which ignores case.
+        Dim n As String = "A" & New Random(Guid.NewGuid().GetHashCode()).Next(10000000, 99999999).ToString(), p As String = "P" & Uniq(), bl As String = "B_A"
         Exec("insert into 生产_产品资料主表 (版号) values (@p0)", n)
         Exec("insert into 参数表 (参数名称,参数) values ('改版','G|0|1')")
         Try
