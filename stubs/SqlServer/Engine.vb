@@ -265,10 +265,27 @@ Public Module Engine
             Next
         End If
         Try
-            RunBatchText(ctx, sql, True)
+            UndoneOnError(s, Sub() RunBatchText(ctx, sql, True))
         Finally
             DropTemps(ctx)
         End Try
+    End Sub
+
+    ''' <summary>In an open transaction a failed request undoes only its own work, as in SQL Server; the transaction goes on.</summary>
+    Private Sub UndoneOnError(s As Session, work As Action)
+        Dim tx = s.Transaction
+        If tx Is Nothing Then work() : Return
+        tx.Save("ts_request")
+        Try
+            work()
+        Catch When s.Transaction Is tx
+            Try
+                tx.Rollback("ts_request")
+            Catch
+            End Try
+            Throw
+        End Try
+        If s.Transaction Is tx Then tx.Release("ts_request")
     End Sub
 
     Public Sub ExecuteProcedure(s As Session, name As String, parameters As IList(Of TdsParameter), sink As IResultSink)
@@ -282,7 +299,8 @@ Public Module Engine
         End If
         Dim proc = EngineRoutines.FindProcedure(procName)
         If proc Is Nothing Then Throw New Exception("Could not find stored procedure '" & procName & "'.")
-        Dim ret = RunProcedure(s, sink, proc, args)
+        Dim ret As Integer
+        UndoneOnError(s, Sub() ret = RunProcedure(s, sink, proc, args))
         sink.SendReturnStatus(ret)
     End Sub
 
