@@ -88,6 +88,8 @@ Public Class OfficeTests
             cn.Open()
             Using tr As System.Data.SqlClient.SqlTransaction = cn.BeginTransaction(), cmd As New System.Data.SqlClient.SqlCommand("", cn, tr)
                 Call New ClsRiZhi().AddRZ(New rz With {.rq = Now, .bm = "D" & u, .ren = "R" & u, .g = "撤销"}, cmd)
+                ' A log line that fails (a department too long for its column) is dropped; the caller's transaction goes on.
+                Call New ClsRiZhi().AddRZ(New rz With {.rq = Now, .bm = New String("D"c, 101), .ren = "R" & u, .g = "撤销"}, cmd)
                 Assert.Single(g_Data.GetDataTable(cmd, "select * from 日志表 where 部门='D" & u & "'").Rows)
                 tr.Rollback()
             End Using
