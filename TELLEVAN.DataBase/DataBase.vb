@@ -150,8 +150,9 @@ Public Class DataBase
 
     ''' <summary>
     ''' Runs a stored procedure on cmd, binding values by position to the parameter names read
-    ''' from syscolumns, and returns its return value as text. cmd is left as a text command with
-    ''' no parameters.
+    ''' from syscolumns (a value that is Nothing is not sent, so the procedure's default applies, as
+    ''' ClsBan.GetOneResultByProcedure does), and returns its return value as text. cmd is left as a
+    ''' text command with no parameters.
     ''' </summary>
     Public Function GetOneResultByProcedure(ByVal cmd As SqlCommand, ByVal procedureName As String, ByVal ParamArray values() As Object) As String
         cmd.Parameters.Clear()
@@ -162,7 +163,7 @@ Public Class DataBase
         cmd.CommandType = CommandType.StoredProcedure
         Try
             For i As Integer = 0 To Math.Min(values.Length, names.Rows.Count) - 1
-                cmd.Parameters.AddWithValue(names.Rows(i)(0).ToString(), If(values(i), DBNull.Value))
+                cmd.Parameters.AddWithValue(names.Rows(i)(0).ToString(), values(i))
             Next
             Dim ret As SqlParameter = cmd.Parameters.Add("RetVal", SqlDbType.Int)
             ret.Direction = ParameterDirection.ReturnValue
