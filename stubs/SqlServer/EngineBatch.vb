@@ -355,7 +355,7 @@ Public Module EngineBatch
         End Select
     End Sub
 
-    Private Function SplitTop(toks As List(Of Tok), from As Integer) As List(Of List(Of Tok))
+    Friend Function SplitTop(toks As List(Of Tok), from As Integer) As List(Of List(Of Tok))
         Dim r As New List(Of List(Of Tok))
         Dim cur As New List(Of Tok)
         Dim depth = 0

@@ -73,7 +73,7 @@ Public Module EngineRoutines
                 paramToks.Add(toks(k)) : k += 1
             End While
         End If
-        For Each part In SplitFlat(paramToks)
+        For Each part In EngineBatch.SplitTop(paramToks, 0)
             If part.Count = 0 OrElse part(0).Kind <> TokKind.Var Then Continue For
             Dim p As New ParamInfo With {.Name = part(0).Text}
             Dim j = 1
@@ -132,20 +132,6 @@ Public Module EngineRoutines
             End If
         Next
         Return -1
-    End Function
-
-    Private Function SplitFlat(toks As List(Of Tok)) As List(Of List(Of Tok))
-        Dim r As New List(Of List(Of Tok))
-        Dim cur As New List(Of Tok)
-        Dim depth = 0
-        For Each x In toks
-            If x.IsOp("(") Then depth += 1
-            If x.IsOp(")") Then depth -= 1
-            If depth = 0 AndAlso x.IsOp(",") Then r.Add(cur) : cur = New List(Of Tok) : Continue For
-            cur.Add(x)
-        Next
-        r.Add(cur)
-        Return r
     End Function
 
     Private Sub Register(r As RoutineInfo)
