@@ -63,7 +63,7 @@ CREATE TABLE [PRDHPD] (
     [HPD07] nvarchar(50) NULL,
     [HPD08] nvarchar(100) NULL,
     [HPD09] nvarchar(100) NULL,
-    [HPD10] int NULL
+    [HPD10] decimal(18,2) NULL
 )
 GO
 

@@ -174,10 +174,10 @@ Partial Public Class ClsBan
                         SetTxtValue(getDepCNName(subcj) & "完成时间", sysTime)
                     End If
             End Select
+            strSql = ComposetoStr("update", "生产_生产进度表", "版号='" & Replace(banhao, "'", "''") & "' ")
+            cmd.CommandText = strSql
+            cmd.ExecuteNonQuery()
         End If
-        strSql = ComposetoStr("update", "生产_生产进度表", "版号='" & Replace(banhao, "'", "''") & "' ")
-        cmd.CommandText = strSql
-        cmd.ExecuteNonQuery()
     End Sub
     ''' <summary>
     ''' Returns "" when the unit does not require in-order completion, when the department is not

@@ -360,4 +360,21 @@ Public Class ProductionFlowTests
         Assert.Equal(1, b.GetTZTime("013", bh, "2024-03-01 08:00").Rows.Count)
         Assert.Equal(0, b.GetTZTime("01011", bh, "2024-03-01 08:00").Rows.Count)
     End Sub
+
+    ' Rule: a push that names no workshop gives every roller its next step and stamps no completion time.
+    <Fact>
+    Public Sub PushWithoutWorkshopSetsNextStepsOnly()
+        Dim bh As String = NewPlate("0110")
+        InTx(g_Data, Sub(cmd) Call New ClsBan().PushCjgunWc(bh, "1,2", cmd))
+        Assert.Equal("013", One("select 辊下工序 from 生产_辊位置表 where 版号='" & bh & "' and 序号='2'"))
+        Assert.Equal("", Progress(bh, "机加工完成时间"))
+    End Sub
+
+    ' Rule: a stop closed on completion is recorded with its length in hours (fractions kept).
+    <Fact>
+    Public Sub StopOnCompletionRecordsItsHours()
+        Dim bh As String = NewPlate("013")
+        InTx(g_Data, Sub(cmd) Call New ClsBan().InsertHPD_KTZ(cmd, bh, "1", "013", "2024-03-01 08:00", "2024-03-01 10:30", 0))
+        Assert.Equal(2.5D, CDec(One("select HPD10 from PRDHPD where HPD04='" & bh & "' and HPD07='2'")))
+    End Sub
 End Class
