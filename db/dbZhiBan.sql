@@ -2112,7 +2112,8 @@ CREATE TABLE [电子档案_机加工] (
     [State] bit NULL,
     [版号] nvarchar(100) NULL,
     [序号] nvarchar(100) NULL,
-    [日期] datetime NULL
+    [日期] datetime NULL,
+    [加工后尺寸] nvarchar(100) NULL
 )
 GO
 

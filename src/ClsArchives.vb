@@ -264,21 +264,21 @@ Public Class ClsArchives
 		ElseIf TName = "档案_工作站" Then
 			strSql = "select top 100 a.id,a.版号,a.支数,a.品名,b.客户名称,a.入库时间,d.cPerFeature2 as 画稿人, a.硬盘编号,a.存档时间,c.cPerFeature2 as 存档人,a.备注 from " + TName +
 " a left join dbo.[权限_客户管理表] b on a.客户名称=b.id left join dbo.[sb_Person] c on a.存档人=c.cPerFeature1  left join dbo.[sb_Person] d on a.画稿人=d.cPerFeature1 "
-			strSql = strSql + " " + tj + " and  (dbo.[档案_工作站].[State] =0 or dbo.[档案_工作站].[State] is null)  order by a.版号 asc"
+			strSql = strSql + " " + tj + " and  (a.[State] =0 or a.[State] is null)  order by a.版号 asc"
 
 			dt = g_Data.GetDataTable(strSql)
 			Return dt
 		ElseIf TName = "档案_烟版" Then
 			strSql = "select top 100 a.id,a.版号,a.支数,a.品名,b.客户名称,a.色数,a.文件个数,a.入库时间,d.cPerFeature2 as 画稿人, a.硬盘编号,a.存档时间,c.cPerFeature2 as 存档人,a.备注 from " + TName +
 " a left join dbo.[权限_客户管理表] b on a.客户名称=b.id left join dbo.[sb_Person] c on a.存档人=c.cPerFeature1  left join dbo.[sb_Person] d on a.画稿人=d.cPerFeature1 "
-			strSql = strSql + " " + tj + " and  (dbo.[档案_烟版].[State] =0 or dbo.[档案_烟版].[State] is null)  order by a.版号 asc"
+			strSql = strSql + " " + tj + " and  (a.[State] =0 or a.[State] is null)  order by a.版号 asc"
 
 			dt = g_Data.GetDataTable(strSql)
 			Return dt
 		ElseIf TName = "档案_画稿" Then
 			strSql = "select top 100 a.id,a.版号,a.支数,a.品名,b.客户名称,a.入库时间,d.cPerFeature2 as 画稿人, a.硬盘编号,a.存档时间,c.cPerFeature2 as 存档人,a.备注 from " + TName +
 " a left join dbo.[权限_客户管理表] b on a.客户名称=b.id left join dbo.[sb_Person] c on a.存档人=c.cPerFeature1  left join dbo.[sb_Person] d on a.画稿人=d.cPerFeature1 "
-			strSql = strSql + " " + tj + " and  (dbo.[档案_画稿].[State] =0 or dbo.[档案_画稿].[State] is null)  order by a.版号 asc"
+			strSql = strSql + " " + tj + " and  (a.[State] =0 or a.[State] is null)  order by a.版号 asc"
 
 			dt = g_Data.GetDataTable(strSql)
 			Return dt

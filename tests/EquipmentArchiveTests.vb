@@ -117,6 +117,19 @@ Public Class EquipmentArchiveTests
     End Sub
 
     <Fact>
+    Public Sub J55_ArtworkWorkstationAndCigaretteFilesAreQueriedByPlateNameAndCustomer()
+        TestDb.Init()
+        Dim u As String = Uniq(), a As New ClsArchives, t As Date = Later()
+        Dim s As struArchives = NewBag(u, t)
+        a.AddHg(s) : a.AddGzz(s) : a.AddYb(s)
+        For Each tn As String In {"档案_画稿", "档案_工作站", "档案_烟版"}
+            Dim r As DataRow = a.QueryDangAn(True, t.AddDays(-1), t.AddDays(1), s.bh, "茶叶", "客户" & u, tn).Rows.Cast(Of DataRow).Single()
+            Assert.Equal("稿" & u & "|档" & u, r("画稿人") & "|" & r("存档人"))
+        Next
+        Assert.Empty(a.QueryDangAn(True, t.AddDays(1), t.AddDays(2), s.bh, "", "", "档案_画稿").Rows)
+    End Sub
+
+    <Fact>
     Public Sub J56_BagIsBorrowedAndReturned()
         TestDb.Init()
         Dim u As String = Uniq(), a As New ClsArchives, t As Date = Later()
@@ -256,6 +269,21 @@ Public Class EquipmentArchiveTests
         Assert.Equal(0.60446, ModFormular.getTongUsing(1000, 600, 0.1F, 200, 60), 5)
         Assert.Equal(6.31579, ModFormular.getElectricityUsing(100, 12, 380, 2), 5)
         Assert.Equal(1.0, ModFormular.getTjjUsing(5000, 200), 5)
+    End Sub
+
+    <Fact>
+    Public Sub J58_PlatingParametersComeFromTheRollerTheMachiningAndTheTank()
+        TestDb.Init()
+        Dim u As String = Uniq(), bh As String = "PP" & u
+        Exec("insert into 生产_辊位置表 (版号,序号,成活尺寸,铬厚度) values (@p0,'1',100,8)", bh)
+        Exec("insert into 电子档案_机加工 (版号,序号,日期,加工后尺寸) values (@p0,'1',getdate(),'96,95')", bh)
+        Exec("insert into 生产_产品资料主表 (版号,序号,堵头) values (@p0,'1,2','80,90')", bh)
+        Exec("insert into 生产_槽号设置 (车间,设备号,系数,研磨余量,镀镍厚度,电流密度) values ('0121',@p0,1.2,10,5,20)", "C" & u)
+        ModFormular.setParameter(bh, "1", "0121", "C" & u)
+        Dim p As ModFormular.basicInfo = ModFormular.theParameter
+        ' copper on (100 - 96) / 2 + 10 / 100; nickel 5 / 100
+        Assert.Equal("96|80|2.1|0.05|1.2|20", p.ganggun & "|" & p.dukongwaijing & "|" & p.duhou & "|" & p.duhou_nie & "|" & p.caoxishu & "|" & p.dianliumidu)
+        Assert.Equal(100 * 3.1415925F, p.zhouchang)
     End Sub
 
     <Fact>
