@@ -40,7 +40,8 @@ CREATE TABLE [出库表] (
     [出库方式] nvarchar(100) NULL,
     [HW] nvarchar(100) NULL,
     [PC] nvarchar(100) NULL,
-    [VPC] nvarchar(100) NULL
+    [VPC] nvarchar(100) NULL,
+    [ID] int IDENTITY(1,1) NOT NULL PRIMARY KEY
 )
 GO
 

@@ -1161,7 +1161,7 @@ Public Class ClsStore
                         " where a.入库日期 between '" & time1 & "' and '" & time2 & "' group by b.库房,b.材料类型 "
             Else
                 strsql = "select b.库房,(SELECT " & IIf(g_CurrentCultureName = "zh-CN", "dbZhiBan.dbo.费用名称表.费用名称", "isnull(dbZhiBan.dbo.费用名称表.[" & g_CurrentCultureName & "],dbZhiBan.dbo.费用名称表.费用名称)") & " as 费用名称 FROM dbZhiBan.dbo.费用名称表 WHERE 当前节点编号 = b.材料类型) as 材料类型,sum(a.金额) as 入库总金额 from HD_StoreServer.dbStore.dbo.财务入库表 a left join HD_StoreServer.dbStore.dbo.库存表 b on a.料号=b.料号 " &
-                       " where a.入库日期 between '" & time1 & "' and '" & time2 & "'and b.库房 like N'%" & thehouse & "%' and b.材料类型 like '%" & thetype & "% ' group by b.库房, b.材料类型 "
+                       " where a.入库日期 between '" & time1 & "' and '" & time2 & "'and b.库房 like N'%" & thehouse & "%' and b.材料类型 like '%" & thetype & "%' group by b.库房, b.材料类型 "
             End If
         ElseIf theSign = 3 Then '显示金额明细
             If thehouse = "" Then

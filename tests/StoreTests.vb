@@ -163,6 +163,18 @@ Public Class StoreTests
     End Sub
 
     <Fact>
+    Public Sub J50_IssueLineIsEditedInItsGrid()
+        TestDb.Init()
+        Dim id As String = Item(10, 100)
+        InTx(g_DataStore, Sub(cmd) ClsStore.OutStore(cmd, id, 4, 40, "013", "", "P1", "P2", #3/6/2035#, "公司A"))
+        Dim sql As String = "select * from 出库表 where 料号='" & id & "'"
+        Dim dt As DataTable = g_DataStore.GetDataTable(sql)
+        dt.Rows(0)("备注") = "退回"
+        Assert.Equal("修改成功！", New ClsStore().OutStoreUpdate(dt, sql))
+        Assert.Equal("退回|4", Row("select 备注,出库数量 from 出库表 where 料号='" & id & "'"))
+    End Sub
+
+    <Fact>
     Public Sub J51_ReceivingAddsQuantityAndMoneyAndReweighsThePrice()
         TestDb.Init()
         Dim id As String = Item(10, 100, "", "二库")
@@ -249,6 +261,7 @@ Public Class StoreTests
         Assert.Equal("材" & type & "|40", Vals(store.getInformation(d1, d2, 6).Select("库房='" & house & "'")(0)).Replace("|" & house, ""))
         Assert.Equal(1, store.getInformation(d1, d2, 5).Select("料号='" & id & "'").Length)
 
+        Assert.Equal(house & "|材" & type & "|100", Vals(store.getMoney(house, type, d1, d2, 2).Rows(0)))
         Dim bal As DataRow = store.getBanMoney(house, type, d1, d2, 1).Rows(0)
         Assert.Equal("10|100|6|60|4|40", String.Join("|", New String() {"入库总数量", "入库总金额", "出库总数量", "出库总金额", "数量差值", "金额差值"}.Select(Function(c) N(bal(c)))))
     End Sub

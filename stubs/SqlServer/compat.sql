@@ -17,7 +17,10 @@ create or replace function public.ts_num(text) returns numeric language sql immu
 create or replace function public.ts_date(text) returns timestamp language sql stable as $$
   select case when $1 is null then null when btrim($1) = '' then timestamp '1900-01-01' else timestamp_in(textout($1), 0, -1) end $$;
 
-create or replace function public.getdate() returns timestamp language sql volatile as $$ select clock_timestamp()::timestamp(3) $$;
+-- getdate: a whole number of 10 ms, a time datetime holds exactly (3/300 s), so it comes back unchanged from a client
+create or replace function public.getdate() returns timestamp language sql volatile as $$
+  select (date_trunc('second', t) + round(extract(microseconds from t)::numeric % 1000000 / 10000) * interval '10 milliseconds')::timestamp(3)
+  from (select clock_timestamp()::timestamp as t) s $$;
 
 -- isnull: the result takes the first argument's type, the second is converted to it
 create or replace function public.isnull(text, text) returns text language sql immutable as $$ select coalesce($1, $2) $$;
