@@ -185,7 +185,7 @@ Partial Public Class ClsFinance
         Dim dtBF As DataTable
         Dim strsql As String
 
-        strsql = "SELECT a.版号,a.加工支数,a.版长,a.周长,b.id,b.客户名称,a.品名,a.登记日期,a.输入日期 as 发版日期,a.加工材料,a.总价,a.优惠,c.cPerFeature1,c.cPerFeature2 as 业务员,d.cDeptCode,d.cDeptName as 办事处,a.审核,(select " & IIf(g_CurrentCultureName = "zh-CN", "cText", "ISNULL([" & g_CurrentCultureName & "],cText)") & " as cText,cCode from sb_NormalType where cType='FPType2')  as 发票类型,cast(isnull(A.iTaxRate,0)*100 as float) [税率%],cast(isnull(A.iTax,0) as float) 税金,cast(isnull(A.iYHTax,0) + isnull(A.iJMTax,0) as float) 优惠税,cast(isnull(A.iTax,0) + isnull(A.iYHTax,0) + isnull(A.iJMTax,0) as float) 税金合计 FROM 财务表 a "
+        strsql = "SELECT a.版号,a.加工支数,a.版长,a.周长,b.id,b.客户名称,a.品名,a.登记日期,a.输入日期 as 发版日期,a.加工材料,a.总价,a.优惠,c.cPerFeature1,c.cPerFeature2 as 业务员,d.cDeptCode,d.cDeptName as 办事处,a.审核,(select " & IIf(g_CurrentCultureName = "zh-CN", "cText", "ISNULL([" & g_CurrentCultureName & "],cText)") & " as cText from sb_NormalType where cType='FPType2' and cCode=a.iInvoiceType)  as 发票类型,cast(isnull(A.iTaxRate,0)*100 as float) [税率%],cast(isnull(A.iTax,0) as float) 税金,cast(isnull(A.iYHTax,0) + isnull(A.iJMTax,0) as float) 优惠税,cast(isnull(A.iTax,0) + isnull(A.iYHTax,0) + isnull(A.iJMTax,0) as float) 税金合计 FROM 财务表 a "
         strsql = strsql & " left join 权限_客户管理表 b on a.客户名称=b.id "
         strsql = strsql & " left join sb_Person c on a.业务员=c.cPerFeature1 "
         strsql = strsql & " left join sb_Department d on a.办事处=d.cDeptCode "

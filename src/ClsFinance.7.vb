@@ -399,7 +399,7 @@ Partial Public Class ClsFinance
     Function Searchcw2(ByVal bh As String) As DataTable
         Dim strsql As String
 
-        strsql = cwTostr(False) & " where (a.[State] =0 or a.[State] is null) and  版号 like '" & Replace(bh, "'", "''") & "%'"
+        strsql = cwTostr(False) & " where (a.[State] =0 or a.[State] is null) and  a.版号 like '" & Replace(bh, "'", "''") & "%'"
 
         Dim dtTmp As DataTable = g_Data.GetDataTable(strsql)
         Return dtTmp

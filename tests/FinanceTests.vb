@@ -76,6 +76,17 @@ Public Class FinanceTests
     End Sub
 
     <Fact>
+    Public Sub UnauditedFeesShowTheirInvoiceTypeAndFeesAreFoundByPlatePrefix()
+        TestDb.Init()
+        Dim bh As String = Fee("null", 500), code As Integer = New Random(Guid.NewGuid().GetHashCode()).Next(1000000, 9999999)
+        Exec("insert into sb_NormalType(cType,cCode,cText) values('FPType2','" & code & "',N'增票" & code & "')")
+        Exec("update 财务表 set 审核='0',iInvoiceType=" & code & " where 版号='" & bh & "'")
+        Dim fin As New ClsFinance
+        Assert.Equal("增票" & code, fin.SearchkhBF().Select("版号='" & bh & "'").Single()("发票类型"))
+        Assert.Equal(bh, fin.Searchcw2(bh.Substring(0, 9)).Rows.Cast(Of DataRow).Single()("版号"))
+    End Sub
+
+    <Fact>
     Public Sub AddCW_UpdatesThePlatesFeeRowWhenThereIsOneElseInsertsIt()
         TestDb.Init()
         Dim fin As New ClsFinance
