@@ -2121,7 +2121,7 @@ CREATE TABLE [电子档案_研磨操作] (
     [State] bit NULL,
     [版号] nvarchar(100) NULL,
     [序号] nvarchar(100) NULL,
-    [加工后尺寸] decimal(18,4) NULL
+    [加工后尺寸] nvarchar(100) NULL
 )
 GO
 

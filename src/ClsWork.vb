@@ -137,7 +137,7 @@ Public Class ClsWork
                 ' The department codes returned here are ORed into the workshop clause in the same
                 ' way as in the date-range query.
                 bumenTbl = ClsEmployee.getAllBumenByNum(chejian)
-                If bumenTbl IsNot Nothing Then
+                If bumenTbl.Rows.Count > 0 Then
                     staffWhere = staffWhere + (" or 车间='" & bumenTbl.Rows(0).Item("cDeptCode") & "'")
                     For rowNum = 1 To bumenTbl.Rows.Count - 1
                         staffWhere = staffWhere + (" or 车间='" & bumenTbl.Rows(rowNum).Item("cDeptCode") & "'")

@@ -377,4 +377,17 @@ Public Class ProductionFlowTests
         InTx(g_Data, Sub(cmd) Call New ClsBan().InsertHPD_KTZ(cmd, bh, "1", "013", "2024-03-01 08:00", "2024-03-01 10:30", 0))
         Assert.Equal(2.5D, CDec(One("select HPD10 from PRDHPD where HPD04='" & bh & "' and HPD07='2'")))
     End Sub
+
+    ' Rule: the grinding record's finished sizes are read back as the text written ("a,b,c"); none gives ",,".
+    <Fact>
+    Public Sub GrindingSizesAreReadAsText()
+        Dim bh As String = NewPlate("0122")
+        Exec("insert into 电子档案_研磨操作(State,版号,序号,加工后尺寸) values(0,'" & bh & "','1','118.5,119,119.5')")
+        Dim cc As String = ""
+        Dim jg As New Clsjigong
+        jg.ShowMcwcCc(bh, "1", cc)
+        Assert.Equal("118.5,119,119.5", cc)
+        jg.ShowMcwcCc(bh, "2", cc)
+        Assert.Equal(",,", cc)
+    End Sub
 End Class

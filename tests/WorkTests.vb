@@ -264,6 +264,19 @@ Public Class WorkTests
         Assert.Equal(2.0, New Clsjigong().getZjwczs(bh, "013", "1"))
     End Sub
 
+    ' Rule: a plate's work query takes the workshop's own rows, and its sections' rows when it has sections.
+    <Fact>
+    Public Sub WorkOfAPlateCoversTheWorkshopAndItsSections()
+        Dim bh As String = NewPlate()
+        Dim cj As String = "W" & Uid(), lone As String = "W" & Uid()
+        Dept(cj, "车间" & cj, "") : Dept(cj & "1", "工段" & cj, cj) : Dept(lone, "车间" & lone, "")
+        For Each c As String In New String() {cj, cj & "1", lone}
+            Exec("insert into 记工表(版号,序号,车间,支数,时间) values('" & bh & "','1','" & c & "',1,getdate())")
+        Next
+        Assert.Equal(2, g_Data.GetDataTable(New ClsWork().getSql(cj, bh)).Rows.Count)
+        Assert.Equal(1, g_Data.GetDataTable(New ClsWork().getSql(lone, bh)).Rows.Count)
+    End Sub
+
     ' ---------------- J32 ----------------
 
     <Fact>
