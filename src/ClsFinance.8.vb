@@ -292,7 +292,7 @@ Partial Public Class ClsFinance
             str1 = "j.cText"
             str2 = "k.cText"
         Else
-            strBanGongType = " (select isnull(" & g_CurrentCultureName & ",cText) from dbZhiBan.dbo.sb_NormalType where cType='BanGunType' and cCode in (select 版辊结构 from 生产_产品资料主表 where 版号=a.版号))"
+            strBanGongType = " (select isnull([" & g_CurrentCultureName & "],cText) from dbZhiBan.dbo.sb_NormalType where cType='BanGunType' and cCode in (select 版辊结构 from 生产_产品资料主表 where 版号=a.版号))"
             str = "isnull(h.[" & g_CurrentCultureName & "],h.cText) "
             str1 = "isnull(j.[" & g_CurrentCultureName & "],j.cText) "
             str2 = "isnull(k.[" & g_CurrentCultureName & "],k.cText) "

@@ -283,6 +283,23 @@ Public Class FinanceTests
         Assert.Equal("60|250|14.17", D(dt.Rows(0)("面积_平方厘米")) & "|" & D(dt.Rows(0)("尾款")) & "|" & D(dt.Rows(0)("折厘米价")))
     End Sub
 
+    ' Another g_CurrentCultureName names a column (tests run one at a time: TestDb).
+    <Fact>
+    Public Sub SearchDK_ListsOpenFeesWithTheRollTypeInTheUsersLanguage()
+        TestDb.Init()
+        Dim st() As String = Staff(), bh As String = Fee("null", 800), code As String = Key("BG")
+        Exec("update 财务表 set 业务员='" & st(0) & "' where 版号='" & bh & "'")
+        Exec("insert into sb_NormalType(cType,cCode,cText,[en-US]) values('BanGunType','" & code & "',N'无缝','Seamless')")
+        Exec("insert into 生产_产品资料主表(版号,版辊结构) values('" & bh & "','" & code & "')")
+        g_CurrentCultureName = "en-US"
+        Try
+            Dim row As DataRow = New ClsFinance().SearchDK(#1/1/2035#, #2/1/2035#, "", "", st(0), "").Rows.Cast(Of DataRow).Single()
+            Assert.Equal(bh & "|Seamless|800", row("版号") & "|" & row("版辊结构") & "|" & D(row("尾款")))
+        Finally
+            g_CurrentCultureName = "zh-CN"
+        End Try
+    End Sub
+
     <Fact>
     Public Sub DelMonth_RefusesWhileALaterMonthIsSettledElseDeletesTheMonth()
         TestDb.Init()
