@@ -190,7 +190,8 @@ Public Module TdsTypes
                 If len = 4 Then Return Epoch1900.AddDays(BitConverter.ToUInt16(b, p)).AddMinutes(BitConverter.ToUInt16(b, p + 2))
                 Dim days = BitConverter.ToInt32(b, p)
                 Dim ticks300 = BitConverter.ToUInt32(b, p + 4)
-                Return Epoch1900.AddDays(days).AddTicks(CLng(Math.Round(ticks300 * 10000000.0 / 300.0)))
+                ' to whole milliseconds, as the datetime columns keep it: a value read back matches in a WHERE
+                Return Epoch1900.AddDays(days).AddMilliseconds(Math.Round(ticks300 * 1000.0 / 300.0))
             Case TDateN
                 Return DateTime.MinValue.AddDays(Int24(b, p))
             Case TTimeN
