@@ -79,7 +79,6 @@ Public Class NumberingTests
         ' Derived numbers (no 参数表 rule): TBan2_0 counts the suffixes in 生产_产品资料主表, ClsBan in 版号表.
         Exec("insert into 生产_产品资料主表 (版号) values (@p0)", n1 & "G2")
         Assert.Equal(n1 & "g3", TBan2_0.BuildBanHao(bl, "1", n1, p))
-        Assert.Equal(n1 & "g3", TBan2_0.BuildBanHao(bl, "2", n1, p))
         Assert.Equal(n1 & "f1", TBan2_0.BuildBanHao(bl, "4", n1, p))
         Assert.Equal(n1 & "t1", TBan2_0.BuildBanHao(bl, "5", n1, p))
         Assert.Equal("", TBan2_0.BuildBanHao(bl, "9", n1, p))

@@ -102,20 +102,11 @@ Public Class OfficeTests
         TestDb.Init()
         Dim name As String = "参数" & Uniq()
         Assert.True(toolsfrm.AddParameters(name, "3"))
-        Assert.Equal("3", toolsfrm.ParametersString(name))
         Assert.True(toolsfrm.AddParameters(name, "4"))
+        Assert.Equal("4", toolsfrm.ParametersString(name))   ' the newest row wins
+        Assert.Equal("", toolsfrm.ParametersString(name & "无"))
         Assert.True(toolsfrm.ModificationParameters(name, "2"))
         Assert.Equal({"2", "2"}, toolsfrm.ParametersList(name).Rows.Cast(Of DataRow).Select(Function(r) CStr(r("参数"))))
-    End Sub
-
-    <Fact>
-    Public Sub J64_NewestRowWinsAndUnknownNameGivesEmpty()
-        TestDb.Init()
-        Dim name As String = "参数" & Uniq()
-        toolsfrm.AddParameters(name, "旧")
-        toolsfrm.AddParameters(name, "新")
-        Assert.Equal("新", toolsfrm.ParametersString(name))
-        Assert.Equal("", toolsfrm.ParametersString(name & "无"))
     End Sub
 
     ' A form named Frm+u holding grid1 (Tag u) with columns a, b, c of widths 60, 70, 80.

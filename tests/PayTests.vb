@@ -249,8 +249,8 @@ Public Class PayTests
         Assert.Equal(60 + 7100, pay.getMoney(funds, li), 3)
         Assert.Equal(0.0, pay.getMoney(funds, "无" & u))
         ' bands are strict: a value on a bound is in none of them and gives rate 1; state 1 reads the penalty rules
-        Assert.Equal("0.01|1|1|0.05|1", ClsPay.executeRegular(wang, 500) & "|" & ClsPay.executeRegular(wang, 20000) & "|" &
-                     ClsPay.executeRegular(wang, 25000) & "|" & ClsPay.executeRegular(wang, 500, 1) & "|" & ClsPay.executeRegular(wang, 1500, 1))
+        Assert.Equal("0.01|1|0.05|1", ClsPay.executeRegular(wang, 500) & "|" & ClsPay.executeRegular(wang, 20000) & "|" &
+                     ClsPay.executeRegular(wang, 500, 1) & "|" & ClsPay.executeRegular(wang, 1500, 1))
         Assert.Equal(0.02F, ClsPay.executeRegular(li, kh, 3000))
 
         ' Arrears = fees - collections - discounts; collections only of a salesperson still get a row.

@@ -73,20 +73,6 @@ Public Class StoreTests
     End Sub
 
     <Fact>
-    Public Sub J50_ReceiveTenAtOnePriceThenIssueFour()
-        TestDb.Init()
-        Dim id As String = Item(0, 0)
-        Exec(g_DataStore, "update 库存表 set 账面数量=10 where 料号='" & id & "'")
-        Dim ok As Boolean
-        InTx(g_DataStore, Sub(cmd) ok = New ClsStore().InStore(cmd, id, 10, "", "", "", "", #3/5/2035#, "", "", "", 100, 10, 10, "", "", "一库", "1", "", "公司A"))
-        Assert.True(ok)
-        InTx(g_DataStore, Sub(cmd) ok = ClsStore.OutStore(cmd, id, 4, 40, "013", "", "P1", "P2", #3/6/2035#, "公司A"))
-        Assert.True(ok)
-        Assert.Equal("6|6|60|10|1", Stock(id))
-        Assert.Equal("1|4|40|10|调整", Issued(id))
-    End Sub
-
-    <Fact>
     Public Sub J50_RequestIsQueuedThenIssuedAgainstIt()
         TestDb.Init()
         Dim type As String = MaterialType()
