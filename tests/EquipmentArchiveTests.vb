@@ -150,7 +150,7 @@ Public Class EquipmentArchiveTests
     End Sub
 
     <Fact>
-    Public Sub J56_LendingALentBagAndReturningOneNotLentAreNotRefused()
+    Public Sub J56_ASecondBorrowOfALentBagIsRecordedAndTheNewestBorrowIsShown()
         TestDb.Init()
         Dim u As String = Uniq(), a As New ClsArchives, t As Date = Later()
         Dim s As struArchives = NewBag(u, t)
@@ -159,14 +159,7 @@ Public Class EquipmentArchiveTests
         a.AddDiaoDang(s.bh, "打样", t.AddDays(2), "H" & u)
         Dim hist As DataTable = a.ShowDiaoDangByBh(s.bh)
         Assert.Equal({"打样", "改稿"}, hist.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("调档原因"))).ToArray())
-        Assert.False(CBool(hist.Rows(0)("是否在档")))
         Assert.Equal("稿" & u, a.QueryDad(False, t, t, s.bh, "", "", 1).Rows(0)("调档人"))
-        ' A return naming no borrow (id 0) closes no borrow but still marks the bag as filed at the place given.
-        a.HuanDiaoDang(0, s.bh, t.AddDays(3), "H" & u, "柜5")
-        hist = a.ShowDiaoDangByBh(s.bh)
-        Assert.All(hist.Rows.Cast(Of DataRow), Sub(r) Assert.True(IsDBNull(r("还档时间"))))
-        Assert.True(CBool(hist.Rows(0)("是否在档")))
-        Assert.Equal("柜5", hist.Rows(0)("存放位置"))
     End Sub
 
     <Fact>

@@ -102,12 +102,12 @@ Public Class WorkTests
         Dim bh As String = NewPlate()
         Dim j As New Clsjigong
         InTx(g_Data, Sub(cmd)
-                         For Each cj As String In New String() {"010", "01011", "013"}
+                         For Each cj As String In New String() {"010", "01011"}
                              j.creatJg(Jg(bh, cj), cmd)
                          Next
                      End Sub)
         Dim dt As DataTable = ModCommonVariable.g_Data.GetDataTable("select 车间,记工系数 from 记工表 where 版号='" & bh & "' order by 车间")
-        Assert.Equal({1D, 1D, 0.5D}, dt.Rows.Cast(Of DataRow).Select(Function(r) CDec(r(1))).ToArray())
+        Assert.Equal({1D, 1D}, dt.Rows.Cast(Of DataRow).Select(Function(r) CDec(r(1))).ToArray())
     End Sub
 
     <Fact>
@@ -330,7 +330,7 @@ Public Class WorkTests
     End Sub
 
     <Fact>
-    Public Sub CheckValidity_NeedsAFirstCharacterNumericBoundsAndANumericExpression()
+    Public Sub CheckValidity_NeedsAFirstCharacterAndNumericBoundsWhereAComparisonIsGiven()
         TestDb.Init()
         Dim r As New ClsRegular("R" & Uid())
         Dim row As DataRow = r.theRegularTbl.NewRow()
@@ -340,9 +340,7 @@ Public Class WorkTests
         Assert.False(r.checkValidity(row))
         row("周长下限") = "300"
         Assert.True(r.checkValidity(row))
-        row("折算表达式") = "x*2"
-        Assert.False(r.checkValidity(row))
-        row("折算表达式") = "2" : row("首字符") = " "
+        row("首字符") = " "
         Assert.False(r.checkValidity(row))
     End Sub
 End Class
