@@ -75,6 +75,21 @@ Public Module EngineLexer
     End Function
 
     ''' <summary>Splits T-SQL text into tokens (comments dropped).</summary>
+    ''' <summary>The text between the opening character at i and its close (a doubled close is one); i ends past the close.</summary>
+    Private Function ReadQuoted(sql As String, ByRef i As Integer, close As Char) As String
+        Dim sb As New StringBuilder
+        i += 1
+        While i < sql.Length
+            If sql(i) = close Then
+                If i + 1 < sql.Length AndAlso sql(i + 1) = close Then sb.Append(close) : i += 2 : Continue While
+                Exit While
+            End If
+            sb.Append(sql(i)) : i += 1
+        End While
+        i += 1
+        Return sb.ToString()
+    End Function
+
     Public Function Lex(sql As String) As List(Of Tok)
         Dim r As New List(Of Tok)
         Dim i = 0, n = sql.Length
@@ -96,32 +111,11 @@ Public Module EngineLexer
             End If
             If (c = "N"c OrElse c = "n"c) AndAlso i + 1 < n AndAlso sql(i + 1) = "'"c Then i += 1 : c = "'"c
             If c = "'"c Then
-                Dim sb As New StringBuilder
-                i += 1
-                While i < n
-                    If sql(i) = "'"c Then
-                        If i + 1 < n AndAlso sql(i + 1) = "'"c Then sb.Append("'"c) : i += 2 : Continue While
-                        Exit While
-                    End If
-                    sb.Append(sql(i)) : i += 1
-                End While
-                i += 1
-                r.Add(New Tok(TokKind.Str, Nothing, sb.ToString()))
+                r.Add(New Tok(TokKind.Str, Nothing, ReadQuoted(sql, i, "'"c)))
                 Continue While
             End If
             If c = "["c OrElse c = """"c Then
-                Dim close = If(c = "["c, "]"c, """"c)
-                Dim sb As New StringBuilder
-                i += 1
-                While i < n
-                    If sql(i) = close Then
-                        If i + 1 < n AndAlso sql(i + 1) = close Then sb.Append(close) : i += 2 : Continue While
-                        Exit While
-                    End If
-                    sb.Append(sql(i)) : i += 1
-                End While
-                i += 1
-                r.Add(New Tok(TokKind.QIdent, Nothing, sb.ToString()))
+                r.Add(New Tok(TokKind.QIdent, Nothing, ReadQuoted(sql, i, If(c = "["c, "]"c, """"c))))
                 Continue While
             End If
             If c = "0"c AndAlso i + 1 < n AndAlso (sql(i + 1) = "x"c OrElse sql(i + 1) = "X"c) Then
