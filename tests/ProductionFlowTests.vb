@@ -283,11 +283,15 @@ Public Class ProductionFlowTests
     <Fact>
     Public Sub J20_ShutdownForImprovement()
         Dim bh As String = NewPlate("013")
-        Exec("update 生产_产品资料表 set 状态='在制' where 版号='" & bh & "'")
+        Exec("update 生产_产品资料表 set 状态='在制',版长=333 where 版号='" & bh & "'")
         If One("select count(*) from 参数表 where 参数名称='停工改善状态'") = "0" Then Exec("insert into 参数表(参数名称,参数) values('停工改善状态',0)")
         Dim b As New ClsBan
         Dim zz As DataRow = b.GetZZ_Area_PC().Rows(0)
-        Assert.True(CDec(zz("iArea")) >= 1D AndAlso CDec(zz("iPC")) >= 2D)
+        ' The area in production to two places (decimal(18,2)), this plate's 0.333 m² among it.
+        Dim area As Decimal = CDec(One("select sum(a.版长 * a.周长 * a.支数 / 1000000.00) from 生产_产品资料表 a inner join 生产_生产进度表 b on a.版号=b.版号 and b.看样标志<>1" &
+                                       " where (a.state=0 or a.state is null) and a.状态='在制' and (a.归类='0' or a.归类='1')"))
+        Assert.Equal(Math.Round(area, 2), CDec(zz("iArea")))
+        Assert.True(CDec(zz("iPC")) >= 2D)
         Dim reason As String = "超量" & bh
         Assert.True(b.DoShutImprove("2", CDec(zz("iArea")), CDec(zz("iPC")), "120", "300", "admin", reason, "24"))
         Assert.Equal("2", b.getParameterValuebyKey("停工改善状态"))
@@ -295,7 +299,8 @@ Public Class ProductionFlowTests
         Assert.Equal(CStr(24 * 60), hours)
         Assert.True(b.DoShutImprove("0", 0, 0, "", "", "admin", "", ""))
         Assert.Equal("0", b.getParameterValuebyKey("停工改善状态"))
-        Assert.Equal("1", One("select count(*) from PRD_shut_improve_Record where cReason=N'" & reason & "' and bClosed<>0"))
+        ' bClosed takes iType 2 as bit: 1.
+        Assert.Equal("1", One("select cast(bClosed as int) from PRD_shut_improve_Record where cReason=N'" & reason & "'"))
     End Sub
 
     ' Rule: a roller with a route of its own follows it; the others follow the plate's roller route.

@@ -180,6 +180,7 @@ Public Module Engine
             c.Open()
             For Each sch In Scalar(c, "select string_agg(nspname, ',') from pg_namespace where nspname in ('dbzhiban','dbstore','人事管理') or nspname in (select distinct schema_name from public.ts_routines)").ToString().Split(","c)
                 Exec(c, "select public.ts_catalog_views('" & sch.Replace("'", "''") & "')")
+                Exec(c, "select public.ts_bit_triggers('" & sch.Replace("'", "''") & "')")
             Next
             Exec(c, "create table if not exists public.ts_names(lower text primary key, original text)")
             For Each kv In Names

@@ -163,7 +163,7 @@ Public Module EngineBatch
         Dim value = v.Value
         Dim tn = If(v.TypeName, InferType(value))
         Dim cat = TypeCategory(tn)
-        Dim pg = MapType(EngineLexer.Lex(tn), False)
+        Dim pg = MapType(Structure_(EngineLexer.Lex(tn)), False)
         If value Is Nothing OrElse TypeOf value Is DBNull Then Return If(cat = "s"c, "NULL", "CAST(NULL AS " & pg & ")")
         If TypeOf value Is Byte() Then
             params.Add(New NpgsqlParameter() With {.Value = value, .NpgsqlDbType = NpgsqlDbType.Bytea})

@@ -183,6 +183,27 @@ begin
      where n.nspname = %L and c.relkind in ('r', 'p', 'v') and a.attnum > 0 and not a.attisdropped$v$, sch, sch, sch);
 end $$;
 
+-- bit columns (smallint here) take 1 for any non-zero value written to them, in INSERT and UPDATE, as SQL Server stores it
+create or replace function public.ts_bit01() returns trigger language plpgsql as $$
+declare c text;
+begin
+  foreach c in array TG_ARGV loop
+    if (to_jsonb(NEW) ->> c)::numeric not in (0, 1) then NEW := jsonb_populate_record(NEW, jsonb_build_object(c, 1)); end if;
+  end loop;
+  return NEW;
+end $$;
+
+create or replace function public.ts_bit_triggers(sch text) returns void language plpgsql as $$
+declare r record;
+begin
+  for r in select c.oid::regclass as t, string_agg(quote_literal(a.attname), ', ') as cols
+             from pg_class c join pg_namespace n on n.oid = c.relnamespace join pg_attribute a on a.attrelid = c.oid
+            where n.nspname = sch and c.relkind = 'r' and a.attnum > 0 and not a.attisdropped and a.atttypid = 'int2'::regtype
+            group by c.oid loop
+    execute format('create trigger ts_bit01 before insert or update on %s for each row execute function public.ts_bit01(%s)', r.t, r.cols);
+  end loop;
+end $$;
+
 -- text written into number / datetime columns (INSERT … SELECT, UPDATE … SET with text expressions): SQL Server converts
 create or replace function public.ts_int(text) returns integer language sql immutable as $$ select trunc(public.ts_num($1))::integer $$;
 create or replace function public.ts_smallint(text) returns smallint language sql immutable as $$ select trunc(public.ts_num($1))::smallint $$;
