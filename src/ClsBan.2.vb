@@ -433,10 +433,10 @@ Partial Public Class ClsBan
 
         Dim sql As String = "select * from 生产_版号规则"
         If guilei = "0" Then '新制
-            sql = "select 新制周期 as 生产周期 from 生产_版号规则 where 产品品种='" & QuoteSqlValue(fl) & "' and 版辊类别='" & QuoteSqlValue(banlei) & "'"
+            sql = "select 新制周期 as 生产周期 from 生产_版号规则 where 产品品种='" & QuoteSqlValue(fl) & "' and 版辊类别='" & QuoteSqlValue(b_leibie) & "'"
             If b_s.Length > 1 Then sql += " and [首字符]='" & QuoteSqlValue(b_shouzifu) & "'"
         ElseIf guilei = "1" Then '改版
-            sql = "select 改版周期 as 生产周期 from 生产_版号规则 where 产品品种='" & QuoteSqlValue(fl) & "' and 版辊类别='" & QuoteSqlValue(banlei) & "'"
+            sql = "select 改版周期 as 生产周期 from 生产_版号规则 where 产品品种='" & QuoteSqlValue(fl) & "' and 版辊类别='" & QuoteSqlValue(b_leibie) & "'"
             If b_s.Length > 1 Then sql += " and [首字符]='" & QuoteSqlValue(b_shouzifu) & "'"
         End If
         Dim cmd As SqlDataReader = g_Data.GetDataReader(sql)

@@ -215,7 +215,7 @@ Partial Public Class ClsJiHua
                 pString = " 办事处='" & ClsEmployee.getBumenNumByName(YeWu) & "' and "
             Case 4
                 subString = "客户名称"
-                str = "(select 客户名称 from 权限_客户管理表 where 客户名称 = a.客户名称 ) as 客户名称"
+                str = "(select 客户名称 from 权限_客户管理表 where 权限_客户管理表.id = a.客户名称 ) as 客户名称"
                 pString = " 业务员编号='" & Replace(YeWu, "'", "''") & "' and "
         End Select
 

@@ -186,7 +186,7 @@ Public Class ClsPopedomManage
     End Sub
     '按提交时间查询学习心得
     Public Function SearchXD(ByVal xdtime As Date) As DataTable
-        sqlString = "SELECT 心得日期, 培训项目, 学习心得 FROM 学习心得 WHERE (心得日期 > '" & xdtime & "' AND 心得日期 <= '" & xdtime & "')"
+        sqlString = "SELECT 心得日期, 培训项目, 学习心得 FROM 学习心得 WHERE (心得日期 >= '" & xdtime.Date & "' AND 心得日期 < '" & xdtime.Date.AddDays(1) & "')"
         Dim ds As DataTable = g_Data.GetDataTable(sqlString)
         Return ds
     End Function

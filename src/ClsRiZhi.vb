@@ -24,7 +24,7 @@ Public Class ClsRiZhi
         End Try
     End Sub
     Public Function SearchRZ(ByVal rztime As DateTime) As DataTable
-        strSql = "SELECT 日期, 部门,(select cPerFeature2 from sb_Person where cPerFeature1=人员编号) as 人员, 日志 FROM 日志表 WHERE (日期 > '" & rztime & " ' AND 日期 <= '" & rztime & "')"
+        strSql = "SELECT 日期, 部门,(select cPerFeature2 from sb_Person where cPerFeature1=人员编号) as 人员, 日志 FROM 日志表 WHERE (日期 >= '" & rztime.Date & " ' AND 日期 < '" & rztime.Date.AddDays(1) & "')"
         SearchRZ = g_Data.GetDataTable(strSql)
 
     End Function

@@ -212,6 +212,7 @@ Public Class Clsjigong
         Tools.SetValue("返工", jg.fgbzhi)
         Tools.SetTxtValueN("小组", Tools.GetTxt(jg.xz))
         Tools.SetTxtValue("员工编号", jg.rybh)
+        Tools.SetTxtValueN("姓名", jg.ry)
         Tools.SetNumValue("支数", jg.zs)
         Tools.SetTxtValue("票类型", Tools.GetTxt(jg.plx))
         Tools.SetTxtValue("计划时间", jg.jh_time)

@@ -97,6 +97,8 @@ Public Module ModWBZZB
             Dim stream As IO.Stream = wc.OpenRead(url & "?WSDL")
             Dim sd As System.Web.Services.Description.ServiceDescription = _
             System.Web.Services.Description.ServiceDescription.Read(stream)
+            stream.Close()
+            wc.Dispose()
             Dim sdi As New System.Web.Services.Description.ServiceDescriptionImporter
             sdi.AddServiceDescription(sd, "", "")
             Dim cn As New System.CodeDom.CodeNamespace(_namespace)

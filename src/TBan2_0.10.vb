@@ -341,7 +341,7 @@ Partial Public Class TBan2_0
         Dim dr As DataRow
         For bh = 0 To dt.Rows.Count - 1
             dr = dt.Rows(bh)
-            banhao = dr("版号").ToString()
+            banhao = dr("版号").ToString().ToUpper()
 
             '思路 截取 版号 没有 G的 版号 就是第一版 不用 拼接 G1
             If guilei = "1" OrElse guilei = "2" Then

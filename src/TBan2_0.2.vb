@@ -269,12 +269,7 @@ Partial Public Class TBan2_0
                     Else
                         str = str & ";" & GetTxt(drs(ji)("IFD03"))
                     End If
-                    ' bf gathers the IFD13 values as decimal digits, not as a sum. & joins the
-                    ' texts and the assignment turns the result back into an Integer. With
-                    ' values 1, 0 and 2, bf goes 0 to "01" = 1, then "10" = 10, then "102" =
-                    ' 102, so bs becomes "102". A leading 0 is lost, and a joined text above
-                    ' 2147483647 raises an OverflowException.
-                    bf = bf & GetNum(drs(ji)("IFD13"))
+                    bf = bf + GetNum(drs(ji)("IFD13"))
                     si = si + 1
                 Next
                 oBan.SeXu(i).xh = str

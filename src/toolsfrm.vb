@@ -82,7 +82,7 @@ Public Class toolsfrm
       ProgramName = Application.ProductName
       containerName = c1.Parent.Name
       CtlName = c1.Name
-      Tag = c1.Tag
+      Tag = If(c1.Tag, "")
 
       '先删除
       g_Data.ExecuteNonQuery("delete from 设置_列宽表 where 程序名称='" & ProgramName & "' and 窗体名称='" & containerName & "' and 控件名='" & CtlName & "' and 标识='" & Tag & "' ")
@@ -111,7 +111,7 @@ Public Class toolsfrm
       ' The layout is keyed by the given name, not c1.Name. getColwidth looks up by c1.Name, so it
       ' only restores these rows when the two names match.
       xCtlName = ctlName
-      Tag = c1.Tag
+      Tag = If(c1.Tag, "")
 
       '先删除
       g_Data.ExecuteNonQuery("delete from 设置_列宽表 where 程序名称='" & ProgramName & "' and 窗体名称='" & containerName & "' and 控件名='" & xCtlName & "' and 标识='" & Tag & "' ")
@@ -137,7 +137,7 @@ Public Class toolsfrm
       ProgramName = Application.ProductName
       containerName = c1.Parent.Name
       CtlName = c1.Name
-      Tag = c1.Tag
+      Tag = If(c1.Tag, "")
       Dim xdt As DataTable
       ' Date formatting also runs here so it applies even when no layout has been saved.
       For j1 As Integer = 1 To c1.Cols.Count - 1

@@ -232,6 +232,7 @@ Public Class EquipmentArchiveTests
         Dim xd As New ClsPopedomManage.xd With {.rq = #3/15/2024 10:00:00 AM#, .xm = "安全培训" & u, .f = "先断电再检修", .name = "张", .number = "S" & u}
         InTx(g_Data, Sub(cmd) pm.AddXD(cmd, xd))
         Assert.Equal("先断电再检修", pm.SearchXD(#3/15/2024#, #3/16/2024#).Select("培训项目='安全培训" & u & "'").Single()("学习心得"))
+        Assert.Single(pm.SearchXD(#3/15/2024#).Select("培训项目='安全培训" & u & "'"))   ' the day's notes
     End Sub
 
     <Fact>

@@ -20,6 +20,7 @@ Public Class NumberingTests
         Dim ban As ClsBan = ClsBan.getDefInstance()
         Assert.Equal(72D, ban.GetZhouqu(p, b, "0"))
         Assert.Equal(96D, ban.GetZhouqu(p, b, "1"))
+        Assert.Equal(72D, ban.GetZhouqu(p, b & "_" & u, "0"))   ' 类别_首字符
         Assert.Equal("1", ClsBan.getFangShi(p, b, u))
 
         Dim id As Integer = CInt(row("id"))
@@ -82,6 +83,9 @@ Public Class NumberingTests
         Assert.Equal(n1 & "f1", TBan2_0.BuildBanHao(bl, "4", n1, p))
         Assert.Equal(n1 & "t1", TBan2_0.BuildBanHao(bl, "5", n1, p))
         Assert.Equal("", TBan2_0.BuildBanHao(bl, "9", n1, p))
+        ' The suffixes it writes itself (lower case) count too.
+        Exec("insert into 生产_产品资料主表 (版号) values (@p0)", n1 & "t1")
+        Assert.Equal(n1 & "t2", TBan2_0.BuildBanHao(bl, "5", n1, p))
         Exec("insert into 版号表 (版号) values (@p0)", n1 & "f1")
         Assert.Equal(n1 & "g1", ban.getbanhao(bl, "1", n1, p))
         Assert.Equal(n1 & "f2", ban.getbanhao(bl, "2", n1, p))

@@ -78,6 +78,8 @@ Public Class OfficeTests
         Assert.Equal("改计划" & u, row("日志"))
         Assert.Single(log.SearchRZ(at.AddMinutes(-1), at).Select("部门='D" & u & "'"))
         Assert.Empty(log.SearchRZ(at, at.AddMinutes(1)).Select("部门='D" & u & "'"))
+        Assert.Single(log.SearchRZ(at.AddHours(5)).Select("部门='D" & u & "'"))   ' the day's rows
+        Assert.Empty(log.SearchRZ(at.AddDays(1)).Select("部门='D" & u & "'"))
     End Sub
 
     <Fact>
@@ -135,6 +137,20 @@ Public Class OfficeTests
         For j As Integer = 1 To 3
             g.Cols(j).Width = 20
         Next
+        toolsfrm.getColwidth(g)
+        Assert.Equal("a60 b70 c80", Layout(g))
+        g.Parent.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub J65_GridWithoutTagKeepsOneLayout()
+        TestDb.Init()
+        Dim u As String = Uniq(), g As C1.Win.C1FlexGrid.C1FlexGrid = GridOnForm(u)
+        g.Tag = Nothing
+        toolsfrm.saveColwidth(g)
+        toolsfrm.saveColwidth(g)
+        Assert.Equal("4", One("select count(*) from 设置_列宽表 where 窗体名称='Frm" & u & "'"))
+        g.Cols(1).Width = 20
         toolsfrm.getColwidth(g)
         Assert.Equal("a60 b70 c80", Layout(g))
         g.Parent.Dispose()
@@ -258,6 +274,9 @@ Public Class OfficeTests
             worker.IsBackground = True
             worker.Start()
             Assert.Equal(4, InvokeWebservice(url, "J70", "Calc", "Subtract", New Object() {7, 3}))
+            Dim second As Threading.Tasks.Task(Of Object) = Threading.Tasks.Task.Run(Function() InvokeWebservice(url, "J70", "Calc", "Subtract", New Object() {9, 4}))
+            Assert.True(second.Wait(20000), "the second call never returned")
+            Assert.Equal(5, second.Result)
         End Using
         Assert.ThrowsAny(Of Exception)(Function() InvokeWebservice(url, "J70", "Calc", "Subtract", New Object() {7, 3}))
     End Sub
@@ -297,6 +316,7 @@ Public Class OfficeTests
                 End If
                 Dim bytes As Byte() = Text.Encoding.UTF8.GetBytes(body)
                 ctx.Response.ContentType = "text/xml; charset=utf-8"
+                ctx.Response.ContentLength64 = bytes.Length
                 ctx.Response.OutputStream.Write(bytes, 0, bytes.Length)
                 ctx.Response.Close()
             End While

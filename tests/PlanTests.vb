@@ -311,6 +311,11 @@ Public Class PlanTests
             Assert.Equal({"4", "2"}, {CStr(t.Rows(0)("总套数")), CStr(t.Rows(0)("误期数"))})
         Next
         Assert.Equal("办事处" & u, New ClsJiHua().ShowYewuWq(2, "市场" & u, d, d.AddDays(10)).Rows(0)("办事处"))
+        ' By customer of one salesperson: the plates hold the customer's id, the list shows its name.
+        Assert.True(ClsClientManage.getDefInstance().AppendUserAndEditUser(New ClsClientManage.StructClientManageType With {.cName = "客户" & u, .firstTime = "2020-01-02"}, "lq"))
+        Exec("update 生产_产品资料主表 set 业务员编号=@p0,客户名称=@p1 where 市场部=@p2", "Y" & u, ClsEmployee.getKehuNumByName("客户" & u), "M" & u)
+        Dim byCustomer As DataRow = New ClsJiHua().ShowYewuWq(4, "Y" & u, d, d.AddDays(10)).Rows.Cast(Of DataRow).Single()
+        Assert.Equal({"客户" & u, "4", "2"}, {CStr(byCustomer("客户名称")), CStr(byCustomer("总套数")), CStr(byCustomer("误期数"))})
     End Sub
 
     <Fact>

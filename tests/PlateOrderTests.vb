@@ -121,6 +121,8 @@ Public Class PlateOrderTests
         Assert.Equal(wb, w.banhao)
         Assert.Equal("网上品", w.pming)
         Assert.Equal("1;2", w.SeXu(0).xh)
+        Assert.Equal("2", w.SeXu(0).bs)   ' the group's rollers added up, as GetBanPrint does
+        Assert.Equal("2", TBan2_0.GetBanPrint(wb, "zh-CN").SeXu(0).bs)
         Assert.Equal(102.0, w.chicun(2).llcc)
         Assert.Equal(2, w.dy.Length)
         Assert.Equal(1, w.tsdy)

@@ -89,7 +89,7 @@ Public Class WorkTests
         Dim dt As DataTable = ModCommonVariable.g_Data.GetDataTable("select 记工序号,折算支数 from 记工_机加工 where 版号='" & bh & "' order by 记工序号")
         Assert.Equal({"1", "2"}, dt.Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))).ToArray())
         Assert.All(dt.Rows.Cast(Of DataRow), Sub(r) Assert.Equal(3D, CDec(r(1))))
-        Assert.Equal(1, j.queryJg(bh, "", "013", "").Rows.Count)
+        Assert.Equal("张三", j.queryJg(bh, "", "013", "").Rows.Cast(Of DataRow).Single()("操作者"))
         Assert.Equal(1.0, j.getCjjgzs(bh, "1", "013", ""), 6)
         Dim works As DataTable = New ClsWork().queryWorks("0110", Today, Today.AddDays(1))
         Assert.Equal(2, works.Select("版号='" & bh & "'").Length)
