@@ -786,14 +786,43 @@ GO
 CREATE TABLE [temp_JM] (
     [bdel] bit NULL,
     [版号] nvarchar(100) NULL,
-    [减免金额] decimal(18,4) NULL
+    [减免金额] decimal(18,4) NULL,
+    [申请ID] int NULL,
+    [减免类别] nvarchar(100) NULL,
+    [品名] nvarchar(100) NULL,
+    [客户名称] nvarchar(50) NULL,
+    [业务员] nvarchar(100) NULL,
+    [印版品种] nvarchar(100) NULL,
+    [版辊类别] nvarchar(100) NULL,
+    [审批人] nvarchar(100) NULL,
+    [减免原因] nvarchar(500) NULL,
+    [申请人] nvarchar(100) NULL,
+    [cFree1] nvarchar(100) NULL,
+    [cFree2] nvarchar(100) NULL,
+    [cFree3] nvarchar(100) NULL,
+    [cFree4] nvarchar(100) NULL,
+    [cFree5] nvarchar(100) NULL
 )
 GO
 
 CREATE TABLE [temp_YH] (
     [bdel] bit NULL,
     [版号] nvarchar(100) NULL,
-    [优惠金额] decimal(18,4) NULL
+    [优惠金额] decimal(18,4) NULL,
+    [客户名称] nvarchar(50) NULL,
+    [业务员] nvarchar(100) NULL,
+    [办事处] nvarchar(100) NULL,
+    [版类] nvarchar(100) NULL,
+    [备注] nvarchar(500) NULL,
+    [印刷品种] nvarchar(100) NULL,
+    [发版日期] datetime NULL,
+    [开票号码] nvarchar(100) NULL,
+    [State] bit NULL,
+    [申请ID] int NULL,
+    [申请人] nvarchar(100) NULL,
+    [审批人] nvarchar(100) NULL,
+    [品名] nvarchar(100) NULL,
+    [cYHTYpe] nvarchar(100) NULL
 )
 GO
 
@@ -1363,7 +1392,7 @@ CREATE TABLE [版号表] (
     [版长] decimal(18,4) NULL,
     [周长] decimal(18,4) NULL,
     [version] int NULL,
-    [类别] nvarchar(100) NULL
+    [类别] nvarchar(100) NULL DEFAULT ''
 )
 GO
 
@@ -1753,7 +1782,7 @@ CREATE TABLE [生产_槽号设置] (
 GO
 
 CREATE TABLE [生产_流程] (
-    [车间] nvarchar(100) NULL,
+    [车间] nvarchar(100) NULL DEFAULT '',
     [类别] nvarchar(100) NULL,
     [版号] nvarchar(100) NULL,
     [流程] nvarchar(500) NULL,

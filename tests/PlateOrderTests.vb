@@ -55,6 +55,7 @@ Public Class PlateOrderTests
         Assert.Equal("BL|1;2,3", One("select 版类+'|'+序号 from 生产_产品资料表 where 版号='" & bh & "'"))
         Assert.Equal(3, Count("生产_辊位置表", bh))
         Assert.Equal(1, Count("版号表", bh) * Count("生产_生产进度表", bh))
+        Assert.True(New ClsBan().BanhaoIsExist(bh))   ' a second registration is refused
 
         Dim wb As String = Key("PW"), design As String = Key("SJ")
         Exec("insert into PRD_SheJi(SheJi001,SheJi004) values('" & design & "','')")

@@ -28,12 +28,11 @@ Public Class ProductionFlowTests
         Next
         Exec("insert into 生产_生产进度表(版号,片位置,辊位置,看样标志,停制标志,返工标志,State) values('" & bh & "','009','" & gw & "',0,0,0,0)")
         Exec("insert into PRDIFO(IFO02) values('" & bh & "')")
-        Exec("insert into 生产_流程(版号,类别,序号,车间,流程,State) values('" & bh & "','片流程','','','" & PlateRoute & "',0)")
-        Exec("insert into 生产_流程(版号,类别,序号,车间,流程,State) values('" & bh & "','辊流程','','','" & RollerRoute & "',0)")
         For i As Integer = 1 To 2
             Exec("insert into 生产_辊位置表(版号,序号,颜色,顺序,辊位置,辊位顺序,创建时间,State) values('" & bh & "','" & i & "','" &
                  IIf(i = 1, "红", "蓝") & "'," & (i - 1) & ",'" & gw & "','0',getdate(),0)")
         Next
+        InTx(g_Data, Sub(cmd) Call New ClsLiuCheng().liucheng_save(cmd, bh, "", PlateRoute, RollerRoute))
         Return bh
     End Function
 
@@ -78,6 +77,7 @@ Public Class ProductionFlowTests
     Public Sub J12_RoutesAreSavedReadAndChanged()
         Dim bh As String = NewPlate("0110")
         Dim lc As New ClsLiuCheng
+        Assert.Equal(3, lc.liucheng_query_pian(Nothing, bh).Rows.Count)   ' the plate route that NewPlate saved
         Dim steps As DataTable = Nothing
         InTx(g_Data, Sub(cmd)
                          lc.liucheng_save(cmd, bh, "", "", "0110,013,014,016")
@@ -196,8 +196,18 @@ Public Class ProductionFlowTests
         Assert.Equal("9", One("select IFO13 from PRDIFO where IFO02='" & bh & "'"))
         Assert.False(New ClsBan().IsAllowComplete(bh))
 
+        ' The fee (500 once priced) and a discount and a waiver pending for the restart.
+        Dim fin As New ClsFinance, cw As New ClsFinance.CW With {.bh = bh, .djrq = Now, .srrq = Now, .khmc = "1", .jgzs = 2, .bc = 50, .zc = 30, .zj = 500}
+        InTx(g_Data, Sub(cmd)
+                         fin.AddCW(cmd, cw)
+                         fin.updateBF(cmd, cw)
+                     End Sub)
+        Exec("insert into temp_YH(版号,优惠金额,客户名称,业务员,cYHTYpe) values(@p0,100,'1','Y1','1')", bh)
+        Exec("insert into temp_JM(版号,减免金额,客户名称,业务员,减免类别) values(@p0,20,'1','Y1','1')", bh)
         k.pflage = False : k.gflage = False : k.rqi = CStr(Now) : k.yyin = "恢复"
         k.kzhi()
+        Assert.Equal(380D, CDec(One("select 尾款 from 财务表 where 版号='" & bh & "'")))
+        Assert.Equal("Y1|Y1", One("select (select 业务员 from 优惠表 where 版号='" & bh & "')+'|'+(select 业务员 from 减免表 where 版号='" & bh & "')"))
         Assert.True(New ClsBan().IsAllowComplete(bh))
         Assert.InRange(CDec(One("select 停制时间 from 生产_产品资料主表 where 版号='" & bh & "'")), 1.9D, 2.1D)
         Dim rec As DataTable = k.queryRecord(bh)
