@@ -135,7 +135,7 @@ Public Class DataBase
         Return cmd.ExecuteReader(CommandBehavior.CloseConnection)
     End Function
 
-    ''' <summary>Writes the changes of dt back to the table that selectSql reads.</summary>
+    ''' <summary>Writes the changes of dt back to the table that selectSql reads: rows matched by their key, only changed columns written.</summary>
     Public Sub updateDataset(ByVal dt As DataTable, ByVal selectSql As String)
         Using cmd As SqlCommand = NewCommand(selectSql), cn As SqlConnection = cmd.Connection
             updateDataset(cmd, dt, selectSql)
@@ -143,6 +143,39 @@ Public Class DataBase
     End Sub
 
     Public Sub updateDataset(ByVal cmd As SqlCommand, ByVal dt As DataTable, ByVal selectSql As String)
+        Dim edited As DataRow() = dt.Select("", "", DataViewRowState.ModifiedCurrent)
+        If edited.Length > 0 Then
+            ' Edited rows: the table the form shows may hold looked-up values beside the stored ones,
+            ' so a row is found by its key and only the stored columns it changed are written.
+            Dim schema As DataTable
+            If cmd.Connection.State = ConnectionState.Closed Then cmd.Connection.Open()
+            Using rd As SqlDataReader = Prepare(cmd, selectSql).ExecuteReader(CommandBehavior.KeyInfo Or CommandBehavior.SchemaOnly)
+                schema = rd.GetSchemaTable()
+            End Using
+            Dim keys As DataRow() = schema.Select("IsKey = true")
+            If keys.Length = 0 Then Throw New InvalidOperationException("The select returns no key column: " & selectSql)
+            For Each row As DataRow In edited
+                Dim sets As New List(Of String), where As New List(Of String)
+                cmd.Parameters.Clear()
+                For Each col As DataRow In schema.Rows
+                    Dim name As String = CStr(col("ColumnName"))
+                    If Not dt.Columns.Contains(name) OrElse CBool(col("IsExpression")) OrElse CBool(col("IsKey")) Then Continue For
+                    If Object.Equals(row(name, DataRowVersion.Original), row(name, DataRowVersion.Current)) Then Continue For
+                    sets.Add("[" & CStr(col("BaseColumnName")) & "]=@v" & sets.Count)
+                    cmd.Parameters.AddWithValue("@v" & (sets.Count - 1), row(name))
+                Next
+                For Each key As DataRow In keys
+                    where.Add("[" & CStr(key("BaseColumnName")) & "]=@k" & where.Count)
+                    cmd.Parameters.AddWithValue("@k" & (where.Count - 1), row(CStr(key("ColumnName")), DataRowVersion.Original))
+                Next
+                If sets.Count > 0 Then
+                    Prepare(cmd, "update [" & CStr(keys(0)("BaseTableName")) & "] set " & String.Join(",", sets) & " where " & String.Join(" and ", where)).ExecuteNonQuery()
+                End If
+                row.AcceptChanges()
+            Next
+            cmd.Parameters.Clear()
+        End If
+        ' Added and deleted rows through the command builder.
         Using da As New SqlDataAdapter(Prepare(cmd, selectSql)), cb As New SqlCommandBuilder(da)
             da.Update(dt)
         End Using

@@ -214,7 +214,7 @@ Partial Public Class ClsPay
                     ' The penalty is 欠款 times the factor executeRegular returns for the absolute
                     ' debt, rounded to 2 places. Only the magnitude goes in, so the sign follows
                     ' 欠款: if the factor for 500 is 0.01, then 欠款 = -500 gives -5.00.
-                    dr0("欠款罚款") = Math.Round(GetNum(dr0("欠款")) * executeRegular("", GetTxt(dr0("姓名")), Math.Abs(GetNum(dr0("欠款"))), 1), 2)
+                    dr0("欠款罚款") = Math.Round(GetNum(dr0("欠款")) * executeRegular(GetTxt(dr0("姓名")), CSng(Math.Abs(GetNum(dr0("欠款")))), 1), 2)
                 End If
             Next
         Else

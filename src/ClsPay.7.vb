@@ -223,6 +223,7 @@ Partial Public Class ClsPay
         End If
         For i = 0 To kongli.Rows.Count - 1
             Dim row As DataRow = kongli.Rows(i)
+            If CInt(row.Item("iLevel")) <> 1 Then Continue For ' the children only: the callers recurse into them
             theBumen = New ClsCheJianInfo
             theBumen.departmentNum = CStr(row.Item("cDeptCode"))
             theBumen.departmentName = CStr(row.Item("cDeptName"))

@@ -227,6 +227,7 @@ Partial Public Class ClsPay
                 rowTemp("月") = strDate
                 rowTemp("车间") = allRen(i).bumenNum
                 rowTemp("员工编号") = allRen(i).employeeNum
+                rowTemp("职务") = allRen(i).employeeZhiWu
                 performanceTbl.Rows.Add(rowTemp)
 
             Next

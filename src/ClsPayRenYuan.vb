@@ -23,9 +23,9 @@ Public Class ClsPayRenYuan
 
         If tmpArr.Length > 0 Then
             For i As Integer = 0 To tmpArr.Length - 1
-                ' Only employees whose state text is "在职" are kept. The result is Nothing when
+                ' Only serving employees (state "1") are kept. The result is Nothing when
                 ' none are kept.
-                If tmpArr(i).employeeState = "在职" Then
+                If tmpArr(i).employeeState = "1" Then
                     arrList.Add(tmpArr(i))
                 End If
             Next

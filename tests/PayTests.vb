@@ -87,6 +87,8 @@ Public Class PayTests
         Assert.Equal("M" & u, super.Rows.Cast(Of DataRow).Single()("员工编号"))
         Assert.Equal(w & "2", One("select 车间 from 工资_辊线 where 员工编号=@p0 and 月=@p1", "M" & u, day1))
         Assert.Equal("2", One("select count(*) from 工资_绩效表 where 员工编号 in (@p0,@p1) and 月=@p2", "M" & u, "N" & u, day1))
+        InTx(g_Data, Sub(cmd) Call New ClsPay().deleteSuperGzBB(cmd, m & "-1", duty))
+        Assert.Equal("0|0", One("select count(*) from 工资_辊线 where 员工编号 in (@p0,@p1)", "M" & u, "N" & u) & "|" & One("select count(*) from 工资_绩效表 where 员工编号 in (@p0,@p1)", "M" & u, "N" & u))
     End Sub
 
     <Fact>
@@ -199,6 +201,9 @@ Public Class PayTests
         Assert.Equal("工人" & u & "|车间" & u, shown("职务") & "|" & shown("车间"))
         Assert.True(pay.auditingGzBB(ws, w, riqi))
         Assert.Equal("1|1", One("select 提交 from 工资_辊线 where 员工编号=@p0", "A" & u) & "|" & One("select 经理审核 from 工资_辊线 where 员工编号=@p0", "A" & u))
+        ' Finance approves the sheet as shown (names looked up): saved by the row's key.
+        Assert.True(pay.auditingGzBB_F(pay.showGzBB(w, riqi), New ArrayList From {w}, riqi))
+        Assert.Equal("1", One("select 财务审核 from 工资_辊线 where 员工编号=@p0", "A" & u))
 
         ' Managers' sheet: duty names through HD_fn_GetDutyNames; submit and approve by month.
         Dim sup As DataTable = pay.showSuperGzBB(riqi, "3" & u)
@@ -207,9 +212,8 @@ Public Class PayTests
         Assert.True(pay.auditingGzBB(sup, "高层管理", riqi))
         Assert.Equal("1|1", One("select 提交 from 工资_辊线 where 员工编号=@p0", "M" & u) & "|" & One("select 经理审核 from 工资_辊线 where 员工编号=@p0", "M" & u))
 
-        ' Reopen: the workshop rows are written back through updateDataset, the managers' by id.
-        Dim own As DataTable = Sheet("车间=@p0 and 月=@p1 and 员工编号=@p2", w, day1, "A" & u)
-        Assert.True(pay.rereferGzBb(own, w, riqi))
+        ' Reopen: the workshop rows as shown are written back through updateDataset, the managers' by id.
+        Assert.True(pay.rereferGzBb(pay.showGzBB(w, riqi), w, riqi))
         Assert.True(pay.rereferGzBb(pay.showSuperGzBB(riqi, "3" & u), New ArrayList From {w}, riqi))
         Assert.Equal("0|0||0|0|", String.Join("|", Sheet("车间=@p0", w).Rows.Cast(Of DataRow).Select(Function(r) r("提交") & "|" & r("经理审核") & "|" & r("提交时间"))))
 
@@ -270,6 +274,21 @@ Public Class PayTests
     End Sub
 
     <Fact>
+    Public Sub J36_SalesSheetTakesTheArrearsPenaltyOfTheSalesperson()
+        TestDb.Init()
+        Dim u As String = Uniq(), s As String = "005" & u, m As String = Month(), sun As String = "孙" & u
+        Exec("insert into sb_Department (cDeptCode,cDeptName,cFeeType,cFaCode) values (@p0,@p1,'LB0001','')", s, "销售" & u)
+        AddPerson("S" & u, sun, s, "1", 1)
+        Exec("insert into 工资业务欠款罚款规则表 (业务员,客户名称,下限,上限,百分比) values (@p0,'',0,5000,2)", sun)
+        InTx(g_Data, Sub(cmd) Call New ClsFinance().AddCW(cmd, New ClsFinance.CW With {.bh = Key("FS"), .djrq = CDate(m & "-10"), .srrq = CDate(m & "-10"), .khmc = "1", .ywy = sun, .jgzs = 1, .bc = 50, .zc = 30, .zj = 1950}))
+        Dim pay As New ClsPay
+        pay.creatGzBB(s, m)
+        Dim row As DataRow = pay.importParameter(pay.showGzBB_ZhiBiao(s, m & "-1"), s, m).Rows.Cast(Of DataRow).Single()
+        ' 1950 owed, at the salesperson's 2 %
+        Assert.Equal("1950|39", CDec(row("欠款")).ToString("0.##") & "|" & CDec(row("欠款罚款")).ToString("0.##"))
+    End Sub
+
+    <Fact>
     Public Sub J36_GeneralRuleTakesTheBandOfAllCollections()
         TestDb.Init()
         Dim u As String = Uniq(), zhou As String = "周" & u, r As New Random(Guid.NewGuid().GetHashCode())
@@ -325,6 +344,7 @@ Public Class PayTests
         Dim subs As DataTable = ClsEmployee.getAllSubBumenByNum(w)
         Assert.Equal(w & "1:1|" & w & "11:2|" & w & "2:1", String.Join("|", subs.Select("", "cDeptCode").Select(Function(r) r("cDeptCode") & ":" & r("iLevel"))))
         Assert.Equal({"'" & w & "'", "'" & w & "1'", "'" & w & "11'", "'" & w & "2'"}, New ClsPay().getallChejians(w).Split(","c).OrderBy(Function(x) x, StringComparer.Ordinal).ToArray())
+        Assert.Equal({w & "1", w & "11", w & "2"}, New ClsPay().getAllChejiansByNum(w).Select(Function(x) x.departmentNum).OrderBy(Function(x) x, StringComparer.Ordinal).ToArray())   ' each once
         Assert.Empty(ClsEmployee.getAllSubBumenByNum(w & "11").Rows.Cast(Of DataRow))
         ' a department listed as its own parent is not its own child
         Exec("insert into sb_Department (cDeptCode,cDeptName,cFeeType,cFaCode) values (@p0,'环','LB0001',@p0)", "Q" & u)
@@ -361,6 +381,9 @@ Public Class PayTests
         AddPerson("C" & u, "丙" & u, w & "1", "2", 0)
         AddPerson("D" & u, "丁" & u, w, "1", 2)
         Assert.Equal("甲" & u, ClsEmployee.getRenByNum("A" & u))
+        ' everyone of the department and below, once; the numbers of those serving
+        Assert.Equal("A,B,C,D", String.Join(",", New ClsPay().getAllRenYuans(w).Select(Function(x) x.employeeNum.Substring(0, 1)).OrderBy(Function(x) x)))
+        Assert.Equal({"A" & u, "B" & u}, New ClsPayRenYuan().getRenYuansNum(w).OrderBy(Function(x) x, StringComparer.Ordinal).ToArray())
         Assert.Equal("A" & u, ClsEmployee.getNumByRen("甲" & u))
         Assert.Equal("", ClsEmployee.getRenByNum("X" & u))
 
