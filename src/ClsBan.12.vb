@@ -76,8 +76,8 @@ Partial Public Class ClsBan
 
             procGw.Addrecord(cmd, banhao, rs.zhshu, rs.xh, "", "019", rs.sysTime, "WG")
         End If
-        If xiapian = "财务" Or xiapian = "财务" Then '下入库片之后，说明已经下完全部都工序了
-            g_Data.ExecuteNonQuery(cmd, "update 生产_产品进度表 set 片位置='财务',辊位置='财务' where 版号='" & Replace(banhao, "'", "''") & "' ")
+        If xiapian = "入库" Or xiapian = "财务" Then '下入库片之后，说明已经下完全部都工序了
+            g_Data.ExecuteNonQuery(cmd, "update 生产_生产进度表 set 片位置='财务',辊位置='财务' where 版号='" & Replace(banhao, "'", "''") & "' ")
 
         End If
 
