@@ -510,7 +510,7 @@ Partial Public Class ClsBan
         ' Positions are served in IFD03 order, and each one takes the closest candidate that still
         ' has pieces left.
         For twolunnum = 0 To rs.Rows.Count - 1
-            If Convert.ToInt16(rs.Rows(twolunnum).Item("ID")) = 0 Then
+            If Convert.ToInt64(rs.Rows(twolunnum).Item("ID")) = 0 Then
                 For onerownum = 0 To rs1.Rows.Count - 1
                     If Convert.ToInt16(rs1.Rows(onerownum).Item("支数")) > 0 Then
                         TELLEVAN.DataBase.Tools.InitcomposeStr()
