@@ -14,10 +14,10 @@ Partial Public Class ClsBan
 
         Dim hasRecord As Boolean
 
-        strSql = "update 生产_车间完成记录表 set 完成时间=getdate() where 完成时间='1900-1-1' and 版号='" & banhao & "' and 车间='" & cj & "'"
+        strSql = "update 生产_车间完成记录表 set 完成时间=getdate() where 完成时间='1900-1-1' and 版号='" & Replace(banhao, "'", "''") & "' and 车间='" & Replace(cj, "'", "''") & "'"
         g_Data.ExecuteNonQuery(cmd, strSql)
 
-        strSql = "select * from 生产_车间完成记录表 where (dbo.[生产_车间完成记录表].[State] =0 or dbo.[生产_车间完成记录表].[State] is null) and  版号='" & banhao & "' and 车间='" & cj & "' and 完成时间='1900-1-1' order by id desc"
+        strSql = "select * from 生产_车间完成记录表 where (dbo.[生产_车间完成记录表].[State] =0 or dbo.[生产_车间完成记录表].[State] is null) and  版号='" & Replace(banhao, "'", "''") & "' and 车间='" & Replace(cj, "'", "''") & "' and 完成时间='1900-1-1' order by id desc"
         dt = g_Data.GetDataTable(cmd, strSql)
         If dt.Rows.Count > 0 Then
             hasRecord = True
@@ -126,7 +126,7 @@ Partial Public Class ClsBan
 
         If dtTZHDTime IsNot Nothing Then
             If dtTZHDTime.Rows.Count > 0 Then
-                Dim cjWcID As Decimal = g_Data.GetOneResult("select ident_current('生产_车间完成记录表')")
+                Dim cjWcID As Decimal = If(hasRecord, dt.Rows(0)("id"), g_Data.GetOneResult(cmd, "select @@identity"))
                 InsertHPD(cmd, cjWcID, banhao, xh, cj, jincj, sysTime, fgbz, dtTZHDTime)
             End If
         End If
@@ -302,10 +302,10 @@ Partial Public Class ClsBan
     Public Function GetTZTime(cj As String, banhao As String, jincj As String) As DataTable
 
         strSql = "create table #t_TZ(id decimal(18,0),版号 varchar(50),停制日期" & vbTab & "datetime,开制日期 DateTime)" &
-            " declare @sql varchar(2000) declare @cj varchar(50) set @cj='" & cj & "'"
+            " declare @sql varchar(2000) declare @cj varchar(50) set @cj='" & Replace(cj, "'", "''") & "'"
         strSql = strSql & " set @sql='insert into #t_TZ(版号,停制日期,开制日期)" &
             " select 版号,停制日期,开制日期 from 生产_开停制" &
-            " where 版号 in (select [substring] from dbo.TELLEVAN_fn_Split2(''" & banhao & "'','',''))'" &
+            " where 版号 in (select [substring] from dbo.TELLEVAN_fn_Split2(''" & Replace(banhao, "'", "''''") & "'','',''))'" &
             " if(@cj='009') begin set @sql=@sql+' and 类型 in (1,2,3)' end"
         strSql = strSql & " else if(dbo.HD_fn_IsChildDept('LB0004', '010', @cj)=1) begin set @sql=@sql+' and 类型 in (2,3)' end"
         strSql = strSql & " else begin set @sql=@sql+' and 类型 in (1,3)' end"
@@ -343,10 +343,10 @@ Partial Public Class ClsBan
         sql = "update 参数表 set 参数='" & sType & "' where 参数名称='停工改善状态' "
         If sType = "1" Then
             sql = sql & " insert into PRD_shut_improve_Record([dDate],[dBeginDate],[iArea],[iPC],[iType],[cAreaMax],[cPCMax],[cPerson],[bClosed],cReason,dMinDate_Recovery) " & _
-                " select convert(VARCHAR(10),getdate(),120),getdate()," & iArea.ToString & "," & iPC.ToString & "," & sType & ",'" & sAreaMax & "','" & sPCMax & "','" & sUserName & "',0 ,'" & sReason & "',getdate()"
+                " select convert(VARCHAR(10),getdate(),120),getdate()," & iArea.ToString & "," & iPC.ToString & "," & sType & ",'" & sAreaMax & "','" & sPCMax & "','" & sUserName & "',0 ,'" & Replace(sReason, "'", "''") & "',getdate()"
         ElseIf sType = "2" Then
             sql = sql & " insert into PRD_shut_improve_Record([dDate],[dBeginDate],[iArea],[iPC],[iType],[cAreaMax],[cPCMax],[cPerson],[bClosed],cReason,dMinDate_Recovery) " & _
-                " select convert(VARCHAR(10),getdate(),120),getdate()," & iArea.ToString & "," & iPC.ToString & "," & sType & ",'" & sAreaMax & "','" & sPCMax & "','" & sUserName & "',0 ,'" & sReason & "',DATEADD(hour," & sTGSpan & ",getdate())"
+                " select convert(VARCHAR(10),getdate(),120),getdate()," & iArea.ToString & "," & iPC.ToString & "," & sType & ",'" & sAreaMax & "','" & sPCMax & "','" & sUserName & "',0 ,'" & Replace(sReason, "'", "''") & "',DATEADD(hour," & sTGSpan & ",getdate())"
         ElseIf sType = "0" Then
             sql = sql & " update PRD_shut_improve_Record set [bClosed]=[iType],[dOperateDate]=getdate(),[cPersonHF]='" & g_CurrentUserName & "' where [bClosed]=0 "
         End If
