@@ -354,8 +354,10 @@ Public Class ClsBanGunWei
                     If mbj.gwcolle(k).xh = Tools.GetTxt(drow("序号")) Then
                         If Not mbj.gwcolle(k).gunLc Is Nothing Then
 
-                        Else
+                        ElseIf Not mbj.gunLc Is Nothing Then
                             mbj.gwcolle(k).gunLc = mbj.gunLc.Clone
+                        Else
+                            Exit For
                         End If
 
                         For j = 0 To mbj.gwcolle(k).gunLc.Length - 1
@@ -543,7 +545,7 @@ Public Class ClsBanGunWei
 
                 Do While click <= 19
                     If dt.Rows(i)("辊位置") = "0121" Or dt.Rows(i)("辊位置") = "011" Then
-                        If g(click, 0) = dt.Rows(i)("辊位置2") Then
+                        If g(click, 0) = Tools.GetTxt(dt.Rows(i)("辊位置2")) Then
 
                             If g(click, 1) = "" Then
                                 g(click, 1) = dt.Rows(i)("序号")
@@ -1236,12 +1238,12 @@ Public Class ClsBanGunWei
         For i = 0 To xhs.Length - 1
             If nextgw = "013" Then
                 strSql = "update 生产_辊位置表 set 辊位置='013',辊下工序='',辊难干=0 where 版号='" & banhao & "' and 序号='" & xhs(i) & "' and  (电雕工艺='3' or 电雕工艺='' or 电雕工艺 is null)  "
-                g_Data.ExecuteNonQuery(strSql)
+                g_Data.ExecuteNonQuery(cmd, strSql)
                 strSql = "update 生产_辊位置表 set 辊位置='014',辊下工序='',辊难干=0 where 版号='" & banhao & "' and 序号='" & xhs(i) & "' and ( 电雕工艺='2' )   "
-                g_Data.ExecuteNonQuery(strSql)
+                g_Data.ExecuteNonQuery(cmd, strSql)
             Else
                 strSql = "update 生产_辊位置表 set 辊位置='" & nextgw & "',辊下工序='',辊难干=0 where 版号='" & banhao & "' and 序号='" & xhs(i) & "'   "
-                g_Data.ExecuteNonQuery(strSql)
+                g_Data.ExecuteNonQuery(cmd, strSql)
             End If
 
         Next
@@ -1395,7 +1397,7 @@ Public Class ClsBanGunWei
         End If
 
         For i = 0 To gongx.Length - 1
-            If gongx(i).e = cj And gongx(i).sx = pwsx Then
+            If gongx(i).e = cj And gongx(i).sx = pwsx And i < gongx.Length - 1 Then
                 nextcj = gongx(i + 1).e
                 nextpiansx = gongx(i + 1).sx
             End If
@@ -1408,15 +1410,20 @@ Public Class ClsBanGunWei
         Dim depname As String
         Dim gongx() As String
         Dim i As Integer
+        Dim depdt As DataTable
         gongx = num.Split(",")
         depname = ""
         For i = 0 To gongx.Length - 1
             getnumstr = "select cDeptCode,cDeptName from sb_department where cdeptcode='" & gongx(i) & "'"
+            depdt = g_Data.GetDataTable(getnumstr)
+            If depdt.Rows.Count = 0 Then
+                Continue For
+            End If
             If depname = "" Then
 
-                depname = g_Data.GetDataTable(getnumstr).Rows(0)("cdeptname")
+                depname = depdt.Rows(0)("cdeptname")
             Else
-                depname = depname & "," & g_Data.GetDataTable(getnumstr).Rows(0)("cdeptname")
+                depname = depname & "," & depdt.Rows(0)("cdeptname")
             End If
         Next
         Return depname
