@@ -221,6 +221,7 @@ Public Class ClsClientManage
     End Sub
     ''根据客户姓名返回客户信息
     Public Sub ClientManageGetOneName(ByVal userName As String)
+        Me.type1 = New StructClientManageType()
         Me.sqlString = "select * from 权限_客户管理表 where isnull(bdel,0)<>1 and 客户名称=N'" & Replace(userName, "'", "''") & "'"
         Dim reader As SqlClient.SqlDataReader
         reader = g_Data.GetDataReader(Me.sqlString)
@@ -254,6 +255,8 @@ Public Class ClsClientManage
             Me.type1.nj = reader("内径").ToString()
             Me.type1.flh = reader("法兰厚").ToString()
             Me.type1.jcgg = reader("键槽规格").ToString()
+            Me.type1.dz = reader("递增").ToString()
+            Me.type1.F1Data = reader("F1Data").ToString()
             Me.type1.clientZzbType = reader("客户类别").ToString()
             Me.type1.jjyq = reader("机加要求").ToString()
             Me.type1.dkyq = reader("雕刻要求").ToString()
