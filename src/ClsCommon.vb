@@ -55,6 +55,9 @@ Public Class ClsCommon
             n.Text = rws(i).Item("NodeText").ToString
             n.NodeID = rws(i).Item("NodeID").ToString
             n.Tag = n.NodeID
+            If tree.CheckBoxes AndAlso p_DataTable.Columns.Contains("IsSelected") AndAlso Not IsDBNull(rws(i).Item("IsSelected")) AndAlso rws(i).Item("IsSelected") = 1 Then
+                n.Checked = True
+            End If
             tree.Nodes.Add(n)
             FillChildNode(n, p_DataTable)
         Next
@@ -69,7 +72,7 @@ Public Class ClsCommon
                 n.Text = r.Item("NodeText").ToString
                 n.NodeID = r.Item("NodeID").ToString
                 n.Tag = n.NodeID
-                If tree.CheckBoxes AndAlso p_DataTable.Columns.Contains("IsSelected") AndAlso Not (r.Item("IsSelected") Is Nothing) AndAlso r.Item("IsSelected") = 1 Then
+                If tree.CheckBoxes AndAlso p_DataTable.Columns.Contains("IsSelected") AndAlso Not IsDBNull(r.Item("IsSelected")) AndAlso r.Item("IsSelected") = 1 Then
                     n.Checked = True
                 End If
                 tree.Nodes.Add(n)
@@ -88,7 +91,7 @@ Public Class ClsCommon
             sub_node.Text = rws(i).Item("NodeText").ToString
             sub_node.NodeID = rws(i).Item("NodeID").ToString
             sub_node.Tag = sub_node.NodeID
-            If node.TreeView.CheckBoxes AndAlso p_DataTable.Columns.Contains("IsSelected") AndAlso Not (rws(i).Item("IsSelected") Is Nothing) AndAlso rws(i).Item("IsSelected") = 1 Then
+            If node.TreeView.CheckBoxes AndAlso p_DataTable.Columns.Contains("IsSelected") AndAlso Not IsDBNull(rws(i).Item("IsSelected")) AndAlso rws(i).Item("IsSelected") = 1 Then
                 sub_node.Checked = True
             End If
             node.Nodes.Add(sub_node)
