@@ -576,7 +576,6 @@ Public Class ClsEmployee
             theTable = g_Data.GetDataTable(theString)
         End If
 
-        theTable = g_Data.GetDataTable(theString)
         If theTable.Rows.Count > 0 Then
             theValue = Tools.GetTxt(theTable.Rows(0).Item("类别名称"))
         End If
