@@ -214,9 +214,9 @@ Public Class ClsEqu
         If wc = "全部" Then
             strSql = " WHERE (维修时间 BETWEEN '" & wxtime.Year & "-" & wxtime.Month & "-1' AND '" & wxtime.Year & "-" & wxtime.Month & "-" & Date.DaysInMonth(wxtime.Year, wxtime.Month) & "')"
         ElseIf wc = "已完成" Then
-            strSql = " WHERE (维修时间 BETWEEN '" & wxtime.Year & "-" & wxtime.Month & "-1' AND '" & wxtime.Year & "-" & wxtime.Month & "-" & Date.DaysInMonth(wxtime.Year, wxtime.Month) & "') AND 是否完成 = '已完成'"
+            strSql = " WHERE (维修时间 BETWEEN '" & wxtime.Year & "-" & wxtime.Month & "-1' AND '" & wxtime.Year & "-" & wxtime.Month & "-" & Date.DaysInMonth(wxtime.Year, wxtime.Month) & "') AND 是否完成 <> '0'"
         ElseIf wc = "未完成" Then
-            strSql = " WHERE (维修时间 BETWEEN '" & wxtime.Year & "-" & wxtime.Month & "-1' AND '" & wxtime.Year & "-" & wxtime.Month & "-" & Date.DaysInMonth(wxtime.Year, wxtime.Month) & "') AND 是否完成 = '未完成'"
+            strSql = " WHERE (维修时间 BETWEEN '" & wxtime.Year & "-" & wxtime.Month & "-1' AND '" & wxtime.Year & "-" & wxtime.Month & "-" & Date.DaysInMonth(wxtime.Year, wxtime.Month) & "') AND 是否完成 = '0'"
         End If
         strSql = "SELECT ID, 设备名称, 使用车间, 厂内编号, 维修时间, 是否完成, 维修内容, 任务类型, 故障现象, 故障原因, 故障性质, 报障人, ( select cPerFeature2 from sb_Person where cPerFeature1=人员编号) as 维修人, 任务安排人, 故障级别, 完成时间, 维修记录, 误期原因, 考核 FROM 维修" & strSql
         Dim dt As DataTable = g_Data.GetDataTable(strSql)
@@ -226,9 +226,9 @@ Public Class ClsEqu
         If wc = "全部" Then
             strSql = " WHERE (维修时间 BETWEEN '" & awxtime & "' AND '" & bwxtime & "')"
         ElseIf wc = "已完成" Then
-            strSql = " WHERE (维修时间 BETWEEN '" & awxtime & "' AND '" & bwxtime & "') AND 是否完成 = '已完成'"
+            strSql = " WHERE (维修时间 BETWEEN '" & awxtime & "' AND '" & bwxtime & "') AND 是否完成 <> '0'"
         ElseIf wc = "未完成" Then
-            strSql = " WHERE (维修时间 BETWEEN '" & awxtime & "' AND '" & bwxtime & "') AND 是否完成 = '未完成'"
+            strSql = " WHERE (维修时间 BETWEEN '" & awxtime & "' AND '" & bwxtime & "') AND 是否完成 = '0'"
         End If
         strSql = "SELECT ID, 设备名称, 使用车间, 厂内编号, 维修时间, 是否完成, 维修内容, 任务类型, 故障现象, 故障原因, 故障性质, 报障人,( select cPerFeature2 from sb_Person where cPerFeature1=人员编号) as 维修人, 任务安排人, 故障级别, 完成时间, 维修记录, 误期原因, 考核 FROM 维修" & strSql
         Dim dt As DataTable = g_Data.GetDataTable(strSql)
@@ -292,7 +292,9 @@ Public Class ClsEqu
             Dim dp As String = dt.Columns(0).ColumnName
             drp.DisplayMember = dp
             drp.DataSource = dt
+            Return True
         Catch ex As Exception
+            Return False
         Finally
         End Try
     End Function
