@@ -345,8 +345,8 @@ Public Class ClsFileMannage
     Public Function yhKH(ByVal akhtime As String, ByVal bkhtime As String, ByVal number As String) As DataTable
         If bkhtime = "" Then
             strSql = "SELECT id,日期, 考核类型, 考核摘要, 被考核人, 奖罚" &
-                     " FROM 考核 where 被考核人编号='" & Replace(number, "'", "''") & "' and (日期 > '" & Replace(akhtime, "'", "''") & "' AND" &
-                     " 日期 <= '" & Replace(akhtime, "'", "''") & "')"
+                     " FROM 考核 where 被考核人编号='" & Replace(number, "'", "''") & "' and (日期 > '" & Replace(akhtime, "'", "''") & "'" &
+                     ")"
         Else
             strSql = "SELECT id,日期, 考核类型, 考核摘要, 被考核人, 奖罚" &
                      " FROM 考核 where 被考核人编号='" & Replace(number, "'", "''") & "' and (日期 > '" & Replace(akhtime, "'", "''") & "' AND" &
@@ -373,15 +373,15 @@ Public Class ClsFileMannage
         ElseIf rol = "业务经理" Then
             str = " and 被考核人权限 like '[业务]%' "
         ElseIf rol.IndexOf("主任") > 0 Then
-            str = " and 被考核人权限 like '%" & Replace(rol.Substring(0, rol.IndexOf("主任")), "'", "''") & "员工%' or " &
-                  "  被考核人权限 like '%" & Replace(rol, "'", "''") & "%' "
+            str = " and (被考核人权限 like '%" & Replace(rol.Substring(0, rol.IndexOf("主任")), "'", "''") & "员工%' or " &
+                  "  被考核人权限 like '%" & Replace(rol, "'", "''") & "%') "
         ElseIf rol.IndexOf("部长") > 0 Then
-            str = " and 被考核人权限 like  '" & Replace(rol.Substring(0, rol.IndexOf("部长")), "'", "''") & "员工%' or " &
-                  "  被考核人权限 like '%" & Replace(rol, "'", "''") & "%' "
+            str = " and (被考核人权限 like  '" & Replace(rol.Substring(0, rol.IndexOf("部长")), "'", "''") & "员工%' or " &
+                  "  被考核人权限 like '%" & Replace(rol, "'", "''") & "%') "
         End If
         strSql = "SELECT id,日期, 考核类型, 考核摘要, 被考核人, 被考核人部门, 被考核人工序, 奖罚" &
-                " FROM 考核 WHERE (日期 > '" & khtime & "' AND" &
-                " 日期 <= '" & khtime.Date & "')" & str
+                " FROM 考核 WHERE (日期 >= '" & khtime.Date & "' AND" &
+                " 日期 < '" & khtime.Date.AddDays(1) & "')" & str
         Dim dt As DataTable = g_Data.GetDataTable(strSql)
         Return dt
     End Function
