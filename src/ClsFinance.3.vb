@@ -202,6 +202,8 @@ Partial Public Class ClsFinance
             needSettle = True
         Else
             needSettle = False
+            sqlText = "select isnull(结算周期,0) from dbo.[财务表] where 版号='" & banhao & "'"
+            jszq = CInt(Val(g_Data.GetOneResult(cmd, sqlText)))
         End If
         Dim yhkSql, yhkDate, ipAddress, logText As String
         Dim intervalDays As Integer
