@@ -61,9 +61,9 @@ Partial Public Class ClsFinance
             & c4 & " as 版类," _
             & c5 & " as 加工材料,isnull(a.总价,0) as 总价,isnull(a.优惠,0) as 优惠,isnull(a.cJMTotal,0) as 减免,a.备注,f.cPerFeature2 as 业务员," _
             & c6 & " as 办事处,a.发版号,a.议定价,a.保价金额,a.运费,a.发票号,a.付款,a.到帐,a.合同号,a.登记日期," _
-            & c10 & " as 审核,isnull(a.付款金额,0) as 付款金额,a.付款日期,a.付款方式,isnull(a.到帐金额,0) as 到帐金额,a.到帐日期," _
+            & c9 & " as 审核,isnull(a.付款金额,0) as 付款金额,a.付款日期,a.付款方式,isnull(a.到帐金额,0) as 到帐金额,a.到帐日期," _
             & c7 & " as 到帐方式,a.印刷品种,a.客户级别,isnull(a.尾款,0) as 尾款,a.申免批准理由," _
-            & c9 & " as 死帐,a.ID,a.入库时间,a.发版单打印," _
+            & c10 & " as 死帐,a.ID,a.入库时间,a.发版单打印," _
             & c8 & " as 市场部,a.开票金额,a.死帐审核,a.计算类别,a.计算单价,a.审核时间,a.激光支数,a.自带料支数," _
             & "isnull(a.结算方式,'') 结算方式编号," _
             & "isnull((select [cText] from [sb_NormalType] where cType='PayCyc' and [cCode]=isnull(a.[结算方式],'')),'') 结算方式 " _
@@ -73,9 +73,9 @@ Partial Public Class ClsFinance
             & c1 & " as 类别," _
             & c4 & " as 版类,'优惠查询' as [加工材料],0 as [总价], isnull(j.优惠金额,0) as 优惠金额,isnull(m.减免金额,0) as 减免金额,a.备注,f.cPerFeature2 as 业务员," _
             & c6 & " as 办事处,a.发版号,a.议定价,a.保价金额,a.运费,a.发票号,a.付款,a.到帐,a.合同号,a.登记日期," _
-            & c10 & " as 审核,isnull(a.付款金额,0) as 付款金额,a.付款日期,a.付款方式,isnull(a.到帐金额,0) as 到帐金额,a.到帐日期," _
+            & c9 & " as 审核,isnull(a.付款金额,0) as 付款金额,a.付款日期,a.付款方式,isnull(a.到帐金额,0) as 到帐金额,a.到帐日期," _
             & c7 & " as 到帐方式,a.印刷品种,a.客户级别,isnull(a.尾款,0) as 尾款,a.申免批准理由," _
-            & c9 & " as 死帐,a.ID,a.入库时间,a.发版单打印," _
+            & c10 & " as 死帐,a.ID,a.入库时间,a.发版单打印," _
             & c8 & " as 市场部,a.开票金额,a.死帐审核,a.计算类别,a.计算单价,a.审核时间,a.激光支数,a.自带料支数 " _
             & "FROM 财务表 a "
         End If
@@ -131,9 +131,9 @@ Partial Public Class ClsFinance
             & c4 & " as 版类," _
             & c5 & " as 加工材料,isnull(a.总价,0) as 总价,isnull(a.优惠,0) as 优惠,isnull(a.cJMTotal,0) as 减免,a.备注,f.cPerFeature2 as 业务员," _
             & c6 & " as 办事处,a.发版号,a.议定价,a.保价金额,a.运费,a.发票号,a.付款,a.到帐,a.合同号,a.登记日期," _
-            & c10 & " as 审核,isnull(a.付款金额,0) as 付款金额,a.付款日期,a.付款方式,isnull(a.到帐金额,0) as 到帐金额,a.到帐日期," _
+            & c9 & " as 审核,isnull(a.付款金额,0) as 付款金额,a.付款日期,a.付款方式,isnull(a.到帐金额,0) as 到帐金额,a.到帐日期," _
             & c7 & " as 到帐方式,a.印刷品种,a.客户级别,isnull(a.尾款,0) as 尾款,a.申免批准理由," _
-            & c9 & " as 死帐,a.ID,a.入库时间,a.发版单打印," _
+            & c10 & " as 死帐,a.ID,a.入库时间,a.发版单打印," _
             & c8 & " as 市场部,isnull(a.开票金额,0) 已开票金额,isnull(a.总价,0)-isnull(a.优惠,0)-isnull(a.cJMtotal,0)-isnull(a.开票金额,0) 待开票金额,0.00 as 本次开票金额,a.死帐审核,a.计算类别,a.计算单价,a.审核时间,a.激光支数,a.自带料支数 " _
             & "FROM 财务表 a "
         Else
@@ -141,9 +141,9 @@ Partial Public Class ClsFinance
             & c1 & " as 类别," _
             & c4 & " as 版类,'优惠查询' as [加工材料],0 as [总价], isnull(j.优惠金额,0) as 优惠金额,isnull(m.减免金额,0) as 减免金额,a.备注,f.cPerFeature2 as 业务员," _
             & c6 & " as 办事处,a.发版号,a.议定价,a.保价金额,a.运费,a.发票号,a.付款,a.到帐,a.合同号,a.登记日期," _
-            & c10 & " as 审核,isnull(a.付款金额,0) as 付款金额,a.付款日期,a.付款方式,isnull(a.到帐金额,0) as 到帐金额,a.到帐日期," _
+            & c9 & " as 审核,isnull(a.付款金额,0) as 付款金额,a.付款日期,a.付款方式,isnull(a.到帐金额,0) as 到帐金额,a.到帐日期," _
             & c7 & " as 到帐方式,a.印刷品种,a.客户级别,isnull(a.尾款,0) as 尾款,a.申免批准理由," _
-            & c9 & " as 死帐,a.ID,a.入库时间,a.发版单打印," _
+            & c10 & " as 死帐,a.ID,a.入库时间,a.发版单打印," _
             & c8 & " as 市场部,isnull(a.开票金额,0) 已开票金额,isnull(a.总价,0)-isnull(a.优惠,0)-isnull(a.cJMtotal,0)-isnull(a.开票金额,0) 待开票金额,0.00 as 本次开票金额,a.死帐审核,a.计算类别,a.计算单价,a.审核时间,a.激光支数,a.自带料支数 " _
             & "FROM 财务表 a "
         End If
@@ -222,11 +222,11 @@ Partial Public Class ClsFinance
         sqlstr = sqlstr & tempStr
         '加入优惠查询
         If blnShow = True Then
-            sqlstr = sqlstr & " union all " & " right join 优惠表 j on a.版号=j.版号 where  (j.[State] =0 or j.[State] is null) and  (j.开票号码='' or j.开票号码 is null) and j.优惠日期 > '" & atime & "' AND j.优惠日期 <= '" & btime & "'"
+            sqlstr = sqlstr & " union all " & Replace(cwTostrNew(True), "isnull(m.减免金额,0)", "0") & " right join 优惠表 j on a.版号=j.版号 where  (j.[State] =0 or j.[State] is null) and  (j.开票号码='' or j.开票号码 is null) and j.优惠日期 > '" & atime & "' AND j.优惠日期 <= '" & btime & "'"
             sqlstr = sqlstr & tempStr
 
             '加入减免查询
-            sqlstr = sqlstr & " union all " & " right join 减免表 m on a.版号=k.版号 where  m.减免日期 > '" & atime & "' AND m.减免日期 <= '" & btime & "'"
+            sqlstr = sqlstr & " union all " & Replace(cwTostrNew(True), "isnull(j.优惠金额,0)", "0") & " right join 减免表 m on a.版号=m.版号 where  m.减免日期 > '" & atime & "' AND m.减免日期 <= '" & btime & "'"
             sqlstr = sqlstr & tempStr
 
         End If
@@ -394,7 +394,7 @@ Partial Public Class ClsFinance
             sqlstr = sqlstr & tempStr
 
             '加入减免查询
-            sqlstr = sqlstr & " union all " & " right join 减免表 m on a.版号=k.版号 where  m.减免日期 > '" & atime & "' AND m.减免日期 <= '" & btime & "'"
+            sqlstr = sqlstr & " union all " & " right join 减免表 m on a.版号=m.版号 where  m.减免日期 > '" & atime & "' AND m.减免日期 <= '" & btime & "'"
             sqlstr = sqlstr & tempStr
 
         End If
