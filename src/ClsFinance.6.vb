@@ -71,7 +71,7 @@ Partial Public Class ClsFinance
         '发票根据版号分解   fp.BhJinE="sdf,12.4;sdf,45.5 
         Dim fpID As Decimal
         ' The detail rows below link to the invoice through this identity value of 发票表.
-        fpID = g_Data.GetOneResult("select ident_current('发票表')")
+        fpID = g_Data.GetOneResult(cmd, "select @@identity")
         Dim banhao, bh() As String, bhje As Decimal
         Dim t As Date, t2 As Date
         ' Server time is read once, so every detail row of this invoice gets the same 最后修改日期.
