@@ -44,7 +44,7 @@ Partial Public Class ClsFinance
         strsql = strsql & " inner join sb_Department e on d.cFaCode=e.cDeptCode left join sb_NormalType f on a.回款方式=f.cCode and f.cType='hkMode' left join sb_Bank g on a.cBank=g.ID left join sb_NormalType h on a.cYSKMode=h.cCode and h.cType='yskMode' "
 
 
-        strsql = strsql & " WHERE (a.回款日期 > '" & sdate & "' AND a.回款日期 <= '" & edate & "')"
+        strsql = strsql & " WHERE (a.回款日期 > '" & sdate.ToString("yyyyMMdd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "' AND a.回款日期 <= '" & edate.ToString("yyyyMMdd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "')"
         If hkfs = "" Then
             strsql = strsql & strTmp
         Else
@@ -269,7 +269,7 @@ Partial Public Class ClsFinance
             strsql = "SELECT e.客户名称,f.cPerFeature2 as 业务员," & msBmc & " as 办事处,c.IFB28 as 客户订单号, c.版号, c.品名,c.颜色, c.加工支数,c.激光支数,c.自带料支数,c.版长, c.周长, isnull(c.总价,0) as 总价,isnull(c.优惠,0) as 优惠,c.入库时间, d.开票号码, isnull(c.开票金额,0)开票金额, d.开票日期, d.开票单位 "
             strsql = strsql & " FROM 发票表 d left JOIN (select a.入库时间,a.发票号,a.版号, a.品名, a.加工支数,b.颜色,a.激光支数,a.自带料支数, a.版长, a.周长, a.总价, a.优惠  ,h.发票ID,h.开票金额,b2.ifb28 "
             strsql = strsql & " from 财务表 a left join PRDIFB b2 on b2.IFB02 = a.版号 left join dbo.[生产_产品资料主表] b on (a.[State] =0 or a.[State] is null) and a.版号=b.版号 And (b.[State] =0 or b.[State] is null)"
-            strsql = strsql & " left join 发票明细表 h on h.状态<>1 and h.版号=a.版号) c "
+            strsql = strsql & " left join 发票明细表 h on h.状态<>1 and h.版号=a.版号 where (a.[State] =0 or a.[State] is null)) c "
             strsql = strsql & " ON c.发票ID=d.ID "
             strsql = strsql & " left join 权限_客户管理表 e on d.客户名称=e.id "
             strsql = strsql & " left join sb_Person f on d.业务员=f.cPerFeature1 "
@@ -279,7 +279,7 @@ Partial Public Class ClsFinance
         Else
             strsql = "SELECT e.客户名称,f.cPerFeature2 as 业务员," & msBmc & " as 办事处, c.版号, c.品名,c.颜色, c.加工支数,c.激光支数,c.自带料支数,c.版长, c.周长, isnull(c.总价,0) as 总价,isnull(c.优惠,0) as 优惠,c.入库时间, d.开票号码, d.开票金额, d.开票日期, d.开票单位 "
             strsql = strsql & " FROM 发票表 d left JOIN (select a.入库时间,a.发票号,a.版号, a.品名, a.加工支数,b.颜色,a.激光支数,a.自带料支数, a.版长, a.周长, a.总价, a.优惠 "
-            strsql = strsql & " from 财务表 a left join dbo.[生产_产品资料主表] b on (a.[State] =0 or a.[State] is null) and a.版号=b.版号 And (b.[State] =0 or b.[State] is null)) c "
+            strsql = strsql & " from 财务表 a left join dbo.[生产_产品资料主表] b on (a.[State] =0 or a.[State] is null) and a.版号=b.版号 And (b.[State] =0 or b.[State] is null) where (a.[State] =0 or a.[State] is null)) c "
             strsql = strsql & " ON (c.发票号 = d.开票号码 OR c.发票号 LIKE d.开票号码 + ',%' OR c.发票号 LIKE '%,' + d.开票号码 + ',%' OR c.发票号 LIKE '%,' + d.开票号码) "
 
             strsql = strsql & " left join 权限_客户管理表 e on d.客户名称=e.id "
