@@ -92,13 +92,24 @@ Partial Public Class ClsFinance
         Next
 
         For i As Integer = 0 To dtOther1.Rows.Count - 1
+            ExsitFlag = False
             For j As Integer = 0 To dtMain.Rows.Count - 1
                 If GetTxt(dtOther1.Rows(i)("客户名称")) = GetTxt(dtMain.Rows(j)("客户名称")) And _
                     GetTxt(dtOther1.Rows(i)("业务员")) = GetTxt(dtMain.Rows(j)("业务员")) Then
                     dtMain.Rows(j)("优惠金额") = CDec(GetNum(dtMain.Rows(j)("优惠金额"))) + CDec(GetNum(dtOther1.Rows(i)("优惠金额")))
+                    ExsitFlag = True
                     Exit For
                 End If
             Next
+
+            If ExsitFlag = False Then
+                Dim newdr1 As DataRow
+                newdr1 = dtMain.NewRow()
+                newdr1("客户名称") = dtOther1.Rows(i)("客户名称")
+                newdr1("业务员") = dtOther1.Rows(i)("业务员")
+                newdr1("优惠金额") = GetNum(dtOther1.Rows(i)("优惠金额"))
+                dtMain.Rows.Add(newdr1)
+            End If
         Next
 
         For k As Integer = 0 To dtMain.Rows.Count - 1
@@ -159,7 +170,7 @@ Partial Public Class ClsFinance
 
         For i As Integer = 0 To ncount - 1
 
-            drArr = bt.Select("客户名称='" & dt1.Rows(i)("客户名称") & "' and 业务员='" & dt1.Rows(i)("业务员") & "'")
+            drArr = bt.Select("客户名称='" & Replace(GetTxt(dt1.Rows(i)("客户名称")), "'", "''") & "' and 业务员='" & Replace(GetTxt(dt1.Rows(i)("业务员")), "'", "''") & "'")
 
             If drArr.Length > 0 Then
                 For Each drTemp In drArr
@@ -173,7 +184,7 @@ Partial Public Class ClsFinance
         ncount = bt.Rows.Count
         For i As Integer = 0 To ncount - 1
             drTemp1 = bt.Rows(i)
-            drArr1 = dt1.Select("客户名称='" & drTemp1("客户名称") & "' and 业务员='" & drTemp1("业务员") & "'")
+            drArr1 = dt1.Select("客户名称='" & Replace(GetTxt(drTemp1("客户名称")), "'", "''") & "' and 业务员='" & Replace(GetTxt(drTemp1("业务员")), "'", "''") & "'")
             If drArr1.Length = 0 Then
                 nextdr = dt1.NewRow
                 nextdr("客户名称") = GetTxt(drTemp1("客户名称"))
