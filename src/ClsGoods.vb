@@ -51,6 +51,7 @@ Public Class ClsGoods
             End If
         Catch ex As Exception
             MsgBox(ex.Message)
+            Throw
         Finally
 
         End Try
@@ -87,6 +88,7 @@ Public Class ClsGoods
             End If
         Catch ex As Exception
             MsgBox(ex.Message)
+            Throw
         Finally
 
         End Try
@@ -123,6 +125,7 @@ Public Class ClsGoods
             End If
         Catch ex As Exception
             MsgBox(ex.Message)
+            Throw
         Finally
 
         End Try
