@@ -38,7 +38,7 @@ Public Class ClsGuestBook
         If tj = "" Then
             sqlString = "select * from 权限_业务员留言表 where usernumber ='" & Replace(usernumber, "'", "''") & "'"
         Else
-            sqlString = "select * from 权限_业务员留言表 where usernumber ='" & Replace(usernumber, "'", "''") & "'"
+            sqlString = "select * from 权限_业务员留言表 where usernumber ='" & Replace(usernumber, "'", "''") & "' and (" & tj & ")"
         End If
 
         Return g_Data.GetDataTable(sqlString)
