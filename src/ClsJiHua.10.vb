@@ -14,7 +14,7 @@ Partial Public Class ClsJiHua
         strCj = ""
         ' A workshop entry starts only when 车间 differs from the previous kept row, so each
         ' workshop's rows must arrive next to each other. strCj carries across all three loops.
-        strSql = "select sum(a.版长*a.周长*a.支数/5500) as 折合支数5500,sum(支数) as 支数,版类,b.辊位置 as 车间 from 生产_产品资料表 a left  outer join (select 版号, count(*) as 生产支数,辊位置 from  生产_辊位置表 where (dbo.[生产_辊位置表].[State] =0 or dbo.[生产_辊位置表].[State] is null)  group by 版号,辊位置) b on a.版号=b.版号 COLLATE Chinese_PRC_CI_AS  where (a.[State] =0 or a.[State] is null) and  a.状态='在制' and (a.归类='0' or a.归类='1') and a.预付日期<getdate() group by b.辊位置,版类 "
+        strSql = "select sum(a.版长*a.周长*a.支数/5500) as 折合支数5500,sum(支数) as 支数,版类,b.辊位置 as 车间 from 生产_产品资料表 a left  outer join (select 版号, count(*) as 生产支数,辊位置 from  生产_辊位置表 where (dbo.[生产_辊位置表].[State] =0 or dbo.[生产_辊位置表].[State] is null)  group by 版号,辊位置) b on a.版号=b.版号 COLLATE Chinese_PRC_CI_AS  where (a.[State] =0 or a.[State] is null) and  a.状态='在制' and (a.归类='0' or a.归类='1') and a.预付日期<getdate() group by b.辊位置,版类 order by b.辊位置 "
         dt = g_Data.GetDataTable(strSql)
         For i = 0 To dt.Rows.Count - 1
             drow = dt.Rows(i)
