@@ -22,13 +22,13 @@ Partial Public Class ClsJiHua
        & " order by 预付日期 "
             dt = g_Data.GetDataTable(strSql)
 
-            ' Bucket i runs from strq.AddMonths(i) to strq.AddMonths(i + 1), and both bounds are
-            ' compared strictly. A small plate (小版) counts as half a job. For example, 3 small and
+            ' Bucket i runs from strq.AddMonths(i), inclusive, to strq.AddMonths(i + 1), exclusive.
+            ' A small plate (小版) counts as half a job. For example, 3 small and
             ' 2 other plates give 1.5 + 2 = 3.5.
             For i As Integer = 0 To DateDiff(DateInterval.Month, strq, edrq) - 1
-                tmp = GetNum(dt.Compute("count(版类)", "版类='小版' and 预付日期>'" & strq.AddMonths(i) _
+                tmp = GetNum(dt.Compute("count(版类)", "版类='小版' and 预付日期>='" & strq.AddMonths(i) _
                 & "' and 预付日期<'" & strq.AddMonths(i + 1) & "'")) / 2
-                tmp += GetNum(dt.Compute("count(版类)", "版类<>'小版' and 预付日期>'" & strq.AddMonths(i) _
+                tmp += GetNum(dt.Compute("count(版类)", "版类<>'小版' and 预付日期>='" & strq.AddMonths(i) _
                 & "' and 预付日期<'" & strq.AddMonths(i + 1) & "'"))
                 ' The label is the month in which the bucket ends. With strq in January, bucket 0
                 ' is labelled 2.
@@ -60,6 +60,7 @@ Partial Public Class ClsJiHua
                 ' Single quotes are doubled so a workshop name cannot end the SQL string literal.
                 strWhere += " 车间 = '" & Replace(Cjs(i), "'", "''") & "' "
             Next
+            strWhere = "(" & strWhere & ")"
 
             ' Grouping by 版号 counts each plate number once, even when several completion rows
             ' exist for it. MAX picks one plan time and one plate type per plate.
@@ -111,9 +112,9 @@ Partial Public Class ClsJiHua
             dt = g_Data.GetDataTable(strSql)
 
             For i As Integer = 0 To DateDiff(DateInterval.Day, strq, edrq) - 1
-                tmp = GetNum(dt.Compute("count(版类)", "版类='小版' and 预付日期>'" & strq.AddDays(i) _
+                tmp = GetNum(dt.Compute("count(版类)", "版类='小版' and 预付日期>='" & strq.AddDays(i) _
                 & "' and 预付日期<'" & strq.AddDays(i + 1) & "'")) / 2
-                tmp += GetNum(dt.Compute("count(版类)", "版类<>'小版' and 预付日期>'" & strq.AddDays(i) _
+                tmp += GetNum(dt.Compute("count(版类)", "版类<>'小版' and 预付日期>='" & strq.AddDays(i) _
                 & "' and 预付日期<'" & strq.AddDays(i + 1) & "'"))
                 ' Unlike the monthly labels, a daily label is the day on which the bucket starts.
                 day(i) = strq.AddDays(i).Day
@@ -142,6 +143,7 @@ Partial Public Class ClsJiHua
                 End If
                 strWhere += " 车间 = '" & Replace(Cjs(i), "'", "''") & "' "
             Next
+            strWhere = "(" & strWhere & ")"
             strSql = "SELECT   MAX(计划时间) AS 计划时间, MAX(版类) AS 版类  FROM 生产_车间完成记录表 where (dbo.[生产_车间完成记录表].[State] =0 or dbo.[生产_车间完成记录表].[State] is null) and  " & strWhere & " and 计划时间 between '" & strq & "' and '" & edrq & "' GROUP BY 版号  order by 计划时间 "
 
             dt = g_Data.GetDataTable(strSql)
