@@ -63,7 +63,7 @@ Partial Public Class ClsJiHua
         Dim dp() As String
         Dim nemployee As New ClsEmployee
         Dim t As Date = "6:00:00"
-        Dim rq As Date
+        Dim rq As Date = jgrqi
         Dim jiagongShiChang As Double
         Dim GYS As ClsEmployee
         If glc Is Nothing Then
@@ -89,10 +89,11 @@ Partial Public Class ClsJiHua
                 dep(i) = ClsEmployee.getBumenByNumI(cmd, dp(i))
             End If
 
-            jiagongShiChang += dep(i).jiagongAge
+            If dep(i) IsNot Nothing Then jiagongShiChang += dep(i).jiagongAge
         Next
 
         For i As Integer = 0 To dep.Length - 1
+            If dep(i) Is Nothing Then Continue For
             If dep(i).departmentName Like "*机加*" Then
                 ' Machining starts from jgrqi. Later stages add to rq, so each finish time builds
                 ' on the previous stage in route order. Example: 100 h span, weights 2/3/5 give
