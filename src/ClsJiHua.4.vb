@@ -188,8 +188,8 @@ Partial Public Class ClsJiHua
         Next
         m = ClsCommon.GetServerTime
         Dim dtlz As Date = m
-        ' ss counts restarts. A Nothing entry sends the loop back to index_xl with m and jh kept
-        ' as they are. Once ss reaches emp.Length the sub ends.
+        ' ss counts skipped entries. A Nothing entry is skipped with m and jh kept as they are.
+        ' Once ss reaches emp.Length the sub ends.
         Dim ss As Integer = 1
 LL:
         For i As Integer = index_xl To emp.Length - 1
@@ -198,7 +198,7 @@ LL:
                     GoTo ll1
                 Else
                     ss += 1
-                    GoTo LL
+                    Continue For
                 End If
             End If
             cd = Tools.GetNum(emp(i).fangongAge)
