@@ -131,7 +131,7 @@ Partial Public Class ClsJiHua
                                 Exit While
                             Else
                                 tznum = tznum + 1
-                                Continue While
+                                Continue For
                             End If
                         End If
                         ' These Ifs are independent. A department name that matches several
