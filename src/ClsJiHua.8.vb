@@ -176,7 +176,7 @@ Partial Public Class ClsJiHua
             temp1(m).zhzs5500 = temp1(m).zhzs5500 + Tools.GetNum(drow("折合支数5500"))
         Next
         ' Only plates that also have a progress row with 片位置 013 or 014 are counted.
-        strSql = "select sum(a.版长*a.周长*b.生产支数/5500) as 折合支数5500,sum(支数) as 支数,sum(b.生产支数) as 生产支数,版类 from 生产_产品资料表 a inner join (select 版号, count(*) as 生产支数,辊位置 from  生产_辊位置表 where (dbo.[生产_辊位置表].[State] =0 or dbo.[生产_辊位置表].[State] is null) and  (辊位置='013' ) group by 版号,辊位置) b on a.版号=b.版号,生产_生产进度表 c where (c.[State] =0 or c.[State] is null) and  (a.[State] =0 or a.[State] is null) and  a.版号=c.版号 and (c.片位置='013' or c.片位置='014')  and a.状态='在制'  and (归类='0' or 归类='1') and a.分类 = '" & banlei & "'"
+        strSql = "select sum(a.版长*a.周长*b.生产支数/5500) as 折合支数5500,sum(支数) as 支数,sum(b.生产支数) as 生产支数,版类 from 生产_产品资料表 a inner join (select 版号, count(*) as 生产支数,辊位置 from  生产_辊位置表 where (dbo.[生产_辊位置表].[State] =0 or dbo.[生产_辊位置表].[State] is null) and  (辊位置='013' ) group by 版号,辊位置) b on a.版号=b.版号 where exists (select 1 from 生产_生产进度表 c where (c.[State] =0 or c.[State] is null) and  a.版号=c.版号 and (c.片位置='013' or c.片位置='014')) and  (a.[State] =0 or a.[State] is null) and a.状态='在制'  and (归类='0' or 归类='1') and a.分类 = '" & banlei & "'"
         strSql = strSql & " group by 版类  order by 版类"
         dt = g_Data.GetDataTable(strSql)
         ' This entry and the 电雕片, 拼版片, 014 and 镀铬退镀 entries are added only when their query
@@ -214,7 +214,7 @@ Partial Public Class ClsJiHua
             temp1(m).zhzs5500 = temp1(m).zhzs5500 + Tools.GetNum(drow("折合支数5500"))
         Next
         '0103非本色
-        strSql = "select sum(a.版长*a.周长*a.支数/5500) as 折合支数5500,sum(支数) as 支数,b.片位置 as 车间,版类 from 生产_产品资料表 a inner join (select 版号,片位置 from  生产_生产进度表 where ( 生产_生产进度表.[State] =0 or  生产_生产进度表.[State] is null) and  (片位置='0103' and 辊位置='013')) b on a.版号=b.版号 COLLATE Chinese_PRC_CI_AS where 状态='在制'and (归类='0' or 归类='1') and a.分类 = '" & banlei & "'"
+        strSql = "select sum(a.版长*a.周长*a.支数/5500) as 折合支数5500,sum(支数) as 支数,b.片位置 as 车间,版类 from 生产_产品资料表 a inner join (select 版号,片位置 from  生产_生产进度表 where ( 生产_生产进度表.[State] =0 or  生产_生产进度表.[State] is null) and  (片位置='0103' and 辊位置='013')) b on a.版号=b.版号 COLLATE Chinese_PRC_CI_AS where (a.[State] =0 or a.[State] is null) and  状态='在制'and (归类='0' or 归类='1') and a.分类 = '" & banlei & "'"
         strSql = strSql & " group by b.片位置 ,版类  order by b.片位置 ,版类"
         dt = g_Data.GetDataTable(strSql)
         If dt.Rows.Count > 0 Then
