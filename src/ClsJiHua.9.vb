@@ -174,7 +174,7 @@ Partial Public Class ClsJiHua
             groupby = "(select 客户名称 from 权限_客户管理表 where 权限_客户管理表.id = a.客户名称) as 客户名称"
             strSql = "SELECT " & groupby & ", sum(支数) AS 接版数, SUM(折合数*支数) AS 折合数,cast(sum(版长*周长*支数)/1000000 as decimal(20,2)) as 接版面积," & _
                      "cast(sum(版长*周长*支数)/550000 as decimal(20,2)) as 标准版支数 FROM " & _
-                     "(SELECT CASE 版类 WHEN '小版' THEN 0.5 ELSE 1 END AS 折合数, * from 生产_产品资料主表 " & _
+                     "(SELECT CASE WHEN 版类='小版' OR 版类 IN (SELECT 类别编号 FROM 生产_品种版类 WHERE 类别名称='小版') THEN 0.5 ELSE 1 END AS 折合数, * from 生产_产品资料主表 " & _
                      "where ( 归类 <>'3' and 归类 <> '2') " & _
                      "And (dbo.[生产_产品资料主表].[State] =0 or dbo.[生产_产品资料主表].[State] is null) and " & tj & " and 接稿日期 between '" & strq & "' and '" & edrq & "') a  " & _
                      "GROUP BY 客户名称 order by 折合数 desc"
@@ -183,7 +183,7 @@ Partial Public Class ClsJiHua
             groupby = " (select " & strCName & " from sb_Department where cdeptcode = 市场部) as 市场部 "
             strSql = "SELECT " & groupby & ", sum(支数) AS 接版数, SUM(折合数*支数) AS 折合数,cast(sum(版长*周长*支数)/1000000 as decimal(20,2)) as 接版面积," & _
                      "cast(sum(版长*周长*支数)/550000 as decimal(20,2)) as 标准版支数 FROM " & _
-                     "(SELECT CASE 版类 WHEN '小版' THEN 0.5 ELSE 1 END AS 折合数, * from 生产_产品资料主表 " & _
+                     "(SELECT CASE WHEN 版类='小版' OR 版类 IN (SELECT 类别编号 FROM 生产_品种版类 WHERE 类别名称='小版') THEN 0.5 ELSE 1 END AS 折合数, * from 生产_产品资料主表 " & _
                      "where ( 归类 <>'3' and 归类 <> '2')  " & _
                      "And (dbo.[生产_产品资料主表].[State] =0 or dbo.[生产_产品资料主表].[State] is null)  and " & tj & " and 接稿日期 between '" & strq & "' and '" & edrq & "') a " & _
                      "GROUP BY 市场部 order by 折合数 desc"
@@ -192,7 +192,7 @@ Partial Public Class ClsJiHua
             groupby = " (select " & strCName & " from sb_Department where cdeptcode = 办事处) as 办事处 "
             strSql = "SELECT " & groupby & ", sum(支数) AS 接版数, SUM(折合数*支数) AS 折合数,cast(sum(版长*周长*支数)/1000000 as decimal(20,2)) as 接版面积," & _
                      "cast(sum(版长*周长*支数)/550000 as decimal(20,2)) as 标准版支数 FROM " & _
-                     "(SELECT CASE 版类 WHEN '小版' THEN 0.5 ELSE 1 END AS 折合数, * from 生产_产品资料主表" & _
+                     "(SELECT CASE WHEN 版类='小版' OR 版类 IN (SELECT 类别编号 FROM 生产_品种版类 WHERE 类别名称='小版') THEN 0.5 ELSE 1 END AS 折合数, * from 生产_产品资料主表" & _
                      " where ( 归类 <>'3' and 归类 <> '2')  " & _
                      "And (dbo.[生产_产品资料主表].[State] =0 or dbo.[生产_产品资料主表].[State] is null) and " & tj & " and 接稿日期 between '" & strq & "' and '" & edrq & "') a " & _
                      "GROUP BY 办事处 order by 折合数 desc"
@@ -201,7 +201,7 @@ Partial Public Class ClsJiHua
             groupby = " (select cPerFeature2 from sb_Person where cPerFeature1 = 业务员编号) as 业务员 "
             strSql = "SELECT " & groupby & ", sum(支数) AS 接版数, SUM(折合数*支数) AS 折合数,cast(sum(版长*周长*支数)/1000000 as decimal(20,2)) as 接版面积," & _
                      "cast(sum(版长*周长*支数)/550000 as decimal(20,2)) as 标准版支数 FROM " & _
-                     "(SELECT CASE 版类 WHEN '小版' THEN 0.5 ELSE 1 END AS 折合数, * from 生产_产品资料主表 " & _
+                     "(SELECT CASE WHEN 版类='小版' OR 版类 IN (SELECT 类别编号 FROM 生产_品种版类 WHERE 类别名称='小版') THEN 0.5 ELSE 1 END AS 折合数, * from 生产_产品资料主表 " & _
                      "where ( 归类 <>'3' and 归类 <> '2') And (dbo.[生产_产品资料主表].[State] =0 or dbo.[生产_产品资料主表].[State] is null) and " & tj & " and 接稿日期 between '" & strq & "' and '" & edrq & "') a " & _
                      "GROUP BY 业务员编号 order by 折合数 desc"
         End If
