@@ -32,6 +32,11 @@ Partial Public Class ClsJiHua
         jh.dljh = ""
         jh.wyjh = ""
         jh.zjjh = ""
+        jh.gjjh = ""
+        jh.ddjh = ""
+        jh.hgjh = ""
+        jh.dfjh = ""
+        jh.txjh = ""
     End Sub
     Public Sub getJh1(banhao As String, glc As String, plc As String, jgrqi As String, yfrqi As String, ByRef jh As struBanJh)
         Dim fg As New ClsBan
@@ -191,8 +196,10 @@ Partial Public Class ClsJiHua
                 jh.zzbjh = jh.dtjh
             Else
                 Dim yg_制作 As ClsEmployee = getBumenByNumI("制作部")
-                jh.hgjh = CDate(zzbStart).AddHours(CDbl(yg_制作.jiagongAge))
-                jh.zzbjh = CDate(zzbStart).AddHours(CDbl(yg_制作.jiagongAge))
+                If Not yg_制作 Is Nothing Then
+                    jh.hgjh = CDate(zzbStart).AddHours(GetNum(yg_制作.jiagongAge))
+                    jh.zzbjh = CDate(zzbStart).AddHours(GetNum(yg_制作.jiagongAge))
+                End If
             End If
             ' All three sub-departments count toward the total, but only 电分 and 图像 get
             ' deadlines here.
