@@ -44,17 +44,17 @@ Partial Public Class ClsJiHua
                     Case "包装版"
                         cjtime = 6
                         If b.guilei = "改版" Then cjtime = 5
-                        If b.guilei = "外返" Then cjtime = 4
+                        If b.guilei = "外返版" Then cjtime = 4
                         If b.zt.fgbzhi Then cjtime = 4
                     Case "台布版", "木纹版", "皮革版"
                         cjtime = 10
                         If b.guilei = "改版" Then cjtime = 6
-                        If b.guilei = "外返" Then cjtime = 5
+                        If b.guilei = "外返版" Then cjtime = 5
                         If b.zt.fgbzhi Then cjtime = 5
                     Case "烫金版", "水松纸版", "烟版"
                         cjtime = 8
                         If b.guilei = "改版" Then cjtime = 6
-                        If b.guilei = "外返" Then cjtime = 4
+                        If b.guilei = "外返版" Then cjtime = 4
                         If b.zt.fgbzhi Then cjtime = 4
                     Case Else
                 End Select
@@ -65,7 +65,7 @@ Partial Public Class ClsJiHua
                     Case "包装版"
                         cjtime = 4
                         If b.guilei = "改版" Then cjtime = 3
-                        If b.guilei = "外返" Then cjtime = 2
+                        If b.guilei = "外返版" Then cjtime = 2
                         If b.zt.fgbzhi Then cjtime = 2
                         ' This check comes last, so an urgent plate always gets 6 hours in this
                         ' workshop, whatever its guilei or fgbzhi.
@@ -73,12 +73,12 @@ Partial Public Class ClsJiHua
                     Case "台布版", "木纹版", "皮革版"
                         cjtime = 5
                         If b.guilei = "改版" Then cjtime = 4
-                        If b.guilei = "外返" Then cjtime = 2
+                        If b.guilei = "外返版" Then cjtime = 2
                         If b.zt.fgbzhi Then cjtime = 2
                     Case "烫金版", "水松纸版", "烟版"
                         cjtime = 8
                         If b.guilei = "改版" Then cjtime = 4
-                        If b.guilei = "外返" Then cjtime = 2
+                        If b.guilei = "外返版" Then cjtime = 2
                         If b.zt.fgbzhi Then cjtime = 2
                     Case Else
                         cjtime = 4
@@ -288,13 +288,13 @@ Partial Public Class ClsJiHua
         ' "车床" gives [车床计划].
         Dim col As String = "[" & cj.Replace("]", "]]") & "计划]"
         If cmd Is Nothing Then
-            ' BETWEEN includes both ends, so a plan at exactly xday plus one day is also returned.
+            ' BETWEEN includes both ends, so a plan at exactly dayStart plus one day is also returned.
             ' Rows with a null plan time fail the test, so the CDate below never sees DBNull.
-            sql = "select " & col & " from 生产_生产进度表 where (dbo.[生产_生产进度表].[State] =0 or dbo.[生产_生产进度表].[State] is null) and  " & col & " between '" & xday & "' and '" & xday.AddDays(1) & "' order by " & col & " desc "
+            sql = "select " & col & " from 生产_生产进度表 where (dbo.[生产_生产进度表].[State] =0 or dbo.[生产_生产进度表].[State] is null) and  " & col & " between '" & dayStart & "' and '" & dayStart.AddDays(1) & "' order by " & col & " desc "
             dt1 = g_Data.GetDataTable(sql)
         Else
-            sql = "select " & col & " from 生产_生产进度表 where (dbo.[生产_生产进度表].[State] =0 or dbo.[生产_生产进度表].[State] is null) and  " & col & " between '" & xday & "' and '" & xday.AddDays(1) & "' order by " & col & " desc "
-            dt1 = g_Data.GetDataTable(sql)
+            sql = "select " & col & " from 生产_生产进度表 where (dbo.[生产_生产进度表].[State] =0 or dbo.[生产_生产进度表].[State] is null) and  " & col & " between '" & dayStart & "' and '" & dayStart.AddDays(1) & "' order by " & col & " desc "
+            dt1 = g_Data.GetDataTable(cmd, sql)
         End If
 
         If dt1.Rows.Count > 0 Then
