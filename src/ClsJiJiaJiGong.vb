@@ -217,6 +217,7 @@ Public Class ClsJiJiaJiGong
                 Next
             Next
         Catch ex As Exception
+            Throw
 
         End Try
 
