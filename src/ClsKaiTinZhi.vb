@@ -191,13 +191,13 @@ Public Class ClsKaiTinZhi
         Dim j As Integer
         ' The latest stop is taken as the first row by 停制日期 descending. Minutes are divided by
         ' 60.0 to give hours to 4 places: a stop at 08:00 restarted at 09:30 adds 1.5000.
-        Dim strTimeSql As String = "select cast(datediff(minute,停制日期,getdate())/60.0 as decimal(20,4)) as 停制时间 from 生产_开停制 " & _
+        Dim strTimeSql As String = "select cast(datediff(minute,停制日期,'" & Convert.ToDateTime(rqi).ToString("yyyy-MM-dd'T'HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "')/60.0 as decimal(20,4)) as 停制时间 from 生产_开停制 " & _
                     " where 版号='" & SqlLiteral(banhao) & "' order by 停制日期 desc "
         Dim tzTime As Decimal = GetNum(g_Data.GetOneResult(strTimeSql))
         ' isnull treats a missing total as 0, so the first stop's hours are not lost. The same
         ' hours go to both product tables.
-        Dim strSql1 As String = "update 生产_产品资料主表 set 停制时间=isnull(停制时间,0)+ " & tzTime & " where 版号='" & SqlLiteral(banhao) & "'"
-        Dim strSql2 As String = "update 生产_产品资料表 set 停制时间=isnull(停制时间,0)+ " & tzTime & " where 版号='" & SqlLiteral(banhao) & "'"
+        Dim strSql1 As String = "update 生产_产品资料主表 set 停制时间=isnull(停制时间,0)+ " & tzTime.ToString(System.Globalization.CultureInfo.InvariantCulture) & " where 版号='" & SqlLiteral(banhao) & "'"
+        Dim strSql2 As String = "update 生产_产品资料表 set 停制时间=isnull(停制时间,0)+ " & tzTime.ToString(System.Globalization.CultureInfo.InvariantCulture) & " where 版号='" & SqlLiteral(banhao) & "'"
 
         g_Data.ExecuteNonQuery(strSql1)
         g_Data.ExecuteNonQuery(strSql2)
@@ -262,7 +262,7 @@ Public Class ClsKaiTinZhi
         If iyh <> 0 Or ijm <> 0 Then
             ' Each amount is wrapped in parentheses so a negative sum still works. With iyh = -5,
             ' the text reads 尾款-(-5), not 尾款--5. With iyh = 100 and ijm = 20, 尾款 drops by 120.
-            strSql = "update dbo.财务表 set 优惠=isnull(优惠,0)+(" & iyh & "),cJMtotal = isnull(cJMtotal,0)+(" & ijm & "),尾款=isnull(尾款,0)-(" & iyh & ")-(" & ijm & ") where 版号='" & SqlLiteral(banhao) & "'"
+            strSql = "update dbo.财务表 set 优惠=isnull(优惠,0)+(" & iyh.ToString(System.Globalization.CultureInfo.InvariantCulture) & "),cJMtotal = isnull(cJMtotal,0)+(" & ijm.ToString(System.Globalization.CultureInfo.InvariantCulture) & "),尾款=isnull(尾款,0)-(" & iyh.ToString(System.Globalization.CultureInfo.InvariantCulture) & ")-(" & ijm.ToString(System.Globalization.CultureInfo.InvariantCulture) & ") where 版号='" & SqlLiteral(banhao) & "'"
             g_Data.ExecuteNonQuery(strSql)
         End If
 
