@@ -53,7 +53,7 @@ Public Class ClsLoan
         Else
             sqlUnit = "isnull([" & g_CurrentCultureName & "],cText) "
         End If
-        strSql = "SELECT ID, 日期, 姓名, 金额, 预计还款日期, 借款原因,( select " & sqlUnit & " from sb_NormalType where 是否归还=cCode and cType='sfgh'  ), 还款日期 FROM 借款表 WHERE (日期 BETWEEN '" & atime & "' AND '" & btime & "')"
+        strSql = "SELECT ID, 日期, 姓名, 金额, 预计还款日期, 借款原因,( select " & sqlUnit & " from sb_NormalType where 是否归还=cCode and cType='sfgh'  ), 还款日期 FROM 借款表 WHERE (日期 BETWEEN '" & atime.ToString("yyyy-MM-dd'T'HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & btime.ToString("yyyy-MM-dd'T'HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "')"
         dt = g_Data.GetDataTable(strSql)
         Return dt
     End Function
