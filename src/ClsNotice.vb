@@ -67,9 +67,9 @@ Public Class ClsNotice
     End Function
 
     Public Function ListBhNoticeByCj(ByVal cj As String) As DataTable
-        ' AND binds tighter than OR. The State filter (0 or null) applies only to the 片位置 match,
-        ' so plates matched through 辊位置 or 辊位置2 are listed whatever their State.
-        strSql = "select * from 车间版号通知 where 版号 in (select 版号 from 生产_生产进度表 where (dbo.[生产_生产进度表].[State] =0 or dbo.[生产_生产进度表].[State] is null) and  片位置='" & Replace(cj, "'", "''") & "' or 辊位置='" & Replace(cj, "'", "''") & "' or 辊位置2='" & Replace(cj, "'", "''") & "')"
+        ' AND binds tighter than OR. The State filter (0 or null) applies to every position match,
+        ' whether the plate is matched through 片位置, 辊位置 or 辊位置2.
+        strSql = "select * from 车间版号通知 where 版号 in (select 版号 from 生产_生产进度表 where (dbo.[生产_生产进度表].[State] =0 or dbo.[生产_生产进度表].[State] is null) and  (片位置='" & Replace(cj, "'", "''") & "' or 辊位置='" & Replace(cj, "'", "''") & "' or 辊位置2='" & Replace(cj, "'", "''") & "'))"
         Return g_Data.GetDataTable(strSql)
     End Function
 
