@@ -194,13 +194,14 @@ Partial Public Class ClsPay
         If InStr(chejian, "005") > 0 Then
             Dim nameAl As New ArrayList
             For intI = 0 To currentTbl.Rows.Count - 1
-                nameAl.Add(GetTxt(currentTbl.Rows(intI)("姓名")))
+                If currentTbl.Rows(intI).RowState <> DataRowState.Deleted Then nameAl.Add(GetTxt(currentTbl.Rows(intI)("姓名")))
             Next
             Dim tbl As DataTable = mergeTbl(nameAl, getBanFee(nameAl, startDate, endDate), getYouHui(nameAl, startDate, endDate), getFunds(nameAl, startDate, endDate), getPenalty(nameAl, startDate, endDate))
             Dim dr0 As DataRow
             Dim drTrue() As DataRow
             For intI = 0 To currentTbl.Rows.Count - 1
                 dr0 = currentTbl.Rows(intI)
+                If dr0.RowState = DataRowState.Deleted Then Continue For
                 ' Sales rows are matched to the merged fee table by name alone, and only the first
                 ' match is used. Two sales staff with the same name therefore get the same
                 ' figures.
@@ -233,6 +234,8 @@ Partial Public Class ClsPay
                         ElseIf chejian = "011" Then
                             If dr("工序").ToString <> "" Then
                                 drs = gatherWorkTbl.Select("员工编号 = '" & GetTxt(dr("员工编号")) & "' and 工序编号='" & GetTxt(dr("工序编号")) & "'")
+                            Else
+                                drs = Nothing
                             End If
                         Else
                             drs = gatherWorkTbl.Select("员工编号 = '" & GetTxt(dr("员工编号")) & "' and 车间编号='" & GetTxt(dr("车间编号")) & "' and  工序编号='" & GetTxt(dr("工序编号")) & "'")
