@@ -46,7 +46,7 @@ Partial Public Class ClsPay
                         theRow("当日生产工资") = 0
                     End If
                 Else
-                    If theRow("当日完成") >= 130 Then
+                    If theRow("当日完成") >= 120 Then
                         theRow("当日生产工资") = (theRow("当日完成") - 120) * 2 + 40
                     Else
                         theRow("当日生产工资") = 0
@@ -56,10 +56,10 @@ Partial Public Class ClsPay
 
             Dim theDate As Date = CDate(theRow("日期"))
             Dim theDay As Integer = theDate.Day
-            ' This stores 当日完成 by day of month (index 1 to 31) for every row, whatever the
-            ' workshop. The 电镀 branch below reads the previous day's entry, so its result depends
+            ' This stores 当日完成 by day of month (index 1 to 31) for 电镀 rows only. The 电镀
+            ' branch below reads the previous day's entry, so its result depends
             ' on that day's row having been visited earlier in this loop.
-            theArr(theDay) = theRow("当日完成")
+            If theRow("车间") = "电镀" Then theArr(theDay) = theRow("当日完成")
             If theRow("车间") = "电镀" Then
                 theDate = CDate(theRow("日期"))
                 theDay = theDate.Day
@@ -68,7 +68,7 @@ Partial Public Class ClsPay
                 ' for the day before startDate, not from theArr.
                 If theDate.Day = 26 And (theDate.Month = CDate(startDate).Month) Then
                     '每月26日，与上月25日对比 
-                    Dim sqlStr As String = "select 日期,车间,存活数 as 当日存活,目标*目标完成率 as 当日完成 from 生产管理_车间存活表  where 日期='" & CDate(startDate).AddDays(-1) & "'"
+                    Dim sqlStr As String = "select 日期,车间,存活数 as 当日存活,目标*目标完成率 as 当日完成 from 生产_车间存活表  where 车间='电镀' and 日期='" & CDate(startDate).AddDays(-1) & "'"
                     Dim frTbl As DataTable = g_Data.GetDataTable(sqlStr)
                     If frTbl.Rows.Count > 0 Then
                         If theRow("当日完成") >= frTbl.Rows(0)("当日完成") Then
@@ -410,15 +410,15 @@ Partial Public Class ClsPay
         Dim theMoney As Double
         Dim theArray As ArrayList
         theArray = getCustomers(theName, 0)
-        Dim subArr() As DataRow = theTbl.Select("业务员='" & theName & "'")
+        Dim subArr() As DataRow = theTbl.Select("业务员='" & Replace(theName, "'", "''") & "'")
         ' A salesperson with no collections in the period gets 0, and no rule lookup is made.
         If subArr.Length = 0 Then Return 0
-        Dim theAllMoney As Double = Tools.GetNum(theTbl.Compute("Sum(回款金额)", "业务员='" & theName & "'"))
+        Dim theAllMoney As Double = Tools.GetNum(theTbl.Compute("Sum(回款金额)", "业务员='" & Replace(theName, "'", "''") & "'"))
         Dim theeeMoney As Double
         '客户优先
         If Not theArray Is Nothing Then
             For KK As Integer = 0 To theArray.Count - 1
-                theeeMoney = Tools.GetNum(theTbl.Compute("Sum(回款金额)", "业务员='" & theName & "' and 客户名称='" & theArray(KK) & "'"))
+                theeeMoney = Tools.GetNum(theTbl.Compute("Sum(回款金额)", "业务员='" & Replace(theName, "'", "''") & "' and 客户名称='" & Replace(CStr(theArray(KK)), "'", "''") & "'"))
                 ' Each customer that has its own rule is paid at that customer's rate on its own
                 ' collected sum, and that sum is taken out of the salesperson's total. Whatever is
                 ' left is paid at the general rate below. For example, a total of 10000 with
@@ -460,10 +460,10 @@ Partial Public Class ClsPay
         If theTbl.Rows.Count > 0 Then
             Dim KK As Integer
             For KK = 0 To theTbl.Rows.Count - 1
-                ' A value must lie strictly between 下限 and 上限, so a value exactly on a bound does
-                ' not fall in that band. Bands are tried in the order the rows come back, and the
+                ' A value must be at least 下限 and below 上限, so a value exactly on 上限 falls
+                ' in the band that starts there. Bands are tried in the order the rows come back, and the
                 ' first match wins.
-                If (theValue > Tools.GetNum(theTbl.Rows(KK)("下限")) And theValue < Tools.GetNum(theTbl.Rows(KK)("上限"))) Then
+                If (theValue >= Tools.GetNum(theTbl.Rows(KK)("下限")) And theValue < Tools.GetNum(theTbl.Rows(KK)("上限"))) Then
                     ' 百分比 is stored as a percentage, so 3 becomes a rate of 0.03.
                     Return Tools.GetNum(theTbl.Rows(KK)("百分比")) / 100
                 End If
@@ -495,7 +495,7 @@ Optional ByVal theState As Integer = 0) As Single
         If theTbl.Rows.Count > 0 Then
             Dim KK As Integer
             For KK = 0 To theTbl.Rows.Count - 1
-                If (theValue > Tools.GetNum(theTbl.Rows(KK)("下限")) And theValue < Tools.GetNum(theTbl.Rows(KK)("上限"))) Then
+                If (theValue >= Tools.GetNum(theTbl.Rows(KK)("下限")) And theValue < Tools.GetNum(theTbl.Rows(KK)("上限"))) Then
                     Return Tools.GetNum(theTbl.Rows(KK)("百分比")) / 100
                 End If
             Next
