@@ -69,6 +69,7 @@ Partial Public Class ClsPay
             If GetTxt(tmpRow.Item("输入部门编号")) = chejian Then
                 If GetTxt(tmpRow.Item("制单人编号")) <> "" Then
                     tmpPerson.theId = GetTxt(tmpRow.Item("制单人编号"))
+                    tmpPerson.theName = GetTxt(tmpRow.Item("制单人"))
                     If Not persons.Contains(tmpPerson) Then
                         persons.Add(tmpPerson)
                     End If
