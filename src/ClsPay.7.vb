@@ -87,9 +87,8 @@ Partial Public Class ClsPay
                 Case "0110"
                     table = "记工_机加工"
                     Dim stf As String
-                    ' between includes beginDate itself, whereas the other branches use >
-                    ' beginDate and <= endDate.
-                    stf = " 输入时间 between '" & beginDate & "' and '" & endDate & "'  and 工序='0110'"
+                    ' Like the other branches, this uses > beginDate and <= endDate.
+                    stf = " 输入时间 > '" & beginDate & "' and 输入时间 <= '" & endDate & "'  and 工序='0110'"
                     fldr = "select 员工编号, 姓名,工序  from " & table & " where " & stf & " group by 员工编号,姓名,工序 "
                 Case Else
                     table = "记工表"
