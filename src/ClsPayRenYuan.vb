@@ -54,12 +54,11 @@ Public Class ClsPayRenYuan
         If strArr.Length > 0 Then
             For i As Integer = 0 To strArr.Length - 1
 
-                ' Only states "1" and "0" are kept. Department "005" keeps every duty. Because
-                ' InStr returns 1 for an empty search string, an empty duty is excluded outside
-                ' "005".
+                ' Only states "1" and "0" are kept. Department "005" keeps every duty. An empty
+                ' duty is kept too, since InStr returns 1 for an empty search string.
                 If (strArr(i).employeeState = "1" Or _
                     strArr(i).employeeState = "0") And _
-                    (InStr(columnZhi, strArr(i).employeeZhiWu) <= 0 _
+                    (strArr(i).employeeZhiWu = "" Or InStr(columnZhi, strArr(i).employeeZhiWu) <= 0 _
                     Or chejian = "005") Then
                     ' basicInfo is a structure, so each Add stores a separate copy.
                     Dim basicInfo As basicInfo
