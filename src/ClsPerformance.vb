@@ -75,7 +75,7 @@ Public Class ClsPerformance
             ' department was given.
             myrow("被考核人部门") = chejian
             ' Each key came from tmpTable, so at least one row matches the sum.
-            myrow("奖罚汇总") = tmpTable.Compute("Sum(奖罚)", "考核类型='" & tmpArray(i).thetype & "' and 被考核人='" & tmpArray(i).thename & "' and 被考核人编号='" & tmpArray(i).theId & "'")
+            myrow("奖罚汇总") = tmpTable.Compute("Sum(奖罚)", "考核类型='" & EscapeSqlQuote(tmpArray(i).thetype) & "' and 被考核人='" & EscapeSqlQuote(tmpArray(i).thename) & "' and 被考核人编号='" & EscapeSqlQuote(tmpArray(i).theId) & "'")
 
             myTable.Rows.Add(myrow)
         Next
