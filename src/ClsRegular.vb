@@ -120,7 +120,7 @@ Public Class ClsRegular
         End If
         subRegularArray = New ArrayList
         Dim i As Integer
-        Dim strSql As String = ("首字符='" & firstStr & "'")
+        Dim strSql As String = ("首字符='" & Replace(firstStr, "'", "''") & "'")
         Dim theRows() As DataRow = theRegularTbl.Select(strSql)
         For i = 0 To theRows.Length - 1
             subRegularArray.Add(theRows(i))
@@ -153,7 +153,7 @@ Public Class ClsRegular
             Return Nothing
         End If
         Dim intCurrentIndex As Integer = theTblArray.IndexOf(currentRow)
-        If intCurrentIndex <> 0 Then
+        If intCurrentIndex > 0 Then
 
             theRow = theTblArray.Item(intCurrentIndex - 1)
             Return theTblArray.Item(intCurrentIndex - 1)
@@ -235,7 +235,7 @@ Public Class ClsRegular
                         Else
                             b13 = True
                         End If
-                        intValid = b1 And b2 And b3 And b4 And b5 And b6 And b7 And b8 And b9 And b11 And b12 And b13
+                        intValid = b1 And b2 And b3 And b4 And b5 And b6 And b7 And b8 And b9 And b11 And b12 And b13 And b14
                         If intValid Then
                             If Tools.GetTxt(theRow("折算方式")) = "0" Or Tools.GetTxt(theRow("折算方式")) = "" Then
                                 Return Tools.GetNum(theRow("折算表达式"))
