@@ -124,8 +124,8 @@ Public Class ClsWork
                 theTbl = "记工_机加工"
                 banhaoStaff = " 版号='" & Replace(banhao, "'", "''") & "'"
                 theItem = item1
-                getSql = "select " & theItem & " from " & theTbl & " where 车间='" & chejian &
-                                "' and " & banhaoStaff
+                getSql = "select " & theItem & " from " & theTbl & " where 车间='011'" &
+                                " and " & banhaoStaff
             Case "设计部"
                 theTbl = "生产_产品资料主表"
                 banhaoStaff = " 版号='" & Replace(banhao, "'", "''") & "'"
@@ -255,7 +255,7 @@ Public Class ClsWork
                                                            "姓名= '" + GetTxt(workerList(rowNum).theName) + "' and 车间='" + GetTxt(workerList(rowNum).theChejian) + "'")
                             gatherRow.Item("记工合计") = workTable.Compute("Sum(记工合计)",
                                                            "姓名= '" + GetTxt(workerList(rowNum).theName) + "' and 车间='" + GetTxt(workerList(rowNum).theChejian) + "'")
-                        ElseIf chejian = "011" Then
+                        ElseIf chejian = "011" Or chejian = "0110" Then
                             gatherRow.Item("生产支数") = workTable.Compute("Sum(支数)",
                                                            "姓名= '" + GetTxt(workerList(rowNum).theName) + "' and 工序='" + GetTxt(workerList(rowNum).theChejian) + "'")
                             gatherRow.Item("记工合计") = workTable.Compute("Sum(记工合计)",
@@ -292,7 +292,7 @@ Public Class ClsWork
                                                            "员工编号= '" + GetTxt(workerList(rowNum).theNum) + "' and 车间='" + GetTxt(workerList(rowNum).theChejian) + "'")
                             gatherRow.Item("记工合计") = workTable.Compute("Sum(记工合计)",
                                                            "员工编号= '" + GetTxt(workerList(rowNum).theNum) + "' and 车间='" + GetTxt(workerList(rowNum).theChejian) + "'")
-                        ElseIf chejian = "011" Then
+                        ElseIf chejian = "011" Or chejian = "0110" Then
                             gatherRow.Item("生产支数") = workTable.Compute("Sum(支数)",
                             "员工编号= '" + GetTxt(workerList(rowNum).theNum) + "' and 工序='" + GetTxt(workerList(rowNum).theChejian) + "'")
                             gatherRow.Item("记工合计") = workTable.Compute("Sum(记工合计)",
