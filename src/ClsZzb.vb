@@ -7,6 +7,8 @@ Public Class ClsZzb
         If tj = "" Then
             ' Lists active departments of zzbtype 7, 4 or 9 that have 4-character codes.
             sqlString = "SELECT sb_Department.cDeptCode AS cDeptCode,sb_Department.cDeptName AS cDeptName,zzbtype, len(cdeptcode) FROM sb_department where (zzbtype=7 or zzbtype=4 or zzbtype=9) and buse=1 and  len(cdeptcode)=4 "
+        Else
+            sqlString = "SELECT sb_Department.cDeptCode AS cDeptCode,sb_Department.cDeptName AS cDeptName,zzbtype, len(cdeptcode) FROM sb_department where buse=1 and " & tj
 
         End If
 
