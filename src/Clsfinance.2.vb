@@ -353,12 +353,12 @@ Partial Public Class ClsFinance
         cmd.ExecuteNonQuery()
       Case 7
         strb = strb.Replace("013,", ",").Replace("014,", "")
-        st5 = stra.IndexOf(",镀铬,")
-        If st5 < 0 Then st5 = stra.IndexOf(",凹样,")
+        st5 = strb.IndexOf(",镀铬,")
+        If st5 < 0 Then st5 = strb.IndexOf(",凹样,")
         If st5 < 0 Then st5 = 0
         strb = strb.Insert(st5, ",013")
         strSql = "update  [生产_流程] set [流程]=@lc where [版号]=@bh and [序号]=@xh and [类别]='片流程' and ([车间] is null or [车间]='')"
-        cmd.Parameters("@lc").Value = stra
+        cmd.Parameters("@lc").Value = strb
         cmd.CommandText = strSql
         cmd.ExecuteNonQuery()
 
@@ -369,12 +369,12 @@ Partial Public Class ClsFinance
         cmd.CommandText = strSql
         cmd.ExecuteNonQuery()
       Case 8
-        st6 = stra.IndexOf(",镀铬,")
-        If st6 < 0 Then st6 = stra.IndexOf(",凹样,")
+        st6 = strb.IndexOf(",镀铬,")
+        If st6 < 0 Then st6 = strb.IndexOf(",凹样,")
         If st6 < 0 Then st6 = 0
         strb = strb.Insert(st6, ",014")
         strSql = "update  [生产_流程] set [流程]=@lc where [版号]=@bh and [序号]=@xh and [类别]='片流程' and ([车间] is null or [车间]='')"
-        cmd.Parameters("@lc").Value = stra
+        cmd.Parameters("@lc").Value = strb
         cmd.CommandText = strSql
         cmd.ExecuteNonQuery()
         strSql = "delete  [生产_流程] where [版号]=@bh and [序号]=@xh and [类别]='片流程' and [车间] in ('013','014')"
@@ -384,12 +384,12 @@ Partial Public Class ClsFinance
         cmd.CommandText = strSql
         cmd.ExecuteNonQuery()
       Case 9
-        st7 = stra.IndexOf(",镀铬,")
-        If st7 < 0 Then st7 = stra.IndexOf(",凹样,")
+        st7 = strb.IndexOf(",镀铬,")
+        If st7 < 0 Then st7 = strb.IndexOf(",凹样,")
         If st7 < 0 Then st7 = 0
         strb = strb.Insert(st7, ",014,013")
         strSql = "update  [生产_流程] set [流程]=@lc where [版号]=@bh and [序号]=@xh and [类别]='片流程' and ([车间] is null or [车间]='')"
-        cmd.Parameters("@lc").Value = stra
+        cmd.Parameters("@lc").Value = strb
         cmd.CommandText = strSql
         cmd.ExecuteNonQuery()
         strSql = "delete  [生产_流程] where [版号]=@bh and [序号]=@xh and [类别]='片流程' and [车间] in ('013','014')"
@@ -451,13 +451,13 @@ Partial Public Class ClsFinance
         cmd.ExecuteNonQuery()
       Case 16
         '无雕刻改电光合雕
-        stra = stra.Replace("013,", ",").Replace("014,", "")
-        st8 = stra.IndexOf(",镀铬,")
-        If st8 < 0 Then st8 = stra.IndexOf(",凹样,")
+        strb = strb.Replace("013,", ",").Replace("014,", "")
+        st8 = strb.IndexOf(",镀铬,")
+        If st8 < 0 Then st8 = strb.IndexOf(",凹样,")
         If st8 < 0 Then st8 = 0
-        stra = stra.Insert(st8, ",013,014")
+        strb = strb.Insert(st8, ",013,014")
         strSql = "update  [生产_流程] set [流程]=@lc where [版号]=@bh and [序号]=@xh and [类别]='片流程' and ([车间] is null or [车间]='')"
-        cmd.Parameters("@lc").Value = stra
+        cmd.Parameters("@lc").Value = strb
         cmd.CommandText = strSql
         cmd.ExecuteNonQuery()
         strSql = "delete  [生产_流程] where [版号]=@bh and [序号]=@xh and [类别]='片流程' and [车间] in ('013','014')"
