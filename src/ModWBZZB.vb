@@ -93,12 +93,12 @@ Public Module ModWBZZB
     End Function
     Public Function InvokeWebservice(ByVal url As String, ByVal _namespace As String, ByVal classname As String, ByVal methodname As String, ByVal args() As Object) As Object
         Try
-            Dim wc As New System.Net.WebClient
-            Dim stream As IO.Stream = wc.OpenRead(url & "?WSDL")
-            Dim sd As System.Web.Services.Description.ServiceDescription = _
-            System.Web.Services.Description.ServiceDescription.Read(stream)
-            stream.Close()
-            wc.Dispose()
+            Dim sd As System.Web.Services.Description.ServiceDescription
+            Using wc As New System.Net.WebClient
+                Using stream As IO.Stream = wc.OpenRead(url & "?WSDL")
+                    sd = System.Web.Services.Description.ServiceDescription.Read(stream)
+                End Using
+            End Using
             Dim sdi As New System.Web.Services.Description.ServiceDescriptionImporter
             sdi.AddServiceDescription(sd, "", "")
             Dim cn As New System.CodeDom.CodeNamespace(_namespace)
