@@ -876,7 +876,7 @@ Partial Public Class TBan2_0
 
             cmd.Transaction.Commit()
         Catch ex As Exception
-            cmd.Transaction.Rollback()
+            If cmd.Transaction IsNot Nothing Then cmd.Transaction.Rollback()
             Throw ex
         Finally
             ' Closing happens on every path, including rollback and rethrow.
