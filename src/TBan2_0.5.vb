@@ -950,7 +950,7 @@ Partial Public Class TBan2_0
             End If
 
         Catch ex As Exception
-            cmd.Transaction.Rollback()
+            If cmd.Transaction IsNot Nothing Then cmd.Transaction.Rollback()
             Throw ex
         Finally
             If conn.State = ConnectionState.Open Then conn.Close()
