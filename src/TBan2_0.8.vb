@@ -507,10 +507,10 @@ Partial Public Class TBan2_0
         baof = 0
 
         For I = 0 To ban.SeXu.Length - 1
-            If ban.SeXu(I).bs <> "0" Then
+            If ban.SeXu(I).bs <> "0" AndAlso ban.SeXu(I).bs <> "" Then
                 ' Collects xh of entries whose ddgycode is 2, 3 or 4 and sums their bs. Here an
-                ' empty xh is not skipped, and bs must parse as an integer, since only "0" is
-                ' excluded.
+                ' empty xh is not skipped, and bs must parse as an integer, since only "0" and
+                ' empty are excluded.
                 If ban.SeXu(I).ddgycode = 2 OrElse ban.SeXu(I).ddgycode = 3 OrElse ban.SeXu(I).ddgycode = 4 Then
                     If jgxh = "" Then
                         jgxh = ban.SeXu(I).xh
