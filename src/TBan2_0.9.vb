@@ -608,11 +608,11 @@ Partial Public Class TBan2_0
         Dim jgxh As String = ""
         Dim jgzs As Integer = 0
         Dim pdte As Integer = 0
-        ' jgxh collects the xh of every entry with bs other than "0" and ddgycode 2, 3 or 4,
-        ' and jgzs sums their bs. An empty bs passes the "0" test and makes ToInt32 throw.
+        ' jgxh collects the xh of every entry with bs neither empty nor "0" and ddgycode 2, 3 or 4,
+        ' and jgzs sums their bs.
         ' Example: bs "2" and "3" with codes 2 and 4 give jgzs 5.
         For pdte = 0 To ban.SeXu.Length - 1
-            If ban.SeXu(pdte).bs <> "0" Then
+            If ban.SeXu(pdte).bs <> "0" And ban.SeXu(pdte).bs <> "" Then
                 If ban.SeXu(pdte).ddgycode = 2 OrElse ban.SeXu(pdte).ddgycode = 3 OrElse ban.SeXu(pdte).ddgycode = 4 Then
                     If jgxh = "" Then
                         jgxh = ban.SeXu(pdte).xh
