@@ -18,7 +18,7 @@ Partial Public Class TBan2_0
         sqlCmd = "select IFB09 as 合同编号,(select cCompName from sb_Company where sysCompID = IFB03) as 客户名称,IFB06 as 电话,(select cFeature3 from sb_Person2_0 where sysPerID = IFB07) as 业务员 from PRDIFB where IFB02='" & banhao & "'"
         Dim tdrp As DataTable = g_Data.GetDataTable(sqlCmd)
         ' Only the first row is used, and any further rows are ignored.
-        If tdrp IsNot Nothing And tdrp.Rows.Count <> 0 Then
+        If tdrp IsNot Nothing AndAlso tdrp.Rows.Count <> 0 Then
             Dim rp As DataRow = tdrp.Rows(0)
             p.hetongbh = TELLEVAN.DataBase.Tools.GetTxt(rp.Item("合同编号"))
             p.khming = TELLEVAN.DataBase.Tools.GetTxt(rp.Item("客户名称"))
