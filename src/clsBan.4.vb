@@ -221,10 +221,12 @@ Partial Public Class ClsBan
         ElseIf cDept.Substring(0, 3) = "017" Then
             strSql = "TELLEVAN_sp_GetChejianCunhuo @state='在制',@cj='017',@subcj='" + sqlDept + "',@flage='1',@p_PartCols=1,@p_banhao='" + sqlBanhao + "'"
 
-        ElseIf cDept.Substring(0, 4) = "0121" Then
+        ElseIf cDept.StartsWith("0121", StringComparison.Ordinal) Then
             strSql = "TELLEVAN_sp_GetChejianCunhuo @state='在制',@cj='0121',@subcj='" + sqlDept + "',@flage='1',@p_PartCols=1,@p_banhao='" + sqlBanhao + "'"
-        ElseIf cDept.Substring(0, 4) = "0122" Then
+        ElseIf cDept.StartsWith("0122", StringComparison.Ordinal) Then
             strSql = "TELLEVAN_sp_GetChejianCunhuo @state='在制',@cj='0122',@subcj='" + sqlDept + "',@flage='1',@p_PartCols=1,@p_banhao='" + sqlBanhao + "'"
+        Else
+            Return ""
         End If
 
         dt = g_Data.GetDataTable(strSql)
@@ -297,7 +299,7 @@ Partial Public Class ClsBan
         If Not dtTZHDTime Is Nothing AndAlso dtTZHDTime.Rows.Count > 0 Then
             ' The identity is read after the insert so the detail rows from InsertHPD point to
             ' this completion row.
-            Dim cjId As Decimal = CDec(g_Data.GetOneResult("select ident_current('生产_车间完成记录表')"))
+            Dim cjId As Decimal = CDec(g_Data.GetOneResult(cmd, "select @@identity"))
             InsertHPD(cmd, cjId, banhao, xh, cj, jincj, sysTime, fgbz, dtTZHDTime)
         End If
     End Sub
@@ -345,7 +347,7 @@ Partial Public Class ClsBan
         cmd.CommandText = strSql
         cmd.ExecuteNonQuery()
         If Not dtTZHDTime Is Nothing AndAlso dtTZHDTime.Rows.Count > 0 Then
-            Dim cjId As Decimal = CDec(g_Data.GetOneResult("select ident_current('生产_车间完成记录表')"))
+            Dim cjId As Decimal = CDec(g_Data.GetOneResult(cmd, "select @@identity"))
             InsertHPD(cmd, cjId, banhao, xh, cj, jincj, sysTime, fgbz, dtTZHDTime)
         End If
     End Sub
