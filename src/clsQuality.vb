@@ -69,6 +69,7 @@ Public Class ClsQuality
 
             For i = 0 To dv.Count - 1
                 chejian = Tools.GetTxt(dv.Item(i).Item("部门编号"))
+                If chejian = "" Then chejian = Tools.GetTxt(dv.Item(i).Item("车间"))
                 struct(i).chejian = chejian
                 struct(i).zs = Tools.GetNum(dv.Item(i).Item("zhshuofsum"))
                 zhsum += struct(i).zs
