@@ -38,7 +38,7 @@ Partial Public Class ClsBan
 
             TELLEVAN.DataBase.Tools.SetTxtValue("版号", banhao)
             TELLEVAN.DataBase.Tools.SetValue("支数", "支数+" & zhshu)
-            TELLEVAN.DataBase.Tools.SetValue("序号", "序号+'" + xh + "'")
+            TELLEVAN.DataBase.Tools.SetValue("序号", "序号+'" + Replace(xh, "'", "''") + "'")
             TELLEVAN.DataBase.Tools.SetTxtValue("车间", cj)
 
             TELLEVAN.DataBase.Tools.SetTxtValue("版类", b.banlei)
@@ -73,7 +73,7 @@ Partial Public Class ClsBan
             End If
             TELLEVAN.DataBase.Tools.SetTxtValueN("原因", reason)
             If hasRecord = True Then
-                strSql = TELLEVAN.DataBase.Tools.ComposetoStr("update", "生产_车间完成记录表", "版号='" & banhao & "' and 完成时间='1900-1-1' ")
+                strSql = TELLEVAN.DataBase.Tools.ComposetoStr("update", "生产_车间完成记录表", "版号='" & Replace(banhao, "'", "''") & "' and 完成时间='1900-1-1' ")
             End If
         Else
 
@@ -179,21 +179,21 @@ Partial Public Class ClsBan
 
         If dtTZHDTime IsNot Nothing Then
             If dtTZHDTime.Rows.Count > 0 Then
-                Dim cjWcID As Decimal = g_Data.GetOneResult("select ident_current('生产_车间完成记录表')")
+                Dim cjWcID As Decimal = g_Data.GetOneResult(cmd, "select @@identity")
                 InsertHPD(cmd, cjWcID, banhao, xh, cj, jincj, sysTime, fgbz, dtTZHDTime)
             End If
         End If
 
-        Dim result As String = g_Data.GetOneResult(cmd, "select equipment_code from MES_DC_EQUIPMENT where cbanhao='" & banhao & "' and cxuhao='" & xh & "' and process_code='" & cj & "'")
+        Dim result As String = g_Data.GetOneResult(cmd, "select equipment_code from MES_DC_EQUIPMENT where cbanhao='" & Replace(banhao, "'", "''") & "' and cxuhao='" & Replace(xh, "'", "''") & "' and process_code='" & Replace(cj, "'", "''") & "'")
 
         If result <> "" Then
-            strSql = "insert into  MES_DC_XFLog(unitid,gwcode,eqcode,cbanhao,cxuhao,ddatetime,itype,iperson) values(1,'" + cj + "','" + result + "','" + banhao + "','" + xh + "',getdate(),3,'" & g_CurrentUserID & "') "
+            strSql = "insert into  MES_DC_XFLog(unitid,gwcode,eqcode,cbanhao,cxuhao,ddatetime,itype,iperson) values(1,'" + Replace(cj, "'", "''") + "','" + result + "','" + Replace(banhao, "'", "''") + "','" + Replace(xh, "'", "''") + "',getdate(),3,'" & g_CurrentUserID & "') "
             g_Data.ExecuteNonQuery(cmd, strSql)
 
-            strSql = "update MES_DC_EQUIPMENT set iJGStatus=0,cbanhao='',cxuhao='',dDateTime=null where cbanhao='" & banhao & "' and cxuhao='" & xh & "' and process_code='" & cj & "'"
+            strSql = "update MES_DC_EQUIPMENT set iJGStatus=0,cbanhao='',cxuhao='',dDateTime=null where cbanhao='" & Replace(banhao, "'", "''") & "' and cxuhao='" & Replace(xh, "'", "''") & "' and process_code='" & Replace(cj, "'", "''") & "'"
             g_Data.ExecuteNonQuery(cmd, strSql)
 
-            strSql = "delete from  MES_DC_Adgust  where cbanhao='" & banhao & "' and cxuhao='" & xh & "' and gwcode='" & cj & "'"
+            strSql = "delete from  MES_DC_Adgust  where cbanhao='" & Replace(banhao, "'", "''") & "' and cxuhao='" & Replace(xh, "'", "''") & "' and gwcode='" & Replace(cj, "'", "''") & "'"
             g_Data.ExecuteNonQuery(cmd, strSql)
         End If
     End Sub
@@ -241,7 +241,7 @@ Partial Public Class ClsBan
 
         If dtTZHDTime IsNot Nothing Then
             If dtTZHDTime.Rows.Count > 0 Then
-                Dim cjWcID As Decimal = g_Data.GetOneResult("select ident_current('生产_车间完成记录表')")
+                Dim cjWcID As Decimal = g_Data.GetOneResult(cmd, "select @@identity")
                 InsertHPD(cmd, cjWcID, banhao, xh, cj, jincj, sysTime, fgbz, dtTZHDTime)
             End If
         End If
