@@ -338,6 +338,9 @@ Public Class ClsBanGunWei
                 gongx = Tools.GetTxt(drow("流程"))
                 lc2 = Split(gongx, ",")
                 gxcj = Tools.GetTxt(drow("车间"))
+                If mbj.gunLc Is Nothing Then
+                    Continue For
+                End If
                 For k = 0 To mbj.gunLc.Length - 1
                     If mbj.gunLc(k).e = gxcj Then
                         ReDim mbj.gunLc(k).subgongxu(lc2.Length - 1)
