@@ -177,6 +177,7 @@ Public Class ClsClientManage
     End Function
     ''根据id返回客户信息(列表-修改判断)
     Public Sub ClientManageGetOne(ByVal userID As String)
+        Me.type1 = New StructClientManageType()
         Me.sqlString = "select * from 权限_客户管理表 where id='" & Replace(userID, "'", "''") & "'"
         Dim reader As SqlClient.SqlDataReader
         reader = g_Data.GetDataReader(Me.sqlString)
