@@ -245,8 +245,8 @@ Public Class ClsEmployee
 
     End Function
     ''' <summary>
-    ''' The code must match a department whose fee type is not LB0005, or Rows(0) throws. A DBNull
-    ''' in any of the copied columns also fails on conversion to String.
+    ''' An unknown code, or one whose fee type is LB0005, gives Nothing. A DBNull in any of the
+    ''' copied columns fails on conversion to String.
     ''' </summary>
     Public Shared Function getBumenByNumI(ByVal chejianNum As String) As ClsEmployee
         Dim theTable As DataTable
@@ -255,6 +255,7 @@ Public Class ClsEmployee
 
         oneString = "SELECT * FROM dbo.[sb_Department]  WHERE cDeptCode = '" & SqlText(chejianNum) & "' and cFeeType <>'LB0005'"
         theTable = g_Data.GetDataTable(oneString)
+        If theTable.Rows.Count = 0 Then Return Nothing
 
         Dim getBuMenInfo As New ClsEmployee
         getBuMenInfo.chejianName = theTable.Rows(0).Item("cDeptName")
@@ -279,6 +280,7 @@ Public Class ClsEmployee
         oneString = "SELECT * FROM dbo.[sb_Department]  WHERE cDeptCode = '" & SqlText(chejianNum) & "' and cFeeType <>'LB0005'"
 
         theTable = g_Data.GetDataTable(cmd, oneString)
+        If theTable.Rows.Count = 0 Then Return Nothing
         Dim getBuMenInfo As New ClsEmployee
         getBuMenInfo.chejianName = theTable.Rows(0).Item("cDeptName")
         getBuMenInfo.chejianNum = theTable.Rows(0).Item("cDeptCode")
