@@ -270,21 +270,21 @@ Partial Public Class ClsFinance
             If lx = "客户" Then
                 ' Old customer ids are mapped to the new id, so payments under several old ids add
                 ' up on one row.
-                strSql = "SELECT b.syscompid id,c.ccompname 客户名称, SUM(a.回款金额) AS 回款金额 FROM 回款表 a left join (select id,dbo.HD_fn_GetNewKHid_ByOldid(id) syscompid from 权限_客户管理表) b on a.客户名称=b.id left join sb_company c on b.syscompid = c.syscompid WHERE a.回款日期 > '" & sdate & "' AND a.回款日期 <= '" & edate & "' group by b.syscompid,c.ccompname"
+                strSql = "SELECT b.syscompid id,c.ccompname 客户名称, SUM(a.回款金额) AS 回款金额 FROM 回款表 a left join (select id,dbo.HD_fn_GetNewKHid_ByOldid(id) syscompid from 权限_客户管理表) b on a.客户名称=b.id left join sb_company c on b.syscompid = c.syscompid WHERE a.回款日期 > '" & sdate.ToString("yyyyMMdd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "' AND a.回款日期 <= '" & edate.ToString("yyyyMMdd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "' group by b.syscompid,c.ccompname"
             End If
 
             If lx = "业务员" Then
-                strSql = "SELECT b.cPerFeature1,b.cPerFeature2 as 业务员, SUM(a.回款金额) AS 回款金额 FROM 回款表 a left join sb_Person b on a.业务员=b.cPerFeature1 WHERE a.回款日期 > '" & sdate & "' AND a.回款日期 <= '" & edate & "' GROUP BY b.cPerFeature1,b.cPerFeature2"
+                strSql = "SELECT b.cPerFeature1,b.cPerFeature2 as 业务员, SUM(a.回款金额) AS 回款金额 FROM 回款表 a left join sb_Person b on a.业务员=b.cPerFeature1 WHERE a.回款日期 > '" & sdate.ToString("yyyyMMdd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "' AND a.回款日期 <= '" & edate.ToString("yyyyMMdd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "' GROUP BY b.cPerFeature1,b.cPerFeature2"
             End If
         Else
 
             If lx = "客户" Then
                 ' The payment method is matched as a substring, not as an exact code.
-                strSql = "SELECT b.syscompid id,c.ccompname 客户名称, SUM(a.回款金额) AS 回款金额 FROM 回款表 a left join (select id,dbo.HD_fn_GetNewKHid_ByOldid(id) syscompid from 权限_客户管理表) b on a.客户名称=b.id left join sb_company c on b.syscompid = c.syscompid  WHERE a.回款日期 > '" & sdate & "' AND a.回款日期 <= '" & edate & "' and a.回款方式 like '%" + Replace(hkfs, "'", "''") + "%' group by b.syscompid,c.ccompname"
+                strSql = "SELECT b.syscompid id,c.ccompname 客户名称, SUM(a.回款金额) AS 回款金额 FROM 回款表 a left join (select id,dbo.HD_fn_GetNewKHid_ByOldid(id) syscompid from 权限_客户管理表) b on a.客户名称=b.id left join sb_company c on b.syscompid = c.syscompid  WHERE a.回款日期 > '" & sdate.ToString("yyyyMMdd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "' AND a.回款日期 <= '" & edate.ToString("yyyyMMdd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "' and a.回款方式 like '%" + Replace(hkfs, "'", "''") + "%' group by b.syscompid,c.ccompname"
             End If
 
             If lx = "业务员" Then
-                strSql = "SELECT b.cPerFeature1,b.cPerFeature2 as 业务员, SUM(a.回款金额) AS 回款金额 FROM 回款表 a left join sb_Person b on a.业务员=b.cPerFeature1 WHERE a.回款日期 > '" & sdate & "' AND a.回款日期 <= '" & edate & "' and a.回款方式 like '%" + Replace(hkfs, "'", "''") + "%' GROUP BY b.cPerFeature1,b.cPerFeature2"
+                strSql = "SELECT b.cPerFeature1,b.cPerFeature2 as 业务员, SUM(a.回款金额) AS 回款金额 FROM 回款表 a left join sb_Person b on a.业务员=b.cPerFeature1 WHERE a.回款日期 > '" & sdate.ToString("yyyyMMdd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "' AND a.回款日期 <= '" & edate.ToString("yyyyMMdd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "' and a.回款方式 like '%" + Replace(hkfs, "'", "''") + "%' GROUP BY b.cPerFeature1,b.cPerFeature2"
             End If
         End If
 
@@ -334,7 +334,7 @@ Partial Public Class ClsFinance
         ' The inner join drops every payment whose office is missing or has no parent department,
         ' even though the joins before it are left joins.
         strSql = strSql & " inner join sb_Department e on d.cFaCode=e.cDeptCode left join sb_NormalType f on a.回款方式=f.cCode and f.cType='hkMode' left join sb_NormalType h on a.cYSKMode=h.cCode and h.cType='yskMode' "
-        strSql = strSql & " WHERE (a.回款日期 > '" & sdate & "' AND a.回款日期 <= '" & edate & "')"
+        strSql = strSql & " WHERE (a.回款日期 > '" & sdate.ToString("yyyyMMdd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "' AND a.回款日期 <= '" & edate.ToString("yyyyMMdd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "')"
 
         ' lx must be 市场部, 办事处, 客户 or 业务员; any other value leaves no query.
         If hkfs = "" Then
