@@ -82,7 +82,7 @@ Partial Public Class ClsFinance
         strsql = strsql & " left join sb_Bank g on a.cBank=g.ID"
         strsql = strsql & " left join sb_NormalType h on a.cYSKMode=h.cCode and h.cType='yskMode' "
 
-        strsql = strsql & " WHERE (a.回款日期 > '" & sdate & "' AND a.回款日期 <= '" & edate & "' and a.回款方式 like '%" & Replace(hkfs, "'", "''") & "%')"
+        strsql = strsql & " WHERE (a.回款日期 > '" & sdate.ToString("yyyyMMdd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "' AND a.回款日期 <= '" & edate.ToString("yyyyMMdd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "' and a.回款方式 like '%" & Replace(hkfs, "'", "''") & "%')"
         If Trim(bl) <> "全部" And Trim(bl) <> "" Then
             strsql = strsql & " and a.版类='" & Replace(Trim(bl), "'", "''") & "'"
         End If
