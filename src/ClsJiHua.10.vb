@@ -50,7 +50,7 @@ Partial Public Class ClsJiHua
         Next
         ' These workshops are taken from the piece position in the progress table, not from the
         ' roller position.
-        strSql = "select sum(a.版长*a.周长*a.支数/5500) as 折合支数5500,sum(支数) as 支数,b.片位置 as 车间,版类 from 生产_产品资料表 a left  outer join (select 版号,片位置 from  生产_生产进度表 where (dbo.[生产_生产进度表].[State] =0 or dbo.[生产_生产进度表].[State] is null) ) b on a.版号=b.版号 COLLATE Chinese_PRC_CI_AS  where (a.[State] =0 or a.[State] is null) and  a.状态='在制' and (a.归类='0' or a.归类='1') and a.预付日期<getdate() group by b.片位置,版类"
+        strSql = "select sum(a.版长*a.周长*a.支数/5500) as 折合支数5500,sum(支数) as 支数,b.片位置 as 车间,版类 from 生产_产品资料表 a left  outer join (select 版号,片位置 from  生产_生产进度表 where (dbo.[生产_生产进度表].[State] =0 or dbo.[生产_生产进度表].[State] is null) ) b on a.版号=b.版号 COLLATE Chinese_PRC_CI_AS  where (a.[State] =0 or a.[State] is null) and  a.状态='在制' and (a.归类='0' or a.归类='1') and a.预付日期<getdate() group by b.片位置,版类 order by b.片位置"
         dt = g_Data.GetDataTable(strSql)
         For i = 0 To dt.Rows.Count - 1
             drow = dt.Rows(i)
@@ -80,7 +80,7 @@ Partial Public Class ClsJiHua
             End If
         Next
         ' Only progress rows whose roller position equals the piece position count here.
-        strSql = "select sum(a.版长*a.周长*a.支数/5500) as 折合支数5500,sum(支数) as 支数,b.片位置 as 车间,版类 from 生产_产品资料表 a left  outer join (select 版号,片位置 from  生产_生产进度表 where (dbo.[生产_生产进度表].[State] =0 or dbo.[生产_生产进度表].[State] is null) and  (辊位置=片位置)) b on a.版号=b.版号 COLLATE Chinese_PRC_CI_AS where (a.[State] =0 or a.[State] is null) and  状态='在制'and (归类='0' or 归类='1') and a.预付日期<getdate() group by b.片位置,版类"
+        strSql = "select sum(a.版长*a.周长*a.支数/5500) as 折合支数5500,sum(支数) as 支数,b.片位置 as 车间,版类 from 生产_产品资料表 a left  outer join (select 版号,片位置 from  生产_生产进度表 where (dbo.[生产_生产进度表].[State] =0 or dbo.[生产_生产进度表].[State] is null) and  (辊位置=片位置)) b on a.版号=b.版号 COLLATE Chinese_PRC_CI_AS where (a.[State] =0 or a.[State] is null) and  状态='在制'and (归类='0' or 归类='1') and a.预付日期<getdate() group by b.片位置,版类 order by b.片位置"
         dt = g_Data.GetDataTable(strSql)
         For i = 0 To dt.Rows.Count - 1
             drow = dt.Rows(i)
