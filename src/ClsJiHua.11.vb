@@ -190,7 +190,7 @@ Partial Public Class ClsJiHua
         Next i
 
         '雕刻下版
-        strSql = "select sum(a.版长*a.周长*b.生产支数/5500) as 折合支数5500,sum(支数) as 支数,sum(b.生产支数) as 生产支数,版类 from 生产_产品资料表 a inner join (select 版号, count(*) as 生产支数,辊位置 from  生产_辊位置表 where (dbo.[生产_辊位置表].[State] =0 or dbo.[生产_辊位置表].[State] is null) and  (辊位置='013' ) group by 版号,辊位置) b on a.版号=b.版号,生产_生产进度表 c where (c.[State] =0 or c.[State] is null) and  (a.[State] =0 or a.[State] is null) and  a.版号=c.版号 and (c.片位置='013' or c.片位置='014')  and a.状态='在制'  and (a.归类='2') and a.分类 like '%" & banlei & "%'"
+        strSql = "select sum(a.版长*a.周长*b.生产支数/5500) as 折合支数5500,sum(支数) as 支数,sum(b.生产支数) as 生产支数,版类 from 生产_产品资料表 a inner join (select 版号, count(*) as 生产支数,辊位置 from  生产_辊位置表 where (dbo.[生产_辊位置表].[State] =0 or dbo.[生产_辊位置表].[State] is null) and  (辊位置='013' ) group by 版号,辊位置) b on a.版号=b.版号 where exists (select 1 from 生产_生产进度表 c where (c.[State] =0 or c.[State] is null) and  a.版号=c.版号 and (c.片位置='013' or c.片位置='014')) and  (a.[State] =0 or a.[State] is null) and a.状态='在制'  and (a.归类='2') and a.分类 like '%" & banlei & "%'"
         strSql = strSql & " group by 版类  order by 版类"
         dt = g_Data.GetDataTable(strSql)
         ' In a single-line If, every statement after Then is conditional. So when there are no
