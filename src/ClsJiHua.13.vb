@@ -44,9 +44,9 @@ Partial Public Class ClsJiHua
             dt = g_Data.GetDataTable(strSql)
             For i As Integer = 0 To DateDiff(DateInterval.Month, strq, edrq) - 1
                 ' Completed work sums the 支数 column, while planned work counts rows.
-                tmp = GetNum(dt.Compute("sum(支数)", "版类='小版' and 入库时间>'" & strq.AddMonths(i) _
+                tmp = GetNum(dt.Compute("sum(支数)", "版类='小版' and 入库时间>='" & strq.AddMonths(i) _
                 & "' and 入库时间<'" & strq.AddMonths(i + 1) & "'")) / 2
-                tmp += GetNum(dt.Compute("sum(支数)", "版类<>'小版' and 入库时间>'" & strq.AddMonths(i) _
+                tmp += GetNum(dt.Compute("sum(支数)", "版类<>'小版' and 入库时间>='" & strq.AddMonths(i) _
                 & "' and 入库时间<'" & strq.AddMonths(i + 1) & "'"))
                 month(i) = strq.AddMonths(i + 1).Month
                 wc(i) = tmp
@@ -68,9 +68,9 @@ Partial Public Class ClsJiHua
 
             dt = g_Data.GetDataTable(strSql)
             For i As Integer = 0 To DateDiff(DateInterval.Month, strq, edrq) - 1
-                tmp = GetNum(dt.Compute("count(版类)", "版类='小版' and 计划时间>'" & strq.AddMonths(i) _
+                tmp = GetNum(dt.Compute("count(版类)", "版类='小版' and 计划时间>='" & strq.AddMonths(i) _
                 & "' and 计划时间<'" & strq.AddMonths(i + 1) & "'")) / 2
-                tmp += GetNum(dt.Compute("count(版类)", "版类<>'小版' and 计划时间>'" & strq.AddMonths(i) _
+                tmp += GetNum(dt.Compute("count(版类)", "版类<>'小版' and 计划时间>='" & strq.AddMonths(i) _
                 & "' and 计划时间<'" & strq.AddMonths(i + 1) & "'"))
                 month(i) = strq.AddMonths(i + 1).Month
                 jh(i) = tmp
@@ -82,9 +82,9 @@ Partial Public Class ClsJiHua
             & strq & "' and '" & edrq & "' GROUP BY 版号  order by 完成时间 "
             dt = g_Data.GetDataTable(strSql)
             For i As Integer = 0 To DateDiff(DateInterval.Month, strq, edrq) - 1
-                tmp = GetNum(dt.Compute("count(版类)", "版类='小版' and 完成时间>'" & strq.AddMonths(i) _
+                tmp = GetNum(dt.Compute("count(版类)", "版类='小版' and 完成时间>='" & strq.AddMonths(i) _
                 & "' and 完成时间<'" & strq.AddMonths(i + 1) & "'")) / 2
-                tmp += GetNum(dt.Compute("count(版类)", "版类<>'小版' and 完成时间>'" & strq.AddMonths(i) _
+                tmp += GetNum(dt.Compute("count(版类)", "版类<>'小版' and 完成时间>='" & strq.AddMonths(i) _
                 & "' and 完成时间<'" & strq.AddMonths(i + 1) & "'"))
                 month(i) = strq.AddMonths(i + 1).Month
                 wc(i) = tmp
@@ -128,9 +128,9 @@ Partial Public Class ClsJiHua
             dt = g_Data.GetDataTable(strSql)
             For i As Integer = 0 To DateDiff(DateInterval.Day, strq, edrq) - 1
 
-                tmp = GetNum(dt.Compute("count(版类)", "版类='小版' and 入库时间>'" & strq.AddDays(i) _
+                tmp = GetNum(dt.Compute("count(版类)", "版类='小版' and 入库时间>='" & strq.AddDays(i) _
                 & "' and 入库时间<'" & strq.AddDays(i + 1) & "'")) / 2
-                tmp += GetNum(dt.Compute("count(版类)", "版类<>'小版' and 入库时间>'" & strq.AddDays(i) _
+                tmp += GetNum(dt.Compute("count(版类)", "版类<>'小版' and 入库时间>='" & strq.AddDays(i) _
                 & "' and 入库时间<'" & strq.AddDays(i + 1) & "'"))
                 day(i) = strq.AddDays(i).Day
                 wc(i) = tmp
@@ -149,9 +149,9 @@ Partial Public Class ClsJiHua
             dt = g_Data.GetDataTable(strSql)
 
             For i As Integer = 0 To DateDiff(DateInterval.Day, strq, edrq) - 1
-                tmp = GetNum(dt.Compute("count(版类)", "版类='小版' and 计划时间>'" & strq.AddDays(i) _
+                tmp = GetNum(dt.Compute("count(版类)", "版类='小版' and 计划时间>='" & strq.AddDays(i) _
                 & "' and 计划时间<'" & strq.AddDays(i + 1) & "'")) / 2
-                tmp += GetNum(dt.Compute("count(版类)", "版类<>'小版' and 计划时间>'" & strq.AddDays(i) _
+                tmp += GetNum(dt.Compute("count(版类)", "版类<>'小版' and 计划时间>='" & strq.AddDays(i) _
                 & "' and 计划时间<'" & strq.AddDays(i + 1) & "'"))
                 day(i) = strq.AddDays(i).Day
                 jh(i) = tmp
@@ -163,9 +163,9 @@ Partial Public Class ClsJiHua
 
             dt = g_Data.GetDataTable(strSql)
             For i As Integer = 0 To DateDiff(DateInterval.Day, strq, edrq) - 1
-                tmp = GetNum(dt.Compute("count(版类)", "版类='小版' and 完成时间>'" & strq.AddDays(i) _
+                tmp = GetNum(dt.Compute("count(版类)", "版类='小版' and 完成时间>='" & strq.AddDays(i) _
                 & "' and 完成时间<'" & strq.AddDays(i + 1) & "'")) / 2
-                tmp += GetNum(dt.Compute("count(版类)", "版类<>'小版' and 完成时间>'" & strq.AddDays(i) _
+                tmp += GetNum(dt.Compute("count(版类)", "版类<>'小版' and 完成时间>='" & strq.AddDays(i) _
                 & "' and 完成时间<'" & strq.AddDays(i + 1) & "'"))
                 day(i) = strq.AddDays(i).Day
                 wc(i) = tmp
