@@ -205,7 +205,7 @@ Partial Public Class ClsPay
                 ' Sales rows are matched to the merged fee table by name alone, and only the first
                 ' match is used. Two sales staff with the same name therefore get the same
                 ' figures.
-                drTrue = tbl.Select("业务员='" & GetTxt(dr0("姓名")) & "'")
+                drTrue = tbl.Select("业务员='" & Replace(GetTxt(dr0("姓名")), "'", "''") & "'")
                 If drTrue.Length > 0 Then
                     dr0("版费") = GetNum(drTrue(0)("版费"))
                     dr0("优惠") = GetNum(drTrue(0)("优惠"))
@@ -322,7 +322,7 @@ Partial Public Class ClsPay
                         ' from the zero rule below.
                         If Not tmpAl.Contains(GetTxt(gongziTbl.Rows(intI)("姓名"))) Then
                             tmpAl.Add(GetTxt(gongziTbl.Rows(intI)("姓名")))
-                            gongziTbl.Rows(intI)(gzType) = jixiaoTbl.Compute("Sum(奖罚汇总)", str & " and 被考核人='" & GetTxt(gongziTbl.Rows(intI)("姓名")) & "' and 被考核人编号='" & GetTxt(gongziTbl.Rows(intI)("员工编号")) & "'")
+                            gongziTbl.Rows(intI)(gzType) = jixiaoTbl.Compute("Sum(奖罚汇总)", str & " and 被考核人='" & Replace(GetTxt(gongziTbl.Rows(intI)("姓名")), "'", "''") & "' and 被考核人编号='" & GetTxt(gongziTbl.Rows(intI)("员工编号")) & "'")
                         End If
                         ' Compute returns DBNull when no assessment row matches. When GetNum reads
                         ' that as zero, the cell is stored as a plain 0.
@@ -332,7 +332,7 @@ Partial Public Class ClsPay
                         If gzType = "工资系数" Then
                             ' The coefficient is summed again for every row, repeated names
                             ' included. A zero result becomes 1 rather than 0.
-                            gongziTbl.Rows(intI)(gzType) = jixiaoTbl.Compute("Sum(奖罚汇总)", str & " and 被考核人='" & GetTxt(gongziTbl.Rows(intI)("姓名")) & "' and 被考核人编号='" & GetTxt(gongziTbl.Rows(intI)("员工编号")) & "'")
+                            gongziTbl.Rows(intI)(gzType) = jixiaoTbl.Compute("Sum(奖罚汇总)", str & " and 被考核人='" & Replace(GetTxt(gongziTbl.Rows(intI)("姓名")), "'", "''") & "' and 被考核人编号='" & GetTxt(gongziTbl.Rows(intI)("员工编号")) & "'")
                             If GetNum(gongziTbl.Rows(intI)(gzType)) = 0 Then
                                 gongziTbl.Rows(intI)(gzType) = 1
                             End If
