@@ -96,7 +96,7 @@ Partial Public Class ClsPay
                 If gongziTbl.Rows(counter3).RowState <> DataRowState.Deleted Then
                     ' Every live row is overwritten with the summed rewards and penalties matching
                     ' both the person's name and their employee number.
-                    gongziTbl.Rows(counter3)(one) = GetNum(jixiaoTbl.Compute("Sum(奖罚汇总)", sumSelect & " and 被考核人='" & GetTxt(gongziTbl.Rows(counter3)("姓名")) & "' and 被考核人编号='" & GetTxt(gongziTbl.Rows(counter3)("员工编号")) & "'"))
+                    gongziTbl.Rows(counter3)(one) = GetNum(jixiaoTbl.Compute("Sum(奖罚汇总)", sumSelect & " and 被考核人='" & Replace(GetTxt(gongziTbl.Rows(counter3)("姓名")), "'", "''") & "' and 被考核人编号='" & GetTxt(gongziTbl.Rows(counter3)("员工编号")) & "'"))
                 End If
 
             Next
@@ -262,7 +262,7 @@ Partial Public Class ClsPay
             currentRow("被考核人编号") = performanceList(counter).theId
             ' Every result row gets the department name of chejian, not a per-person department.
             currentRow("被考核人部门") = ClsEmployee.getBumenNameByNum(chejian, "cDeptName", Nothing)
-            currentRow("奖罚汇总") = recordTbl.Compute("Sum(奖罚)", "考核类型='" & performanceList(counter).thetype & "' and 被考核人='" & performanceList(counter).thename & "' and 被考核人编号='" & performanceList(counter).theId & "'")
+            currentRow("奖罚汇总") = recordTbl.Compute("Sum(奖罚)", "考核类型='" & Replace(CStr(performanceList(counter).thetype), "'", "''") & "' and 被考核人='" & Replace(CStr(performanceList(counter).thename), "'", "''") & "' and 被考核人编号='" & Replace(CStr(performanceList(counter).theId), "'", "''") & "'")
             ResultTbl.Rows.Add(currentRow)
         Next
         Return ResultTbl
