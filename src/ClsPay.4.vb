@@ -245,10 +245,10 @@ Partial Public Class ClsPay
                 theRow("业务员") = personList(KK)
                 ' Only the first matching row from each source table is used. Any column with no
                 ' match is left as DBNull.
-                subRows1 = theTbl1.Select("业务员='" & personList(KK) & "'")
-                subRows2 = theTbl2.Select("业务员='" & personList(KK) & "'")
-                subRows3 = theTbl3.Select("业务员='" & personList(KK) & "'")
-                subRows4 = theTbl4.Select("业务员='" & personList(KK) & "'")
+                subRows1 = theTbl1.Select("业务员='" & Replace(CStr(personList(KK)), "'", "''") & "'")
+                subRows2 = theTbl2.Select("业务员='" & Replace(CStr(personList(KK)), "'", "''") & "'")
+                subRows3 = theTbl3.Select("业务员='" & Replace(CStr(personList(KK)), "'", "''") & "'")
+                subRows4 = theTbl4.Select("业务员='" & Replace(CStr(personList(KK)), "'", "''") & "'")
 
                 If subRows1.Length > 0 Then
                     theRow("版费") = Tools.GetNum(subRows1(0)("版费"))
@@ -359,7 +359,7 @@ Partial Public Class ClsPay
         Dim sqlStr As String
         sqlStr = "SELECT  SUM(优惠金额) as 优惠金额 " _
             & "FROM 优惠表 " _
-            & "WHERE (dbo.[优惠表].[State] =0 or dbo.[优惠表].[State] is null) and  (优惠日期 BETWEEN '" & startDate & "' AND '" & endDate & "' and 业务员='" & Replace(thePerson, "'", "''") & "') "
+            & "WHERE (dbo.[优惠表].[State] =0 or dbo.[优惠表].[State] is null) and  (优惠日期 BETWEEN '" & startDate.ToString("yyyyMMdd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "' AND '" & endDate.ToString("yyyyMMdd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "' and 业务员='" & Replace(thePerson, "'", "''") & "') "
         Dim theRows As DataTable = g_Data.GetDataTable(sqlStr)
         Dim theNum As Double = Tools.GetNum(theRows.Rows(0)("优惠金额"))
         Return theNum
@@ -378,7 +378,7 @@ Partial Public Class ClsPay
             theRow = theTbl.NewRow
             theRow("人员编号") = ""
             theRow("业务员") = personList(KK)
-            theRow("回款金额") = Tools.GetNum(tbl.Compute("Sum(回款金额)", "业务员='" & personList(KK) & "'"))
+            theRow("回款金额") = Tools.GetNum(tbl.Compute("Sum(回款金额)", "业务员='" & Replace(CStr(personList(KK)), "'", "''") & "'"))
             theRow("回款提成") = getMoney(tbl, CStr(personList(KK)))
             theTbl.Rows.Add(theRow)
         Next
@@ -394,7 +394,7 @@ Partial Public Class ClsPay
         Dim sqlStr As String
         ' The range excludes startDate itself (>) and includes endDate (<=), unlike the BETWEEN
         ' used for plate fees and discounts. Each result row is one salesperson and customer pair.
-        sqlStr = "select 业务员,客户名称,sum(回款金额) as 回款金额 from 回款表 where (回款日期 > '" & startDate & "' AND 回款日期 <= '" & endDate & "') group by 业务员,客户名称"
+        sqlStr = "select 业务员,客户名称,sum(回款金额) as 回款金额 from 回款表 where (回款日期 > '" & startDate.ToString("yyyyMMdd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "' AND 回款日期 <= '" & endDate.ToString("yyyyMMdd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "') group by 业务员,客户名称"
         Dim theTbl As DataTable = g_Data.GetDataTable(sqlStr)
         Return theTbl
     End Function
