@@ -69,6 +69,7 @@ Public Class EquipmentArchiveTests
         Assert.Equal("换轴承", e.SearchWX(#3/20/2031#).Select(mine).Single()("维修记录"))
         Assert.Empty(e.SearchWX(#4/1/2031#).Select(mine))
         Assert.Single(e.SearchWX(#3/1/2031#, #3/31/2031#, "1", "C" & u).Rows)
+        Assert.Single(e.SearchWX(#3/1/2031#, #3/31/2031#, "已完成").Select(mine))
         ' Completed but not accepted: the workshop's list shows it until 验收 is written.
         Assert.Single(e.SearchCJWXWC("C" & u).Rows)
         wx.ys = "1" : wx.ysjg = "合格" : wx.ystime = "2031-03-12 08:00"

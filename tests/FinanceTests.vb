@@ -260,6 +260,11 @@ Public Class FinanceTests
         Assert.Equal(1, done.Rows.Count)
         Assert.Equal(part, fin.SearchKHFP(kh, "", t1, t2, False, False, True, False, False).Rows(0)("版号"))
         Assert.Equal(waiting, fin.SearchKHFP(kh, "", t1, t2, False, False, False, False, True).Rows(0)("版号"))
+        ' Shown with its discounts: the uninvoiced fee and a pending discount on it.
+        InTx(g_Data, Sub(cmd) fin.AddYH(cmd, New ClsFinance.YH With {.banhao = waiting, .yhrq = "2035-01-12", .khname = kh, .yhje = "100"}))
+        Dim shown As DataTable = fin.SearchKHFP(kh, "", t1, t2, True)
+        Assert.Equal(2, shown.Rows.Count)
+        Assert.Equal(100D, CDec(shown.Select("加工材料='优惠查询'").Single()("优惠")))
     End Sub
 
     <Fact>

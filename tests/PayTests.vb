@@ -252,7 +252,7 @@ Public Class PayTests
         Dim funds As DataTable = pay.SearchReturnFunds(s, e)
         Assert.Equal(60 + 7100, pay.getMoney(funds, li), 3)
         Assert.Equal(0.0, pay.getMoney(funds, "无" & u))
-        ' bands are strict: a value on a bound is in none of them and gives rate 1; state 1 reads the penalty rules
+        ' a value on the top band's upper bound is in no band and gives rate 1; state 1 reads the penalty rules
         Assert.Equal("0.01|1|0.05|1", ClsPay.executeRegular(wang, 500) & "|" & ClsPay.executeRegular(wang, 20000) & "|" &
                      ClsPay.executeRegular(wang, 500, 1) & "|" & ClsPay.executeRegular(wang, 1500, 1))
         Assert.Equal(0.02F, ClsPay.executeRegular(li, kh, 3000))
@@ -301,6 +301,8 @@ Public Class PayTests
         Dim funds As DataTable = New ClsPay().getFunds(New ArrayList From {zhou}, s, e)
         Assert.Equal(6000.0, funds.Rows(0)("回款金额"))
         Assert.Equal(180.0, CDbl(funds.Rows(0)("回款提成")), 3)
+        ' A band includes its lower bound: 5000 is at 3%, not the whole amount.
+        Assert.Equal(0.03F, ClsPay.executeRegular(zhou, 5000))
     End Sub
 
     <Fact>
@@ -315,6 +317,7 @@ Public Class PayTests
         Dim sums As DataTable = f.SearchKaoHeGBperson(d.AddDays(-1), d.AddDays(1), w)
         Assert.Equal("乙" & u & ":10|甲" & u & ":-30", String.Join("|", sums.Select().OrderBy(Function(r) CStr(r("被考核人")), StringComparer.Ordinal).Select(Function(r) r("被考核人") & ":" & CDec(r("奖罚")).ToString("0"))))
         Assert.Empty(f.SearchKaoHeGBperson(d, d.AddDays(1), w).Rows.Cast(Of DataRow))   ' the start is excluded
+        Assert.Equal(5, f.SearchKH(d, "总经理").Select("被考核人 like '%" & u & "'").Length)   ' the whole day
 
         Dim perf As DataTable = New ClsPerformance().computePerformance(d.AddDays(-1), d.AddDays(1), w)
         Assert.Equal("奖" & u & "/乙" & u & "/10|奖" & u & "/甲" & u & "/20|罚" & u & "/甲" & u & "/-50",

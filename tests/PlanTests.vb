@@ -88,6 +88,10 @@ Public Class PlanTests
         Assert.Equal(#3/1/2024 8:00:00 PM#, CDate(a.jjjh))
         Assert.Equal(#3/3/2024 8:00:00 AM#, CDate(a.ddjh))
         Assert.Equal("", a.zzbjh)
+        ' A route without machining chains from the start time too.
+        Dim n As New ClsBan.struBanJh
+        p.getJh("X", "0121,013", "x", #3/1/2024 8:00:00 AM#, #3/3/2024 8:00:00 AM#, n)
+        Assert.Equal(#3/3/2024 8:00:00 AM#, CDate(n.ddjh))
         ' Without a delivery time each workshop takes its own hours; another plate's plan at the same
         ' time moves this one by 10 ms only.
         Exec("insert into 生产_生产进度表(版号,机加工计划,State) values('PL" & Uid() & "','2024-03-01 12:00',0)")

@@ -300,7 +300,7 @@ Public Class ProductionFlowTests
         ' The area in production to two places (decimal(18,2)), this plate's 0.333 m² among it.
         Dim area As Decimal = CDec(One("select sum(a.版长 * a.周长 * a.支数 / 1000000.00) from 生产_产品资料表 a inner join 生产_生产进度表 b on a.版号=b.版号 and b.看样标志<>1" &
                                        " where (a.state=0 or a.state is null) and a.状态='在制' and (a.归类='0' or a.归类='1')"))
-        Assert.Equal(Math.Round(area, 2), CDec(zz("iArea")))
+        Assert.Equal(Math.Round(area, 2, MidpointRounding.AwayFromZero), CDec(zz("iArea")))
         Assert.True(CDec(zz("iPC")) >= 2D)
         Dim reason As String = "超量" & bh
         Assert.True(b.DoShutImprove("2", CDec(zz("iArea")), CDec(zz("iPC")), "120", "300", "admin", reason, "24"))
