@@ -92,23 +92,23 @@ Partial Public Class ClsBan
             cName = "isnull([" & g_CurrentCultureName & "],cDeptName)" & " as cDeptName"
         End If
         Dim dts() As String = num.Split(",")
-        Dim aa As String = ""
+        Dim depNames As String = ""
 
         ' A code with no department row is skipped, so the result can hold fewer names than codes
         ' were given.
         For i = 0 To dts.Length - 1
             strSql = "select cDeptCode, " & cName & " from sb_department where cdeptcode='" & Replace(dts(i), "'", "''") & "'"
-            If aa = "" Then
+            If depNames = "" Then
                 If g_Data.GetDataTable(strSql).Rows.Count > 0 Then
-                    aa = g_Data.GetDataTable(strSql).Rows(0)("cdeptname")
+                    depNames = g_Data.GetDataTable(strSql).Rows(0)("cdeptname")
                 End If
             Else
                 If g_Data.GetDataTable(strSql).Rows.Count > 0 Then
-                    aa = aa & "," & g_Data.GetDataTable(strSql).Rows(0)("cdeptname")
+                    depNames = depNames & "," & g_Data.GetDataTable(strSql).Rows(0)("cdeptname")
                 End If
             End If
         Next
-        Return aa
+        Return depNames
     End Function
 
 
@@ -120,17 +120,17 @@ Partial Public Class ClsBan
         Dim strSql As String
         Dim i As Integer
         Dim dts() As String = num.Split(",")
-        Dim aa As String = ""
+        Dim depNames As String = ""
 
         For i = 0 To dts.Length - 1
             strSql = "select cDeptCode,cDeptName from sb_department where cdeptcode='" & Replace(dts(i), "'", "''") & "'"
-            If aa = "" Then
-                aa = g_Data.GetDataTable(strSql).Rows(0)("cdeptname")
+            If depNames = "" Then
+                depNames = g_Data.GetDataTable(strSql).Rows(0)("cdeptname")
             Else
-                aa = aa & "," & g_Data.GetDataTable(strSql).Rows(0)("cdeptname")
+                depNames = depNames & "," & g_Data.GetDataTable(strSql).Rows(0)("cdeptname")
             End If
         Next
-        Return aa
+        Return depNames
     End Function
 
     ''' <summary>

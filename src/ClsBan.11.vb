@@ -15,21 +15,21 @@ Partial Public Class ClsBan
         End Select
         strSql += " group by b.车间,b.版类 order by b.车间 "
         dt = g_Data.GetDataTable(strSql)
-        Dim xxx As String = ""
-        Dim yyy As Integer
+        Dim chejian As String = ""
+        Dim n As Integer
         Dim X(dt.Rows.Count) As StruscTj
         For i As Integer = 0 To dt.Rows.Count - 1
-            If xxx <> GetTxt(dt.Rows(i)("车间")) Then
-                yyy = yyy + 1
-                xxx = GetTxt(dt.Rows(i)("车间"))
-                X(yyy).xiangmu = xxx
+            If chejian <> GetTxt(dt.Rows(i)("车间")) Then
+                n = n + 1
+                chejian = GetTxt(dt.Rows(i)("车间"))
+                X(n).xiangmu = chejian
             End If
             If GetTxt(dt.Rows(i)("版类")) = "BZ00001" Then
-                X(yyy).xiaozs = X(yyy).xiaozs + GetNum(dt.Rows(i)("支数"))
+                X(n).xiaozs = X(n).xiaozs + GetNum(dt.Rows(i)("支数"))
             Else
-                X(yyy).dazs = X(yyy).dazs + GetNum(dt.Rows(i)("支数"))
+                X(n).dazs = X(n).dazs + GetNum(dt.Rows(i)("支数"))
             End If
-            X(yyy).zhzs5500 = X(yyy).zhzs5500 + GetNum(dt.Rows(i)("折合支数5500"))
+            X(n).zhzs5500 = X(n).zhzs5500 + GetNum(dt.Rows(i)("折合支数5500"))
         Next
         For i As Integer = 0 To X.Length - 1
             X(i).zhzs = GetNum(X(i).dazs) + GetNum(X(i).xiaozs / 2)
@@ -46,19 +46,19 @@ Partial Public Class ClsBan
         End Select
         strSql += " group by 车间,版类 order by 车间 "
         dt = g_Data.GetDataTable(strSql)
-        Dim xxx As String = ""
-        Dim yyy As Integer
+        Dim chejian As String = ""
+        Dim n As Integer
         Dim X(dt.Rows.Count) As StruscTj
         For i As Integer = 0 To dt.Rows.Count - 1
-            If xxx <> GetTxt(dt.Rows(i)("车间")) Then
-                yyy = yyy + 1
-                xxx = GetTxt(dt.Rows(i)("车间"))
-                X(yyy).xiangmu = xxx
+            If chejian <> GetTxt(dt.Rows(i)("车间")) Then
+                n = n + 1
+                chejian = GetTxt(dt.Rows(i)("车间"))
+                X(n).xiangmu = chejian
             End If
             If ClsEmployee.getBanGeWenNameByNum(GetTxt(dt.Rows(i)("版类")), "类别名称", Nothing) = "小版" Then
-                X(yyy).xiaozs = X(yyy).xiaozs + GetNum(dt.Rows(i)("支数"))
+                X(n).xiaozs = X(n).xiaozs + GetNum(dt.Rows(i)("支数"))
             Else
-                X(yyy).dazs = X(yyy).dazs + GetNum(dt.Rows(i)("支数"))
+                X(n).dazs = X(n).dazs + GetNum(dt.Rows(i)("支数"))
             End If
         Next
         For i As Integer = 0 To X.Length - 1

@@ -301,7 +301,7 @@ Public Class ClsEqu
     Public Function GetBianHao(ByVal bh As String, ByVal DataName As String, ByVal field As String) As String
         Dim num As String = ""
         Dim len As Integer
-        Dim bb As New Random, skey As String = ""
+        Dim skey As String = ""
         Randomize()
         ' Rnd() is below 1, so skey is a whole number from 1 to 99999. It is padded to five digits
         ' after bh, so skey 42 gives bh & "00042".

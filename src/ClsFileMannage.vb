@@ -345,8 +345,7 @@ Public Class ClsFileMannage
     Public Function yhKH(ByVal akhtime As String, ByVal bkhtime As String, ByVal number As String) As DataTable
         If bkhtime = "" Then
             strSql = "SELECT id,日期, 考核类型, 考核摘要, 被考核人, 奖罚" &
-                     " FROM 考核 where 被考核人编号='" & Replace(number, "'", "''") & "' and (日期 > '" & Replace(akhtime, "'", "''") & "'" &
-                     ")"
+                     " FROM 考核 where 被考核人编号='" & Replace(number, "'", "''") & "' and (日期 > '" & Replace(akhtime, "'", "''") & "')"
         Else
             strSql = "SELECT id,日期, 考核类型, 考核摘要, 被考核人, 奖罚" &
                      " FROM 考核 where 被考核人编号='" & Replace(number, "'", "''") & "' and (日期 > '" & Replace(akhtime, "'", "''") & "' AND" &

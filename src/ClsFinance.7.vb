@@ -325,11 +325,11 @@ Partial Public Class ClsFinance
 
     Sub updatafp(ByVal cmd As SqlClient.SqlCommand, ByVal tj As String)
 
-        Dim aa() As String = tj.Split(","c)
+        Dim banhaos() As String = tj.Split(","c)
         Dim i As Integer = 0
         Dim s As String = " "
-        For i = 0 To aa.Length - 1
-            s = s & " 版号='" & Replace(aa(i), "'", "''") & "' or "
+        For i = 0 To banhaos.Length - 1
+            s = s & " 版号='" & Replace(banhaos(i), "'", "''") & "' or "
         Next
         s = s.Remove(s.LastIndexOf("or"), 3)
 

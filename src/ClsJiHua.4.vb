@@ -154,7 +154,6 @@ Partial Public Class ClsJiHua
     ''' set for it in jhBase.
     ''' </summary>
     Public Sub getfgGxJh(ByVal cmd As SqlClient.SqlCommand, ByVal banhao As String, ByVal subglc As String, ByVal jhBase As ClsBan.struBanJh, ByRef jh As ClsBan.struBanJh, ByVal gx As String)
-        Dim bb As New ClsBan
         If subglc Is Nothing Then
             subglc = ""
         End If

@@ -414,18 +414,18 @@ Partial Public Class ClsPay
         ' A salesperson with no collections in the period gets 0, and no rule lookup is made.
         If subArr.Length = 0 Then Return 0
         Dim theAllMoney As Double = Tools.GetNum(theTbl.Compute("Sum(回款金额)", "业务员='" & Replace(theName, "'", "''") & "'"))
-        Dim theeeMoney As Double
+        Dim customerMoney As Double
         '客户优先
         If Not theArray Is Nothing Then
             For KK As Integer = 0 To theArray.Count - 1
-                theeeMoney = Tools.GetNum(theTbl.Compute("Sum(回款金额)", "业务员='" & Replace(theName, "'", "''") & "' and 客户名称='" & Replace(CStr(theArray(KK)), "'", "''") & "'"))
+                customerMoney = Tools.GetNum(theTbl.Compute("Sum(回款金额)", "业务员='" & Replace(theName, "'", "''") & "' and 客户名称='" & Replace(CStr(theArray(KK)), "'", "''") & "'"))
                 ' Each customer that has its own rule is paid at that customer's rate on its own
                 ' collected sum, and that sum is taken out of the salesperson's total. Whatever is
                 ' left is paid at the general rate below. For example, a total of 10000 with
                 ' customer A at 3000 and a 2% rule gives 3000 × 0.02 = 60, and the remaining 7000
                 ' uses the general rule.
-                theMoney += theeeMoney * executeRegular(theName, CStr(theArray(KK)), CSng(theeeMoney), 0)
-                theAllMoney -= theeeMoney
+                theMoney += customerMoney * executeRegular(theName, CStr(theArray(KK)), CSng(customerMoney), 0)
+                theAllMoney -= customerMoney
             Next
         End If
         '其他的

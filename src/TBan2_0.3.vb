@@ -7,8 +7,8 @@ Imports TELLEVAN.DataBase
 Partial Public Class TBan2_0
 #Region "点击印前回传，获得实体信息"
     Public Shared Function GetBanBase(ByVal banhao As String, cul As String, wu As String) As BanBase
-        Dim bb As New BanBase
-        bb.banhao = banhao
+        Dim ban As New BanBase
+        ban.banhao = banhao
         banhao = Replace(banhao, "'", "''")
         cul = Replace(cul, "]", "]]")
         wu = Replace(wu, "'", "''")
@@ -56,7 +56,7 @@ Partial Public Class TBan2_0
                     help = help & "~~~~~" & dt.Rows(i)("HEL02").ToString() & "|" & dt.Rows(i)("HEL03").ToString() & "|" & dt.Rows(i)("HEL04").ToString()
                 End If
             Next
-            bb.help = help
+            ban.help = help
         End If
 
         '版辊类别
@@ -78,7 +78,7 @@ Partial Public Class TBan2_0
                     bglb = bglb & "|" & dt.Rows(i)("版辊编号").ToString() & "," & dt.Rows(i)("版辊类别").ToString()
                 End If
             Next
-            bb.bglb = bglb
+            ban.bglb = bglb
         End If
 
 
@@ -105,7 +105,7 @@ Partial Public Class TBan2_0
                     yssl = yssl & "|" & dt.Rows(i)("COL01").ToString() & "," & dt.Rows(i)("COL04").ToString()
                 End If
             Next
-            bb.ysys = yssl
+            ban.ysys = yssl
         End If
 
         '美术印数颜色
@@ -128,7 +128,7 @@ Partial Public Class TBan2_0
                     yssl = yssl & "," & dt.Rows(i)("COL01").ToString()
                 End If
             Next
-            bb.MRysys = yssl
+            ban.MRysys = yssl
         End If
 
         '打孔规源
@@ -144,7 +144,7 @@ Partial Public Class TBan2_0
                     dkgy = dkgy & "|" & dt.Rows(i)("cCode").ToString() & "," & dt.Rows(i)("cText").ToString()
                 End If
             Next
-            bb.dkgy = dkgy
+            ban.dkgy = dkgy
         End If
 
         '印刷方式
@@ -160,7 +160,7 @@ Partial Public Class TBan2_0
                     ysfs = ysfs & "|" & dt.Rows(i)("cCode").ToString() & "," & dt.Rows(i)("cText").ToString()
                 End If
             Next
-            bb.ysfs = ysfs
+            ban.ysfs = ysfs
         End If
 
         '衬印物
@@ -194,7 +194,7 @@ Partial Public Class TBan2_0
                     cyw = cyw & "|" & dt.Rows(i)("CYW01").ToString() & "," & dt.Rows(i)("CYW04").ToString() & "," & dt.Rows(i)("CYW05").ToString() & "," & dt.Rows(i)("CYW80").ToString()
                 End If
             Next
-            bb.cyw = cyw
+            ban.cyw = cyw
         End If
 
         '制袋种类
@@ -218,11 +218,11 @@ Partial Public Class TBan2_0
                     zdlx1 = zdlx1 & "|" & dt.Rows(i)("ZDT01").ToString() & "," & dt.Rows(i)("ZDT04").ToString()
                 End If
             Next
-            bb.zdlx = zdlx1
+            ban.zdlx = zdlx1
         End If
 
         sql = "select ZDT05 from sb_ZhiDai where ZDT01='" & zdlx & "'"
-        bb.zdlxFile = ModCommonVariable.g_Data.GetOneResult(sql)
+        ban.zdlxFile = ModCommonVariable.g_Data.GetOneResult(sql)
 
         '制袋上机员
         sql = "select '' as [员工编号],'' as [员工姓名] union all select [sysPerID] as [员工编号],[cFeature3] as [员工姓名] from [sb_Person2_0] where [cFeature28] in ('0','1') and [cFeature30] in (select 工序编号 from FunDo_fn_GetChildDeps_ByNum('008',1))"
@@ -239,7 +239,7 @@ Partial Public Class TBan2_0
                 End If
 
             Next
-            bb.sjr = sjr
+            ban.sjr = sjr
         End If
 
         '文件格式
@@ -255,7 +255,7 @@ Partial Public Class TBan2_0
                     wjgs = wjgs & "|" & dt.Rows(i)("cCode").ToString() & "," & dt.Rows(i)("cText").ToString()
                 End If
             Next
-            bb.wjgs = wjgs
+            ban.wjgs = wjgs
         End If
 
         '前面密控线
@@ -287,7 +287,7 @@ Partial Public Class TBan2_0
                 End If
 
             Next
-            bb.qmkx = qMKX
+            ban.qmkx = qMKX
         End If
 
         '左密控线
@@ -319,7 +319,7 @@ Partial Public Class TBan2_0
                 End If
 
             Next
-            bb.zmkx = zMKX
+            ban.zmkx = zMKX
         End If
 
         '后密控线
@@ -350,7 +350,7 @@ Partial Public Class TBan2_0
                     End If
                 End If
             Next
-            bb.hmkx = hmkx
+            ban.hmkx = hmkx
         End If
 
         '图纸
@@ -367,10 +367,10 @@ Partial Public Class TBan2_0
                     tz = tz & "|" & Tools.GetTxt(dt.Rows(i)("ID")) & "," & Tools.GetTxt(dt.Rows(i)("图纸名称"))
                 End If
             Next
-            bb.tz = tz
+            ban.tz = tz
         End If
         '印艮
-        bb.yijian = ModCommonVariable.g_Data.GetOneResult("select IFO20 from PRDIFO where IFO02 = '" & banhao & "'")
+        ban.yijian = ModCommonVariable.g_Data.GetOneResult("select IFO20 from PRDIFO where IFO02 = '" & banhao & "'")
 
         '可使用（所有）艮工艺
         sql = "select '' as 编号,'' as 名称 union all select [SheJi001] as 编号,[SheJi002] as 名称 from PRD_SheJi"
@@ -394,11 +394,11 @@ Partial Public Class TBan2_0
                     sjName = sjName & "|" & dt.Rows(i)("编号").ToString() & "," & dt.Rows(i)("名称").ToString()
                 End If
             Next
-            bb.sjName = sjName
+            ban.sjName = sjName
         End If
 
 
-        Return bb
+        Return ban
     End Function
 #End Region
 End Class
