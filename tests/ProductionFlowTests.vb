@@ -96,6 +96,9 @@ Public Class ProductionFlowTests
         ' Roller 2 got its own route, engraving replaced by laser.
         Assert.Equal("0110,014,014,016", One("select 流程 from 生产_流程 where 版号='" & bh & "' and 序号='2' and 类别='辊流程' and 车间=''"))
         Assert.Equal("1", One("select count(*) from 日志表 where 日志=N'工艺审核中修改流程,版号" & bh & "序号2电雕改光雕'"))
+        ' Adding engraving (op 7) to roller 1 rebuilds its plate route from the plate route, not the roller route.
+        InTx(g_Data, Sub(cmd) Call New ClsFinance().UpdateLiuCheng(7, bh, "1", "013", "tester", "P01", "127.0.0.1", cmd))
+        Assert.Equal(",013" & PlateRoute, One("select 流程 from 生产_流程 where 版号='" & bh & "' and 序号='1' and 类别='片流程' and 车间=''"))
 
         ' Templates of a plate category, and machining steps rebuilt per roller from its material.
         Dim cat As String = "C" & bh
