@@ -190,7 +190,6 @@ Partial Public Class ClsJiHua
         ' ss counts skipped entries. A Nothing entry is skipped with m and jh kept as they are.
         ' Once ss reaches emp.Length the sub ends.
         Dim ss As Integer = 1
-LL:
         For i As Integer = index_xl To emp.Length - 1
             If emp(i) Is Nothing Then
                 If ss = emp.Length Then

@@ -319,10 +319,9 @@ Partial Public Class ClsJiHua
                 End If
             Next
             For i = 0 To bumens.Length - 1
-                ' crqi starts at drq on the first pass and then accumulates, so the three pre-press
-                ' steps are chained: each plan is the end of the previous step. With 10 hours up to
-                ' zzbjh and step hours 2, 3 and 5, txjh is drq+2h, dfjh drq+5h and hgjh drq+10h.
-                If i = 0 Then crqi = drq
+                ' crqi starts at drq and accumulates, so the three pre-press steps are chained: each
+                ' plan is the end of the previous step. With 10 hours up to zzbjh and step hours 2, 3
+                ' and 5, txjh is drq+2h, dfjh drq+5h and hgjh drq+10h.
                 ' zzbjh is empty only when the plating plan it copied was empty; then each step
                 ' takes its own hours.
                 If jh.zzbjh = "" Then
