@@ -184,7 +184,7 @@ Public Class PayTests
     <Fact>
     Public Sub J35_SheetIsSubmittedApprovedAndReopened()
         TestDb.Init()
-        Dim u As String = Uniq(), w As String = "W" & u, m As String = Month(), riqi As String = m & "-1", day1 As Date = CDate(riqi)
+        Dim u As String = Uniq(), w As String = "W" & u, m As String = Month(), riqi As String = m & "-1"
         AddTree(u)
         AddPerson("A" & u, "甲" & u, w, "1" & u, 1)
         AddPerson("M" & u, "经" & u, w, "3" & u, 1)

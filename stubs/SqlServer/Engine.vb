@@ -25,14 +25,14 @@ Public Module Engine
 
     ''' <summary>Remembers a column name as db/ spells it (PostgreSQL keeps it lower case).</summary>
     Public Sub RecordName(original As String)
-        Dim l = AsciiLower(original)
-        If l <> original Then Names.TryAdd(l, original)
+        Dim lower = AsciiLower(original)
+        If lower <> original Then Names.TryAdd(lower, original)
     End Sub
 
     ''' <summary>A result column name as SQL Server would give it: the spelling of db/ for a folded table column.</summary>
     Public Function DisplayName(pgName As String) As String
-        Dim o As String = Nothing
-        If pgName IsNot Nothing AndAlso Names.TryGetValue(pgName, o) Then Return o
+        Dim spelled As String = Nothing
+        If pgName IsNot Nothing AndAlso Names.TryGetValue(pgName, spelled) Then Return spelled
         Return pgName
     End Function
 
@@ -47,7 +47,7 @@ Public Module Engine
             Dim psi As New ProcessStartInfo(file) With {.RedirectStandardOutput = True, .RedirectStandardError = True, .UseShellExecute = False}
             For Each a In args : psi.ArgumentList.Add(a) : Next
             Using p = Process.Start(psi)
-                Dim o = p.StandardOutput.ReadToEndAsync()
+                p.StandardOutput.ReadToEndAsync()
                 Dim e = p.StandardError.ReadToEnd()
                 p.WaitForExit()
                 If p.ExitCode <> 0 AndAlso e.Trim() <> "" Then Console.Error.WriteLine(file & ": " & e.Trim())

@@ -74,7 +74,6 @@ Public Module EngineLexer
         Return IsIdentStart(c) OrElse Char.IsDigit(c) OrElse c = "$"c OrElse c = "#"c OrElse c = "@"c
     End Function
 
-    ''' <summary>Splits T-SQL text into tokens (comments dropped).</summary>
     ''' <summary>The text between the opening character at i and its close (a doubled close is one); i ends past the close.</summary>
     Private Function ReadQuoted(sql As String, ByRef i As Integer, close As Char) As String
         Dim sb As New StringBuilder
@@ -90,6 +89,7 @@ Public Module EngineLexer
         Return sb.ToString()
     End Function
 
+    ''' <summary>Splits T-SQL text into tokens (comments dropped).</summary>
     Public Function Lex(sql As String) As List(Of Tok)
         Dim r As New List(Of Tok)
         Dim i = 0, n = sql.Length

@@ -48,8 +48,7 @@ Public Module EngineRoutines
         Dim lastName As String = Nothing
         While k < toks.Count AndAlso (toks(k).Kind = TokKind.Word OrElse toks(k).Kind = TokKind.QIdent OrElse toks(k).IsOp("."))
             If Not toks(k).IsOp(".") Then
-                If Not isProc AndAlso lastName IsNot Nothing AndAlso Not toks(k - 1).IsOp(".") Then Exit While
-                If isProc AndAlso lastName IsNot Nothing AndAlso Not toks(k - 1).IsOp(".") Then Exit While
+                If lastName IsNot Nothing AndAlso Not toks(k - 1).IsOp(".") Then Exit While
                 lastName = toks(k).IdentName
             End If
             k += 1
@@ -176,7 +175,7 @@ Public Module EngineRoutines
         ctx.Sink.SendDone(0, False)
     End Sub
 
-    Private Function Q(name As String) As String
+    Private Function QuoteIdent(name As String) As String
         Return """" & name.Replace("""", """""") & """"
     End Function
 
@@ -193,7 +192,7 @@ Public Module EngineRoutines
                 If i < 0 Then Throw New Exception("Must declare the scalar variable """ & n & """ in function " & r.Name & ".")
                 Return "CAST(NULL AS " & r.Params(i).PgType & ")"
             End Function
-        Dim sig = Q(r.Schema) & "." & Q(r.Name) & "(" & String.Join(", ", r.Params.Select(Function(p) p.PgType)) & ")"
+        Dim sig = QuoteIdent(r.Schema) & "." & QuoteIdent(r.Name) & "(" & String.Join(", ", r.Params.Select(Function(p) p.PgType)) & ")"
         Dim returns As String
         Dim bodySql As String
         If r.Kind = "FN" Then
@@ -210,7 +209,7 @@ Public Module EngineRoutines
             Using cmd As New NpgsqlCommand("select attname, format_type(atttypid, atttypmod) from pg_attribute where attrelid = 'pg_temp.ts_describe'::regclass and attnum > 0 order by attnum", ctx.S.Connection, ctx.S.Transaction)
                 Using rd = cmd.ExecuteReader()
                     While rd.Read()
-                        cols.Add(Q(rd.GetString(0)) & " " & If(rd.GetString(1) = "unknown", "text", rd.GetString(1)))
+                        cols.Add(QuoteIdent(rd.GetString(0)) & " " & If(rd.GetString(1) = "unknown", "text", rd.GetString(1)))
                     End While
                 End Using
             End Using
@@ -218,7 +217,7 @@ Public Module EngineRoutines
             returns = "table(" & String.Join(", ", cols) & ")"
         End If
         Exec(ctx, "drop function if exists " & sig & " cascade")
-        Exec(ctx, "create function " & sig & " returns " & returns & " language sql stable set search_path = " & Q(r.Schema) & ", public as $ts$ " & bodySql & " $ts$")
+        Exec(ctx, "create function " & sig & " returns " & returns & " language sql stable set search_path = " & QuoteIdent(r.Schema) & ", public as $ts$ " & bodySql & " $ts$")
     End Sub
 
     ''' <summary>Loads the kept routines into memory (the stand-in may restart on an existing database).</summary>

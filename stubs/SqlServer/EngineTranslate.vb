@@ -48,7 +48,7 @@ Public Module EngineTranslate
         Dim name = AsciiLower(nameTok.IdentName)
         Dim args As String = Nothing
         Dim grp = toks.FirstOrDefault(Function(t) t.Kind = TokKind.Group)
-        If grp IsNot Nothing Then args = String.Join("", grp.Items.Select(Function(t) t.Text & If(t.Kind = TokKind.Word, "", "")))
+        If grp IsNot Nothing Then args = String.Join("", grp.Items.Select(Function(t) t.Text))
         If args IsNot Nothing Then args = args.Replace(" ", "")
         Select Case name
             Case "varchar", "nvarchar", "char", "nchar", "character", "sysname"
@@ -222,8 +222,7 @@ Public Module EngineTranslate
         Dim seq = Structure_(flat)
         If seq.Count = 0 Then Return ""
         If seq(0).IsWord("create") Then
-            Dim k = 1
-            If k < seq.Count AndAlso seq(k).IsWord("table") Then Return TranslateCreateTable(seq, ctx)
+            If seq.Count > 1 AndAlso seq(1).IsWord("table") Then Return TranslateCreateTable(seq, ctx)
             If seq.Skip(1).Take(4).Any(Function(t) t.IsWord("index")) Then Return TranslateCreateIndex(seq, ctx)
         End If
         If seq(0).IsWord("alter") AndAlso seq.Count > 3 AndAlso seq(1).IsWord("table") Then
