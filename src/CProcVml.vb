@@ -13,15 +13,12 @@ Public Class CProcVml
         getDefInstance = DefInstance
     End Function
     Public Function splitVmlObj(ByVal vml As String) As String()
-        Dim j As Long = 0
         Dim vmlbuf() As String
-        Dim x() As String
         ' A CRLF goes after every '>', but the split is on CR only, so each piece after the first
         ' starts with an LF. For example, "<a><b>" gives "<a>", LF "<b>" and a final LF piece.
         vml = vml.Replace(">", ">" & Chr(13) & Chr(10))
         vmlbuf = vml.Split(Chr(13))
-        x = vmlbuf
-        splitVmlObj = x
+        splitVmlObj = vmlbuf
     End Function
 
     Public Function composeVml(ByRef x() As String) As String
