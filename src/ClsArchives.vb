@@ -3,9 +3,7 @@ Imports TELLEVAN.DataBase
 Public Class ClsArchives
 	Dim strSql As String
 	Dim strsql2 As String
-	Dim drow As DataRow
 	Dim dt As DataTable
-	Dim ds As DataSet
 
 	Public Sub New()
 
