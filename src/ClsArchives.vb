@@ -308,13 +308,11 @@ Public Class ClsArchives
 
 		ElseIf TName = "档案_工作站" Then
 			Dim dtdbname As DataTable
-			Dim q As String
 			Dim n As Integer
 			strSql = "select top 100 a.id,a.版号,a.支数,a.品名,b.客户名称,a.入库时间,d.cPerFeature2 as 画稿人, a.硬盘编号,a.存档时间,c.cPerFeature2 as 存档人,a.备注 from " + TName +
 " a left join dbo.[权限_客户管理表] b on a.客户名称=b.id left join dbo.[sb_Person] c on a.存档人=c.cPerFeature1  left join dbo.[sb_Person] d on a.画稿人=d.cPerFeature1 "
 			strSql = strSql + " " + tj + "  and  (a.[State] =0 or a.[State] is null) "
-			q = "select BDD07 from BKODD group by BDD07"
-			dtdbname = g_Data.GetDataTable(q)
+			dtdbname = g_Data.GetDataTable("select BDD07 from BKODD group by BDD07")
 			For n = 0 To dtdbname.Rows.Count - 1
 				strSql = strSql + " union all select top 100 a.id,a.版号,a.支数,a.品名,b.客户名称,a.入库时间,d.cPerFeature2 as 画稿人, a.硬盘编号,a.存档时间,c.cPerFeature2 as 存档人,a.备注 from " & dtdbname.Rows(n)(0) & ".dbo." & TName &
 " a left join dbo.[权限_客户管理表] b on a.客户名称=b.id left join dbo.[sb_Person] c on a.存档人=c.cPerFeature1  left join dbo.[sb_Person] d on a.画稿人=d.cPerFeature1 "
@@ -325,14 +323,12 @@ Public Class ClsArchives
 			Return dt
 		ElseIf TName = "档案_烟版" Then
 			Dim dtdbname As DataTable
-			Dim q As String
 			Dim n As Integer
 			strSql = "select top 100 a.id,a.版号,a.支数,a.品名,b.客户名称,a.色数,a.文件个数,a.入库时间,d.cPerFeature2 as 画稿人, a.硬盘编号,a.存档时间,c.cPerFeature2 as 存档人,a.备注 from " + TName +
 " a left join dbo.[权限_客户管理表] b on a.客户名称=b.id left join dbo.[sb_Person] c on a.存档人=c.cPerFeature1  left join dbo.[sb_Person] d on a.画稿人=d.cPerFeature1 "
 			strSql = strSql + " " + tj + "  and  (a.[State] =0 or a.[State] is null) "
 
-			q = "select BDD07 from BKODD group by BDD07"
-			dtdbname = g_Data.GetDataTable(q)
+			dtdbname = g_Data.GetDataTable("select BDD07 from BKODD group by BDD07")
 			For n = 0 To dtdbname.Rows.Count - 1
 				strSql = strSql + " union all select top 100 a.id,a.版号,a.支数,a.品名,b.客户名称,a.色数,a.文件个数,a.入库时间,d.cPerFeature2 as 画稿人, a.硬盘编号,a.存档时间,c.cPerFeature2 as 存档人,a.备注 from " & dtdbname.Rows(n)(0) & ".dbo." & TName &
 " a left join dbo.[权限_客户管理表] b on a.客户名称=b.id left join dbo.[sb_Person] c on a.存档人=c.cPerFeature1  left join dbo.[sb_Person] d on a.画稿人=d.cPerFeature1 "
@@ -343,14 +339,12 @@ Public Class ClsArchives
 			Return dt
 		ElseIf TName = "档案_画稿" Then
 			Dim dtdbname As DataTable
-			Dim q As String
 			Dim n As Integer
 			strSql = "select top 100 a.id,a.版号,a.支数,a.品名,b.客户名称,a.入库时间,d.cPerFeature2 as 画稿人, a.硬盘编号,a.存档时间,c.cPerFeature2 as 存档人,a.备注 from " + TName +
 " a left join dbo.[权限_客户管理表] b on a.客户名称=b.id left join dbo.[sb_Person] c on a.存档人=c.cPerFeature1  left join dbo.[sb_Person] d on a.画稿人=d.cPerFeature1 "
 			strSql = strSql + " " + tj + "  and  (a.[State] =0 or a.[State] is null) "
 
-			q = "select BDD07 from BKODD group by BDD07"
-			dtdbname = g_Data.GetDataTable(q)
+			dtdbname = g_Data.GetDataTable("select BDD07 from BKODD group by BDD07")
 			For n = 0 To dtdbname.Rows.Count - 1
 				strSql = strSql + " union all select top 100 a.id,a.版号,a.支数,a.品名,b.客户名称,a.入库时间,d.cPerFeature2 as 画稿人, a.硬盘编号,a.存档时间,c.cPerFeature2 as 存档人,a.备注 from " & dtdbname.Rows(n)(0) & ".dbo." & TName &
 " a left join dbo.[权限_客户管理表] b on a.客户名称=b.id left join dbo.[sb_Person] c on a.存档人=c.cPerFeature1  left join dbo.[sb_Person] d on a.画稿人=d.cPerFeature1 "
@@ -368,7 +362,6 @@ Public Class ClsArchives
 	''' </summary>
 	Public Function QueryDad(flag As Boolean, strq As Date, edrq As Date, bh As String, pming As String, khmc As String) As DataTable
 		Dim dtdbname As DataTable
-		Dim q As String
 		Dim n As Integer
 		Dim tj As String = ""
 		Dim tjDiaodang As String
@@ -409,8 +402,7 @@ Public Class ClsArchives
 				 tjCustom & tjPerson & tjDiaodang & tj & " and (a.[State] =0 or a.[State] is null) "
 
 		'2023年9月21日 新加查询档案袋全部数据库
-		q = "select BDD07 from BKODD group by BDD07"
-		dtdbname = g_Data.GetDataTable(q)
+		dtdbname = g_Data.GetDataTable("select BDD07 from BKODD group by BDD07")
 		For n = 0 To dtdbname.Rows.Count - 1
 			tjDiaodang = " left join (select * from " & dtdbname.Rows(n)(0) & ".dbo.档案_调档 a where (a.[State] =0 or a.[State] is null) and  id in (select max(id) from " & dtdbname.Rows(n)(0) & ".dbo.档案_调档 " & tjDiaodangCode & " group by 版号) ) t on a.版号=t.版号 "
 			strSql = strSql + " union all select a.id,a.版号,a.支数,a.品名,b.客户名称,a.入库时间,a.入档资料,a.入档时间,c.cPerFeature2 as 入档人,a.是否在档,a.存放位置,t.还档时间 from " & dtdbname.Rows(n)(0) & ".dbo.档案_档案袋 a " &
@@ -425,7 +417,6 @@ Public Class ClsArchives
 	''' </summary>
 	Public Function QueryDad(flag As Boolean, strq As Date, edrq As Date, bh As String, pming As String, khmc As String, type As Int16) As DataTable
 		Dim dtdbname As DataTable
-		Dim q As String
 		Dim n As Integer
 		Dim tj As String = ""
 		Dim tjDiaodang As String
@@ -466,8 +457,7 @@ Public Class ClsArchives
 				 tjCustom & tjDiaodang & tj & "  and  (a.[State] =0 or a.[State] is null) "
 
 		'2023年9月21日 新加查询档案袋全部数据库
-		q = "select BDD07 from BKODD group by BDD07"
-		dtdbname = g_Data.GetDataTable(q)
+		dtdbname = g_Data.GetDataTable("select BDD07 from BKODD group by BDD07")
 		For n = 0 To dtdbname.Rows.Count - 1
 			tjDiaodang = " left join (select * from " & dtdbname.Rows(n)(0) & ".dbo.档案_调档 a where (a.[State] =0 or a.[State] is null) and  id in (select max(id) from " & dtdbname.Rows(n)(0) & ".dbo.档案_调档 " & tjDiaodangCode & " group by 版号) ) t on a.版号=t.版号 "
 			strSql = strSql + " union all select a.id,a.版号,a.支数,a.品名,b.客户名称,a.入库时间,a.入档资料,a.入档时间,(select cPerFeature2 from dbo.[sb_Person] where cPerFeature1=a.入档人) as 入档人,a.是否在档,a.存放位置,t.还档时间,t.调档时间,(select cPerFeature2 from dbo.[sb_Person] where cPerFeature1=t.调档人) as 调档人 from " & dtdbname.Rows(n)(0) & ".dbo.档案_档案袋 a " &
