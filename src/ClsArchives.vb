@@ -468,24 +468,24 @@ Public Class ClsArchives
 		Return dt
 	End Function
 
-	Private Sub Maketj(ByVal Name As String, ByVal Value As String, ByRef temp As String)
+	Private Sub Maketj(ByVal Name As String, ByVal Value As String, ByRef whereText As String)
 		If Value <> "" Then
-			If temp <> "" Then
-				temp = temp + "and "
+			If whereText <> "" Then
+				whereText = whereText + "and "
 			End If
-			temp = temp + " " + Name + " like '%" + SqlText(Value) + "%' "
+			whereText = whereText + " " + Name + " like '%" + SqlText(Value) + "%' "
 		End If
 	End Sub
 
 	''' <summary>
 	''' N is nvarcahr
 	''' </summary>
-	Private Sub MaketjN(ByVal Name As String, ByVal Value As String, ByRef temp As String)
+	Private Sub MaketjN(ByVal Name As String, ByVal Value As String, ByRef whereText As String)
 		If Value <> "" Then
-			If temp <> "" Then
-				temp = temp + "and "
+			If whereText <> "" Then
+				whereText = whereText + "and "
 			End If
-			temp = temp + " " + Name + " like N'%" + SqlText(Value) + "%' "
+			whereText = whereText + " " + Name + " like N'%" + SqlText(Value) + "%' "
 		End If
 	End Sub
 
