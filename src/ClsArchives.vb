@@ -57,7 +57,7 @@ Public Class ClsArchives
 	End Function
 
 	''' <summary>
-	''' 2024-05-10 修改，修正档案袋、工作站、画稿、烟版资料入档信息的函数
+	''' 按版号更新档案袋的入档信息
 	''' </summary>
 	Public Sub UpdateDad(struA As struArchives)
 		Call Tools.InitcomposeStr()
@@ -78,7 +78,7 @@ Public Class ClsArchives
 	End Sub
 
 	''' <summary>
-	''' 2024-05-10 修改，修正档案袋、工作站、画稿、烟版资料入档信息的函数
+	''' 按版号更新画稿的存档信息
 	''' </summary>
 	Public Sub UpdateHg(struA As struArchives)
 		Call Tools.InitcomposeStr()
@@ -100,7 +100,7 @@ Public Class ClsArchives
 	End Sub
 
 	''' <summary>
-	''' 2024-05-10 修改，修正档案袋、工作站、画稿、烟版资料入档信息的函数
+	''' 按版号更新工作站的存档信息
 	''' </summary>
 	Public Sub UpdateGzz(struA As struArchives)
 		Call Tools.InitcomposeStr()
@@ -122,7 +122,7 @@ Public Class ClsArchives
 	End Sub
 
 	''' <summary>
-	''' 2024-05-10 修改，修正档案袋、工作站、画稿、烟版资料入档信息的函数
+	''' 按版号更新烟版的存档信息
 	''' </summary>
 	Public Sub UpdateYb(struA As struArchives)
 		Call Tools.InitcomposeStr()
@@ -244,7 +244,7 @@ Public Class ClsArchives
 	End Sub
 
 	''' <summary>
-	''' 2024-05-10 修改，修正档案袋、工作站、画稿、烟版有客户名称条件查询时，数据不报空白的问题
+	''' 按版号、品名、客户名称查询工作站、烟版或画稿档案（flag 为真时再按时间段筛选），最多100条
 	''' </summary>
 	Public Function QueryDangAn(flag As Boolean, strq As DateTime, edrq As DateTime, bh As String, pming As String, khmc As String, TName As String) As DataTable
 		Dim tj As String = "where a.版号 like '%" + SqlText(bh) + "%' and a.品名 like  N'%" + SqlText(pming) + "%' and a.客户名称 in ( select id from 权限_客户管理表 where 客户名称 like  N'%" + SqlText(khmc) + "%') "
@@ -285,7 +285,7 @@ Public Class ClsArchives
 	End Function
 
 	''' <summary>
-	''' 2024-05-10 修改：修复当存档记录中只有硬盘编号，无客户名称时，存档记录查询不到的问题
+	''' 按版号、硬盘编号查询当前库和各历史库的工作站、烟版或画稿档案；客户名称不为空时再按客户名称筛选，flag 为真时再按时间段筛选
 	''' </summary>
 	Public Function QueryDangAn(flag As Boolean, strq As Date, edrq As Date, bh As String, pming As String, khmc As String, harddisk As String, TName As String) As DataTable
 		Dim tj As String
@@ -390,7 +390,7 @@ Public Class ClsArchives
 		If tj <> "" Then
 			tj = " where " & tj
 		End If
-		'2023年10月17日 还档时间只显示最后一笔
+		'还档时间只显示最后一笔
 		tjDiaodang = " left join (select * from 档案_调档 a where (a.[State] =0 or a.[State] is null) and  id in (select max(id) from 档案_调档 " & tjDiaodangCode & " group by 版号) ) t on a.版号=t.版号 "
 
 		Dim tjCustom As String
@@ -401,7 +401,7 @@ Public Class ClsArchives
 		strSql = "select a.id,a.版号,a.支数,a.品名,b.客户名称,a.入库时间,a.入档资料,a.入档时间,c.cPerFeature2 as 入档人,a.是否在档,a.存放位置,t.还档时间 from 档案_档案袋 a " &
 				 tjCustom & tjPerson & tjDiaodang & tj & " and (a.[State] =0 or a.[State] is null) "
 
-		'2023年9月21日 新加查询档案袋全部数据库
+		'同时查询各历史库的档案袋
 		dtdbname = g_Data.GetDataTable("select BDD07 from BKODD group by BDD07")
 		For n = 0 To dtdbname.Rows.Count - 1
 			tjDiaodang = " left join (select * from " & dtdbname.Rows(n)(0) & ".dbo.档案_调档 a where (a.[State] =0 or a.[State] is null) and  id in (select max(id) from " & dtdbname.Rows(n)(0) & ".dbo.档案_调档 " & tjDiaodangCode & " group by 版号) ) t on a.版号=t.版号 "
@@ -445,18 +445,17 @@ Public Class ClsArchives
 		If tj <> "" Then
 			tj = " where " & tj
 		End If
-		'2023年10月17日 还档时间只显示最后一笔
+		'还档时间只显示最后一笔
 		tjDiaodang = " left join (select * from 档案_调档 a where (a.[State] =0 or a.[State] is null) and  id in (select max(id) from 档案_调档 " & tjDiaodangCode & " group by 版号) ) t on a.版号=t.版号 "
 
 		Dim tjCustom As String
 
 		tjCustom = " left join 权限_客户管理表 b on a.客户名称=b.id "
-		'2023年10月23日  原来入档人\调档人\还档人 取得是sb_Person表id
-		' 现在改成用cPerFeature1
+		'入档人、调档人按 sb_Person 的 cPerFeature1 取名称
 		strSql = "select a.id,a.版号,a.支数,a.品名,b.客户名称,a.入库时间,a.入档资料,a.入档时间,(select cPerFeature2 from dbo.[sb_Person] where cPerFeature1=a.入档人) as 入档人,a.是否在档,a.存放位置,t.还档时间,t.调档时间,(select cPerFeature2 from dbo.[sb_Person] where cPerFeature1=t.调档人) as 调档人 from 档案_档案袋 a " &
 				 tjCustom & tjDiaodang & tj & "  and  (a.[State] =0 or a.[State] is null) "
 
-		'2023年9月21日 新加查询档案袋全部数据库
+		'同时查询各历史库的档案袋
 		dtdbname = g_Data.GetDataTable("select BDD07 from BKODD group by BDD07")
 		For n = 0 To dtdbname.Rows.Count - 1
 			tjDiaodang = " left join (select * from " & dtdbname.Rows(n)(0) & ".dbo.档案_调档 a where (a.[State] =0 or a.[State] is null) and  id in (select max(id) from " & dtdbname.Rows(n)(0) & ".dbo.档案_调档 " & tjDiaodangCode & " group by 版号) ) t on a.版号=t.版号 "
