@@ -4,10 +4,7 @@ Public Class ClsBanGunWei
     Dim drow As DataRow
     Dim dt As DataTable
     Dim ds As DataSet
-    Dim banhao As String
     Public procJh As New ClsJiHua
-
-    Dim cmd As SqlClient.SqlCommand = Nothing
 
     Function queryGwtotable(ByVal banhao As String, ByVal cj As String) As DataTable
         strSql = "select * from 生产_辊位置表 where (dbo.[生产_辊位置表].[State] =0 or dbo.[生产_辊位置表].[State] is null) and  版号='" & banhao & "' "
@@ -76,7 +73,6 @@ Public Class ClsBanGunWei
         Dim yanse2 As String = ""
         Dim spliter As String = ""
         Dim lastyanse As String = ""
-        Dim maxsx As String = ""
         For i As Integer = 0 To mx.gwcolle.Length - 1
             If lastyanse = mx.gwcolle(i).yanse Then
                 spliter = ";"
@@ -95,7 +91,6 @@ Public Class ClsBanGunWei
             Else
                 sx2 = mx.gwcolle(i).xh
             End If
-            maxsx = mx.gwcolle(i).xh
             lastyanse = mx.gwcolle(i).yanse
         Next
 
@@ -109,7 +104,6 @@ Public Class ClsBanGunWei
         Dim spliter As String = ""
         Dim lastyanse As String = ""
         Dim mx As ClsBan.GunWei
-        Dim maxsx As String = ""
         mx = querygw(banhao, "", "", cmd, "0")
         For i As Integer = 0 To mx.gwcolle.Length - 1
             If lastyanse = mx.gwcolle(i).yanse Then
@@ -129,7 +123,6 @@ Public Class ClsBanGunWei
             Else
                 sx = mx.gwcolle(i).xh
             End If
-            maxsx = mx.gwcolle(i).xh
             lastyanse = mx.gwcolle(i).yanse
         Next
 
@@ -435,7 +428,6 @@ Public Class ClsBanGunWei
     Sub updateGunInfo(ByVal cmd As SqlClient.SqlCommand, ByVal banhao As String)
         Dim dt As DataTable
         Dim gunxh As String = ""
-        Dim gw2 As String = ""
         Dim gwxx As String = ""
         Dim gworder As String = ""
         Dim gw As String = ""
@@ -706,7 +698,7 @@ Public Class ClsBanGunWei
         Dim gx() As String
         Dim gwCol As ClsBan.GunWei
         gx = Split(xh, ",")
-        gwCol = querygw(banhao, "", "", cmd)
+        gwCol = querygw(banhao, "", "", Nothing)
         Dim tmpbool As Boolean
         Dim allfalse As Boolean
         For i = 0 To gx.Length - 1
@@ -1293,8 +1285,6 @@ Public Class ClsBanGunWei
 
     Sub pianWc(ByVal banhao As String, ByVal cj As String, ByVal nextcj As String, ByVal sysTime As Date, ByVal cmd As SqlClient.SqlCommand)
         Dim b As struBan
-        Dim jion As String = ""
-        Dim jiont As String
         Dim bjC As New ClsBan
         b = bjC.queryBan(banhao, cmd)
         Dim nextpiansx As Integer
@@ -1346,14 +1336,6 @@ Public Class ClsBanGunWei
         b.sysTime = ClsCommon.GetServerTime
         If Not b.zt.kybzhi Then
             Addrecord(cmd, banhao, b.zhshu, "", "" & cj, nextcj, b.sysTime, "")
-        End If
-        If cj = "010" Then
-            jion = b.jincj.hg
-            jiont = b.jh.hgjh
-            jion = b.hg & "," & b.tx & "," & b.df
-        ElseIf cj = "009" Then
-            jion = b.jincj.gj
-            jiont = b.jh.gjjh
         End If
     End Sub
 
