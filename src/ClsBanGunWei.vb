@@ -230,7 +230,6 @@ Public Class ClsBanGunWei
         xh = Split(mbj.xh, ",")
         diaoke = Split(diaokeStr, ",")
         ReDim diaoke(a.Length - 1)
-        mbj.xh = mbj.xh
         mbj.yanse = yanse
         ReDim mbj.yanseColle(a.Length - 1)
 
@@ -464,7 +463,6 @@ Public Class ClsBanGunWei
                 gunxh = gunxh & "," & Tools.GetTxt(dt.Rows(i)("序号"))
             End If
         Next
-        gwxx = gwxx
         If (gworder <> "") Then
             gwxx = gwxx & " 返工:" & gworder
         End If
