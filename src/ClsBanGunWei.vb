@@ -939,7 +939,7 @@ Public Class ClsBanGunWei
         Dim yscol As ClsBan.GunWei
         Dim found As Boolean = False
         yscol = querygw(banhao, "", "", cmd)
-        For i = 0 To Tools.GetNum(yscol.yanseColle.Length) - 1
+        For i = 0 To yscol.yanseColle.Length - 1
             If yanse = yscol.yanseColle(i).a Then
                 If yscol.yanseColle(i).xh <> "" Then
                     yscol.yanseColle(i).xh = yscol.yanseColle(i).xh & ";" & Trim(xh)
@@ -955,14 +955,14 @@ Public Class ClsBanGunWei
         Next
         If Not found Then
             If Trim(xh) <> "" Then
-                ReDim Preserve yscol.yanseColle(Tools.GetNum(yscol.yanseColle.Length))
+                ReDim Preserve yscol.yanseColle(yscol.yanseColle.Length)
             End If
 
             yscol.yanseColle(i).a = yanse
             yscol.yanseColle(i).xh = xh
         End If
 
-        For i = 0 To Tools.GetNum(yscol.yanseColle.Length) - 1
+        For i = 0 To yscol.yanseColle.Length - 1
             If sx <> "" Then
                 sx = sx & "," & yscol.yanseColle(i).a
                 ys = ys & "," & yscol.yanseColle(i).xh
