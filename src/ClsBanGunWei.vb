@@ -934,8 +934,8 @@ Public Class ClsBanGunWei
     Sub creatGw(ByVal cmd As SqlClient.SqlCommand, ByVal banhao As String, ByVal yanse As String, ByVal xh As String)
         Dim i As Integer
         Dim gunsx As Integer
-        Dim sx As String = ""
-        Dim ys As String = ""
+        Dim yanseList As String = ""
+        Dim xhList As String = ""
         Dim yscol As ClsBan.GunWei
         Dim found As Boolean = False
         yscol = querygw(banhao, "", "", cmd)
@@ -963,17 +963,17 @@ Public Class ClsBanGunWei
         End If
 
         For i = 0 To yscol.yanseColle.Length - 1
-            If sx <> "" Then
-                sx = sx & "," & yscol.yanseColle(i).a
-                ys = ys & "," & yscol.yanseColle(i).xh
+            If yanseList <> "" Then
+                yanseList = yanseList & "," & yscol.yanseColle(i).a
+                xhList = xhList & "," & yscol.yanseColle(i).xh
             Else
-                sx = yscol.yanseColle(i).a
-                ys = yscol.yanseColle(i).xh
+                yanseList = yscol.yanseColle(i).a
+                xhList = yscol.yanseColle(i).xh
             End If
         Next
-        strSql = "update 生产_产品资料表 set 支数=" & yscol.count + 1 & ",序号='" & ys & "' ,颜色='" & sx & "' where 版号='" & banhao & "' "
+        strSql = "update 生产_产品资料表 set 支数=" & yscol.count + 1 & ",序号='" & xhList & "' ,颜色='" & yanseList & "' where 版号='" & banhao & "' "
         g_Data.ExecuteNonQuery(cmd, strSql)
-        strSql = "update 生产_产品资料主表 set 支数=" & yscol.count + 1 & ",序号='" & ys & "' ,颜色='" & sx & "' where 版号='" & banhao & "' "
+        strSql = "update 生产_产品资料主表 set 支数=" & yscol.count + 1 & ",序号='" & xhList & "' ,颜色='" & yanseList & "' where 版号='" & banhao & "' "
         g_Data.ExecuteNonQuery(cmd, strSql)
         If Not yscol.gwcolle Is Nothing Then
             For i = 0 To yscol.gwcolle.Length - 1
