@@ -693,29 +693,29 @@ Public Class ClsBanGunWei
     Function validXhExistent(ByVal banhao As String, ByVal xh As String) As Integer
         Dim existent As Boolean = True
         xh = xh.Replace(";", ",")
-        Dim gx() As String
+        Dim xhArr() As String
         Dim gwCol As ClsBan.GunWei
-        gx = Split(xh, ",")
+        xhArr = Split(xh, ",")
         gwCol = querygw(banhao, "", "", Nothing)
         Dim tmpbool As Boolean
-        Dim allfalse As Boolean
-        For i = 0 To gx.Length - 1
+        Dim anyFound As Boolean
+        For i = 0 To xhArr.Length - 1
             tmpbool = False
 
             If Not gwCol.gwcolle Is Nothing Then
                 For j = 0 To gwCol.gwcolle.Length - 1
-                    If gx(i) = gwCol.gwcolle(j).xh Then
+                    If xhArr(i) = gwCol.gwcolle(j).xh Then
                         tmpbool = True
                         Exit For
                     End If
                 Next
             End If
             existent = existent And tmpbool
-            allfalse = allfalse Or tmpbool
+            anyFound = anyFound Or tmpbool
         Next
         If existent Then
             Return 1
-        ElseIf allfalse Then
+        ElseIf anyFound Then
             Return -1
         Else
             Return 0
