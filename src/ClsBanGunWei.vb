@@ -1481,18 +1481,14 @@ Public Class ClsBanGunWei
                 End If
             Next
         Next
-        Dim isval As Boolean
 
         If xhnum <> zs Then
-            isval = False
-            Return isval
+            Return False
         End If
         yss = Split(yanse, ",")
         If yss.Length <> ysnum Then
-            isval = False
-            Return isval
+            Return False
         End If
-        isval = True
-        Return isval
+        Return True
     End Function
 End Class
