@@ -177,7 +177,7 @@ Partial Public Class ClsBan
     End Function
     Public Function TjqueryScMj(ByVal strq As Date, ByVal edrq As Date, ByVal banlei As String) As StruscTj()
         Dim X(2) As StruscTj
-        Dim xiaoshu, daishu, hjzs, zhdh As Double
+        Dim xiaoshu, daishu, zhdh As Double
         Dim strBanlei As String = ""
         If banlei <> "" Then strBanlei = " and 分类 = '" & Replace(banlei, "'", "''") & "'"
         strSql = "select 版类,sum(支数*版长*周长) as 面积 from 生产_产品资料主表 where 接稿日期 between '" & strq.ToString & "' and '" & edrq.ToString & "' and (归类='0' or 归类='1') " & strBanlei & " And (dbo.[生产_产品资料主表].[State] =0 or dbo.[生产_产品资料主表].[State] is null) group by 版类"
@@ -196,7 +196,6 @@ Partial Public Class ClsBan
         X(0).hjzs = (daishu + xiaoshu) / 1000000
         xiaoshu = 0
         daishu = 0
-        hjzs = 0
         strSql = "select 版类,sum(支数*版长*周长) as 面积 from 生产_产品资料主表 where 入库时间 between '" & strq.ToString & "' and '" & edrq.ToString & "' and (归类='0' or 归类='1') " & strBanlei & "  and (状态='入库' or 状态='发版') And (dbo.[生产_产品资料主表].[State] =0 or dbo.[生产_产品资料主表].[State] is null) group by 版类 "
         dt = g_Data.GetDataTable(strSql)
         For i As Integer = 0 To dt.Rows.Count - 1
