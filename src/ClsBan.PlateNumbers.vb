@@ -160,7 +160,7 @@ Partial Public Class ClsBan
                 ' When no numbers match, the suffix starts at 1 in digit mode or at "A" in letter
                 ' mode.
                 If part(2) = 1 Then
-                    maxNum = CStr(1)
+                    maxNum = "1"
                 Else
                     maxNum = "A"
                 End If
@@ -310,9 +310,9 @@ Partial Public Class ClsBan
         If CDbl(maxNum) < CDbl(maxNum_2) Then maxNum = maxNum_2
 
         If maxNum = "0" Or maxNum = "" Then
-            maxNum = CStr(1)
+            maxNum = "1"
         Else
-            maxNum = "" & CStr(DataBase.Tools.GetNum(maxNum) + 1)
+            maxNum = CStr(DataBase.Tools.GetNum(maxNum) + 1)
         End If
         '防止从12跳到110
         maxNum = maxNum.PadLeft(intLength - leng, "0")

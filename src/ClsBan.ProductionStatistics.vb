@@ -32,7 +32,7 @@ Partial Public Class ClsBan
             X(n).zhzs5500 = X(n).zhzs5500 + GetNum(dt.Rows(i)("折合支数5500"))
         Next
         For i As Integer = 0 To X.Length - 1
-            X(i).zhzs = GetNum(X(i).dazs) + GetNum(X(i).xiaozs / 2)
+            X(i).zhzs = X(i).dazs + X(i).xiaozs / 2
         Next
         tjQueryCjWc = X
     End Function
@@ -62,7 +62,7 @@ Partial Public Class ClsBan
             End If
         Next
         For i As Integer = 0 To X.Length - 1
-            X(i).zhzs = GetNum(X(i).dazs) + GetNum(X(i).xiaozs / 2)
+            X(i).zhzs = X(i).dazs + X(i).xiaozs / 2
         Next
         tjQueryCjWc = X
     End Function

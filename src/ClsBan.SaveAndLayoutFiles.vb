@@ -126,7 +126,7 @@ Partial Public Class ClsBan
         Call Tools.SetValue("菜种版", ban.czb)
         Call Tools.SetValue("重制", ban.chongzhi)
 
-        Call Tools.SetNumValue("多品种", Tools.GetNum(ban.duopinzhong))
+        Call Tools.SetNumValue("多品种", ban.duopinzhong)
         Call Tools.SetTxtValue("系列类别", Tools.GetTxt(ban.xilieLb))
         Call Tools.SetValue("接轴", ban.jiezhou)
         Call Tools.SetTxtValue("登记部门", ban.djbm)
