@@ -89,7 +89,6 @@ Partial Public Class ClsBan
 
 
         Dim get_del10 As String
-        get_del10 = ""
         get_del10 = "delete from PRDIFA where IFA02 = '" & banhaoSql & "'"
         g_Data.ExecuteNonQuery(cmd, get_del10)
 
@@ -288,7 +287,6 @@ Partial Public Class ClsBan
         Dim xchejian As String
         Dim handcj As Boolean
 
-        Dim selectXh() As String = Split(xh, ",")
         Dim serverTime As Date = ClsCommon.GetServerTime()
 
 
@@ -383,9 +381,6 @@ Partial Public Class ClsBan
         Dim nextChejianSx() As Integer = Nothing
         Dim nextChejianBZ() As String = Nothing
 
-        Dim selectXh() As String = Split(xh, ",")
-        Dim serverTime As Date = ClsCommon.GetServerTime()
-
         Dim gw As GunWei = procGw.querygw(banhao, "", "", cmd, "0")
 
         getGunNextcj(gw, xh, chejian, subcj, nextlXxh, procXHs, nextChejianSx, nextChejianBZ)
@@ -425,7 +420,6 @@ Partial Public Class ClsBan
         Dim nextChejianSx() As Integer = Nothing
         Dim nextChejianBz() As String = Nothing
         Dim xchejian As String
-        Dim selectXh() As String = Split(xh, ",")
         Dim serverTime As Date = ClsCommon.GetServerTime()
 
         Dim gw As GunWei = procGw.querygw(banhao, "", "", cmd, "0")
