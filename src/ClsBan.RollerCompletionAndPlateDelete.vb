@@ -279,9 +279,9 @@ Partial Public Class ClsBan
     End Sub
     Public Sub CjgunWc(ByVal banhao As String, ByVal xh As String, ByVal chejian As String, ByVal subcj As String, ByVal cmd As SqlCommand, Optional ByVal bz As String = "")
 
-        Dim procXHs() As String = Nothing
+        Dim nextCjs() As String = Nothing
         Dim zs As Integer
-        Dim nextChejian() As String = Nothing
+        Dim rollXhs() As String = Nothing
         Dim nextChejianSx() As Integer = Nothing
         Dim nextChejianBZ() As String = Nothing
         Dim xchejian As String
@@ -293,31 +293,28 @@ Partial Public Class ClsBan
 
         Dim gw As GunWei = procGw.querygw(banhao, "", "", cmd, "0")
 
-        ' getGunNextcj fills its fifth argument with the roll-number groups and its sixth with the
-        ' next workshops. So here nextChejian holds the roll numbers and procXHs holds the next
-        ' workshops.
-        getGunNextcj(gw, xh, chejian, subcj, nextChejian, procXHs, nextChejianSx, nextChejianBZ)
+        getGunNextcj(gw, xh, chejian, subcj, rollXhs, nextCjs, nextChejianSx, nextChejianBZ)
 
 
-        For i As Integer = 0 To procXHs.Length() - 1
-            If procXHs(i) = "" Then Exit For
-            gunwc(cmd, banhao, nextChejian(i), chejian, subcj, procXHs(i), nextChejianSx(i), nextChejianBZ(i))
+        For i As Integer = 0 To nextCjs.Length() - 1
+            If nextCjs(i) = "" Then Exit For
+            gunwc(cmd, banhao, rollXhs(i), chejian, subcj, nextCjs(i), nextChejianSx(i), nextChejianBZ(i))
             '履历
-            zs = nextChejian(i).Split(",").Length
+            zs = rollXhs(i).Split(",").Length
             xchejian = chejian
             If Not subcj = "" Then
                 xchejian = xchejian & ":" & subcj
             End If
 
             Dim nchejian As String
-            nchejian = procXHs(i)
+            nchejian = nextCjs(i)
 
             If Not nextChejianBZ(i) = "" Then
                 nchejian = nchejian & ":" & nextChejianBZ(i)
             End If
 
             '记录履历
-            Addrecord(banhao, zs, nextChejian(i), xchejian, nchejian, serverTime, bz, cmd)
+            Addrecord(banhao, zs, rollXhs(i), xchejian, nchejian, serverTime, bz, cmd)
         Next
 
         ' Positions are read again after the moves. 辊位置 in the progress table is set to this
@@ -345,18 +342,18 @@ Partial Public Class ClsBan
             logchejian = chejian
         End If
         '更新返工标志,清空报返工序
-        For i As Integer = 0 To nextChejian.Length - 1
-            If procXHs(i) = "" Then
+        For i As Integer = 0 To rollXhs.Length - 1
+            If nextCjs(i) = "" Then
                 Continue For
             End If
             ' 报返工序 holds entries that each start with a comma, so removing ',' plus this step
             ' drops its entry. The flag below is then recomputed so it stays 1 only while the list
             ' is non-empty.
             strSql = "Update 生产_辊位置表 SET 报返工序 = replace(报返工序,','+ '" & EscapeSqlLiteral(logchejian) & "','') " & _
-                    " WHERE (版号 = '" & EscapeSqlLiteral(banhao) & "') AND (序号 in ('" & EscapeSqlLiteral(nextChejian(i)).Replace(",", "','") & "'))"
+                    " WHERE (版号 = '" & EscapeSqlLiteral(banhao) & "') AND (序号 in ('" & EscapeSqlLiteral(rollXhs(i)).Replace(",", "','") & "'))"
             g_Data.ExecuteNonQuery(cmd, strSql)
             strSql = "Update 生产_辊位置表 SET 返工标志 = case when isnull(报返工序,'')='' then 0 else 1 end " & _
-                    "  WHERE (版号 = '" & EscapeSqlLiteral(banhao) & "') AND (序号 in ('" & EscapeSqlLiteral(nextChejian(i)).Replace(",", "','") & "'))"
+                    "  WHERE (版号 = '" & EscapeSqlLiteral(banhao) & "') AND (序号 in ('" & EscapeSqlLiteral(rollXhs(i)).Replace(",", "','") & "'))"
             g_Data.ExecuteNonQuery(cmd, strSql)
         Next
         ' This must run after the per-roll flags above. The plate flag is 1 while any active roll
@@ -376,18 +373,18 @@ Partial Public Class ClsBan
     ''' flags.
     ''' </summary>
     Public Sub CjgunWc2(ByVal banhao As String, ByVal xh As String, ByVal chejian As String, ByVal subcj As String, ByVal cmd As SqlCommand)
-        Dim procXHs() As String = Nothing
-        Dim nextlXxh() As String = Nothing
+        Dim nextCjs() As String = Nothing
+        Dim rollXhs() As String = Nothing
         Dim nextChejianSx() As Integer = Nothing
         Dim nextChejianBZ() As String = Nothing
 
         Dim gw As GunWei = procGw.querygw(banhao, "", "", cmd, "0")
 
-        getGunNextcj(gw, xh, chejian, subcj, nextlXxh, procXHs, nextChejianSx, nextChejianBZ)
+        getGunNextcj(gw, xh, chejian, subcj, rollXhs, nextCjs, nextChejianSx, nextChejianBZ)
 
-        For i As Integer = 0 To procXHs.Length() - 1
-            If procXHs(i) = "" Then Exit For
-            gunwc2(cmd, banhao, nextlXxh(i), chejian, subcj, procXHs(i), nextChejianSx(i), nextChejianBZ(i))
+        For i As Integer = 0 To nextCjs.Length() - 1
+            If nextCjs(i) = "" Then Exit For
+            gunwc2(cmd, banhao, rollXhs(i), chejian, subcj, nextCjs(i), nextChejianSx(i), nextChejianBZ(i))
         Next
 
     End Sub
