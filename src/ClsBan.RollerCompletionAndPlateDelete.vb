@@ -460,12 +460,12 @@ Partial Public Class ClsBan
         Dim subLc() As gongxu = Nothing
         Dim lc() As gongxu = Nothing
         Dim nextSubCj As String
-        Dim maxXhs As Integer = 50
+        Const maxXhs As Integer = 50
         ' The outputs are redimensioned to 51 slots (0 to 50), which discards anything the caller
         ' passed in. Unused slots stay Nothing, which VB compares equal to "", so callers stop at
         ' the first empty entry.
-        ReDim nextChejian(50)
-        ReDim nextsubChejian(50)
+        ReDim nextChejian(maxXhs)
+        ReDim nextsubChejian(maxXhs)
 
         ' Numbers separated by semicolons are treated the same as numbers separated by commas.
         xhs = xhs.Replace(";", ",")
@@ -475,7 +475,7 @@ Partial Public Class ClsBan
         ReDim xh(maxXhs)
 
 
-        ReDim nextChejianSx(50)
+        ReDim nextChejianSx(maxXhs)
 
         For i = 0 To gw.gwcolle.Length - 1
             xhg = gw.gwcolle(i).xh
