@@ -11,21 +11,21 @@ Partial Public Class ClsBan
     Public Sub DeleteBan(ByVal cmd As SqlClient.SqlCommand, ByVal banhao As String)
         Dim get_delCb As String
         Dim get_delZb As String
-        Dim get_del1 As String
-        Dim get_del2 As String
-        Dim get_del3 As String
-        Dim get_del4 As String
+        Dim get_delBhb As String
+        Dim get_delJd As String
+        Dim get_delGw As String
+        Dim get_delJl As String
         Dim get_delLc As String
-        Dim get_delBg1 As String
-        Dim get_delBg3 As String
+        Dim get_delKtz As String
+        Dim get_delYpb As String
         Dim banhaoSql As String = EscapeSqlLiteral(banhao)
         ' Only product rows with State 0 or null are deleted; other rows keep this plate number.
         get_delCb = "delete from 生产_产品资料表 where (dbo.[生产_产品资料表].[State] =0 or dbo.[生产_产品资料表].[State] is null) and  版号='" & banhaoSql & "' "
         get_delZb = "delete from 生产_产品资料主表 where 版号='" & banhaoSql & "' "
-        get_del1 = "delete from 版号表 where 版号='" & banhaoSql & "' "
-        get_del2 = "delete from 生产_生产进度表 where 版号='" & banhaoSql & "' "
-        get_del3 = "delete from 生产_辊位置表 where 版号='" & banhaoSql & "' "
-        get_del4 = "delete from 生产_生产记录表 where 版号='" & banhaoSql & "' "
+        get_delBhb = "delete from 版号表 where 版号='" & banhaoSql & "' "
+        get_delJd = "delete from 生产_生产进度表 where 版号='" & banhaoSql & "' "
+        get_delGw = "delete from 生产_辊位置表 where 版号='" & banhaoSql & "' "
+        get_delJl = "delete from 生产_生产记录表 where 版号='" & banhaoSql & "' "
         get_delLc = "delete from 生产_流程 where 版号='" & banhaoSql & "'" '删除生产流程数据
 
         Dim strBandel As String = ""
@@ -71,69 +71,69 @@ Partial Public Class ClsBan
         End If
 
 
-        get_delBg1 = "delete from dbo.[生产_开停制] where 版号='" & banhaoSql & "' "
-        get_delBg3 = "delete from dbo.[预排版文件] where 版号='" & banhaoSql & "' "
+        get_delKtz = "delete from dbo.[生产_开停制] where 版号='" & banhaoSql & "' "
+        get_delYpb = "delete from dbo.[预排版文件] where 版号='" & banhaoSql & "' "
 
         g_Data.ExecuteNonQuery(cmd, get_delCb)
         g_Data.ExecuteNonQuery(cmd, get_delZb)
-        g_Data.ExecuteNonQuery(cmd, get_del1)
+        g_Data.ExecuteNonQuery(cmd, get_delBhb)
 
-        g_Data.ExecuteNonQuery(cmd, get_del2)
+        g_Data.ExecuteNonQuery(cmd, get_delJd)
 
-        g_Data.ExecuteNonQuery(cmd, get_del3)
-        g_Data.ExecuteNonQuery(cmd, get_del4)
+        g_Data.ExecuteNonQuery(cmd, get_delGw)
+        g_Data.ExecuteNonQuery(cmd, get_delJl)
         g_Data.ExecuteNonQuery(cmd, get_delLc)
 
-        g_Data.ExecuteNonQuery(cmd, get_delBg1)
-        g_Data.ExecuteNonQuery(cmd, get_delBg3)
+        g_Data.ExecuteNonQuery(cmd, get_delKtz)
+        g_Data.ExecuteNonQuery(cmd, get_delYpb)
 
 
-        Dim get_del10 As String
-        get_del10 = "delete from PRDIFA where IFA02 = '" & banhaoSql & "'"
-        g_Data.ExecuteNonQuery(cmd, get_del10)
+        Dim get_delPrd As String
+        get_delPrd = "delete from PRDIFA where IFA02 = '" & banhaoSql & "'"
+        g_Data.ExecuteNonQuery(cmd, get_delPrd)
 
-        get_del10 = "delete from PRDIFB where IFB02 = '" & banhaoSql & "'"
-        g_Data.ExecuteNonQuery(cmd, get_del10)
+        get_delPrd = "delete from PRDIFB where IFB02 = '" & banhaoSql & "'"
+        g_Data.ExecuteNonQuery(cmd, get_delPrd)
 
-        get_del10 = "delete from PRDIFC where IFC02 = '" & banhaoSql & "'"
-        g_Data.ExecuteNonQuery(cmd, get_del10)
+        get_delPrd = "delete from PRDIFC where IFC02 = '" & banhaoSql & "'"
+        g_Data.ExecuteNonQuery(cmd, get_delPrd)
 
-        get_del10 = "delete from PRDIFD where IFD02 = '" & banhaoSql & "'"
-        g_Data.ExecuteNonQuery(cmd, get_del10)
+        get_delPrd = "delete from PRDIFD where IFD02 = '" & banhaoSql & "'"
+        g_Data.ExecuteNonQuery(cmd, get_delPrd)
 
-        get_del10 = "delete from PRDIFE where IFE02 = '" & banhaoSql & "'"
-        g_Data.ExecuteNonQuery(cmd, get_del10)
+        get_delPrd = "delete from PRDIFE where IFE02 = '" & banhaoSql & "'"
+        g_Data.ExecuteNonQuery(cmd, get_delPrd)
 
-        get_del10 = "delete from PRDIFF where IFF02 = '" & banhaoSql & "'"
-        g_Data.ExecuteNonQuery(cmd, get_del10)
+        get_delPrd = "delete from PRDIFF where IFF02 = '" & banhaoSql & "'"
+        g_Data.ExecuteNonQuery(cmd, get_delPrd)
 
-        get_del10 = "delete from PRDIFG where IFG02 = '" & banhaoSql & "'"
-        g_Data.ExecuteNonQuery(cmd, get_del10)
+        get_delPrd = "delete from PRDIFG where IFG02 = '" & banhaoSql & "'"
+        g_Data.ExecuteNonQuery(cmd, get_delPrd)
 
-        get_del10 = "delete from PRDIFH where IFH02 = '" & banhaoSql & "'"
-        g_Data.ExecuteNonQuery(cmd, get_del10)
+        get_delPrd = "delete from PRDIFH where IFH02 = '" & banhaoSql & "'"
+        g_Data.ExecuteNonQuery(cmd, get_delPrd)
 
-        get_del10 = "delete from PRDIFI where IFI02 = '" & banhaoSql & "'"
-        g_Data.ExecuteNonQuery(cmd, get_del10)
+        get_delPrd = "delete from PRDIFI where IFI02 = '" & banhaoSql & "'"
+        g_Data.ExecuteNonQuery(cmd, get_delPrd)
 
-        get_del10 = "delete from PRDIFJ where IFJ02 = '" & banhaoSql & "'"
-        g_Data.ExecuteNonQuery(cmd, get_del10)
+        get_delPrd = "delete from PRDIFJ where IFJ02 = '" & banhaoSql & "'"
+        g_Data.ExecuteNonQuery(cmd, get_delPrd)
 
-        get_del10 = "delete from PRDIFK where IFK02 = '" & banhaoSql & "'"
-        g_Data.ExecuteNonQuery(cmd, get_del10)
+        get_delPrd = "delete from PRDIFK where IFK02 = '" & banhaoSql & "'"
+        g_Data.ExecuteNonQuery(cmd, get_delPrd)
 
-        get_del10 = "delete from PRDIFL where IFL02 = '" & banhaoSql & "'"
-        g_Data.ExecuteNonQuery(cmd, get_del10)
+        get_delPrd = "delete from PRDIFL where IFL02 = '" & banhaoSql & "'"
+        g_Data.ExecuteNonQuery(cmd, get_delPrd)
 
-        get_del10 = "delete from PRDIFM where IFM02 = '" & banhaoSql & "'"
-        g_Data.ExecuteNonQuery(cmd, get_del10)
+        get_delPrd = "delete from PRDIFM where IFM02 = '" & banhaoSql & "'"
+        g_Data.ExecuteNonQuery(cmd, get_delPrd)
 
-        get_del10 = "delete from PRDIFO where IFO02 = '" & banhaoSql & "'"
-        g_Data.ExecuteNonQuery(cmd, get_del10)
+        get_delPrd = "delete from PRDIFO where IFO02 = '" & banhaoSql & "'"
+        g_Data.ExecuteNonQuery(cmd, get_delPrd)
 
 
-        get_del10 = "delete from PRDIFR where IFR02 = '" & banhaoSql & "'"
-        g_Data.ExecuteNonQuery(cmd, get_del10)
+        get_delPrd = "delete from PRDIFR where IFR02 = '" & banhaoSql & "'"
+        g_Data.ExecuteNonQuery(cmd, get_delPrd)
 
     End Sub
     Public Function BanhaoIsExist(ByVal banhao As String) As Boolean
