@@ -399,22 +399,17 @@ Partial Public Class ClsBan
         Dim threemin As Decimal
         Dim threemax As Decimal
         Dim bchang As String
-        Dim zhchang As String
         Dim bchechang As String
-        Dim onedailiaochang As String
         Dim sqldailiaochang As String
 
         Dim cliaoname As String
 
-        Dim daziliaoqusname As Integer
         Dim twomatchzs As String
         Dim jiuliaobianhao As String
 
         Dim Jguan As String
         Dim Jfei As String
-        Dim onelunnum As Integer
         Dim twolunnum As Integer
-        Dim lunnum As Integer
         Dim onerownum As Integer
         Dim xuhaoList As String = ""
         ' xuhao is several position numbers joined by "','", e.g. "1','2','3". Each piece gets its
@@ -459,23 +454,17 @@ Partial Public Class ClsBan
         sqldailiaochang = sqldailiaochang + " A left join 参数表 C on C.参数名称='版长公差' left join 参数表 D on D.参数名称='旧料最多匹配个数'"
         rs1 = g_Data.GetDataTable(sqldailiaochang)
         bchang = 0
-        zhchang = 0
         bchechang = 0
-        onedailiaochang = 0
         twomatchzs = 1
         jiuliaobianhao = 0
-        onedailiaochang = 0
         ' The names do not follow the content here. jiuliaobianhao holds the length tolerance,
         ' twomatchzs holds the maximum number of candidates, and bchechang holds the plug outer
         ' diameter limit. These values are pasted straight into the next query.
         If rs1.Rows.Count > 0 Then
             bchang = rs1.Rows(0).Item("版长")
-            zhchang = rs1.Rows(0).Item("周长")
             bchechang = rs1.Rows(0).Item("堵孔外径")
-            onedailiaochang = rs1.Rows(0).Item("斜度")
             twomatchzs = rs1.Rows(0).Item("匹配个数")
             jiuliaobianhao = rs1.Rows(0).Item("版长公差")
-            onedailiaochang = rs1.Rows(0).Item("键宽")
         End If
         ' At most twomatchzs candidate stock rows are fetched. When that number is smaller than
         ' the count of open positions, some positions get no stock.
@@ -500,11 +489,8 @@ Partial Public Class ClsBan
                 Return str
             End If
         End If
-        daziliaoqusname = rs1.Compute("sum(支数)", "")
         onerownum = 0
         twolunnum = 0
-        lunnum = 0
-        onelunnum = 0
         sql = "select cCompName from sb_Company where sysCompID =1"
         cliaoname = g_Data.GetOneResult(sql)
         ' Positions are served in IFD03 order, and each one takes the closest candidate that still
