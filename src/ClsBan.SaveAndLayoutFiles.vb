@@ -411,7 +411,6 @@ Partial Public Class ClsBan
         Dim rowsSK, rowsBH As DataRow()
 
         GetUnitFile = ""
-        sql = ""
 
         sql = "select distinct IFL09 from PRDIFL where IFL02= '" & Replace(banhao, "'", "''") & "' and isnull(IFL18,0)=0"
         dtBH = g_Data.GetDataTable(sql)

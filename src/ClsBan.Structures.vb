@@ -94,7 +94,6 @@ Partial Public Class ClsBan
         Dim subRs As System.Data.DataRow()
         Dim subrs2 As System.Data.DataRow()
         Dim IFL09Unit As String = ""
-        sql = ""
         ' This list of IFL09 values drives the outer loop, so the names come out grouped by IFL09.
         ' Rows with a non-zero IFL18 are left out here; GetTSUnitFile reads the IFL18=1 rows
         ' instead.

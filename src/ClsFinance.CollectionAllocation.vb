@@ -282,8 +282,6 @@ Partial Public Class ClsFinance
             pzmc = "isnull(e.[" & g_CurrentCultureName & "],e.cText) "
             blmc = "isnull(f.[" & g_CurrentCultureName & "],f.类别名称) "
         End If
-        strSql = ""
-        strtj1 = ""
         sele = ""
         strtj = ""
         ' The range excludes stime and includes etime.

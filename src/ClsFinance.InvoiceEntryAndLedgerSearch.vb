@@ -143,7 +143,6 @@ Partial Public Class ClsFinance
             fldspbj = "isnull(p.[" & g_CurrentCultureName & "],p.cText) "
         End If
 
-        strSql = ""
         Dim strChaX As String = ""
         ' 1 filters on 登记日期, 2 on 输入日期, 3 on 审核时间. Any other value falls back to 输入日期. Each range
         ' excludes the start and includes the end.
