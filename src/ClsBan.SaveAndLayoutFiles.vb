@@ -237,13 +237,11 @@ Partial Public Class ClsBan
 
 
             strSql = "select * from 设置_铜厚度 where 版类='" & Replace(ban.banlei, "'", "''") & "'"
-            dtb = New DataTable
             dtb = g_Data.GetDataTable(cmd, strSql)
             ' When the plate class has no row, the 基本流程 row is used instead. If that row is also
             ' missing, both thicknesses stay 0.
             If dtb.Rows.Count <= 0 Then
                 strSql = "select * from 设置_铜厚度 where 版类='基本流程'"
-                dt2 = New DataTable
                 dt2 = g_Data.GetDataTable(cmd, strSql)
                 If dt2.Rows.Count > 0 Then
                     DianDuCha = Tools.GetNum(dt2.Rows(0).Item("铜厚度"))

@@ -284,7 +284,7 @@ Public Class ClsEqu
         g_Data.ExecuteNonQuery(cmd, strSql)
     End Sub
     Public Function BindDrp(ByVal mystr As String, ByVal drp As ComboBox) As Boolean
-        Dim dt As New DataTable
+        Dim dt As DataTable
         Try
             dt = g_Data.GetDataTable(mystr)
             ' The first column of the query becomes the displayed text, so mystr should select the

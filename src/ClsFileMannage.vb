@@ -26,7 +26,7 @@ Public Class ClsFileMannage
         Public bsRol As String    '报送单位权限
     End Structure
     Public Function AddFile(ByVal sf As SturctFile) As Integer
-        Dim sqlComm As New SqlCommand
+        Dim sqlComm As SqlCommand
         sqlComm = New SqlCommand("insert into 权限_文件管理表(文件类型,文件名称,文件内容,颁发日期,颁发部门,执行单位,抄送单位,报送单位,审批人,文件当前状态,文件后缀,用户名,起草人,审核人,批准人,终止日期)" &
                                   "values (@fileType,@fileName,@filecon,@filetime,@filedep,@zxdw,@csdw,@bsdw,@spr,@zt,@hz,@userName,@qcr,@shr,@pzr,@endTime)")
         Dim parFile As New SqlParameter("@fileType", SqlDbType.NVarChar, 50)
@@ -200,7 +200,7 @@ Public Class ClsFileMannage
         Public rol As String
     End Structure
     Public Function AddSum(ByVal ss As StructSum) As Integer
-        Dim sqlComm As New SqlCommand
+        Dim sqlComm As SqlCommand
         sqlComm = New SqlCommand("insert into 总结表(日期,类型,总结人编号,总结人,总结名称,总结内容,总结后缀,总结人级别)" &
                                   "values (@dtime,@sumType,@sumNumber,@sumName,@name,@sumCon,@sumHz,@sumjb)")
         Dim pardtime As New SqlParameter("@dtime", SqlDbType.NVarChar, 50)
