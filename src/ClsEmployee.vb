@@ -705,8 +705,6 @@ Public Class ClsEmployee
     ''' The argument is passed on as a department code, not a name.
     ''' </summary>
     Public Shared Function getEmployeeInforBychejianName(Optional ByVal chejianName As String = "") As ClsRenInformation()
-        Dim theEmployee As ClsEmployee
-        theEmployee = New ClsEmployee
         Dim dt As DataTable = ClsEmployee.getAllRenYuansByNum(chejianName)
 
         Dim oneArray As ArrayList = New ArrayList()

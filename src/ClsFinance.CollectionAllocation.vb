@@ -159,7 +159,6 @@ Partial Public Class ClsFinance
         Dim cQSClientDk As Decimal
         cQSClientDk = 0
         Dim dr() As DataRow
-        Dim tool As New Tools
         Dim strSql As String
         If dtBh2 IsNot Nothing Then
             If ywyCode = "" Then

@@ -295,7 +295,7 @@ Partial Public Class ClsFinance
         Dim strSql As String 'sdate 开始时间 edate 结束时间 
         Dim dt As DataTable
         Dim strChaX As String 'scb 市场部 bsc 办事处 ywy 业务员 khmc 客户名称
-        Dim fldbm, fldbsc, fldywy, fldwfs As String
+        Dim fldbm, fldbsc As String
 
         ' "合计" acts like an empty filter, so total rows never narrow the query.
         If Trim(scb) <> "" And Trim(scb) <> "合计" Then
@@ -319,13 +319,9 @@ Partial Public Class ClsFinance
         If g_CurrentCultureName = "zh-CN" Then
             fldbm = "e.cDeptName"
             fldbsc = "d.cDeptName"
-            fldywy = "f.cText"
-            fldwfs = "h.cText"
         Else
             fldbm = "isnull(e.[" & g_CurrentCultureName & "],e.cDeptName) "
             fldbsc = "isnull(d.[" & g_CurrentCultureName & "],d.cDeptName) "
-            fldywy = "isnull(f.[" & g_CurrentCultureName & "],f.cText) "
-            fldwfs = "isnull(h.[" & g_CurrentCultureName & "],h.cText) "
         End If
 
         ' This first holds the shared FROM and WHERE tail; the chosen select below wraps it.
