@@ -9,8 +9,7 @@ Public Class ClsEqu
     Dim strSql As String
     Public Function SearchBH(ByVal SearchName As String) As DataTable
         strSql = "SELECT 厂内编号 FROM 设备表 WHERE 设备名称 = '" & Replace(SearchName, "'", "''") & "'"
-        Dim dt As DataTable = g_Data.GetDataTable(strSql)
-        Return dt
+        Return g_Data.GetDataTable(strSql)
     End Function
     Public Function SearchCJWXWC(ByVal bumen As String) As DataTable
         strSql = " SELECT a.ID, a.设备名称, a.厂内编号, a.维修时间, a.维修内容, a.故障现象, a.故障原因, a.故障性质, f.cPerFeature2 AS 报障人," _
@@ -31,8 +30,7 @@ Public Class ClsEqu
         ' Lists tasks in one workshop whose 是否完成 is not '0' and whose 验收 is still '0'. In other
         ' words, these are work not yet accepted.
         strSql = strSql & " WHERE (验收 = '0') and (是否完成 <> '0') AND a.使用车间 = '" & Replace(bumen, "'", "''") & "'"
-        Dim dt As DataTable = g_Data.GetDataTable(strSql)
-        Return dt
+        Return g_Data.GetDataTable(strSql)
     End Function
     ''' <summary>
     ''' cmd is passed to ExecuteNonQuery, so the caller chooses the command the update runs on.
@@ -131,8 +129,7 @@ Public Class ClsEqu
         If cj <> "" Then
             strSql = strSql & " where 使用车间='" & Replace(cj, "'", "''") & "' "
         End If
-        Dim dt As DataTable = g_Data.GetDataTable(strSql)
-        Return dt
+        Return g_Data.GetDataTable(strSql)
     End Function
     Public Function SearchSB(ByVal SearchLX As String, ByVal SearchName As String, ByVal cj As String) As DataTable
         strSql = ""
@@ -165,8 +162,7 @@ Public Class ClsEqu
             End If
             strSql = "SELECT 设备名称, COUNT(*) AS 台数 FROM 设备表" & strSql & " GROUP BY 设备名称"
         End If
-        Dim dt As DataTable = g_Data.GetDataTable(strSql)
-        Return dt
+        Return g_Data.GetDataTable(strSql)
     End Function
     Public Function SearchSB(ByVal SearchLX As String, ByVal SearchName As String, ByVal atime As Date, ByVal btime As Date) As DataTable
         If SearchLX = "车间" Then
@@ -186,14 +182,12 @@ Public Class ClsEqu
             End If
         End If
 
-        Dim dt As DataTable = g_Data.GetDataTable(strSql)
-        Return dt
+        Return g_Data.GetDataTable(strSql)
     End Function
     Public Function SearchWX(ByVal wxtime As Date) As DataTable
         strSql = "SELECT ID, 设备名称, 使用车间, 厂内编号, 维修时间, 是否完成, 维修内容, 任务类型, 故障现象, 故障原因, 故障性质, 报障人,(select cPerFeature2 from sb_Person where cPerFeature1=人员编号) as 维修人, 任务安排人, 故障级别, 完成时间, 维修记录, 误期原因, 考核 FROM 维修" _
         & " WHERE (维修时间 BETWEEN '" & wxtime.Year & "-" & wxtime.Month & "-1' AND '" & wxtime.Year & "-" & wxtime.Month & "-" & Date.DaysInMonth(wxtime.Year, wxtime.Month) & "')"
-        Dim dt As DataTable = g_Data.GetDataTable(strSql)
-        Return dt
+        Return g_Data.GetDataTable(strSql)
     End Function
     Public Function SearchWX(ByVal awxtime As Date, ByVal bwxtime As Date) As DataTable
         strSql = " SELECT a.ID, a.设备名称, a.厂内编号,"
@@ -207,8 +201,7 @@ Public Class ClsEqu
         strSql = strSql & " (SELECT cPerFeature2 FROM sb_Person WHERE cPerFeature1 = a.任务安排人) AS 安排人, a.完成时间, a.维修记录, "
         strSql = strSql & " a.误期原因, a.考核   FROM dbo.维修 a LEFT OUTER JOIN dbo.sb_Person f ON a.报障人 = f.cPerFeature1"
         strSql = strSql & " WHERE (a.维修时间 BETWEEN ' " & awxtime & " ' AND '" & bwxtime & "')"
-        Dim dt As DataTable = g_Data.GetDataTable(strSql)
-        Return dt
+        Return g_Data.GetDataTable(strSql)
     End Function
     Public Function SearchWX(ByVal wxtime As Date, ByVal wc As String) As DataTable
         If wc = "全部" Then
@@ -219,8 +212,7 @@ Public Class ClsEqu
             strSql = " WHERE (维修时间 BETWEEN '" & wxtime.Year & "-" & wxtime.Month & "-1' AND '" & wxtime.Year & "-" & wxtime.Month & "-" & Date.DaysInMonth(wxtime.Year, wxtime.Month) & "') AND 是否完成 = '0'"
         End If
         strSql = "SELECT ID, 设备名称, 使用车间, 厂内编号, 维修时间, 是否完成, 维修内容, 任务类型, 故障现象, 故障原因, 故障性质, 报障人, ( select cPerFeature2 from sb_Person where cPerFeature1=人员编号) as 维修人, 任务安排人, 故障级别, 完成时间, 维修记录, 误期原因, 考核 FROM 维修" & strSql
-        Dim dt As DataTable = g_Data.GetDataTable(strSql)
-        Return dt
+        Return g_Data.GetDataTable(strSql)
     End Function
     Public Function SearchWX(ByVal awxtime As Date, ByVal bwxtime As Date, ByVal wc As String) As DataTable
         If wc = "全部" Then
@@ -231,8 +223,7 @@ Public Class ClsEqu
             strSql = " WHERE (维修时间 BETWEEN '" & awxtime & "' AND '" & bwxtime & "') AND 是否完成 = '0'"
         End If
         strSql = "SELECT ID, 设备名称, 使用车间, 厂内编号, 维修时间, 是否完成, 维修内容, 任务类型, 故障现象, 故障原因, 故障性质, 报障人,( select cPerFeature2 from sb_Person where cPerFeature1=人员编号) as 维修人, 任务安排人, 故障级别, 完成时间, 维修记录, 误期原因, 考核 FROM 维修" & strSql
-        Dim dt As DataTable = g_Data.GetDataTable(strSql)
-        Return dt
+        Return g_Data.GetDataTable(strSql)
     End Function
     Public Function SearchWX(ByVal awxtime As Date, ByVal bwxtime As Date, ByVal wc As String, ByVal cj As String) As DataTable
         strSql = "SELECT ID, 设备名称, 使用车间, 厂内编号, 维修时间, 是否完成, 维修内容, 任务类型, 故障现象, 故障原因, 故障性质, 报障人, (select cPerFeature2 from sb_Person where cPerFeature1=人员编号) as 维修人, 任务安排人, 故障级别, 完成时间, 维修记录, 误期原因, 考核 FROM 维修"
@@ -245,14 +236,12 @@ Public Class ClsEqu
         If cj <> "" Then
             strSql = strSql & " AND 使用车间 = '" & Replace(cj, "'", "''") & "'"
         End If
-        Dim dt As DataTable = g_Data.GetDataTable(strSql)
-        Return dt
+        Return g_Data.GetDataTable(strSql)
     End Function
     Public Function SearchWX() As DataTable
         ' Only tasks whose 是否完成 is '0' are returned.
         strSql = "SELECT ID, 设备名称, 使用车间, 厂内编号, 维修时间, 维修内容, 任务类型, 故障现象, 故障原因, 故障性质, 报障人, (select cPerFeature2 from sb_Person where cPerFeature1=人员编号) as 维修人, 任务安排人, 故障级别, 是否完成, 完成时间, 维修记录, 误期原因, 考核 FROM 维修 WHERE (是否完成 = '0')"
-        Dim dt As DataTable = g_Data.GetDataTable(strSql)
-        Return dt
+        Return g_Data.GetDataTable(strSql)
     End Function
     Public Sub AddWX(ByVal cmd As SqlClient.SqlCommand, ByVal AddWX As WX)
         Tools.InitcomposeStr()
