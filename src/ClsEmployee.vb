@@ -127,15 +127,13 @@ Public Class ClsEmployee
         Return DefInstance
     End Function
     Public Shared Function getAllRenYuansByNum(ByVal chejianNum As String) As DataTable
-        Dim theTable As DataTable
         Dim oneString As String
 
         ' Returns only people with 在职状态 = 1 and cPerFeature49 = 0, whose department is among those
         ' the function returns for this code.
         oneString = "SELECT cPerFeature1, cPerFeature2,cPerFeature13,cPerFeature16 as 学历,cPerFeature3 as 性别 ,cPerFeature26 as 在职状态,cPerFeature27,cPerFeature28,cPerFeature29 FROM sb_Person WHERE (cPerFeature28 IN (select [cDeptCode] from dbo.[TELLEVAN_fn_GetChildDepartments]('','" & SqlText(chejianNum) & "',1))) and cPerFeature49=0 and   cPerFeature26=1"
 
-        theTable = g_Data.GetDataTable(oneString)
-        Return theTable
+        Return g_Data.GetDataTable(oneString)
     End Function
 
     Public Shared Function getAllSubBumenByNum(ByVal chejianNum As String) As DataTable
@@ -160,7 +158,6 @@ Public Class ClsEmployee
     End Function
 
     Public Shared Function getAllBumenByNum(ByVal chejianNum As String) As DataTable
-        Dim theTable As DataTable
         Dim oneString As String
         Dim oneSubString As String
 
@@ -176,13 +173,10 @@ Public Class ClsEmployee
         ' Only direct children whose cFacode equals the given code are returned.
         oneString = (oneString & " FROM dbo.[sb_Department]  WHERE cFeetype <> 'LB0005' and cFacode = '" & SqlText(chejianNum) & "'")
 
-        theTable = g_Data.GetDataTable(oneString)
-
-        Return theTable
+        Return g_Data.GetDataTable(oneString)
     End Function
 
     Public Shared Function getAllBumenByNum_x(ByVal chejianNum As String) As DataTable
-        Dim theTable As DataTable
         Dim oneString As String
         Dim oneSubString As String
         ' The first UNION branch adds a placeholder row with cDeptCode 'x' and blank fields. UNION
@@ -198,13 +192,10 @@ Public Class ClsEmployee
 
         oneString = (oneString & " FROM dbo.[sb_Department]  WHERE cFacode = '" & SqlText(chejianNum) & "'")
 
-        theTable = g_Data.GetDataTable(oneString)
-
-        Return theTable
+        Return g_Data.GetDataTable(oneString)
     End Function
 
     Public Shared Function getAllBumenByNumWithNull(ByVal chejianNum As String) As DataTable
-        Dim theTable As DataTable
         Dim oneString As String
 
         ' A blank code/name row comes first in the SQL text so a list can offer an empty choice.
@@ -217,31 +208,25 @@ Public Class ClsEmployee
 
         oneString = (oneString & " from  dbo.[sb_Department] where cFeetype <> 'LB0005' and cFacode='" & SqlText(chejianNum) & "'")
 
-        theTable = g_Data.GetDataTable(oneString)
-
-        Return theTable
+        Return g_Data.GetDataTable(oneString)
     End Function
 
     Public Shared Function getTempUserToBumen(ByVal tempUserId As String) As DataTable
-        Dim theTable As DataTable
         ' Lists departments reachable through any of the user's roles and limits them to children
         ' of parent code '001'. The result is sorted by code, and LB0005 departments are left out.
         Dim theString As String = "select cDeptCode,cDeptName from sb_department where cFeetype <> 'LB0005' and cdeptcode in (select distinct cdeptcode from sa_roledept where sysroleid in(select sysroleid from sa_userRole where sysUserid = '" & (SqlText(tempUserId) & "'))")
         theString = theString & " and cdeptcode in (select cdeptcode from sb_department where cfacode='001') order by cDeptCode"
-        theTable = g_Data.GetDataTable(theString)
-        Return theTable
+        Return g_Data.GetDataTable(theString)
     End Function
 
 
     Public Shared Function getBumenByNum(ByVal chejianNum As String) As DataTable
-        Dim theTable As DataTable
         Dim oneString As String
 
         ' Every column is returned with cDeptName untranslated. An unknown or LB0005 code gives an
         ' empty table.
         oneString = "SELECT * FROM dbo.[sb_Department]  WHERE cDeptCode = '" & SqlText(chejianNum) & "' and cFeeType <>'LB0005'"
-        theTable = g_Data.GetDataTable(oneString)
-        Return theTable
+        Return g_Data.GetDataTable(oneString)
 
     End Function
     ''' <summary>
@@ -638,11 +623,8 @@ Public Class ClsEmployee
     ''' </summary>
     Public Shared Function getRenYuanAllInfoByNum(ByVal renyuanNum As String) As DataTable
         Dim theString As String
-        Dim theTable As DataTable
         theString = "select * from dbo.[sb_Person]  WHERE cPerFeature1 = '" & SqlText(renyuanNum) & "'"
-        theTable = g_Data.GetDataTable(theString)
-
-        Return theTable
+        Return g_Data.GetDataTable(theString)
     End Function
 
     ''' <summary>
@@ -665,19 +647,14 @@ Public Class ClsEmployee
     ''' Returns all customers whose 业务员id equals the given person number.
     ''' </summary>
     Public Shared Function getKehuInfoByNum(ByVal RenYuanNum As String) As DataTable
-        Dim theTable As DataTable
 
 
         Dim twoString As String
         twoString = "SELECT * FROM dbo.[权限_客户管理表]  WHERE 业务员id = '" & SqlText(RenYuanNum) & "'"
-        theTable = g_Data.GetDataTable(twoString)
-
-
-        Return theTable
+        Return g_Data.GetDataTable(twoString)
     End Function
     Public Shared Function getNormalTypeTableByType(ByVal type As String) As DataTable
         Dim theString As String
-        Dim theTable As DataTable
         theString = ("SELECT ID,cType,")
         theString = (theString & IIf(g_CurrentCultureName.ToLower = "zh-cn", "dbo.sb_NormalType.cText", "isnull([" & g_CurrentCultureName & "],dbo.sb_NormalType.cText)"))
         theString = (theString & " as cText,cCode,")
@@ -687,8 +664,7 @@ Public Class ClsEmployee
         ' For zhibanMode, only codes 0, 1 and 3 are returned.
         If type = "zhibanMode" Then theString = theString & " and (cCode='0' or cCode='1' or cCode='3')"
 
-        theTable = g_Data.GetDataTable(theString)
-        Return theTable
+        Return g_Data.GetDataTable(theString)
     End Function
 
     ''' <summary>
