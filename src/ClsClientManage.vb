@@ -268,14 +268,12 @@ Public Class ClsClientManage
     ''根据客户名称返回客户信息
     Public Function GetInfoByKH(ByVal KHMing As String) As DataTable
         Dim sql As String = "select * from 权限_客户管理表 where 客户名称=N'" & Replace(KHMing, "'", "''") & "'"
-        Dim tempTable As DataTable = g_Data.GetDataTable(sql)
-        Return tempTable
+        Return g_Data.GetDataTable(sql)
     End Function
     ''根据id返回客户信息
     Public Function GetInfoByID(ByVal KHMing As String) As DataTable
         Dim sql As String = "select * from 权限_客户管理表 where id='" & Replace(KHMing, "'", "''") & "'"
-        Dim tempTable As DataTable = g_Data.GetDataTable(sql)
-        Return tempTable
+        Return g_Data.GetDataTable(sql)
     End Function
 
 End Class
