@@ -362,28 +362,22 @@ Partial Public Class ClsBan
     End Function
 
     Public Shared Function getFangShi(ByVal fenlei As String, ByVal banlei As String, ByVal firststr As String) As String
-        Dim fangshi As String
         Dim sql As String
         sql = "select isnull(计算方式,1) as 计算方式 from 生产_版号规则 where 产品品种='" & fenlei & "' and 版辊类别='" & banlei & "' and 首字符='" & firststr & "'"
-        fangshi = g_Data.GetOneResult(sql)
-        Return fangshi
+        Return g_Data.GetOneResult(sql)
 
     End Function
 
     Public Shared Function getShengChan(ByVal fenlei As String, ByVal banlei As String, ByVal firststr As String) As String
-        Dim capacity As String
         Dim sql As String
         sql = "select 生产能力 from 生产_版号规则 where 产品品种='" & fenlei & "' and 版辊类别='" & banlei & "' and 首字符='" & firststr & "'"
-        capacity = g_Data.GetOneResult(sql)
-        Return capacity
+        Return g_Data.GetOneResult(sql)
     End Function
 
     Public Shared Function getYunShu(ByVal fenlei As String, ByVal banlei As String, ByVal firststr As String) As String
-        Dim capacity As String
         Dim sql As String
         sql = "select 运输时间 from 生产_版号规则 where 产品品种='" & fenlei & "' and 版辊类别='" & banlei & "' and 首字符='" & firststr & "'"
-        capacity = g_Data.GetOneResult(sql)
-        Return capacity
+        Return g_Data.GetOneResult(sql)
     End Function
 
 #End Region

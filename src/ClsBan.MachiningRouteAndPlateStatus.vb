@@ -383,10 +383,8 @@ Partial Public Class ClsBan
     End Sub
 
     Public Function GetInfoByKH(ByVal cmd As SqlCommand, ByVal KHMing As String) As DataTable
-        Dim dt As DataTable
         strSql = "select * from 权限_客户管理表 where 客户名称=N'" & Replace(KHMing, "'", "''") & "'"
-        dt = g_Data.GetDataTable(cmd, strSql)
-        Return dt
+        Return g_Data.GetDataTable(cmd, strSql)
     End Function
 
     ''' <summary>
