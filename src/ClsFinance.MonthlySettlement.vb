@@ -209,7 +209,6 @@ Partial Public Class ClsFinance
     End Function
 
     Public Function SearchMonth(ByVal year As String, ByVal month As String) As DataTable
-        Dim oDR1 As DataTable
         Dim sSql As String
 
         sSql = "SELECT B.cPerFeature2 as 业务员, C.[客户名称], cast(a.月初欠款 as nvarchar) as 月初欠款, cast(a.本月版费 as nvarchar) as 本月版费," & _
@@ -219,14 +218,11 @@ Partial Public Class ClsFinance
         sSql += " WHERE (DATEPART(year, a.结算日期) = '" & Replace(year, "'", "''") & "') AND" & _
                 " (DATEPART(month, a.结算日期) = '" & Replace(month, "'", "''") & "')"
 
-        oDR1 = g_Data.GetDataTable(sSql)
-
-        Return oDR1
+        Return g_Data.GetDataTable(sSql)
 
     End Function
 
     Public Function SearchMonth(ByVal atime As Date, ByVal btime As Date, ByVal khname As String, ByVal ywy As String) As DataTable
-        Dim oDR1 As DataTable
         Dim sSql As String
 
         sSql = "SELECT B.cPerFeature2 as 业务员, C.[客户名称],a.年初欠款, a.月初欠款,a.月初欠款人民币, a.本月版费, a.本月回款, a.优惠,a.减免, a.累计欠款,a.累计欠款人民币,a.本年版费累计,a.本年回款累计, a.结算日期 FROM 月结算 a"
@@ -236,23 +232,18 @@ Partial Public Class ClsFinance
                 " AND a.结算日期 <= '" & btime & "')"
 
 
-        oDR1 = g_Data.GetDataTable(sSql)
-
-        Return oDR1
+        Return g_Data.GetDataTable(sSql)
 
     End Function
 
     Public Function SearchMonth(ByVal khname As String) As DataTable
-        Dim oDR1 As DataTable
         Dim sSql As String
 
         sSql = "SELECT B.cPerFeature2 as 业务员, C.[客户名称], a.月初欠款, a.本月版费, a.本月回款, a.优惠, a.累计欠款, a.结算日期 FROM 月结算 a"
         sSql += " inner JOIN (select * from dbo.[sb_Person] ) B ON A.[业务员]=B.[cPerFeature1] " & _
                 " inner JOIN (select * from dbo.[权限_客户管理表] where 客户名称 like '%" & Replace(khname, "'", "''") & "%') C ON A.[客户名称]=C.[id] order by a.结算日期 desc"
 
-        oDR1 = g_Data.GetDataTable(sSql)
-
-        Return oDR1
+        Return g_Data.GetDataTable(sSql)
 
     End Function
 
