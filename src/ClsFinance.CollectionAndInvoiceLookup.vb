@@ -5,7 +5,6 @@ Partial Public Class ClsFinance
 
     Function Searchhk2(ByVal sdate As Date, ByVal edate As Date, ByVal scb As String, ByVal bsc As String, ByVal ywy As String, ByVal khmc As String, ByVal hkfs As String) As DataTable
         Dim strsql, strTmp As String
-        Dim dtTmp As DataTable
 
         If Trim(scb) <> "" And Trim(scb) <> "合计" Then
             strTmp = " " & " and a.办事处 in (select cDeptCode from sb_Department where cFaCode in (select cDeptCode from sb_Department where cDeptName like '%" & Replace(Trim(scb), "'", "''") & "%'))"
@@ -50,12 +49,10 @@ Partial Public Class ClsFinance
         Else
             strsql = strsql & strTmp & " and a.回款方式 like '%" & Replace(hkfs, "'", "''") & "%'"
         End If
-        dtTmp = g_Data.GetDataTable(strsql)
-        Return dtTmp
+        Return g_Data.GetDataTable(strsql)
     End Function
     Public Function Searchhk(ByVal sdate As Date, ByVal edate As Date, ByVal bl As String, ByVal bsc As String, ByVal ywy As String, ByVal khmc As String, ByVal hkfs As String) As DataTable
         Dim strsql As String
-        Dim dtTmp As DataTable
 
         Dim msBmc As String
         Dim msBanLei As String
@@ -95,8 +92,7 @@ Partial Public Class ClsFinance
         If Trim(khmc) <> "" Then
             strsql = strsql & " and a.客户名称 in(" & ToInList(Trim(khmc)) & ")"
         End If
-        dtTmp = g_Data.GetDataTable(strsql)
-        Return dtTmp
+        Return g_Data.GetDataTable(strsql)
     End Function
     Private Function ToInList(ByVal ids As String) As String
         Dim parts() As String = ids.Split(","c)
@@ -135,7 +131,6 @@ Partial Public Class ClsFinance
     End Sub
     Function SearchKHFP(ByVal banlei As String, ByVal BSC As String, ByVal YWY As String, ByVal KHname As String, ByVal banhao As String, ByVal atime As Date, ByVal btime As Date) As DataTable
         Dim strsql As String
-        Dim dtTmp As DataTable
 
         Dim msGYCL As String
         Dim msBMC As String
@@ -161,12 +156,10 @@ Partial Public Class ClsFinance
         If KHname <> "" Then strsql = strsql & " AND (a.客户名称 in(" & ToInList(KHname) & "))"
         If YWY <> "" Then strsql = strsql & " AND (a.业务员 = '" & Replace(YWY, "'", "''") & "')"
         strsql = strsql & " ORDER BY a.输入日期 "
-        dtTmp = g_Data.GetDataTable(strsql)
-        Return dtTmp
+        Return g_Data.GetDataTable(strsql)
     End Function
     Function Searchfp(ByVal bl As String, ByVal bsc As String, ByVal ywy As String, ByVal khmc As String, ByVal bh As String, ByVal kphao As String, ByVal kpdw As String, ByVal stime As Date, ByVal etime As Date) As DataTable
         Dim strsql As String
-        Dim dtTmp As DataTable
         Dim stmp As String
         Dim msBmc As String
 
@@ -209,12 +202,10 @@ Partial Public Class ClsFinance
         strsql = strsql & " left join sb_Person f on a.业务员=f.cPerFeature1 "
         strsql = strsql & " left join sb_Department g on a.办事处=g.cDeptCode and g.cfeetype<>'LB0005' "
 
-        dtTmp = g_Data.GetDataTable(strsql)
-        Return dtTmp
+        Return g_Data.GetDataTable(strsql)
     End Function
     Function Searchfp1(ByVal bl As String, ByVal bsc As String, ByVal ywy As String, ByVal khmc As String, ByVal bh As String, ByVal kphao As String, ByVal kpdw As String, ByVal stime As Date, ByVal etime As Date) As DataTable
         Dim strsql As String
-        Dim dtTmp As DataTable
         Dim msBmc As String
 
         If g_CurrentCultureName = "zh-CN" Then
@@ -248,8 +239,7 @@ Partial Public Class ClsFinance
             strsql = strsql & " and a.开票号码 like '%" & Replace(Trim(kphao), "'", "''") & "%'"
         End If
 
-        dtTmp = g_Data.GetDataTable(strsql)
-        Return dtTmp
+        Return g_Data.GetDataTable(strsql)
     End Function
     Function Searchfpmx(ByVal fph As String)
 
@@ -288,8 +278,7 @@ Partial Public Class ClsFinance
             strsql = strsql & " WHERE   d.开票号码='" & Replace(fph, "'", "''") & "' and g.cfeetype<>'lb0005' "
         End If
 
-        Dim dt As DataTable = g_Data.GetDataTable(strsql)
-        Return dt
+        Return g_Data.GetDataTable(strsql)
     End Function
     Function Searchfp(ByVal kph As String) As DataTable
         Dim strsql As String = "select a.* FROM 发票表 a"
@@ -297,20 +286,17 @@ Partial Public Class ClsFinance
             strsql = strsql & " where a.开票号码='" & Replace(kph, "'", "''") & "'"
         End If
 
-        Dim dt As DataTable = g_Data.GetDataTable(strsql)
-        Return dt
+        Return g_Data.GetDataTable(strsql)
     End Function
 
     Function Searchcw1(ByVal kph As String) As DataTable
         Dim strsql As String
-        Dim dtTmp As DataTable
         Dim kphSql As String = Replace(kph, "'", "''")
 
         strsql = cwTostr(False) & " where (a.[State] =0 or a.[State] is null) and  (a.发票号='" & kphSql & "' or a.发票号 like '" & kphSql & ",%' or " & _
         "a.发票号 like '%," & kphSql & ",%' or a.发票号 like '%," & kphSql & "')"
 
-        dtTmp = g_Data.GetDataTable(strsql)
-        Return dtTmp
+        Return g_Data.GetDataTable(strsql)
     End Function
 
     Function Searchcw3(ByVal tj As String) As DataTable
@@ -319,8 +305,7 @@ Partial Public Class ClsFinance
             strsql = cwTostr(False) & "  where (a.[State] =0 or a.[State] is null) and  " & tj
         End If
 
-        Dim dtTmp As DataTable = g_Data.GetDataTable(strsql)
-        Return dtTmp
+        Return g_Data.GetDataTable(strsql)
     End Function
 
     Sub updatafp(ByVal cmd As SqlClient.SqlCommand, ByVal tj As String)
@@ -401,7 +386,6 @@ Partial Public Class ClsFinance
 
         strsql = cwTostr(False) & " where (a.[State] =0 or a.[State] is null) and  a.版号 like '" & Replace(bh, "'", "''") & "%'"
 
-        Dim dtTmp As DataTable = g_Data.GetDataTable(strsql)
-        Return dtTmp
+        Return g_Data.GetDataTable(strsql)
     End Function
 End Class
