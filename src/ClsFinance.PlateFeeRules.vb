@@ -55,12 +55,10 @@ Partial Public Class ClsFinance
         Call DataBase.Tools.SetTxtValue("光雕加收", struBF.guangdiao)
         Call DataBase.Tools.SetTxtValue("改版加收", struBF.gaiban)
 
-        Dim result As Boolean
         Dim sqlText As String
         sqlText = DataBase.Tools.ComposetoStr("insert", "版费规则表", "")
 
-        result = g_Data.ExecuteNonQuery(sqlText)
-        Return result
+        Return g_Data.ExecuteNonQuery(sqlText)
     End Function
 
     Public Function UpdateBanFei(ByVal struBF As StruBanFei, ByVal cmd As SqlCommand) As Boolean
@@ -99,15 +97,12 @@ Partial Public Class ClsFinance
         Call DataBase.Tools.SetTxtValue("改版加收", struBF.gaiban)
 
         Dim sqlText As String
-        Dim result As Boolean
         sqlText = DataBase.Tools.ComposetoStr("update", "版费规则表", "ID= " & struBF.ID)
 
-        result = g_Data.ExecuteNonQuery(sqlText)
-        Return result
+        Return g_Data.ExecuteNonQuery(sqlText)
     End Function
 
     Public Function ListBanFeiByQuery(ByVal struBF As StruBanFei) As DataTable
-        Dim result As DataTable
         Dim sqlText As String
         If g_CurrentCultureName <> "zh-CN" Then
 
@@ -167,8 +162,7 @@ Partial Public Class ClsFinance
             sqlText = sqlText & " and 图案品种数='" & Replace(struBF.tapzs, "'", "''") & "'"
         End If
         sqlText = sqlText & " order by 版长下限,周长下限"
-        result = g_Data.GetDataTable(sqlText)
-        Return result
+        Return g_Data.GetDataTable(sqlText)
     End Function
 
     Public Sub Updaterktime(ByVal cmd As SqlCommand, ByVal banhao As String, ByVal rq As Date, ByVal KH As String)

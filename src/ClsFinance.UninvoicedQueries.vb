@@ -175,8 +175,7 @@ Partial Public Class ClsFinance
         Else
             sqlstr = sqlstr & " WHERE (a.[State] =0 or a.[State] is null) and  (a.发票号 IS NULL OR a.发票号='') AND (a.客户名称 in(" & ToSqlInList(KHname) & ")) ORDER BY a.输入日期 "
         End If
-        Dim sqldt As DataTable = g_Data.GetDataTable(sqlstr)
-        Return sqldt
+        Return g_Data.GetDataTable(sqlstr)
 
     End Function
 
@@ -185,8 +184,7 @@ Partial Public Class ClsFinance
         ' Single quotes are doubled so the name stays inside the literal. There is no ORDER BY, so
         ' row order is whatever the server returns.
         sqlstr = sqlstr & " WHERE (a.[State] =0 or a.[State] is null) and  (发票号 IS NULL OR 发票号='') AND (a.业务员 = '" & Replace(YWname, "'", "''") & "') "
-        Dim sqldt As DataTable = g_Data.GetDataTable(sqlstr)
-        Return sqldt
+        Return g_Data.GetDataTable(sqlstr)
 
     End Function
     Public Function SearchKHFP(ByVal KHname As String, ByVal YWY As String, ByVal atime As DateTime, ByVal btime As DateTime, Optional ByVal blnShow As Boolean = False, Optional ByVal zt As Boolean = False, Optional ByVal bfkp As Boolean = False) As DataTable
@@ -240,8 +238,7 @@ Partial Public Class ClsFinance
 
         End If
 
-        Dim sqldt As DataTable = g_Data.GetDataTable(sqlstr)
-        Return sqldt
+        Return g_Data.GetDataTable(sqlstr)
     End Function
     Public Function cwTostrNew_FP(Optional ByVal flag As Boolean = False) As String
         Dim c1, c4, c5, c6, c7, c8, c9, c10, c11 As String
@@ -406,8 +403,7 @@ Partial Public Class ClsFinance
             sqlstr = sqlstr & " ORDER BY a.登记日期 "
         End If
 
-        Dim sqldt As DataTable = g_Data.GetDataTable(sqlstr)
-        Return sqldt
+        Return g_Data.GetDataTable(sqlstr)
     End Function
 
     ''' <summary>
