@@ -281,8 +281,6 @@ Partial Public Class ClsBan
         Dim cjWcID As Decimal = g_Data.GetOneResult("select ident_current('生产_开停制')")
 
         Dim type As String = "2"
-        Dim begin As String = TZTime
-        Dim final As String = sysTime
         Dim selfdef As String = DateDiff(DateInterval.Minute, Convert.ToDateTime(TZTime), Convert.ToDateTime(sysTime)) / 60.0
 
         TELLEVAN.DataBase.Tools.InitcomposeStr()
@@ -292,8 +290,8 @@ Partial Public Class ClsBan
         TELLEVAN.DataBase.Tools.SetTxtValue("HPD05", xh)
         TELLEVAN.DataBase.Tools.SetValue("HPD06", fgbz)
         TELLEVAN.DataBase.Tools.SetTxtValue("HPD07", type)
-        TELLEVAN.DataBase.Tools.SetTxtValue("HPD08", begin)
-        TELLEVAN.DataBase.Tools.SetTxtValue("HPD09", final)
+        TELLEVAN.DataBase.Tools.SetTxtValue("HPD08", TZTime)
+        TELLEVAN.DataBase.Tools.SetTxtValue("HPD09", sysTime)
         TELLEVAN.DataBase.Tools.SetValue("HPD10", selfdef)
         strSql = TELLEVAN.DataBase.Tools.ComposetoStr("insert", "PRDHPD", "")
         g_Data.ExecuteNonQuery(cmd, strSql)

@@ -218,9 +218,9 @@ Partial Public Class ClsBan
 
     Public Overridable Function bhaorand(ByVal banlei As String, Optional ByVal pinzhong As String = "") As String
         Dim str As String = ""
-        Dim s_banlei As String = banlei '根据基本信息-版辊类别-首字符管理中的首字符对类别判定
+        '根据基本信息-版辊类别-首字符管理中的首字符对类别判定
         ' banlei is read as "category_firstchar"; the part after "_" is optional.
-        Dim b_s() As String = s_banlei.Split("_")
+        Dim b_s() As String = banlei.Split("_")
         Dim b_leibie As String = b_s(0)
         Dim b_shouzifu As String = ""
         If b_s.Length > 1 Then b_shouzifu = b_s(1)
@@ -297,7 +297,6 @@ Partial Public Class ClsBan
     ''' <param name="intLength">版号长度</param>
     ''' <returns>新的版号</returns>
     Public Shared Function creatNewNum_2(ByVal firstChar As String, ByVal intLength As Integer) As String
-        Dim newNum As String = ""
         Dim maxNum As String, maxNum_2 As String = ""
         Dim leng As Integer = firstChar.Length
         maxNum = getMaxBan(firstChar, intLength - leng)      '获取最大版号,
@@ -316,8 +315,7 @@ Partial Public Class ClsBan
         End If
         '防止从12跳到110
         maxNum = maxNum.PadLeft(intLength - leng, "0")
-        newNum = firstChar & maxNum
-        Return newNum
+        Return firstChar & maxNum
     End Function
 
     ''' <summary>
@@ -378,7 +376,6 @@ Partial Public Class ClsBan
     ''' 获取计划表中的版号的最大号
     ''' </summary>
     Public Function getBbh(ByVal guilei As String, ByVal yuanbanhao As String) As String
-        Dim maxbanhao As String
         Dim sql As String
         Dim banhaorow As DataRow
         Dim dt As DataTable
@@ -421,12 +418,11 @@ Partial Public Class ClsBan
                 End If
             End If
         Next
-        maxbanhao = CStr(maxnum)
-        Return maxbanhao
+        Return CStr(maxnum)
     End Function
     Public Function GetZhouqu(ByVal fl As String, ByVal banlei As String, ByVal guilei As String) As Decimal
-        Dim s_banlei As String = banlei '根据基本信息-版辊类别-首字符管理中的首字符对类别判定，总体基本信息版辊类别对应生产管理每日计划中得库房类别。同时也与打印校验管理中的类别相对应。
-        Dim b_s() As String = s_banlei.Split("_")
+        '根据基本信息-版辊类别-首字符管理中的首字符对类别判定，总体基本信息版辊类别对应生产管理每日计划中得库房类别。同时也与打印校验管理中的类别相对应。
+        Dim b_s() As String = banlei.Split("_")
         Dim b_leibie As String = b_s(0)
         Dim b_shouzifu As String = ""
         If b_s.Length > 1 Then b_shouzifu = b_s(1)
