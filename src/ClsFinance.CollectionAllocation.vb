@@ -85,8 +85,7 @@ Partial Public Class ClsFinance
         If khmc <> "" Then
             ' The customer name is replaced by an ID list from HD_fn_GetAllKHid_BySyscompid. That
             ' list is placed unquoted inside IN (...) below.
-            Dim strID As String = g_Data.GetOneResult(String.Format("select dbo.HD_fn_GetAllKHid_BySyscompid('{0}',0)", Replace(khmc, "'", "''")))
-            khmc = strID
+            khmc = g_Data.GetOneResult(String.Format("select dbo.HD_fn_GetAllKHid_BySyscompid('{0}',0)", Replace(khmc, "'", "''")))
         End If
         strSql = "SELECT cast(0 as bit) 选择,a.ID, a.客户名称 客户ID, b.客户名称, a.回款金额, a.剩余, a.剩余 可分配金额,f.cCode,a.回款方式 hkcode," & shkMode & " as 回款方式,回款日期,b.sysCompID FROM 回款表 a "
         strSql = strSql & " left join 权限_客户管理表 b on a.客户名称=b.id "

@@ -149,9 +149,7 @@ Partial Public Class ClsFinance
         Return Nothing
     End Function
     Public Function SearchBF(ByVal bhao As String) As Double
-        Dim bf As Double = 0
-
-        Return bf
+        Return 0
     End Function
     Public Function SearchBF(ByVal khname As String, ByVal ywy As String, ByVal atime As DateTime, ByVal btime As DateTime) As DataTable
         Dim strsql As String
