@@ -242,8 +242,7 @@ Partial Public Class ClsBan
                                " and A.状态 ='停制' " & _
                                "and isnull(B.停制标志,0)=1"
         Try
-            strSql = g_Data.GetOneResult(strSql)
-            If strSql = "1" Then
+            If g_Data.GetOneResult(strSql) = "1" Then
                 Return False    '不允许办理
             Else
                 Return True     '允许办理

@@ -11,15 +11,13 @@ Public Class ClsCommon
         Dim SqlStr As String
 
         SqlStr = "select getdate()"
-        SqlStr = g_Data.GetOneResult(SqlStr)
-        Return CDate(SqlStr)
+        Return CDate(g_Data.GetOneResult(SqlStr))
     End Function
 
     Public Shared Function getHistoryDBName(ByVal BanHao As String) As String
         Dim SqlStr As String
         SqlStr = "select dbo.HD_fn_GetDataBase('" & Replace(BanHao, "'", "''") & "')"
-        SqlStr = g_Data.GetOneResult(SqlStr)
-        Return SqlStr
+        Return g_Data.GetOneResult(SqlStr)
     End Function
     ''' <summary>
     ''' 返回数据库是否存在数据表

@@ -97,13 +97,12 @@ Partial Public Class ClsFinance
 
             '登记付款方式为账期6的,自动计算应回款时间
             strSql = "select 结算周期 from 财务表 where  版号='" + Replace(banhao, "'", "''") + "' and 结算方式='f6'"
-            ' strSql is reused here to hold the cycle value. It is empty when the plate has no
-            ' 'f6' row.
-            strSql = g_Data.GetOneResult(cmd, strSql)
-            If strSql <> "" Then
+            ' The cycle is empty when the plate has no 'f6' row.
+            Dim jiesuanZhouqi As String = g_Data.GetOneResult(cmd, strSql)
+            If jiesuanZhouqi <> "" Then
                 Dim dt1, dt2 As Date
                 dt1 = Convert.ToDateTime(fp.kprq)
-                dt2 = dt1.AddDays(Tools.GetNum(strSql))
+                dt2 = dt1.AddDays(Tools.GetNum(jiesuanZhouqi))
                 t2 = dt2.ToString("yyyy-MM-dd") + " 23:59:59"
                 Tools.SetTxtValue("应回款时间", t2)
             End If
