@@ -21,8 +21,8 @@ Partial Public Class ClsBan
     ''' </summary>
     Public Sub save(ByVal cmd As Data.SqlClient.SqlCommand, ByVal ban As struBan)
         Dim i As Integer
-        Dim ins2(), chcc2() As String
-        Dim xh2 As String, llcc2() As String
+        Dim llccArr(), chccArr() As String
+        Dim xh2 As String, xhArr() As String
         Dim dtb As DataTable, dt2 As DataTable
         Dim DianDuCha As Double '铜厚
         Dim CrJH As Double '铬厚
@@ -185,13 +185,13 @@ Partial Public Class ClsBan
         ' Sizes are paired with positions by index. The i-th 理论尺寸 and i-th 成活尺寸 go to the i-th 序号,
         ' with ";" counted as ",". So 成活尺寸 and 序号 need at least as many entries as 理论尺寸.
         If ban.lb = "修改" AndAlso (Tools.GetTxt(ban.llcc) <> "" And Tools.GetTxt(ban.chcc) <> "") Then
-            ins2 = ban.llcc.Split(","c)
-            chcc2 = ban.chcc.Split(","c)
+            llccArr = ban.llcc.Split(","c)
+            chccArr = ban.chcc.Split(","c)
             xh2 = ban.xh
             xh2 = xh2.Replace(";", ",")
-            llcc2 = xh2.Split(","c)
-            For i = 0 To ins2.Length - 1
-                strSql = "update 生产_辊位置表 set 理论尺寸='" & Tools.GetNum(ins2(i)) & "',成活尺寸='" & Tools.GetNum(chcc2(i)) & "' where 版号='" & Replace(ban.banhao, "'", "''") & "' and 序号='" & Replace(llcc2(i), "'", "''") & "'  "
+            xhArr = xh2.Split(","c)
+            For i = 0 To llccArr.Length - 1
+                strSql = "update 生产_辊位置表 set 理论尺寸='" & Tools.GetNum(llccArr(i)) & "',成活尺寸='" & Tools.GetNum(chccArr(i)) & "' where 版号='" & Replace(ban.banhao, "'", "''") & "' and 序号='" & Replace(xhArr(i), "'", "''") & "'  "
                 g_Data.ExecuteNonQuery(cmd, strSql)
             Next
         End If
