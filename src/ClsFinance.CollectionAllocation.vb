@@ -320,21 +320,21 @@ Partial Public Class ClsFinance
     Public Function Searchsz(ByVal pz As String, ByVal bl As String, ByVal bsc As String, ByVal ywy As String, ByVal khmc As String, ByVal stime As DateTime, ByVal etime As DateTime) As DataTable
         Dim strSql, strtj As String
         Dim dt As DataTable
-        Dim bscMc, khmcMc, pzmc, blmc As String
+        Dim bscMc, jgclMc, banleiMc, lbMc As String
         If g_CurrentCultureName = "zh-CN" Then
             bscMc = "e.cDeptName"
-            blmc = "f.类别名称"
-            pzmc = "g.类别名称"
-            khmcMc = "h.cText"
+            lbMc = "f.类别名称"
+            banleiMc = "g.类别名称"
+            jgclMc = "h.cText"
         Else
             bscMc = "isnull(e.[" & g_CurrentCultureName & "],e.cDeptName) "
-            blmc = "isnull(f.[" & g_CurrentCultureName & "],f.类别名称) "
-            pzmc = "isnull(g.[" & g_CurrentCultureName & "],g.类别名称) "
-            khmcMc = "isnull(h.[" & g_CurrentCultureName & "],h.cText) "
+            lbMc = "isnull(f.[" & g_CurrentCultureName & "],f.类别名称) "
+            banleiMc = "isnull(g.[" & g_CurrentCultureName & "],g.类别名称) "
+            jgclMc = "isnull(h.[" & g_CurrentCultureName & "],h.cText) "
         End If
         strtj = "(a.输入日期 > '" & stime & "' AND a.输入日期 <= '" & etime & "') AND a.死帐 = '1'"
         strSql = "SELECT c.客户名称, a.品名, a.版号, CONVERT(varchar(100), a.输入日期, 20) AS 输入日期, d.cPerFeature2 as 业务员, " & _
-                 bscMc & " as 办事处, a.总价, b.优惠金额, a.加工支数, a.版长, a.周长, " & blmc & " as 类别, " & pzmc & " as 版类, " & khmcMc & " as 加工材料, a.备注 FROM 财务表 a LEFT OUTER JOIN 优惠表 b ON a.版号 = b.版号 "
+                 bscMc & " as 办事处, a.总价, b.优惠金额, a.加工支数, a.版长, a.周长, " & lbMc & " as 类别, " & banleiMc & " as 版类, " & jgclMc & " as 加工材料, a.备注 FROM 财务表 a LEFT OUTER JOIN 优惠表 b ON a.版号 = b.版号 "
         strSql = strSql & " left join 权限_客户管理表 c on a.客户名称=c.id "
         strSql = strSql & " left join sb_Person d on a.业务员=d.cPerFeature1 "
         strSql = strSql & " left join sb_Department e on a.办事处=e.cDeptCode "
