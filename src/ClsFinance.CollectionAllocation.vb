@@ -38,11 +38,11 @@ Partial Public Class ClsFinance
         g_Data.ExecuteNonQuery(cmd, strSql)
     End Sub
     Public Sub updateDKYJ(ByVal cmd As SqlCommand, ByVal banhao As String, ByVal dzje As Decimal)
-        Dim dModify As String = ClsCommon.GetServerTime()
+        Dim serverTime As String = ClsCommon.GetServerTime()
         Tools.InitcomposeStr()
         Tools.SetTxtValue("办事处", dzje)
         ' The server time is used here, not the client clock.
-        Tools.SetTxtValue("到账日期", dModify)
+        Tools.SetTxtValue("到账日期", serverTime)
         ' The 期初欠款- prefix is stripped from banhao to get the 月结算 id.
         strSql = Tools.ComposetoStr("update", "月结算", "id = '" & Replace(Replace(banhao, "期初欠款-", ""), "'", "''") & "'")
         g_Data.ExecuteNonQuery(cmd, strSql)
@@ -116,26 +116,26 @@ Partial Public Class ClsFinance
         ' Only lines with 状态 0 whose invoice has both HZKPHM and OldKPHM null are included.
         strSql = "select a.ID,a.版号,a.发票ID,a.ID 发票明细ID,a.开票金额,a.到账金额,a.尾款 from dbo.发票明细表 a inner join dbo.发票表 b on a.发票ID=b.ID where a.状态=0 and b.HZKPHM is null and b.OldKPHM is null and a.版号='" & Replace(banhao, "'", "''") & "' and a.尾款<>0 order by a.id"
         dt = g_Data.GetDataTable(cmd, strSql)
-        Dim sumHJE As Decimal, DKJE As Decimal
-        DKJE = QSJinE
-        sumHJE = 0
+        Dim lineAmount As Decimal, remaining As Decimal
+        remaining = QSJinE
+        lineAmount = 0
         For i As Integer = 0 To dt.Rows.Count - 1 Step 1
-            If Tools.GetNum(DKJE) > Tools.GetNum(dt.Rows(i)("尾款")) Then
-                sumHJE = Tools.GetNum(dt.Rows(i)("尾款"))
+            If Tools.GetNum(remaining) > Tools.GetNum(dt.Rows(i)("尾款")) Then
+                lineAmount = Tools.GetNum(dt.Rows(i)("尾款"))
             Else
-                sumHJE = DKJE
+                lineAmount = remaining
             End If
-            DKJE = DKJE - sumHJE
-            If sumHJE <> 0 Then
+            remaining = remaining - lineAmount
+            If lineAmount <> 0 Then
                 strSql = "insert into dbo.发票签收明细表(版号,发票明细ID,开票金额,签收明细ID,到账金额,到账日期)" & _
                                     "select '" & Replace(banhao, "'", "''") & "'," & dt.Rows(i)("ID") & "," & _
-                                    dt.Rows(i)("开票金额") & ",ident_current('[dbzhiban].dbo.回款记录')," & sumHJE & ",'" & _
+                                    dt.Rows(i)("开票金额") & ",ident_current('[dbzhiban].dbo.回款记录')," & lineAmount & ",'" & _
                                     DZtime & "'"
                 g_Data.ExecuteNonQuery(cmd, strSql)
                 ' 尾款 is recomputed from 开票金额 rather than decremented, so it stays consistent with
                 ' the new 到账金额.
-                strSql = "update dbo.发票明细表 set 到账金额=isnull(到账金额,0)+" & sumHJE & _
-                                    ",尾款=开票金额-(isnull(到账金额,0)+" & sumHJE & _
+                strSql = "update dbo.发票明细表 set 到账金额=isnull(到账金额,0)+" & lineAmount & _
+                                    ",尾款=开票金额-(isnull(到账金额,0)+" & lineAmount & _
                                     "),最后修改日期=getdate() where ID=" & dt.Rows(i)("ID") & ""
                 g_Data.ExecuteNonQuery(cmd, strSql)
             End If
