@@ -389,7 +389,7 @@ Partial Public Class ClsBan
     ''' positions or no matching stock.
     ''' </summary>
     Public Function MatchJiuLiao(ByVal banhao As String, ByVal xuhao As String) As ArrayList
-        Dim str As ArrayList = New ArrayList
+        Dim sqlList As ArrayList = New ArrayList
         Dim sql As String
         Dim rs As DataTable
         Dim rs1 As DataTable
@@ -398,13 +398,13 @@ Partial Public Class ClsBan
         Dim threemin As Decimal
         Dim threemax As Decimal
         Dim bchang As String
-        Dim bchechang As String
+        Dim maxPlugDiameter As String
         Dim sqldailiaochang As String
 
-        Dim cliaoname As String
+        Dim compName As String
 
-        Dim twomatchzs As String
-        Dim jiuliaobianhao As String
+        Dim maxCandidates As String
+        Dim lengthTolerance As String
 
         Dim Jguan As String
         Dim Jfei As String
@@ -422,10 +422,10 @@ Partial Public Class ClsBan
         sql = "select IFD02 版号,IFD03 序号,B.版长,B.周长,B.旧料编号,B.iCK 仓库,B.iHW 货位,isnull(B.ID,0) ID from PRDIFD A left join HD_StoreServer.dbstore.dbo.旧料待使用表 B on A.IFD02=B.版号 and A.IFD03=B.序号 and isnull(B.bdel,0)=0 left join sb_Company C on B.公司=C.cCompName and C.sysCompID=1 where IFD02='" + Replace(banhao, "'", "''") + "' and IFD03 in('" + xuhaoList + "') and IFD16 in(1,2,3) order by IFD03"
         rs = g_Data.GetDataTable(sql)
         If rs Is Nothing Then
-            Return str
+            Return sqlList
         Else
             If rs.Rows.Count = 0 Then
-                Return str
+                Return sqlList
             End If
         End If
         sql = "select 参数 from 参数表 where 参数名称='旧料加工范围（钢管）'"
@@ -453,27 +453,25 @@ Partial Public Class ClsBan
         sqldailiaochang = sqldailiaochang + " A left join 参数表 C on C.参数名称='版长公差' left join 参数表 D on D.参数名称='旧料最多匹配个数'"
         rs1 = g_Data.GetDataTable(sqldailiaochang)
         bchang = 0
-        bchechang = 0
-        twomatchzs = 1
-        jiuliaobianhao = 0
-        ' The names do not follow the content here. jiuliaobianhao holds the length tolerance,
-        ' twomatchzs holds the maximum number of candidates, and bchechang holds the plug outer
-        ' diameter limit. These values are pasted straight into the next query.
+        maxPlugDiameter = 0
+        maxCandidates = 1
+        lengthTolerance = 0
+        ' These values are pasted straight into the next query.
         If rs1.Rows.Count > 0 Then
             bchang = rs1.Rows(0).Item("版长")
-            bchechang = rs1.Rows(0).Item("堵孔外径")
-            twomatchzs = rs1.Rows(0).Item("匹配个数")
-            jiuliaobianhao = rs1.Rows(0).Item("版长公差")
+            maxPlugDiameter = rs1.Rows(0).Item("堵孔外径")
+            maxCandidates = rs1.Rows(0).Item("匹配个数")
+            lengthTolerance = rs1.Rows(0).Item("版长公差")
         End If
-        ' At most twomatchzs candidate stock rows are fetched. When that number is smaller than
+        ' At most maxCandidates candidate stock rows are fetched. When that number is smaller than
         ' the count of open positions, some positions get no stock.
-        sql = "select top " & twomatchzs & " 材料编号,C.cText 材料名称,支数,版长,周长,直径,单价,D.cStorageName 仓库,E.cStorageName 货位,B.iCK,B.iHW,B.材料名称 CLMC from PRDIFJ A "
+        sql = "select top " & maxCandidates & " 材料编号,C.cText 材料名称,支数,版长,周长,直径,单价,D.cStorageName 仓库,E.cStorageName 货位,B.iCK,B.iHW,B.材料名称 CLMC from PRDIFJ A "
         ' Steel-tube stock (iGG=1) must have a diameter, rounded to 2 places, between the plate
         ' diameter plus twomin and plus twomax; other stock uses threemin/threemax. For example,
         ' plate diameter 100 with the default "0~1.5" accepts 100.00 to 101.50. Stock length must
         ' be at least the plate length and at most the tolerance longer: plate length 800 with
         ' tolerance 5 accepts 800 to 805.
-        sql = sql & " inner join HD_StoreServer.dbstore.dbo.旧料登记表 B on A.ifj02='" & Replace(banhao, "'", "''") & "' and ((isnull(iGG,0)=1 and round(ISNULL(直径,0),2)>=ISNULL(IFJ05,0)+(" & twomin & ") and round(ISNULL(直径,0),2)<=ISNULL(IFJ05,0)+(" & twomax & ")) or (isnull(iGG,0)=0 and round(ISNULL(直径,0),2)>=ISNULL(IFJ05,0)+(" & threemin & ") and round(ISNULL(直径,0),2)<=ISNULL(IFJ05,0)+(" & threemax & "))) and ( cast(B.堵孔外径 as float)<=" & bchechang & " and B.版长-" & bchang & "<=" & jiuliaobianhao & " and B.版长-" & bchang & ">=0 )"
+        sql = sql & " inner join HD_StoreServer.dbstore.dbo.旧料登记表 B on A.ifj02='" & Replace(banhao, "'", "''") & "' and ((isnull(iGG,0)=1 and round(ISNULL(直径,0),2)>=ISNULL(IFJ05,0)+(" & twomin & ") and round(ISNULL(直径,0),2)<=ISNULL(IFJ05,0)+(" & twomax & ")) or (isnull(iGG,0)=0 and round(ISNULL(直径,0),2)>=ISNULL(IFJ05,0)+(" & threemin & ") and round(ISNULL(直径,0),2)<=ISNULL(IFJ05,0)+(" & threemax & "))) and ( cast(B.堵孔外径 as float)<=" & maxPlugDiameter & " and B.版长-" & bchang & "<=" & lengthTolerance & " and B.版长-" & bchang & ">=0 )"
         sql = sql & " left join dbzhiban.dbo.sb_NormalType C on B.材料名称 = C.cCode and cType = 'CaiLiao' left join HD_StoreServer.dbstore.dbo.sb_Warehouse D on B.iCK = D.sysStorageID left join HD_StoreServer.dbstore.dbo.sb_Warehouse E on B.iHW = E.sysStorageID"
         sql = sql & " left join  PRDIFB F on F.IFB02=A.IFJ02  "
         sql = sql & " left join sb_CompInfo K on F.IFB03=K.CIN02  "
@@ -482,16 +480,16 @@ Partial Public Class ClsBan
         sql = sql & " where A.IFJ02 ='" & Replace(banhao, "'", "''") & "' and A.IFJ27<>1 and B.bDel=0 and B.材料名称=4 and B.支数>0  order by isnull(B.直径,0)-ISNULL(IFJ05,0) asc, B.版长-" & bchang & " asc"
         rs1 = g_Data.GetDataTable(sql)
         If rs1 Is Nothing Then
-            Return str
+            Return sqlList
         Else
             If rs1.Rows.Count = 0 Then
-                Return str
+                Return sqlList
             End If
         End If
         onerownum = 0
         twolunnum = 0
         sql = "select cCompName from sb_Company where sysCompID =1"
-        cliaoname = g_Data.GetOneResult(sql)
+        compName = g_Data.GetOneResult(sql)
         ' Positions are served in IFD03 order, and each one takes the closest candidate that still
         ' has pieces left.
         For twolunnum = 0 To rs.Rows.Count - 1
@@ -509,26 +507,26 @@ Partial Public Class ClsBan
                         TELLEVAN.DataBase.Tools.SetNumValue("金额", 1 * TELLEVAN.DataBase.Tools.GetNum(rs1.Rows(onerownum).Item("单价").ToString))
                         TELLEVAN.DataBase.Tools.SetNumValue("iCK", TELLEVAN.DataBase.Tools.GetNum(rs1.Rows(onerownum).Item("iCK").ToString))
                         TELLEVAN.DataBase.Tools.SetNumValue("iHW", TELLEVAN.DataBase.Tools.GetNum(rs1.Rows(onerownum).Item("iHW").ToString))
-                        TELLEVAN.DataBase.Tools.SetTxtValue("公司", cliaoname)
+                        TELLEVAN.DataBase.Tools.SetTxtValue("公司", compName)
                         TELLEVAN.DataBase.Tools.SetNumValue("bDel", 0)
                         TELLEVAN.DataBase.Tools.SetValue("匹配时间", "getdate()")
                         TELLEVAN.DataBase.Tools.SetValue("dModifyDate", "getdate()")
                         sql = TELLEVAN.DataBase.Tools.ComposetoStr("insert", "[dbstore].dbo.[旧料待使用表]", "")
-                        str.Add(sql)
+                        sqlList.Add(sql)
                         ' The local count is lowered as well, so a later position in this same
                         ' call cannot reserve more pieces of a row than the stock row holds.
                         rs1.Rows(onerownum).Item("支数") = Convert.ToInt16(rs1.Rows(onerownum).Item("支数")) - 1
                         ' This update matches on 材料编号, iCK and iHW together, the same fields
                         ' copied into the reservation.
                         sql = "update [dbstore].dbo.[旧料登记表] set 支数=支数-1,dModifyDate=getdate() where 材料编号='" & Replace(rs1.Rows(onerownum).Item("材料编号").ToString, "'", "''") & "' and iCK=" & rs1.Rows(onerownum).Item("iCK").ToString & " and iHW=" & rs1.Rows(onerownum).Item("iHW").ToString & ""
-                        str.Add(sql)
+                        sqlList.Add(sql)
                         ' Only one piece is reserved per position.
                         Exit For
                     End If
                 Next
             End If
         Next
-        Return str
+        Return sqlList
     End Function
 
 End Class
