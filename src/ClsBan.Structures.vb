@@ -89,8 +89,8 @@ Partial Public Class ClsBan
         Dim rs As System.Data.DataTable
         Dim rs2 As System.Data.DataTable
         Dim Rs3 As System.Data.DataTable
-        Dim lie1 As Integer
-        Dim lie2 As Integer
+        Dim i As Integer
+        Dim j As Integer
         Dim subRs As System.Data.DataRow()
         Dim subrs2 As System.Data.DataRow()
         Dim IFL09Unit As String = ""
@@ -115,26 +115,26 @@ Partial Public Class ClsBan
             IFL09Unit = banhao
         Else
 
-            For lie1 = 0 To rs3.Rows.Count - 1
-                subIFL09 = rs3.Rows(lie1).Item("IFL09").ToString
+            For i = 0 To rs3.Rows.Count - 1
+                subIFL09 = rs3.Rows(i).Item("IFL09").ToString
                 ' The '0' rows are dropped here, leaving only the H and B entries, in 顺序 order.
                 subRs = rs.Select("IFL09 = '" & subIFL09 & "' and IFL07 <> '0'", "顺序")
                 subrs2 = rs2.Select("IFL09 = '" & subIFL09 & "'")
                 If subRs.Length <> 0 Then
-                    For lie2 = 0 To subRs.Length - 1
+                    For j = 0 To subRs.Length - 1
                         ' The first name gets no leading comma. An empty IFL09 adds nothing
                         ' between the plate number and the suffix.
                         If IFL09Unit = "" Then
                             If subIFL09 = "" Then
-                                IFL09Unit = banhao & subRs(lie2).Item("IFL07")
+                                IFL09Unit = banhao & subRs(j).Item("IFL07")
                             Else
-                                IFL09Unit = banhao + subIFL09 & subRs(lie2).Item("IFL07")
+                                IFL09Unit = banhao + subIFL09 & subRs(j).Item("IFL07")
                             End If
                         Else
                             If subIFL09 = "" Then
-                                IFL09Unit = IFL09Unit + "," & banhao & subRs(lie2).Item("IFL07")
+                                IFL09Unit = IFL09Unit + "," & banhao & subRs(j).Item("IFL07")
                             Else
-                                IFL09Unit = IFL09Unit + "," & banhao & subIFL09 & subRs(lie2).Item("IFL07")
+                                IFL09Unit = IFL09Unit + "," & banhao & subIFL09 & subRs(j).Item("IFL07")
                             End If
 
                         End If
