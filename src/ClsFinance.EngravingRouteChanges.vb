@@ -11,7 +11,7 @@ Partial Public Class ClsFinance
   ''' returns.
   ''' </summary>
   Public Sub UpdateLiuCheng(ByVal op As Integer, ByVal bh As String, ByVal xh As String, ByVal dept As String, ByVal username As String, ByVal personCode As String, ByVal ip As String, ByVal cmd As SqlClient.SqlCommand)
-    Dim stra, strb, strc As String
+    Dim rollRoute, plateRoute, logText As String
     Dim st1, st2, st3, st4, st5, st6, st7, st8 As Integer
     ' Nothing becomes an empty string so each parameter carries a value. With xh empty, [序号]=@xh
     ' selects the same rows that serve as the version template.
@@ -42,11 +42,11 @@ Partial Public Class ClsFinance
     ' case when bh had no template rows to copy either. By then the inserts above have already
     ' run. A NULL 流程 value also fails CStr.
     strSql = "select [流程] from  [生产_流程] where (dbo.[生产_流程].[State] =0 or dbo.[生产_流程].[State] is null) and  [版号]=@bh and [序号]=@xh and ([车间] is null or [车间]='') and [类别]='辊流程'"
-    stra = CStr(g_Data.GetDataTable(cmd, strSql).Rows(0)(0))
+    rollRoute = CStr(g_Data.GetDataTable(cmd, strSql).Rows(0)(0))
 
     strSql = "select [流程] from  [生产_流程] where (dbo.[生产_流程].[State] =0 or dbo.[生产_流程].[State] is null) and  [版号]=@bh and [序号]=@xh and ([车间] is null or [车间]='') and [类别]='片流程'"
     ' Reads the plate route the same way, with the same failure cases.
-    strb = CStr(g_Data.GetDataTable(cmd, strSql).Rows(0)(0))
+    plateRoute = CStr(g_Data.GetDataTable(cmd, strSql).Rows(0)(0))
     ' Roll routes are handled first. The op values mean the same change here, in the plate block
     ' below and in the log text.
     Select Case op
@@ -129,18 +129,18 @@ Partial Public Class ClsFinance
         cmd.ExecuteNonQuery()
       Case 7
         '无雕刻改电雕
-        stra = stra.Replace("013,", ",").Replace("014,", "")
+        rollRoute = rollRoute.Replace("013,", ",").Replace("014,", "")
         ' The new code goes in front of the 镀铬 step, else in front of 凹样, else at the very
         ' start. Inserting at the comma that opens ",镀铬," keeps the delimiters intact:
         ' ",005,020,镀铬," becomes ",005,020,013,镀铬,". With neither step found, ",013" is prefixed
         ' and the string still starts with a comma.
-        st1 = stra.IndexOf(",镀铬,")
-        If st1 < 0 Then st1 = stra.IndexOf(",凹样,")
+        st1 = rollRoute.IndexOf(",镀铬,")
+        If st1 < 0 Then st1 = rollRoute.IndexOf(",凹样,")
         If st1 < 0 Then st1 = 0
-        stra = stra.Insert(st1, ",013")
+        rollRoute = rollRoute.Insert(st1, ",013")
         ' The rebuilt string is sent as @lc rather than being spliced into the SQL text.
         strSql = "update  [生产_流程] set [流程]=@lc where [版号]=@bh and [序号]=@xh and [类别]='辊流程' and ([车间] is null or [车间]='')"
-        cmd.Parameters("@lc").Value = stra
+        cmd.Parameters("@lc").Value = rollRoute
         cmd.CommandText = strSql
         cmd.ExecuteNonQuery()
         strSql = "delete  [生产_流程] where [版号]=@bh and [序号]=@xh and [类别]='辊流程' and [车间] in ('013','014')"
@@ -151,13 +151,13 @@ Partial Public Class ClsFinance
         cmd.ExecuteNonQuery()
       Case 8
         '无雕刻改光雕
-        stra = stra.Replace("013,", ",").Replace("014,", "")
-        st2 = stra.IndexOf(",镀铬,")
-        If st2 < 0 Then st2 = stra.IndexOf(",凹样,")
+        rollRoute = rollRoute.Replace("013,", ",").Replace("014,", "")
+        st2 = rollRoute.IndexOf(",镀铬,")
+        If st2 < 0 Then st2 = rollRoute.IndexOf(",凹样,")
         If st2 < 0 Then st2 = 0
-        stra = stra.Insert(st2, ",014")
+        rollRoute = rollRoute.Insert(st2, ",014")
         strSql = "update  [生产_流程] set [流程]=@lc where [版号]=@bh and [序号]=@xh and [类别]='辊流程' and ([车间] is null or [车间]='')"
-        cmd.Parameters("@lc").Value = stra
+        cmd.Parameters("@lc").Value = rollRoute
         cmd.CommandText = strSql
         cmd.ExecuteNonQuery()
         strSql = "delete  [生产_流程] where [版号]=@bh and [序号]=@xh and [类别]='辊流程' and [车间] in ('013','014')"
@@ -168,13 +168,13 @@ Partial Public Class ClsFinance
         cmd.ExecuteNonQuery()
       Case 9
         '无雕刻改光电合雕
-        stra = stra.Replace("013,", ",").Replace("014,", "")
-        st3 = stra.IndexOf(",镀铬,")
-        If st3 < 0 Then st3 = stra.IndexOf(",凹样,")
+        rollRoute = rollRoute.Replace("013,", ",").Replace("014,", "")
+        st3 = rollRoute.IndexOf(",镀铬,")
+        If st3 < 0 Then st3 = rollRoute.IndexOf(",凹样,")
         If st3 < 0 Then st3 = 0
-        stra = stra.Insert(st3, ",014,013")
+        rollRoute = rollRoute.Insert(st3, ",014,013")
         strSql = "update  [生产_流程] set [流程]=@lc where [版号]=@bh and [序号]=@xh and [类别]='辊流程' and ([车间] is null or [车间]='')"
-        cmd.Parameters("@lc").Value = stra
+        cmd.Parameters("@lc").Value = rollRoute
         cmd.CommandText = strSql
         cmd.ExecuteNonQuery()
         strSql = "delete  [生产_流程] where [版号]=@bh and [序号]=@xh and [类别]='辊流程' and [车间] in ('013','014')"
@@ -236,13 +236,13 @@ Partial Public Class ClsFinance
         cmd.ExecuteNonQuery()
       Case 16
         '无雕刻改电光合雕
-        stra = stra.Replace("013,", ",").Replace("014,", "")
-        st4 = stra.IndexOf(",镀铬,")
-        If st4 < 0 Then st4 = stra.IndexOf(",凹样,")
+        rollRoute = rollRoute.Replace("013,", ",").Replace("014,", "")
+        st4 = rollRoute.IndexOf(",镀铬,")
+        If st4 < 0 Then st4 = rollRoute.IndexOf(",凹样,")
         If st4 < 0 Then st4 = 0
-        stra = stra.Insert(st4, ",013,014")
+        rollRoute = rollRoute.Insert(st4, ",013,014")
         strSql = "update  [生产_流程] set [流程]=@lc where [版号]=@bh and [序号]=@xh and [类别]='辊流程' and ([车间] is null or [车间]='')"
-        cmd.Parameters("@lc").Value = stra
+        cmd.Parameters("@lc").Value = rollRoute
         cmd.CommandText = strSql
         cmd.ExecuteNonQuery()
         strSql = "delete  [生产_流程] where [版号]=@bh and [序号]=@xh and [类别]='辊流程' and [车间] in ('013','014')"
@@ -352,13 +352,13 @@ Partial Public Class ClsFinance
         cmd.CommandText = strSql
         cmd.ExecuteNonQuery()
       Case 7
-        strb = strb.Replace("013,", ",").Replace("014,", "")
-        st5 = strb.IndexOf(",镀铬,")
-        If st5 < 0 Then st5 = strb.IndexOf(",凹样,")
+        plateRoute = plateRoute.Replace("013,", ",").Replace("014,", "")
+        st5 = plateRoute.IndexOf(",镀铬,")
+        If st5 < 0 Then st5 = plateRoute.IndexOf(",凹样,")
         If st5 < 0 Then st5 = 0
-        strb = strb.Insert(st5, ",013")
+        plateRoute = plateRoute.Insert(st5, ",013")
         strSql = "update  [生产_流程] set [流程]=@lc where [版号]=@bh and [序号]=@xh and [类别]='片流程' and ([车间] is null or [车间]='')"
-        cmd.Parameters("@lc").Value = strb
+        cmd.Parameters("@lc").Value = plateRoute
         cmd.CommandText = strSql
         cmd.ExecuteNonQuery()
 
@@ -369,12 +369,12 @@ Partial Public Class ClsFinance
         cmd.CommandText = strSql
         cmd.ExecuteNonQuery()
       Case 8
-        st6 = strb.IndexOf(",镀铬,")
-        If st6 < 0 Then st6 = strb.IndexOf(",凹样,")
+        st6 = plateRoute.IndexOf(",镀铬,")
+        If st6 < 0 Then st6 = plateRoute.IndexOf(",凹样,")
         If st6 < 0 Then st6 = 0
-        strb = strb.Insert(st6, ",014")
+        plateRoute = plateRoute.Insert(st6, ",014")
         strSql = "update  [生产_流程] set [流程]=@lc where [版号]=@bh and [序号]=@xh and [类别]='片流程' and ([车间] is null or [车间]='')"
-        cmd.Parameters("@lc").Value = strb
+        cmd.Parameters("@lc").Value = plateRoute
         cmd.CommandText = strSql
         cmd.ExecuteNonQuery()
         strSql = "delete  [生产_流程] where [版号]=@bh and [序号]=@xh and [类别]='片流程' and [车间] in ('013','014')"
@@ -384,12 +384,12 @@ Partial Public Class ClsFinance
         cmd.CommandText = strSql
         cmd.ExecuteNonQuery()
       Case 9
-        st7 = strb.IndexOf(",镀铬,")
-        If st7 < 0 Then st7 = strb.IndexOf(",凹样,")
+        st7 = plateRoute.IndexOf(",镀铬,")
+        If st7 < 0 Then st7 = plateRoute.IndexOf(",凹样,")
         If st7 < 0 Then st7 = 0
-        strb = strb.Insert(st7, ",014,013")
+        plateRoute = plateRoute.Insert(st7, ",014,013")
         strSql = "update  [生产_流程] set [流程]=@lc where [版号]=@bh and [序号]=@xh and [类别]='片流程' and ([车间] is null or [车间]='')"
-        cmd.Parameters("@lc").Value = strb
+        cmd.Parameters("@lc").Value = plateRoute
         cmd.CommandText = strSql
         cmd.ExecuteNonQuery()
         strSql = "delete  [生产_流程] where [版号]=@bh and [序号]=@xh and [类别]='片流程' and [车间] in ('013','014')"
@@ -451,13 +451,13 @@ Partial Public Class ClsFinance
         cmd.ExecuteNonQuery()
       Case 16
         '无雕刻改电光合雕
-        strb = strb.Replace("013,", ",").Replace("014,", "")
-        st8 = strb.IndexOf(",镀铬,")
-        If st8 < 0 Then st8 = strb.IndexOf(",凹样,")
+        plateRoute = plateRoute.Replace("013,", ",").Replace("014,", "")
+        st8 = plateRoute.IndexOf(",镀铬,")
+        If st8 < 0 Then st8 = plateRoute.IndexOf(",凹样,")
         If st8 < 0 Then st8 = 0
-        strb = strb.Insert(st8, ",013,014")
+        plateRoute = plateRoute.Insert(st8, ",013,014")
         strSql = "update  [生产_流程] set [流程]=@lc where [版号]=@bh and [序号]=@xh and [类别]='片流程' and ([车间] is null or [车间]='')"
-        cmd.Parameters("@lc").Value = strb
+        cmd.Parameters("@lc").Value = plateRoute
         cmd.CommandText = strSql
         cmd.ExecuteNonQuery()
         strSql = "delete  [生产_流程] where [版号]=@bh and [序号]=@xh and [类别]='片流程' and [车间] in ('013','014')"
@@ -506,58 +506,58 @@ Partial Public Class ClsFinance
 
     '添加日志------------------------------------------------------------
 
-    strc = ""
+    logText = ""
     Select Case op
       Case 1
-        strc = "电雕改光雕"
+        logText = "电雕改光雕"
       Case 2
-        strc = "光雕改电雕"
+        logText = "光雕改电雕"
       Case 3
-        strc = "电雕改光电合雕"
+        logText = "电雕改光电合雕"
       Case 4
-        strc = "光雕改光电合雕"
+        logText = "光雕改光电合雕"
       Case 5
-        strc = "光电合雕改电雕"
+        logText = "光电合雕改电雕"
       Case 6
-        strc = "光电合雕改光雕"
+        logText = "光电合雕改光雕"
       Case 7
-        strc = "无雕刻改电雕"
+        logText = "无雕刻改电雕"
       Case 8
-        strc = "无雕刻改光雕"
+        logText = "无雕刻改光雕"
       Case 9
-        strc = "无雕刻改光电合雕"
+        logText = "无雕刻改光电合雕"
       Case 10
-        strc = "电雕改无雕刻"
+        logText = "电雕改无雕刻"
       Case 11
-        strc = "光雕改无雕刻"
+        logText = "光雕改无雕刻"
       Case 12
-        strc = "光电合雕改无雕刻"
+        logText = "光电合雕改无雕刻"
       Case 13
-        strc = "电雕改电光合雕"
+        logText = "电雕改电光合雕"
       Case 14
-        strc = "光雕改电光合雕"
+        logText = "光雕改电光合雕"
       Case 15
-        strc = "光电合雕该电光合雕"
+        logText = "光电合雕该电光合雕"
       Case 16
-        strc = "无雕刻改电光合雕"
+        logText = "无雕刻改电光合雕"
       Case 17
-        strc = "电光合掉改电雕"
+        logText = "电光合掉改电雕"
       Case 18
-        strc = "电光合雕改光雕"
+        logText = "电光合雕改光雕"
       Case 19
-        strc = "电光合雕改光电合雕"
+        logText = "电光合雕改光电合雕"
       Case 20
-        strc = "电光合雕改无雕刻"
+        logText = "电光合雕改无雕刻"
     End Select
     ' The log text is the fixed prefix, then bh, xh and the change name. For op 1 with bh "A1"
     ' and xh "2" it reads "工艺审核中修改流程,版号A1序号2电雕改光雕". A Nothing bh or xh concatenates as empty
     ' text.
-    strc = "工艺审核中修改流程,版号" & bh & "序号" & xh & strc
+    logText = "工艺审核中修改流程,版号" & bh & "序号" & xh & logText
     ' [人员] is always written as an empty string. The staff number goes to [人员编号].
     strSql = "insert into  [日志表]([日期],[部门],[人员],[人员编号],[日志],[ip地址]) values(getdate(),@dept,'',@personCode,@rz,@ip)"
     cmd.Parameters.AddWithValue("@dept", If(dept, String.Empty))
     cmd.Parameters.AddWithValue("@personCode", If(personCode, String.Empty))
-    cmd.Parameters.AddWithValue("@rz", strc)
+    cmd.Parameters.AddWithValue("@rz", logText)
     cmd.Parameters.AddWithValue("@ip", If(ip, String.Empty))
     cmd.CommandText = strSql
     cmd.ExecuteNonQuery()
