@@ -29,54 +29,54 @@ Partial Public Class ClsFinance
     ''' flag chooses between the two column lists.
     ''' </summary>
     Public Function cwTostr(Optional ByVal flag As Boolean = False) As String
-        Dim c1, c4, c5, c6, c7, c8, c9, c10 As String
+        Dim lbMc, banleiMc, jgclMc, bscMc, dzfsMc, scbMc, shMc, szMc As String
         If g_CurrentCultureName = "zh-CN" Then
-            c1 = "c.类别名称"
-            c4 = "d.类别名称"
-            c5 = "e.cText"
-            c6 = "g.cDeptName"
-            c7 = "h.cText"
-            c8 = "i.cDeptName"
-            c9 = "l.cText"
-            c10 = "k.cText"
+            lbMc = "c.类别名称"
+            banleiMc = "d.类别名称"
+            jgclMc = "e.cText"
+            bscMc = "g.cDeptName"
+            dzfsMc = "h.cText"
+            scbMc = "i.cDeptName"
+            shMc = "l.cText"
+            szMc = "k.cText"
 
         Else
             ' For any culture other than zh-CN, the column named after the culture is read, with
             ' the Chinese column as the fallback when it is NULL. For en-US this gives
             ' isnull(c.[en-US],c.类别名称).
-            c1 = "isnull(c.[" & g_CurrentCultureName & "],c.类别名称) "
-            c4 = "isnull(d.[" & g_CurrentCultureName & "],d.类别名称) "
-            c5 = "isnull(e.[" & g_CurrentCultureName & "],e.cText) "
-            c6 = "isnull(g.[" & g_CurrentCultureName & "],g.cDeptName) "
-            c7 = "isnull(h.[" & g_CurrentCultureName & "],h.cText) "
-            c8 = "isnull(i.[" & g_CurrentCultureName & "],i.cDeptName) "
-            c9 = "isnull(l.[" & g_CurrentCultureName & "],l.cText) "
-            c10 = "isnull(k.[" & g_CurrentCultureName & "],k.cText) "
+            lbMc = "isnull(c.[" & g_CurrentCultureName & "],c.类别名称) "
+            banleiMc = "isnull(d.[" & g_CurrentCultureName & "],d.类别名称) "
+            jgclMc = "isnull(e.[" & g_CurrentCultureName & "],e.cText) "
+            bscMc = "isnull(g.[" & g_CurrentCultureName & "],g.cDeptName) "
+            dzfsMc = "isnull(h.[" & g_CurrentCultureName & "],h.cText) "
+            scbMc = "isnull(i.[" & g_CurrentCultureName & "],i.cDeptName) "
+            shMc = "isnull(l.[" & g_CurrentCultureName & "],l.cText) "
+            szMc = "isnull(k.[" & g_CurrentCultureName & "],k.cText) "
         End If
         Dim retstr As String
 
         If Not flag Then
             retstr = "SELECT a.版号,a.输入日期,b.客户名称,a.品名,isnull(a.加工支数,0) as 加工支数,a.版长,a.周长,z.颜色," _
-            & c1 & " as 类别," _
-            & c4 & " as 版类," _
-            & c5 & " as 加工材料,isnull(a.总价,0) as 总价,isnull(a.优惠,0) as 优惠,isnull(a.cJMTotal,0) as 减免,a.备注,f.cPerFeature2 as 业务员," _
-            & c6 & " as 办事处,a.发版号,a.议定价,a.保价金额,a.运费,a.发票号,a.付款,a.到帐,a.合同号,a.登记日期," _
-            & c9 & " as 审核,isnull(a.付款金额,0) as 付款金额,a.付款日期,a.付款方式,isnull(a.到帐金额,0) as 到帐金额,a.到帐日期," _
-            & c7 & " as 到帐方式,a.印刷品种,a.客户级别,isnull(a.尾款,0) as 尾款,a.申免批准理由," _
-            & c10 & " as 死帐,a.ID,a.入库时间,a.发版单打印," _
-            & c8 & " as 市场部,a.开票金额,a.死帐审核,a.计算类别,a.计算单价,a.审核时间,a.激光支数,a.自带料支数," _
+            & lbMc & " as 类别," _
+            & banleiMc & " as 版类," _
+            & jgclMc & " as 加工材料,isnull(a.总价,0) as 总价,isnull(a.优惠,0) as 优惠,isnull(a.cJMTotal,0) as 减免,a.备注,f.cPerFeature2 as 业务员," _
+            & bscMc & " as 办事处,a.发版号,a.议定价,a.保价金额,a.运费,a.发票号,a.付款,a.到帐,a.合同号,a.登记日期," _
+            & shMc & " as 审核,isnull(a.付款金额,0) as 付款金额,a.付款日期,a.付款方式,isnull(a.到帐金额,0) as 到帐金额,a.到帐日期," _
+            & dzfsMc & " as 到帐方式,a.印刷品种,a.客户级别,isnull(a.尾款,0) as 尾款,a.申免批准理由," _
+            & szMc & " as 死帐,a.ID,a.入库时间,a.发版单打印," _
+            & scbMc & " as 市场部,a.开票金额,a.死帐审核,a.计算类别,a.计算单价,a.审核时间,a.激光支数,a.自带料支数," _
             & "isnull(a.结算方式,'') 结算方式编号," _
             & "isnull((select [cText] from [sb_NormalType] where cType='PayCyc' and [cCode]=isnull(a.[结算方式],'')),'') 结算方式 " _
             & "FROM 财务表 a "
         Else
             retstr = "SELECT a.版号,a.输入日期,b.客户名称,a.品名,isnull(a.加工支数,0) as 加工支数,a.版长,a.周长,z.颜色," _
-            & c1 & " as 类别," _
-            & c4 & " as 版类,'优惠查询' as [加工材料],0 as [总价], isnull(j.优惠金额,0) as 优惠金额,isnull(m.减免金额,0) as 减免金额,a.备注,f.cPerFeature2 as 业务员," _
-            & c6 & " as 办事处,a.发版号,a.议定价,a.保价金额,a.运费,a.发票号,a.付款,a.到帐,a.合同号,a.登记日期," _
-            & c9 & " as 审核,isnull(a.付款金额,0) as 付款金额,a.付款日期,a.付款方式,isnull(a.到帐金额,0) as 到帐金额,a.到帐日期," _
-            & c7 & " as 到帐方式,a.印刷品种,a.客户级别,isnull(a.尾款,0) as 尾款,a.申免批准理由," _
-            & c10 & " as 死帐,a.ID,a.入库时间,a.发版单打印," _
-            & c8 & " as 市场部,a.开票金额,a.死帐审核,a.计算类别,a.计算单价,a.审核时间,a.激光支数,a.自带料支数 " _
+            & lbMc & " as 类别," _
+            & banleiMc & " as 版类,'优惠查询' as [加工材料],0 as [总价], isnull(j.优惠金额,0) as 优惠金额,isnull(m.减免金额,0) as 减免金额,a.备注,f.cPerFeature2 as 业务员," _
+            & bscMc & " as 办事处,a.发版号,a.议定价,a.保价金额,a.运费,a.发票号,a.付款,a.到帐,a.合同号,a.登记日期," _
+            & shMc & " as 审核,isnull(a.付款金额,0) as 付款金额,a.付款日期,a.付款方式,isnull(a.到帐金额,0) as 到帐金额,a.到帐日期," _
+            & dzfsMc & " as 到帐方式,a.印刷品种,a.客户级别,isnull(a.尾款,0) as 尾款,a.申免批准理由," _
+            & szMc & " as 死帐,a.ID,a.入库时间,a.发版单打印," _
+            & scbMc & " as 市场部,a.开票金额,a.死帐审核,a.计算类别,a.计算单价,a.审核时间,a.激光支数,a.自带料支数 " _
             & "FROM 财务表 a "
         End If
 
@@ -102,49 +102,49 @@ Partial Public Class ClsFinance
     ''' to fill in.
     ''' </summary>
     Public Function cwTostrNew(Optional ByVal flag As Boolean = False) As String
-        Dim c1, c4, c5, c6, c7, c8, c9, c10 As String
+        Dim lbMc, banleiMc, jgclMc, bscMc, dzfsMc, scbMc, shMc, szMc As String
         If g_CurrentCultureName = "zh-CN" Then
-            c1 = "c.类别名称"
-            c4 = "d.类别名称"
-            c5 = "e.cText"
-            c6 = "g.cDeptName"
-            c7 = "h.cText"
-            c8 = "i.cDeptName"
-            c9 = "l.cText"
-            c10 = "k.cText"
+            lbMc = "c.类别名称"
+            banleiMc = "d.类别名称"
+            jgclMc = "e.cText"
+            bscMc = "g.cDeptName"
+            dzfsMc = "h.cText"
+            scbMc = "i.cDeptName"
+            shMc = "l.cText"
+            szMc = "k.cText"
 
         Else
-            c1 = "isnull(c.[" & g_CurrentCultureName & "],c.类别名称) "
-            c4 = "isnull(d.[" & g_CurrentCultureName & "],d.类别名称) "
-            c5 = "isnull(e.[" & g_CurrentCultureName & "],e.cText) "
-            c6 = "isnull(g.[" & g_CurrentCultureName & "],g.cDeptName) "
-            c7 = "isnull(h.[" & g_CurrentCultureName & "],h.cText) "
-            c8 = "isnull(i.[" & g_CurrentCultureName & "],i.cDeptName) "
-            c9 = "isnull(l.[" & g_CurrentCultureName & "],l.cText) "
-            c10 = "isnull(k.[" & g_CurrentCultureName & "],k.cText) "
+            lbMc = "isnull(c.[" & g_CurrentCultureName & "],c.类别名称) "
+            banleiMc = "isnull(d.[" & g_CurrentCultureName & "],d.类别名称) "
+            jgclMc = "isnull(e.[" & g_CurrentCultureName & "],e.cText) "
+            bscMc = "isnull(g.[" & g_CurrentCultureName & "],g.cDeptName) "
+            dzfsMc = "isnull(h.[" & g_CurrentCultureName & "],h.cText) "
+            scbMc = "isnull(i.[" & g_CurrentCultureName & "],i.cDeptName) "
+            shMc = "isnull(l.[" & g_CurrentCultureName & "],l.cText) "
+            szMc = "isnull(k.[" & g_CurrentCultureName & "],k.cText) "
         End If
         Dim retstr As String
 
         If Not flag Then
             retstr = "SELECT a.版号,a.输入日期,b.客户名称,a.品名,isnull(a.加工支数,0) as 加工支数,a.版长,a.周长,z.颜色," _
-            & c1 & " as 类别," _
-            & c4 & " as 版类," _
-            & c5 & " as 加工材料,isnull(a.总价,0) as 总价,isnull(a.优惠,0) as 优惠,isnull(a.cJMTotal,0) as 减免,a.备注,f.cPerFeature2 as 业务员," _
-            & c6 & " as 办事处,a.发版号,a.议定价,a.保价金额,a.运费,a.发票号,a.付款,a.到帐,a.合同号,a.登记日期," _
-            & c9 & " as 审核,isnull(a.付款金额,0) as 付款金额,a.付款日期,a.付款方式,isnull(a.到帐金额,0) as 到帐金额,a.到帐日期," _
-            & c7 & " as 到帐方式,a.印刷品种,a.客户级别,isnull(a.尾款,0) as 尾款,a.申免批准理由," _
-            & c10 & " as 死帐,a.ID,a.入库时间,a.发版单打印," _
-            & c8 & " as 市场部,isnull(a.开票金额,0) 已开票金额,isnull(a.总价,0)-isnull(a.优惠,0)-isnull(a.cJMtotal,0)-isnull(a.开票金额,0) 待开票金额,0.00 as 本次开票金额,a.死帐审核,a.计算类别,a.计算单价,a.审核时间,a.激光支数,a.自带料支数 " _
+            & lbMc & " as 类别," _
+            & banleiMc & " as 版类," _
+            & jgclMc & " as 加工材料,isnull(a.总价,0) as 总价,isnull(a.优惠,0) as 优惠,isnull(a.cJMTotal,0) as 减免,a.备注,f.cPerFeature2 as 业务员," _
+            & bscMc & " as 办事处,a.发版号,a.议定价,a.保价金额,a.运费,a.发票号,a.付款,a.到帐,a.合同号,a.登记日期," _
+            & shMc & " as 审核,isnull(a.付款金额,0) as 付款金额,a.付款日期,a.付款方式,isnull(a.到帐金额,0) as 到帐金额,a.到帐日期," _
+            & dzfsMc & " as 到帐方式,a.印刷品种,a.客户级别,isnull(a.尾款,0) as 尾款,a.申免批准理由," _
+            & szMc & " as 死帐,a.ID,a.入库时间,a.发版单打印," _
+            & scbMc & " as 市场部,isnull(a.开票金额,0) 已开票金额,isnull(a.总价,0)-isnull(a.优惠,0)-isnull(a.cJMtotal,0)-isnull(a.开票金额,0) 待开票金额,0.00 as 本次开票金额,a.死帐审核,a.计算类别,a.计算单价,a.审核时间,a.激光支数,a.自带料支数 " _
             & "FROM 财务表 a "
         Else
             retstr = "SELECT a.版号,a.输入日期,b.客户名称,a.品名,isnull(a.加工支数,0) as 加工支数,a.版长,a.周长,z.颜色," _
-            & c1 & " as 类别," _
-            & c4 & " as 版类,'优惠查询' as [加工材料],0 as [总价], isnull(j.优惠金额,0) as 优惠金额,isnull(m.减免金额,0) as 减免金额,a.备注,f.cPerFeature2 as 业务员," _
-            & c6 & " as 办事处,a.发版号,a.议定价,a.保价金额,a.运费,a.发票号,a.付款,a.到帐,a.合同号,a.登记日期," _
-            & c9 & " as 审核,isnull(a.付款金额,0) as 付款金额,a.付款日期,a.付款方式,isnull(a.到帐金额,0) as 到帐金额,a.到帐日期," _
-            & c7 & " as 到帐方式,a.印刷品种,a.客户级别,isnull(a.尾款,0) as 尾款,a.申免批准理由," _
-            & c10 & " as 死帐,a.ID,a.入库时间,a.发版单打印," _
-            & c8 & " as 市场部,isnull(a.开票金额,0) 已开票金额,isnull(a.总价,0)-isnull(a.优惠,0)-isnull(a.cJMtotal,0)-isnull(a.开票金额,0) 待开票金额,0.00 as 本次开票金额,a.死帐审核,a.计算类别,a.计算单价,a.审核时间,a.激光支数,a.自带料支数 " _
+            & lbMc & " as 类别," _
+            & banleiMc & " as 版类,'优惠查询' as [加工材料],0 as [总价], isnull(j.优惠金额,0) as 优惠金额,isnull(m.减免金额,0) as 减免金额,a.备注,f.cPerFeature2 as 业务员," _
+            & bscMc & " as 办事处,a.发版号,a.议定价,a.保价金额,a.运费,a.发票号,a.付款,a.到帐,a.合同号,a.登记日期," _
+            & shMc & " as 审核,isnull(a.付款金额,0) as 付款金额,a.付款日期,a.付款方式,isnull(a.到帐金额,0) as 到帐金额,a.到帐日期," _
+            & dzfsMc & " as 到帐方式,a.印刷品种,a.客户级别,isnull(a.尾款,0) as 尾款,a.申免批准理由," _
+            & szMc & " as 死帐,a.ID,a.入库时间,a.发版单打印," _
+            & scbMc & " as 市场部,isnull(a.开票金额,0) 已开票金额,isnull(a.总价,0)-isnull(a.优惠,0)-isnull(a.cJMtotal,0)-isnull(a.开票金额,0) 待开票金额,0.00 as 本次开票金额,a.死帐审核,a.计算类别,a.计算单价,a.审核时间,a.激光支数,a.自带料支数 " _
             & "FROM 财务表 a "
         End If
 
@@ -241,27 +241,27 @@ Partial Public Class ClsFinance
         Return g_Data.GetDataTable(sqlstr)
     End Function
     Public Function cwTostrNew_FP(Optional ByVal flag As Boolean = False) As String
-        Dim c1, c4, c5, c6, c7, c8, c9, c10, c11 As String
+        Dim lbMc, banleiMc, jgclMc, bscMc, dzfsMc, scbMc, shMc, szMc, fplxMc As String
         If g_CurrentCultureName = "zh-CN" Then
-            c1 = "c.类别名称"
-            c4 = "d.类别名称"
-            c5 = "e.cText"
-            c6 = "g.cDeptName"
-            c7 = "h.cText"
-            c8 = "i.cDeptName"
-            c9 = "l.cText"
-            c10 = "k.cText"
-            c11 = "m.cText"
+            lbMc = "c.类别名称"
+            banleiMc = "d.类别名称"
+            jgclMc = "e.cText"
+            bscMc = "g.cDeptName"
+            dzfsMc = "h.cText"
+            scbMc = "i.cDeptName"
+            shMc = "l.cText"
+            szMc = "k.cText"
+            fplxMc = "m.cText"
         Else
-            c1 = "isnull(c.[" & g_CurrentCultureName & "],c.类别名称) "
-            c4 = "isnull(d.[" & g_CurrentCultureName & "],d.类别名称) "
-            c5 = "isnull(e.[" & g_CurrentCultureName & "],e.cText) "
-            c6 = "isnull(g.[" & g_CurrentCultureName & "],g.cDeptName) "
-            c7 = "isnull(h.[" & g_CurrentCultureName & "],h.cText) "
-            c8 = "isnull(i.[" & g_CurrentCultureName & "],i.cDeptName) "
-            c9 = "isnull(l.[" & g_CurrentCultureName & "],l.cText) "
-            c10 = "isnull(k.[" & g_CurrentCultureName & "],k.cText) "
-            c11 = "isnull(m.[" & g_CurrentCultureName & "],m.cText) "
+            lbMc = "isnull(c.[" & g_CurrentCultureName & "],c.类别名称) "
+            banleiMc = "isnull(d.[" & g_CurrentCultureName & "],d.类别名称) "
+            jgclMc = "isnull(e.[" & g_CurrentCultureName & "],e.cText) "
+            bscMc = "isnull(g.[" & g_CurrentCultureName & "],g.cDeptName) "
+            dzfsMc = "isnull(h.[" & g_CurrentCultureName & "],h.cText) "
+            scbMc = "isnull(i.[" & g_CurrentCultureName & "],i.cDeptName) "
+            shMc = "isnull(l.[" & g_CurrentCultureName & "],l.cText) "
+            szMc = "isnull(k.[" & g_CurrentCultureName & "],k.cText) "
+            fplxMc = "isnull(m.[" & g_CurrentCultureName & "],m.cText) "
         End If
         Dim retstr As String
 
@@ -270,15 +270,15 @@ Partial Public Class ClsFinance
             ' already invoiced, pending invoicing and pending discounts. For example, 1000 - 50 -
             ' 30 - 400 - 200 - 20 = 300.
             retstr = "SELECT convert(bit,0)[选择],a.版号,a.输入日期,b.客户名称,f.cPerFeature2 as 业务员,isnull(a.总价,0) as 总价,isnull(a.优惠,0) as 优惠,isnull(a.cJMTotal,0) as 减免,isnull(a.到帐金额,0) as 到帐金额,isnull(a.尾款,0) as 尾款,isnull(a.开票金额,0) 已开票金额,isnull(a1.待开票金额,0) 待开票金额,isnull(a1.待审批优惠减免,0) 待审批优惠减免, isnull(a.总价,0)-isnull(a.优惠,0)-isnull(a.cJMtotal,0)-isnull(a.开票金额,0) - isnull(a1.待开票金额,0) - isnull(a1.待审批优惠减免,0) 剩余金额,0.00 as 本次开票金额," _
-            & c11 & " as 发票类型,a.品名,isnull(a.加工支数,0) as 加工支数,a.版长,a.周长,z.颜色," _
-            & c1 & " as 类别," _
-            & c4 & " as 版类," _
-            & c5 & " as 加工材料,a.备注," _
-            & c6 & " as 办事处,a.发版号,a.议定价,a.保价金额,a.运费,a.发票号,a.付款,a.到帐,a.合同号,a.登记日期," _
-            & c9 & " as 审核,isnull(a.付款金额,0) as 付款金额,a.付款日期,a.付款方式,a.到帐日期," _
-            & c7 & " as 到帐方式,a.印刷品种,a.客户级别,a.申免批准理由," _
-            & c10 & " as 死帐,a.ID,a.入库时间,a.发版单打印," _
-            & c8 & " as 市场部,a.死帐审核,a.计算类别,a.计算单价,a.审核时间,a.激光支数,a.自带料支数 "
+            & fplxMc & " as 发票类型,a.品名,isnull(a.加工支数,0) as 加工支数,a.版长,a.周长,z.颜色," _
+            & lbMc & " as 类别," _
+            & banleiMc & " as 版类," _
+            & jgclMc & " as 加工材料,a.备注," _
+            & bscMc & " as 办事处,a.发版号,a.议定价,a.保价金额,a.运费,a.发票号,a.付款,a.到帐,a.合同号,a.登记日期," _
+            & shMc & " as 审核,isnull(a.付款金额,0) as 付款金额,a.付款日期,a.付款方式,a.到帐日期," _
+            & dzfsMc & " as 到帐方式,a.印刷品种,a.客户级别,a.申免批准理由," _
+            & szMc & " as 死帐,a.ID,a.入库时间,a.发版单打印," _
+            & scbMc & " as 市场部,a.死帐审核,a.计算类别,a.计算单价,a.审核时间,a.激光支数,a.自带料支数 "
             ' The invoice-type check comes first, so type 3 always gives '0' even when an amount
             ' is still open. Otherwise '1' needs 审核='1' and a nonzero 剩余金额.
             retstr = retstr & ",case when isnull(a.iInvoiceType,0)=3 then '0' when a.审核='1' and isnull(a.总价,0)-isnull(a.cJMTotal,0)-isnull(a.优惠,0)-isnull(a.开票金额,0) - isnull(a1.待开票金额,0) - isnull(a1.待审批优惠减免,0) <>0 then '1' else '0' end 是否可以开票"
@@ -291,13 +291,13 @@ Partial Public Class ClsFinance
             retstr = retstr & " FROM 财务表 a left join (SELECT 版号,isnull(待审批金额,0)待审批金额,isnull(dbo.HD_fn_GetDSPJE(a.版号,0,1),0) as 待开票金额,isnull(dbo.HD_fn_GetDSPJE(a.版号,0,4),0) 待审批优惠减免 FROM dbo.财务表 a left join ( SELECT SQB04,SUM(SQB11) AS 待审批金额 FROM FINSQB WHERE SQB02 IN (select SQA01 from FINSQA WHERE SQA03 = 6 AND SQA16 in (1,2)) GROUP BY SQB04 ) b on a.版号 = b.SQB04)a1 on a.版号 = a1.版号 "
         Else
             retstr = "SELECT a.版号,a.输入日期,b.客户名称,f.cPerFeature2 as 业务员,0 as [总价], isnull(j.优惠金额,0) as 优惠金额,isnull(m.减免金额,0) as 减免金额,isnull(a.到帐金额,0) as 到帐金额,isnull(a.尾款,0) as 尾款,isnull(a.开票金额,0) 已开票金额,isnull(a.总价,0)-isnull(a.优惠,0)-isnull(a.cJMtotal,0)-isnull(a.开票金额,0) 待开票金额,0.00 as 本次开票金额,a.品名,isnull(a.加工支数,0) as 加工支数,a.版长,a.周长,z.颜色," _
-            & c1 & " as 类别," _
-            & c4 & " as 版类,'优惠查询' as [加工材料],a.备注," _
-            & c6 & " as 办事处,a.发版号,a.议定价,a.保价金额,a.运费,a.发票号,a.付款,a.到帐,a.合同号,a.登记日期," _
-            & c9 & " as 审核,isnull(a.付款金额,0) as 付款金额,a.付款日期,a.付款方式,a.到帐日期," _
-            & c7 & " as 到帐方式,a.印刷品种,a.客户级别,a.申免批准理由," _
-            & c10 & " as 死帐,a.ID,a.入库时间,a.发版单打印," _
-            & c8 & " as 市场部,a.死帐审核,a.计算类别,a.计算单价,a.审核时间,a.激光支数,a.自带料支数 " _
+            & lbMc & " as 类别," _
+            & banleiMc & " as 版类,'优惠查询' as [加工材料],a.备注," _
+            & bscMc & " as 办事处,a.发版号,a.议定价,a.保价金额,a.运费,a.发票号,a.付款,a.到帐,a.合同号,a.登记日期," _
+            & shMc & " as 审核,isnull(a.付款金额,0) as 付款金额,a.付款日期,a.付款方式,a.到帐日期," _
+            & dzfsMc & " as 到帐方式,a.印刷品种,a.客户级别,a.申免批准理由," _
+            & szMc & " as 死帐,a.ID,a.入库时间,a.发版单打印," _
+            & scbMc & " as 市场部,a.死帐审核,a.计算类别,a.计算单价,a.审核时间,a.激光支数,a.自带料支数 " _
             & "FROM 财务表 a "
         End If
 
