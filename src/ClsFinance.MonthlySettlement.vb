@@ -286,18 +286,18 @@ Partial Public Class ClsFinance
         Dim sSql As String
         Dim dtTemp As DataTable
         Dim strBanGongType As String
-        Dim str As String
-        Dim str1, str2 As String
+        Dim dzfsCol As String
+        Dim yspzCol, khjbCol As String
         If g_CurrentCultureName = "zh-CN" Then
             strBanGongType = "(select cText from dbZhiBan.dbo.sb_NormalType where cType='BanGunType' and cCode in (select 版辊结构 from 生产_产品资料主表 where 版号=a.版号))"
-            str = "h.cText"
-            str1 = "j.cText"
-            str2 = "k.cText"
+            dzfsCol = "h.cText"
+            yspzCol = "j.cText"
+            khjbCol = "k.cText"
         Else
             strBanGongType = " (select isnull([" & g_CurrentCultureName & "],cText) from dbZhiBan.dbo.sb_NormalType where cType='BanGunType' and cCode in (select 版辊结构 from 生产_产品资料主表 where 版号=a.版号))"
-            str = "isnull(h.[" & g_CurrentCultureName & "],h.cText) "
-            str1 = "isnull(j.[" & g_CurrentCultureName & "],j.cText) "
-            str2 = "isnull(k.[" & g_CurrentCultureName & "],k.cText) "
+            dzfsCol = "isnull(h.[" & g_CurrentCultureName & "],h.cText) "
+            yspzCol = "isnull(j.[" & g_CurrentCultureName & "],j.cText) "
+            khjbCol = "isnull(k.[" & g_CurrentCultureName & "],k.cText) "
         End If
         strkhid = ""
         If khming <> "" Then
@@ -305,12 +305,12 @@ Partial Public Class ClsFinance
         End If
 
         sSql = "SELECT cast(0 as bit) 选择,a.版号,a.加工支数  as 支数,a.版长,a.周长,a.品名,b.客户名称, " & _
-               str2 & " as 客户级别,f.cPerFeature2 as 业务员," & _
-               str1 & " as 印版品种, " & strBanGongType & " as 版辊结构,convert(varchar(20),a.登记日期,20) as 接版日期," & _
+               khjbCol & " as 客户级别,f.cPerFeature2 as 业务员," & _
+               yspzCol & " as 印版品种, " & strBanGongType & " as 版辊结构,convert(varchar(20),a.登记日期,20) as 接版日期," & _
                " convert(varchar(20),a.输入日期,20) as 发版日期,  " & _
                " (ISNULL(a.总价, 0) - ISNULL(a.优惠, 0)) as 版费, " & _
                " a.付款金额 as 预付金额, convert(varchar(20),a.付款日期,20) as 预付日期, a.付款方式  as 预付方式, " & _
-               " a.到帐金额, " & str & " as 到帐方式, convert(varchar(20),a.到帐日期,20) as 到帐日期," & _
+               " a.到帐金额, " & dzfsCol & " as 到帐方式, convert(varchar(20),a.到帐日期,20) as 到帐日期," & _
                "(isnull(a.总价,0)-isnull(a.优惠,0)-isnull(a.到帐金额,0)) as 尾款" & _
                " FROM 财务表 a"
         sSql += " left join 权限_客户管理表 b on a.客户名称=b.id"
