@@ -386,15 +386,15 @@ Public Class ClsEmployee
     ''' </summary>
     Public Shared Function getBumenNumByName(ByVal cjName As String) As String
         Dim theTable As DataTable
-        Dim oneString As String = ""
+        Dim code As String = ""
 
-        Dim twoString As String
-        twoString = "SELECT * FROM dbo.[sb_Department]  WHERE cDeptName = N'" & SqlText(cjName) & "'"
-        theTable = g_Data.GetDataTable(twoString)
+        Dim sql As String
+        sql = "SELECT * FROM dbo.[sb_Department]  WHERE cDeptName = N'" & SqlText(cjName) & "'"
+        theTable = g_Data.GetDataTable(sql)
         If theTable.Rows.Count > 0 Then
-            oneString = (theTable.Rows(0).Item("cDeptCode"))
+            code = (theTable.Rows(0).Item("cDeptCode"))
         End If
-        Return oneString
+        Return code
     End Function
     ''' <summary>
     ''' Returns 客户名称 of the first row whose id matches, or an empty string.
@@ -424,15 +424,15 @@ Public Class ClsEmployee
     ''' </summary>
     Public Shared Function getKehuNumByName(ByVal kehuName As String) As String
         Dim theTable As DataTable
-        Dim oneString As String = ""
+        Dim khId As String = ""
 
-        Dim twoString As String
-        twoString = "SELECT * FROM dbo.[权限_客户管理表]  WHERE 客户名称 = N'" & SqlText(kehuName) & "'"
-        theTable = g_Data.GetDataTable(twoString)
+        Dim sql As String
+        sql = "SELECT * FROM dbo.[权限_客户管理表]  WHERE 客户名称 = N'" & SqlText(kehuName) & "'"
+        theTable = g_Data.GetDataTable(sql)
         If theTable.Rows.Count > 0 Then
-            oneString = Tools.GetTxt(theTable.Rows(0).Item("id"))
+            khId = Tools.GetTxt(theTable.Rows(0).Item("id"))
         End If
-        Return oneString
+        Return khId
     End Function
 
     ''' <summary>
@@ -633,15 +633,15 @@ Public Class ClsEmployee
     ''' </summary>
     Public Shared Function getPNumByNum(ByVal BuMenNum As String) As String
         Dim theTable As DataTable
-        Dim oneString As String = ""
+        Dim code As String = ""
 
-        Dim twoString As String
-        twoString = "SELECT * FROM dbo.[sb_Department]  WHERE cDeptCode = '" & SqlText(BuMenNum) & "'"
-        theTable = g_Data.GetDataTable(twoString)
+        Dim sql As String
+        sql = "SELECT * FROM dbo.[sb_Department]  WHERE cDeptCode = '" & SqlText(BuMenNum) & "'"
+        theTable = g_Data.GetDataTable(sql)
         If theTable.Rows.Count > 0 Then
-            oneString = (theTable.Rows(0).Item("cFaCode"))
+            code = (theTable.Rows(0).Item("cFaCode"))
         End If
-        Return oneString
+        Return code
     End Function
     ''' <summary>
     ''' Returns all customers whose 业务员id equals the given person number.
@@ -649,9 +649,9 @@ Public Class ClsEmployee
     Public Shared Function getKehuInfoByNum(ByVal RenYuanNum As String) As DataTable
 
 
-        Dim twoString As String
-        twoString = "SELECT * FROM dbo.[权限_客户管理表]  WHERE 业务员id = '" & SqlText(RenYuanNum) & "'"
-        Return g_Data.GetDataTable(twoString)
+        Dim sql As String
+        sql = "SELECT * FROM dbo.[权限_客户管理表]  WHERE 业务员id = '" & SqlText(RenYuanNum) & "'"
+        Return g_Data.GetDataTable(sql)
     End Function
     Public Shared Function getNormalTypeTableByType(ByVal type As String) As DataTable
         Dim theString As String
