@@ -11,7 +11,7 @@ Partial Public Class ClsBan
     ''' <param name="ttime">涂布时间</param>
     Public Function GetYFRQ(ByVal zbfsh As String, ByVal pinzhong As String, ByVal banlei As String, ByVal lb As String, ByVal jgrqi As String, ByVal ttime As String()) As Date
         Dim h_dt As DataTable
-        Dim getDate As Date
+        Dim yfDate As Date
         Dim xzhouqi, gbzhouqi As Decimal
         Dim sql As String, i As Integer
         Dim lastTime As Date
@@ -41,9 +41,9 @@ Partial Public Class ClsBan
         Try
             ' The day comes from jgrqi and the time of day from the chosen shift. If the combined
             ' text is not a valid date, jgrqi is used unchanged.
-            getDate = CDate(Year(jgrqi) & "-" & Month(jgrqi) & "-" & DateAndTime.Day(jgrqi) & " " & start_time)
+            yfDate = CDate(Year(jgrqi) & "-" & Month(jgrqi) & "-" & DateAndTime.Day(jgrqi) & " " & start_time)
         Catch ex As Exception
-            getDate = CDate(jgrqi)
+            yfDate = CDate(jgrqi)
         End Try
         ' If no rule row matches, both cycles stay at 72 hours.
         xzhouqi = 72
@@ -56,11 +56,11 @@ Partial Public Class ClsBan
         End If
         ' zbfsh "1" uses the revision cycle; any other value uses the new-plate cycle.
         If zbfsh = "1" Then
-            getDate = getDate.AddHours(gbzhouqi)
+            yfDate = yfDate.AddHours(gbzhouqi)
         Else
-            getDate = getDate.AddHours(xzhouqi)
+            yfDate = yfDate.AddHours(xzhouqi)
         End If
-        start_time = String.Concat({getDate.Hour, ":", getDate.Minute, ":", getDate.Second})
+        start_time = String.Concat({yfDate.Hour, ":", yfDate.Minute, ":", yfDate.Second})
         If lb = "0" Then
             If start_time <> "" Then
                 lastTime = TimeValue(start_time)
@@ -77,11 +77,11 @@ Partial Public Class ClsBan
             End If
             ' Only the hour, minute and second of getDate are replaced by lastTime; the day that
             ' the cycle hours produced is left as it is.
-            getDate = getDate.AddHours(-getDate.Hour + lastTime.Hour)
-            getDate = getDate.AddMinutes(-getDate.Minute + lastTime.Minute)
-            getDate = getDate.AddSeconds(-getDate.Second + lastTime.Second)
+            yfDate = yfDate.AddHours(-yfDate.Hour + lastTime.Hour)
+            yfDate = yfDate.AddMinutes(-yfDate.Minute + lastTime.Minute)
+            yfDate = yfDate.AddSeconds(-yfDate.Second + lastTime.Second)
         End If
-        Return getDate
+        Return yfDate
     End Function
     ''' <summary>
     ''' 保证传递过来的参数一定要大于0，因为如果小于0，那么get出来的时间就相当于要经过的时间
