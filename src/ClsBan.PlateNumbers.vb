@@ -147,8 +147,8 @@ Partial Public Class ClsBan
         Dim dt As DataTable = g_Data.GetDataTable(sql)
         If dt.Rows.Count > 0 Then
             Dim value As String
-            Dim str As String
-            Dim NewBanhao As String = ""
+            Dim suffix As String
+            Dim newSuffix As String = ""
             Dim maxNum As String = ""
             value = DataBase.Tools.GetTxt(dt.Rows(0)(1))
             Dim part As String()
@@ -170,38 +170,38 @@ Partial Public Class ClsBan
                 Me.banhao = drow("版号")
                 Me.banhao = Me.banhao.ToUpper
                 If part(0) = "" Then
-                    str = Me.banhao.Replace(yuanbanhao, "")
+                    suffix = Me.banhao.Replace(yuanbanhao, "")
                 Else
-                    str = Me.banhao.Replace(yuanbanhao, "").Replace(part(0).ToUpper, "")
+                    suffix = Me.banhao.Replace(yuanbanhao, "").Replace(part(0).ToUpper, "")
                 End If
 
                 '判断如果part(2)==1则按照数字来变动
                 If part(2) = 1 Then
-                    NewBanhao = CStr(DataBase.Tools.GetNum(str) + 1)
-                    If DataBase.Tools.GetNum(NewBanhao) > DataBase.Tools.GetNum(maxNum) Then
-                        maxNum = NewBanhao
+                    newSuffix = CStr(DataBase.Tools.GetNum(suffix) + 1)
+                    If DataBase.Tools.GetNum(newSuffix) > DataBase.Tools.GetNum(maxNum) Then
+                        maxNum = newSuffix
                     End If
                 Else
-                    If str = "" Then
-                        NewBanhao = "A"
+                    If suffix = "" Then
+                        newSuffix = "A"
                     Else
                         ' In letter mode only the last character is stepped. "B" becomes "C", "AZ"
                         ' becomes "AZA", and an empty or digit-ending remainder starts again at
                         ' "A".
-                        Dim lastBanhao As String = str.Substring(str.Length - 1)
-                        If IsNumeric(lastBanhao) Then
-                            NewBanhao = "A"
+                        Dim lastChar As String = suffix.Substring(suffix.Length - 1)
+                        If IsNumeric(lastChar) Then
+                            newSuffix = "A"
                         Else
-                            If lastBanhao = "Z" Then
-                                NewBanhao = str & "A"
+                            If lastChar = "Z" Then
+                                newSuffix = suffix & "A"
                             Else
-                                NewBanhao = str.Substring(0, str.Length - 1) & Chr(Asc(lastBanhao) + 1).ToString
+                                newSuffix = suffix.Substring(0, suffix.Length - 1) & Chr(Asc(lastChar) + 1).ToString
                             End If
                         End If
                     End If
                     ' Letter suffixes are compared as text, so the largest string wins.
-                    If NewBanhao > maxNum Then
-                        maxNum = NewBanhao
+                    If newSuffix > maxNum Then
+                        maxNum = newSuffix
                     End If
                 End If
             Next
