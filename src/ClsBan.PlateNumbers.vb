@@ -234,14 +234,14 @@ Partial Public Class ClsBan
             If pinzhong <> "" Then sql += " and [产品品种]='" & QuoteSqlValue(pinzhong) & "'"
 
 
-            Dim cmd As SqlDataReader = g_Data.GetDataReader(sql)
-            If cmd.Read = True Then
-                If cmd.Item("生成方式") = 0 Then
-                    str = rndbhao(DataBase.Tools.GetTxt(cmd.Item("首字符")))
+            Dim reader As SqlDataReader = g_Data.GetDataReader(sql)
+            If reader.Read = True Then
+                If reader.Item("生成方式") = 0 Then
+                    str = rndbhao(DataBase.Tools.GetTxt(reader.Item("首字符")))
                 Else
-                    str = creatNewNum_2(DataBase.Tools.GetTxt(cmd.Item("首字符")), DataBase.Tools.GetNum(cmd.Item("版号长度")))
+                    str = creatNewNum_2(DataBase.Tools.GetTxt(reader.Item("首字符")), DataBase.Tools.GetNum(reader.Item("版号长度")))
                 End If
-                cmd.Close()
+                reader.Close()
             End If
         End If
 
@@ -254,14 +254,14 @@ Partial Public Class ClsBan
     ''' <param name="bhao">指定版号的前几位字符</param>
     Public Function rndbhao(ByVal bhao As String) As String
         Dim ret As String = ""
-        Dim len As Integer '指定随机生成版号的长度
+        Dim bhLength As Integer '指定随机生成版号的长度
         Dim sql As String = "select * from 生产_版号规则 where 首字符='" & QuoteSqlValue(bhao) & "'"
-        Dim cmd As SqlDataReader = g_Data.GetDataReader(sql)
-        If cmd.Read = True Then
-            len = DataBase.Tools.GetNum(cmd.Item("版号长度"))
-            cmd.Close()
+        Dim reader As SqlDataReader = g_Data.GetDataReader(sql)
+        If reader.Read = True Then
+            bhLength = DataBase.Tools.GetNum(reader.Item("版号长度"))
+            reader.Close()
         Else
-            cmd.Close()
+            reader.Close()
             Return ret
         End If
 
@@ -273,17 +273,17 @@ Partial Public Class ClsBan
             ' Rnd is in [0,1), so the number lies between 1 and 10^n-2, where n is the rule length
             ' minus the prefix length. Example: length 8 with prefix "AB" gives 6 digits, padded,
             ' such as "AB004217".
-            stra = Int((10 ^ (len - bhao.Length) - 2) * Rnd() + 1) '产生随机数
-            stra = stra.PadLeft(len - bhao.Length, "0")
+            stra = Int((10 ^ (bhLength - bhao.Length) - 2) * Rnd() + 1) '产生随机数
+            stra = stra.PadLeft(bhLength - bhao.Length, "0")
             stra = bhao & stra '生成一个随机版号
             sql = "select 版号 from 版号表 where 版号='" & QuoteSqlValue(Trim(stra)) & "'"
-            cmd = g_Data.GetDataReader(sql)
-            If cmd.HasRows = False Then '如果没有相同的版号
+            reader = g_Data.GetDataReader(sql)
+            If reader.HasRows = False Then '如果没有相同的版号
                 ret = stra '返回产生的随机版号
-                cmd.Close()
+                reader.Close()
                 Exit Do
             End If
-            cmd.Close()
+            reader.Close()
         Loop
         Return ret
     End Function
@@ -325,7 +325,7 @@ Partial Public Class ClsBan
     ''' <param name="intlength">版号长度</param>
     Shared Function getMaxBan(ByVal firstChar As String, ByVal intlength As Integer) As String
         Dim str As String = ""
-        Dim cmd As SqlClient.SqlDataReader
+        Dim reader As SqlClient.SqlDataReader
         Dim toollike As String = ""
         ' One "_" per digit, so only numbers with exactly this many characters after firstChar are
         ' counted.
@@ -337,12 +337,12 @@ Partial Public Class ClsBan
         sql &= "from (select [版号] from [版号表] where [版号] like '" & QuoteSqlValue(firstChar) & toollike & "' and 1=isnumeric(substring([版号]," & Len(firstChar) + 1 & ",len([版号])-" & Len(firstChar) & "))"
         '获取生产表中的最大值
         sql &= " union select [版号] from [生产_产品资料主表] where [版号] like '" & QuoteSqlValue(firstChar) & toollike & "' And (dbo.[生产_产品资料主表].[State] =0 or dbo.[生产_产品资料主表].[State] is null) and 1=isnumeric(substring([版号]," & Len(firstChar) + 1 & ",len([版号])-" & Len(firstChar) & ")))" & " T"
-        cmd = g_Data.GetDataReader(sql)
-        If cmd.Read = True Then
-            str = DataBase.Tools.GetTxt(cmd.Item("版号"))
-            cmd.Close()
+        reader = g_Data.GetDataReader(sql)
+        If reader.Read = True Then
+            str = DataBase.Tools.GetTxt(reader.Item("版号"))
+            reader.Close()
         Else
-            cmd.Close()
+            reader.Close()
             Return "0"
         End If
         Return str
@@ -351,7 +351,7 @@ Partial Public Class ClsBan
     Shared Function getMaxBan_2(ByVal firstChar As String, ByVal intlength As Integer) As String
         Dim str As String = ""
 
-        Dim cmd As SqlClient.SqlDataReader
+        Dim reader As SqlClient.SqlDataReader
         Dim toollike As String = ""
         For i As Integer = 1 To intlength
             toollike &= ("_")
@@ -361,12 +361,12 @@ Partial Public Class ClsBan
         sql = "select max(cast(substring([版号]," & Len(firstChar) + 1 & ",len([版号])-" & Len(firstChar) & ") as decimal(18,0))) as [版号] "
         sql &= "from [版号临时表] where [版号] like '" & QuoteSqlValue(firstChar) & toollike & "' and 1=isnumeric(substring([版号]," & Len(firstChar) + 1 & ",len([版号])-" & Len(firstChar) & "))"
 
-        cmd = g_Data.GetDataReader(sql)
-        If cmd.Read = True Then
-            str = DataBase.Tools.GetTxt(cmd.Item("版号"))
-            cmd.Close()
+        reader = g_Data.GetDataReader(sql)
+        If reader.Read = True Then
+            str = DataBase.Tools.GetTxt(reader.Item("版号"))
+            reader.Close()
         Else
-            cmd.Close()
+            reader.Close()
             Return "0"
         End If
         Return str
@@ -435,14 +435,14 @@ Partial Public Class ClsBan
             sql = "select 改版周期 as 生产周期 from 生产_版号规则 where 产品品种='" & QuoteSqlValue(fl) & "' and 版辊类别='" & QuoteSqlValue(b_leibie) & "'"
             If b_s.Length > 1 Then sql += " and [首字符]='" & QuoteSqlValue(b_shouzifu) & "'"
         End If
-        Dim cmd As SqlDataReader = g_Data.GetDataReader(sql)
-        Dim dcmd As Decimal
+        Dim reader As SqlDataReader = g_Data.GetDataReader(sql)
+        Dim zhouqi As Decimal
         ' If several rows match, the last one read wins. With no rows the result is 0.
-        While cmd.Read
-            dcmd = DataBase.Tools.GetTxt(cmd.Item("生产周期"))
+        While reader.Read
+            zhouqi = DataBase.Tools.GetTxt(reader.Item("生产周期"))
         End While
-        cmd.Close()
-        GetZhouqu = dcmd
+        reader.Close()
+        GetZhouqu = zhouqi
     End Function
 
     ''' <summary>
