@@ -52,21 +52,21 @@ Partial Public Class ClsBan
 
         dt = g_Data.GetDataTable(sqlstr)
 
-        Dim xhs As String = ""
-        Dim ages As String = ""
+        Dim gxList As String = ""
+        Dim depNames As String = ""
         If dt.Rows.Count > 0 Then
             ReDim Lc(dt.Rows.Count - 1)
             For i As Integer = 0 To dt.Rows.Count - 1
                 Lc(i) = dt.Rows(i)("流程")
                 If dt.Rows(i)("工序") <> "" Then
-                    If xhs = "" And ages = "" Then
-                        xhs = dt.Rows(i)("工序")
-                        ages = getDepName(dt.Rows(i)("工序"))
+                    If gxList = "" And depNames = "" Then
+                        gxList = dt.Rows(i)("工序")
+                        depNames = getDepName(dt.Rows(i)("工序"))
                     Else
-                        xhs = xhs & "," & dt.Rows(i)("工序")
+                        gxList = gxList & "," & dt.Rows(i)("工序")
                         ' 工序 can hold several codes, and getDepName drops unknown ones, so gy is
                         ' not guaranteed to line up index-for-index with gx.
-                        ages = ages & "," & getDepName(dt.Rows(i)("工序"))
+                        depNames = depNames & "," & getDepName(dt.Rows(i)("工序"))
                     End If
                 End If
             Next
@@ -74,8 +74,8 @@ Partial Public Class ClsBan
         ' With no rows, or only empty 工序, Split("") gives a one-element array holding "", not an
         ' empty array, and Lc keeps its incoming value. Example: rows "0111,0115" and "0122" give
         ' gx = {"0111","0115","0122"}.
-        gx = xhs.Split(",")
-        gy = ages.Split(",")
+        gx = gxList.Split(",")
+        gy = depNames.Split(",")
 
     End Sub
 
@@ -91,13 +91,13 @@ Partial Public Class ClsBan
         Else
             cName = "isnull([" & g_CurrentCultureName & "],cDeptName)" & " as cDeptName"
         End If
-        Dim dts() As String = num.Split(",")
+        Dim codes() As String = num.Split(",")
         Dim depNames As String = ""
 
         ' A code with no department row is skipped, so the result can hold fewer names than codes
         ' were given.
-        For i = 0 To dts.Length - 1
-            strSql = "select cDeptCode, " & cName & " from sb_department where cdeptcode='" & Replace(dts(i), "'", "''") & "'"
+        For i = 0 To codes.Length - 1
+            strSql = "select cDeptCode, " & cName & " from sb_department where cdeptcode='" & Replace(codes(i), "'", "''") & "'"
             If depNames = "" Then
                 If g_Data.GetDataTable(strSql).Rows.Count > 0 Then
                     depNames = g_Data.GetDataTable(strSql).Rows(0)("cdeptname")
@@ -119,11 +119,11 @@ Partial Public Class ClsBan
     Public Function getDepCNName(ByVal num As String) As String
         Dim strSql As String
         Dim i As Integer
-        Dim dts() As String = num.Split(",")
+        Dim codes() As String = num.Split(",")
         Dim depNames As String = ""
 
-        For i = 0 To dts.Length - 1
-            strSql = "select cDeptCode,cDeptName from sb_department where cdeptcode='" & Replace(dts(i), "'", "''") & "'"
+        For i = 0 To codes.Length - 1
+            strSql = "select cDeptCode,cDeptName from sb_department where cdeptcode='" & Replace(codes(i), "'", "''") & "'"
             If depNames = "" Then
                 depNames = g_Data.GetDataTable(strSql).Rows(0)("cdeptname")
             Else
