@@ -422,28 +422,28 @@ Partial Public Class ClsBan
         g_Data.ExecuteNonQuery(cmd, strSql)
 
         '更新产品资料主表电雕工艺2
-        Dim bj As String = ""
+        Dim ddgyAll As String = ""
         ' The per-roller 电雕工艺 values must be read here, before 生产_辊位置表 is deleted below. They are
         ' rebuilt with the same layout as 序号: "1;2,3" gives "a;b,c", where ";" joins rollers in a
         ' group and "," starts a new group.
         strSql = "select 序号 from 生产_产品资料主表 where 版号='" & Replace(banhao, "'", "''") & "'"
-        Dim str As String = g_Data.GetOneResult(cmd, strSql)
-        Dim tx() As String = str.Split(",")
+        Dim xhList As String = g_Data.GetOneResult(cmd, strSql)
+        Dim tx() As String = xhList.Split(",")
         For i = 0 To tx.Length - 1
             Dim ty() As String = tx(i).Split(";")
             For j = 0 To ty.Length - 1
                 strSql = "select 电雕工艺 from 生产_辊位置表 where 版号='" & Replace(banhao, "'", "''") & "' and 序号='" & Replace(ty(j), "'", "''") & "'"
-                Dim bjj As String = g_Data.GetOneResult(cmd, strSql)
+                Dim ddgy As String = g_Data.GetOneResult(cmd, strSql)
                 If i = 0 And j = 0 Then
-                    bj = bjj
+                    ddgyAll = ddgy
                 ElseIf i <> 0 And j = 0 Then
-                    bj = bj & "," & bjj
+                    ddgyAll = ddgyAll & "," & ddgy
                 Else
-                    bj = bj & ";" & bjj
+                    ddgyAll = ddgyAll & ";" & ddgy
                 End If
             Next
         Next
-        strSql = "update 生产_产品资料主表 set 电雕工艺2='" & Replace(bj, "'", "''") & "' where 版号='" & Replace(banhao, "'", "''") & "'"
+        strSql = "update 生产_产品资料主表 set 电雕工艺2='" & Replace(ddgyAll, "'", "''") & "' where 版号='" & Replace(banhao, "'", "''") & "'"
         g_Data.ExecuteNonQuery(cmd, strSql)
 
         strSql = "delete from 生产_辊位置表 where 版号='" & Replace(banhao, "'", "''") & "'"
