@@ -33,9 +33,9 @@ Public Class ClsFileMannage
         parFile.Value = sf.fileType
         sqlComm.Parameters.Add(parFile)
 
-        Dim parjs As New SqlParameter("@fileName", SqlDbType.NVarChar, 50)
-        parjs.Value = sf.fileName
-        sqlComm.Parameters.Add(parjs)
+        Dim parFileName As New SqlParameter("@fileName", SqlDbType.NVarChar, 50)
+        parFileName.Value = sf.fileName
+        sqlComm.Parameters.Add(parFileName)
 
         Dim parfilecon As New SqlParameter("@filecon", SqlDbType.Image)
         parfilecon.Value = sf.filecon
@@ -427,13 +427,13 @@ Public Class ClsFileMannage
         Dim str As String = ""
 
         Dim strCheJian As String = "select [负责车间] from [制版管理系统].dbo.[工资车间设定表] where [负责人]='" & Replace(ModCommonVariable.g_CurrentPersonID, "'", "''") & "'"
-        Dim dtInfor As String = g_Data.GetOneResult(strCheJian)
-        Dim dtInfors As String() = dtInfor.Split(","c)
-        For i As Integer = 0 To dtInfors.Length - 1
+        Dim cjList As String = g_Data.GetOneResult(strCheJian)
+        Dim cjArr As String() = cjList.Split(","c)
+        For i As Integer = 0 To cjArr.Length - 1
             If str = "" Then
-                str = " 被考核人部门='" + Replace(dtInfors(i), "'", "''") + "' "
+                str = " 被考核人部门='" + Replace(cjArr(i), "'", "''") + "' "
             Else
-                str = str + " or 被考核人部门='" + Replace(dtInfors(i), "'", "''") + "' "
+                str = str + " or 被考核人部门='" + Replace(cjArr(i), "'", "''") + "' "
             End If
 
         Next
@@ -482,9 +482,9 @@ Public Class ClsFileMannage
     End Function
     '检验是否访问删除
     Public Function khdelev(ByVal id As String, ByVal number As String) As Boolean
-        Dim sqlcommand As String = "select * from 考核 where id='" & Replace(id, "'", "''") & "'"
+        Dim sql As String = "select * from 考核 where id='" & Replace(id, "'", "''") & "'"
         Dim dr As SqlDataReader
-        dr = g_Data.GetDataReader(sqlcommand)
+        dr = g_Data.GetDataReader(sql)
         Dim temp As Boolean = False
         If dr.Read() Then
             If dr("考核人编号") = number Then
