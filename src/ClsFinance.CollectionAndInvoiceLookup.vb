@@ -23,22 +23,22 @@ Partial Public Class ClsFinance
         End If
 
         Dim msBmc As String
-        Dim msYwy As String
+        Dim msBsc As String
         Dim msHKFS As String
-        Dim msSYYwy As String
+        Dim msYskMode As String
         If g_CurrentCultureName = "zh-CN" Then
             msBmc = "e.cDeptName"
-            msYwy = "d.cDeptName"
+            msBsc = "d.cDeptName"
             msHKFS = "f.cText"
-            msSYYwy = "h.cText"
+            msYskMode = "h.cText"
         Else
             msBmc = "isnull(e.[" & g_CurrentCultureName & "],e.cDeptName) "
-            msYwy = "isnull(d.[" & g_CurrentCultureName & "],d.cDeptName) "
+            msBsc = "isnull(d.[" & g_CurrentCultureName & "],d.cDeptName) "
             msHKFS = "isnull(f.[" & g_CurrentCultureName & "],f.cText) "
-            msSYYwy = "isnull(h.[" & g_CurrentCultureName & "],h.cText) "
+            msYskMode = "isnull(h.[" & g_CurrentCultureName & "],h.cText) "
         End If
 
-        strsql = "SELECT a.ID, b.客户名称, c.cPerFeature2 as 业务员, " & msBmc & " as 市场部, " & msYwy & " as 办事处, a.回款日期, a.回款金额, (case when a.回款方式='3' then " & msHKFS & " + '-' + " & msSYYwy & " else " & msHKFS & " end) as 回款方式,a.剩余,g.cBank + '-' + g.cAccount 银行账号, a.备注,a.cCDHM 承兑号码 FROM 回款表 a "
+        strsql = "SELECT a.ID, b.客户名称, c.cPerFeature2 as 业务员, " & msBmc & " as 市场部, " & msBsc & " as 办事处, a.回款日期, a.回款金额, (case when a.回款方式='3' then " & msHKFS & " + '-' + " & msYskMode & " else " & msHKFS & " end) as 回款方式,a.剩余,g.cBank + '-' + g.cAccount 银行账号, a.备注,a.cCDHM 承兑号码 FROM 回款表 a "
         strsql = strsql & " left join 权限_客户管理表 b on a.客户名称=b.id left join sb_Person c on a.业务员=c.cPerFeature1 left join sb_Department d on a.办事处=d.cDeptCode "
         strsql = strsql & " inner join sb_Department e on d.cFaCode=e.cDeptCode left join sb_NormalType f on a.回款方式=f.cCode and f.cType='hkMode' left join sb_Bank g on a.cBank=g.ID left join sb_NormalType h on a.cYSKMode=h.cCode and h.cType='yskMode' "
 
@@ -57,20 +57,20 @@ Partial Public Class ClsFinance
         Dim msBmc As String
         Dim msBanLei As String
         Dim msHKFS As String
-        Dim msSYYwy As String
+        Dim msYskMode As String
         If g_CurrentCultureName = "zh-CN" Then
             msBmc = "d.cDeptName"
             msBanLei = "e.类别名称"
             msHKFS = "f.cText"
-            msSYYwy = "h.cText"
+            msYskMode = "h.cText"
         Else
             msBmc = "isnull(d.[" & g_CurrentCultureName & "],d.cDeptName) "
             msBanLei = "isnull(e.[" & g_CurrentCultureName & "],e.类别名称) "
             msHKFS = "isnull(f.[" & g_CurrentCultureName & "],f.cText) "
-            msSYYwy = "isnull(h.[" & g_CurrentCultureName & "],h.cText) "
+            msYskMode = "isnull(h.[" & g_CurrentCultureName & "],h.cText) "
         End If
 
-        strsql = "SELECT a.ID, b.客户名称, c.cPerFeature2 as 业务员, " & msBmc & " as 办事处, " & msBanLei & " as 版类, a.回款日期, a.回款金额, (case when a.回款方式='3' then " & msHKFS & " + '-' + " & msSYYwy & " else " & msHKFS & " end) as 回款方式,a.剩余,g.cBank + '-' + g.cAccount 银行账号, a.备注,a.cCDHM 承兑号码 FROM 回款表 a "
+        strsql = "SELECT a.ID, b.客户名称, c.cPerFeature2 as 业务员, " & msBmc & " as 办事处, " & msBanLei & " as 版类, a.回款日期, a.回款金额, (case when a.回款方式='3' then " & msHKFS & " + '-' + " & msYskMode & " else " & msHKFS & " end) as 回款方式,a.剩余,g.cBank + '-' + g.cAccount 银行账号, a.备注,a.cCDHM 承兑号码 FROM 回款表 a "
         strsql = strsql & " left join 权限_客户管理表 b on a.客户名称=b.id "
         strsql = strsql & " left join sb_Person c on a.业务员=c.cPerFeature1 "
         strsql = strsql & " left join sb_Department d on a.办事处=d.cDeptCode "
