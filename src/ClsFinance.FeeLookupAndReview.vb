@@ -49,12 +49,12 @@ Partial Public Class ClsFinance
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Function isAllowFaban(ByVal banhao As String) As Boolean
-        Dim clsBan As New ClsBan '版信息
-        Dim struBan As struBan
-        Dim clsFinance As New ClsFinance '财务
+        Dim banQuery As New ClsBan '版信息
+        Dim banInfo As struBan
+        Dim financeQuery As New ClsFinance '财务
         Dim ban_caiwu As Ban
-        struBan = clsBan.queryBanBasicInfo(banhao, Nothing)
-        Dim clientName As String = struBan.khming
+        banInfo = banQuery.queryBanBasicInfo(banhao, Nothing)
+        Dim clientName As String = banInfo.khming
         Me.ClientManageGetOneName(clientName, "")
         Dim bufeijiesuanfangshi As String, jine As Double
         bufeijiesuanfangshi = type1.clientType
@@ -63,7 +63,7 @@ Partial Public Class ClsFinance
         Else
             jine = 0
         End If
-        ban_caiwu = clsFinance.SearchBan(banhao)
+        ban_caiwu = financeQuery.SearchBan(banhao)
         If bufeijiesuanfangshi = "1" Or bufeijiesuanfangshi Is Nothing Or bufeijiesuanfangshi = "" Then
             Return True
         ElseIf bufeijiesuanfangshi = "2" Then
