@@ -577,14 +577,14 @@ Partial Public Class ClsBan
             str = str & "beizhu=''"
         End If
 
-        Dim fa As String
+        Dim companyName As String
         If cmd Is Nothing Then
-            fa = ClsEmployee.getBumenNameByNum("001", "cDeptName", Nothing)
+            companyName = ClsEmployee.getBumenNameByNum("001", "cDeptName", Nothing)
         Else
-            fa = ClsEmployee.getBumenNameByNum("001", "cDeptName", cmd)
+            companyName = ClsEmployee.getBumenNameByNum("001", "cDeptName", cmd)
         End If
 
-        str = str & " where banhao='" & theBan.banhao & "' and company='" & fa & "'"
+        str = str & " where banhao='" & theBan.banhao & "' and company='" & companyName & "'"
         getUpdateSql = str
     End Function
 
