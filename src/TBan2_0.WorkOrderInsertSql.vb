@@ -8,36 +8,25 @@ Partial Public Class TBan2_0
    ''' colour equal to "0" are rewritten to 全色 inside ban.
    ''' </summary>
    Public Function GetInsertSql(ByVal ban As CBan2_0, ByVal jiehuoren As String, ByVal zzbPlanTime As String) As String
-        Dim guangdiany, guangdiant, ppp2, ppp7, xinzhongzhuangzhi As String
+        Dim ppp2, ppp7, xinzhongzhuangzhi As String
         Dim sql As String
-        Dim savedsql As New ArrayList
-        Dim ppp9, diaokeyq As String
-        Dim TuoBai As String
+        Dim ppp9 As String
         Dim xhs() As String
-        Dim ppp8, MakeXInfo, tianchong, xinshidiaokuai, wufeng, paiban, yblb, dxgg, yw, mkxWz As String
-        Dim xinzhongBN As Integer
-        Dim pb, czb As Integer
-        Dim paibantu, ppp10 As String
+        Dim ppp8, tianchong, xinshidiaokuai, dxgg As String
+        Dim ppp10 As String
         Dim dtProduct As DataTable
-        Dim dtDetailProduct, dtBg As DataTable '各单元及背景数据
         Dim gd As Integer '是否有光电
         Dim Gdwh As String '光电单元的文字(光电的大小和位置)
-        Dim SheetInfo, sheetwh, GdFashe As String
-        Dim yinshuafs As String
+        Dim SheetInfo, GdFashe As String
         Dim TxGongYi As Double  '套线工艺
-        Dim tx As Integer
-        Dim zhibanjj As Double
-        Dim Dtzhibanjj, dtjh As DataTable
         Dim sqlstr As String
-        Dim hz, gt As Integer
-        Dim yzys, gongyiys As Double
         Dim rjzz As Double
-        Dim jianczj, TuoBaiqk As String
+        Dim TuoBaiqk As String
         Dim i As Integer
         Dim baof As Integer
         Dim jgxh As String
         Dim ysfs, hxsf As String
-        Dim ck, hejis As String
+        Dim ck As String
         Dim chccs As String
         Dim ssk As String
         ck = ""
@@ -157,7 +146,6 @@ Partial Public Class TBan2_0
         Next
 
         tianchong = System.Convert.ToString(ban.dutou_waijing) + "," + System.Convert.ToString(ban.dutou_neijing) + "," + System.Convert.ToString(ban.dutou_xiedu) + "," + System.Convert.ToString(ban.dutou_houdu)
-        xinshidiaokuai = ""
         ' Format is width*height/key type/straight key. jcsj wins over jcdz, which wins over jcdy.
         ' Without jczj a bare "/" keeps the field count fixed, e.g. "20*5/单左/".
         xinshidiaokuai = System.Convert.ToString(ban.jcWidth) & "*" & System.Convert.ToString(ban.jcheight)
@@ -281,12 +269,10 @@ Partial Public Class TBan2_0
         makexMain = makexMain + "/" + makexpo
 
         Dim jcxwidth As String        '检测宽度
-        Dim jcxwz As String           '检测线位置
         Dim jcxColor As String
         Dim jcxTuobai As String
         Dim jcxWangCheng As String
         jcxwidth = ""
-        jcxwz = ""
         jcxColor = ""
         jcxTuobai = ""
         jcxWangCheng = ""
@@ -390,7 +376,6 @@ Partial Public Class TBan2_0
         Dim banhaoSql As String = Replace(System.Convert.ToString(ban.banhao), "'", "''")
         sqlstr = "select distinct IFL09 from PRDIFL where IFL02= '" & banhaoSql & "' and isnull(IFL18,0)=0"
         dtProduct = ModCommonVariable.g_Data.GetDataTable(sqlstr)
-        Dim dr As DataRow
         Dim dr2() As DataRow
         Dim dr3() As DataRow
         Dim strTmp As String
@@ -403,7 +388,6 @@ Partial Public Class TBan2_0
         sqlstr = "select * from PRDIFL where IFL02= '" & banhaoSql & "' and isnull(IFL18,0)=0 and IFL07>2"
         dtBgDetail = ModCommonVariable.g_Data.GetDataTable(sqlstr)
         Dim ProductInfo As String
-        Dim DetailInfo As String
         Dim Product As DataRow
         Dim jcstr As String
         ProductInfo = ""
@@ -412,7 +396,6 @@ Partial Public Class TBan2_0
             ProductInfo = ban.banhao
         Else
             For Each Product In dtProduct.Rows
-                DetailInfo = ""
                 ' Each product with H/B rows gets one name per row (banhao & IFL09 & H/B). A
                 ' product with no H/B rows, or with rows where IFL07 > 2, also gets the plain
                 ' banhao & IFL09. Example: banhao "A1", IFL09 "1" with IFL07 1, 2 and 3 gives
@@ -454,7 +437,6 @@ Partial Public Class TBan2_0
             Next
         End If
 
-        jcstr = ""
         ' Casting to float before varchar drops trailing decimal zeros, e.g. 120.50 and 80.00 give
         ' "[120.5,80]".
         sqlstr = "select '[' + cast(cast(IFE03 as float) as varchar(20)) + ',' +  cast(cast(IFE04 as float) as varchar(20)) + ']' from PRDIFE where IFE02= '" & banhaoSql & "'"
@@ -479,7 +461,6 @@ Partial Public Class TBan2_0
         sqlstr = sqlstr & " from PRDIFM where IFM02= '" & banhaoSql & "' order by IFM08"
         dtProduct = g_Data.GetDataTable(sqlstr)
         For i = 0 To dtProduct.Rows.Count - 1
-            ProductInfo = ""
             ProductInfo = "<br>名称:" & dtProduct.Rows(i).Item("名称").ToString
             ProductInfo = ProductInfo & "<br>大小:" & dtProduct.Rows(i).Item("大小").ToString
             ProductInfo = ProductInfo & "<br>位置:" & dtProduct.Rows(i).Item("位置").ToString
@@ -496,7 +477,6 @@ Partial Public Class TBan2_0
         sqlstr = sqlstr & "  from PRDIFR where IFR02= '" & banhaoSql & "' order by IFR06"
         dtProduct = g_Data.GetDataTable(sqlstr)
         For i = 0 To dtProduct.Rows.Count - 1
-            ProductInfo = ""
             ProductInfo = "<br>名称:" & dtProduct.Rows(i).Item("名称").ToString
             ProductInfo = ProductInfo & "<br>大小:" & dtProduct.Rows(i).Item("大小").ToString
             ProductInfo = ProductInfo & "<br>位置:" & dtProduct.Rows(i).Item("位置").ToString
@@ -537,9 +517,6 @@ Partial Public Class TBan2_0
         Else
             yinshuafs2_0 = "表印"
         End If
-
-        sql = ""
-        savedsql = New ArrayList
 
         ' Every column value must be set after InitcomposeStr and before ComposetoStr below; keep
         ' that order.
