@@ -8,89 +8,89 @@ Partial Public Class TBan2_0
    ''' colour equal to "0" are rewritten to 全色 inside ban.
    ''' </summary>
    Public Function GetInsertSql(ByVal ban As CBan2_0, ByVal jiehuoren As String, ByVal zzbPlanTime As String) As String
-        Dim ppp2, ppp7, xinzhongzhuangzhi As String
+        Dim gybhList, yanseList, bangunly As String
         Dim sql As String
-        Dim ppp9 As String
+        Dim ddgyList As String
         Dim xhs() As String
-        Dim ppp8, tianchong, xinshidiaokuai, dxgg As String
-        Dim ppp10 As String
+        Dim chengyinwu, dutou, jiancao, dxgg As String
+        Dim dksdList As String
         Dim dtProduct As DataTable
-        Dim gd As Integer '是否有光电
+        Dim isImage As Integer '是否有版图
         Dim Gdwh As String '光电单元的文字(光电的大小和位置)
         Dim SheetInfo, GdFashe As String
         Dim TxGongYi As Double  '套线工艺
         Dim sqlstr As String
-        Dim rjzz As Double
+        Dim zhzbXs As Double
         Dim TuoBaiqk As String
         Dim i As Integer
-        Dim baof As Integer
+        Dim jgzs As Integer
         Dim jgxh As String
         Dim ysfs, hxsf As String
-        Dim ck As String
+        Dim xhList As String
         Dim chccs As String
-        Dim ssk As String
-        ck = ""
-        ppp9 = ""
-        ppp10 = ""
-        ppp2 = ""
-        ppp7 = ""
+        Dim llccList As String
+        xhList = ""
+        ddgyList = ""
+        dksdList = ""
+        gybhList = ""
+        yanseList = ""
         ysfs = ""
         hxsf = ""
-        ssk = ""
+        llccList = ""
         chccs = ""
-        ' Builds ck with one comma-separated slot per SeXu entry. Entries with empty xh, or bs
+        ' Builds xhList with one comma-separated slot per SeXu entry. Entries with empty xh, or bs
         ' empty or "0", leave an empty slot, so slot positions still match SeXu indexes. Example:
         ' xh "1", "", "2,3" (the second skipped) gives "1,,2;3".
         For jjj As Integer = 0 To ban.SeXu.Length - 1
-            ' ck is only empty before the first slot is written, so this branch starts each list
+            ' xhList is only empty before the first slot is written, so this branch starts each list
             ' and the Else branch appends to it.
-            If ck = "" Then
+            If xhList = "" Then
                 If ban.SeXu(jjj).xh <> "" And ban.SeXu(jjj).bs <> "" And ban.SeXu(jjj).bs <> "0" Then
                     If jjj = ban.SeXu.Length - 1 Then
                         ' Commas inside xh become ";" so one entry never splits into two slots;
                         ' the last entry gets no trailing comma.
-                        ck = ban.SeXu(jjj).xh.Replace(",", ";")
+                        xhList = ban.SeXu(jjj).xh.Replace(",", ";")
                     Else
-                        ck = ban.SeXu(jjj).xh.Replace(",", ";") + ","
+                        xhList = ban.SeXu(jjj).xh.Replace(",", ";") + ","
                     End If
                 Else
                     If jjj <> ban.SeXu.Length - 1 Then
-                        ck = ","
+                        xhList = ","
                     End If
                 End If
                 If ban.SeXu(jjj).yanse <> "" Then
                     ' yanse and ddgy are added only when non-empty, so their lists can be shorter
                     ' than SeXu. dksd, gybh, hxsf and yinshuafsh always add one value per entry.
-                    ppp7 = ban.SeXu(jjj).yanse
+                    yanseList = ban.SeXu(jjj).yanse
                 End If
                 If ban.SeXu(jjj).ddgy <> "" Then
-                    ppp9 = ban.SeXu(jjj).ddgy
+                    ddgyList = ban.SeXu(jjj).ddgy
                 End If
 
-                ppp10 = ban.SeXu(jjj).dksd.ToString
-                ppp2 = ban.SeXu(jjj).gybh.ToString
+                dksdList = ban.SeXu(jjj).dksd.ToString
+                gybhList = ban.SeXu(jjj).gybh.ToString
                 hxsf = ban.SeXu(jjj).hxsf.ToString
                 ysfs = ban.SeXu(jjj).yinshuafsh.ToString
             Else
                 If ban.SeXu(jjj).xh <> "" And ban.SeXu(jjj).bs <> "" And ban.SeXu(jjj).bs <> "0" Then
                     If jjj = ban.SeXu.Length - 1 Then
-                        ck = ck + ban.SeXu(jjj).xh.Replace(",", ";")
+                        xhList = xhList + ban.SeXu(jjj).xh.Replace(",", ";")
                     Else
-                        ck = ck + ban.SeXu(jjj).xh.Replace(",", ";") + ","
+                        xhList = xhList + ban.SeXu(jjj).xh.Replace(",", ";") + ","
                     End If
                 Else
                     If jjj <> ban.SeXu.Length - 1 Then
-                        ck = ck + ","
+                        xhList = xhList + ","
                     End If
                 End If
                 If ban.SeXu(jjj).yanse <> "" Then
-                    ppp7 = ppp7 + "," + ban.SeXu(jjj).yanse
+                    yanseList = yanseList + "," + ban.SeXu(jjj).yanse
                 End If
                 If ban.SeXu(jjj).ddgy <> "" Then
-                    ppp9 = ppp9 + "," + ban.SeXu(jjj).ddgy
+                    ddgyList = ddgyList + "," + ban.SeXu(jjj).ddgy
                 End If
-                ppp10 = ppp10 + "," + ban.SeXu(jjj).dksd.ToString
-                ppp2 = ppp2 + "," + ban.SeXu(jjj).gybh.ToString
+                dksdList = dksdList + "," + ban.SeXu(jjj).dksd.ToString
+                gybhList = gybhList + "," + ban.SeXu(jjj).gybh.ToString
                 hxsf = hxsf + "," + ban.SeXu(jjj).hxsf.ToString
                 ysfs = ysfs + "," + ban.SeXu(jjj).yinshuafsh.ToString
             End If
@@ -99,17 +99,17 @@ Partial Public Class TBan2_0
         Next
         ' Turns ";" back into "," so each part of a multi-part xh is matched on its own; empty
         ' slots are skipped below.
-        xhs = ck.Replace(";", ",").Split(",")
+        xhs = xhList.Replace(";", ",").Split(",")
         For I = 0 To xhs.Length - 1
             If xhs(I) <> "" Then
-                ' Every chicun entry whose xh matches adds one llcc and one chcc, in ck order. A
+                ' Every chicun entry whose xh matches adds one llcc and one chcc, in xhList order. A
                 ' repeated xh adds its sizes again.
                 For J As Integer = 0 To ban.chicun.Length - 1
                     If xhs(I) = ban.chicun(J).xh Then
-                        If ssk = "" Then
-                            ssk = ban.chicun(J).llcc.ToString
+                        If llccList = "" Then
+                            llccList = ban.chicun(J).llcc.ToString
                         Else
-                            ssk = ssk + "," + ban.chicun(J).llcc.ToString
+                            llccList = llccList + "," + ban.chicun(J).llcc.ToString
                         End If
                         If chccs = "" Then
                             chccs = ban.chicun(J).chcc.ToString
@@ -121,63 +121,63 @@ Partial Public Class TBan2_0
             End If
         Next
         ' Example: chengyinwu 12 and chengyinwukd 800 give "12/800".
-        ppp8 = System.Convert.ToString(ban.chengyinwu) & "/" & System.Convert.ToString(ban.chengyinwukd)
+        chengyinwu = System.Convert.ToString(ban.chengyinwu) & "/" & System.Convert.ToString(ban.chengyinwukd)
 
-        Dim zznn As String
+        Dim zhibanziliao As String
 
         dxgg = System.Convert.ToString(ban.dygg_hx) & "*" & System.Convert.ToString(ban.dygg_zx)
-        xinzhongzhuangzhi = "新料"
+        bangunly = "新料"
         ' Both counts zero keeps 新料. Only new stock zero with old rollers present gives 原辊, and
         ' both present gives 新+原.
         If ban.xinliao_zs = 0 And ban.yuangun_zs <> 0 Then
-            xinzhongzhuangzhi = "原辊"
+            bangunly = "原辊"
         End If
         If ban.xinliao_zs <> 0 And ban.yuangun_zs <> 0 Then
-            xinzhongzhuangzhi = "新+原"
+            bangunly = "新+原"
         End If
-        zznn = ""
+        zhibanziliao = ""
         For I = 0 To ban.zhibanziliao.Length - 1
-            If zznn = "" Then
+            If zhibanziliao = "" Then
                 ' Items are joined with a full-width comma, e.g. "A：2张，B：1个".
-                zznn = ban.zhibanziliao(I).name & "：" & ban.zhibanziliao(I).num & ban.zhibanziliao(I).unitName
+                zhibanziliao = ban.zhibanziliao(I).name & "：" & ban.zhibanziliao(I).num & ban.zhibanziliao(I).unitName
             Else
-                zznn = zznn + "，" + ban.zhibanziliao(I).name & "：" & ban.zhibanziliao(I).num & ban.zhibanziliao(I).unitName
+                zhibanziliao = zhibanziliao + "，" + ban.zhibanziliao(I).name & "：" & ban.zhibanziliao(I).num & ban.zhibanziliao(I).unitName
             End If
         Next
 
-        tianchong = System.Convert.ToString(ban.dutou_waijing) + "," + System.Convert.ToString(ban.dutou_neijing) + "," + System.Convert.ToString(ban.dutou_xiedu) + "," + System.Convert.ToString(ban.dutou_houdu)
+        dutou = System.Convert.ToString(ban.dutou_waijing) + "," + System.Convert.ToString(ban.dutou_neijing) + "," + System.Convert.ToString(ban.dutou_xiedu) + "," + System.Convert.ToString(ban.dutou_houdu)
         ' Format is width*height/key type/straight key. jcsj wins over jcdz, which wins over jcdy.
         ' Without jczj a bare "/" keeps the field count fixed, e.g. "20*5/单左/".
-        xinshidiaokuai = System.Convert.ToString(ban.jcWidth) & "*" & System.Convert.ToString(ban.jcheight)
+        jiancao = System.Convert.ToString(ban.jcWidth) & "*" & System.Convert.ToString(ban.jcheight)
         If ban.jcsj = True Then
-            xinshidiaokuai = xinshidiaokuai & "/双键"
+            jiancao = jiancao & "/双键"
         ElseIf ban.jcdz = True Then
-            xinshidiaokuai = xinshidiaokuai & "/单左"
+            jiancao = jiancao & "/单左"
         ElseIf ban.jcdy = True Then
-            xinshidiaokuai = xinshidiaokuai & "/单右"
+            jiancao = jiancao & "/单右"
         Else
-            xinshidiaokuai = xinshidiaokuai & "/无键"
+            jiancao = jiancao & "/无键"
         End If
         If ban.jczj = True Then
-            xinshidiaokuai = xinshidiaokuai & "/直键"
+            jiancao = jiancao & "/直键"
         Else
-            xinshidiaokuai = xinshidiaokuai & "/"
+            jiancao = jiancao & "/"
         End If
 
-        ' gd is 1 for any drawing method other than 无. It also decides below whether the "P"
-        ' factor is read and is stored as isImage.
+        ' isImage is 1 for any drawing method other than 无. It also decides below whether the "P"
+        ' factor is read.
         If ban.zuotufangshi = "无" Then
-            gd = 0
+            isImage = 0
         Else
-            gd = 1
+            isImage = 1
         End If
         TxGongYi = 0
-        rjzz = 0
-        ' Any failure leaves a factor at 0. If only the "P" call fails, rjzz keeps its "H" value
+        zhzbXs = 0
+        ' Any failure leaves a factor at 0. If only the "P" call fails, zhzbXs keeps its "H" value
         ' and TxGongYi stays 0.
         Try
-            rjzz = getZhiZuoBuXS(ban.guilei, ban.shejilx, ban.zuotufangshi, ban.zuogaofangshi, ban.yinshualb, ban.xilieLb, "" & System.Convert.ToString(ban.pzs), "" & System.Convert.ToString(ban.zhshu), ban.khming, "H")
-            If gd = 1 Then
+            zhzbXs = getZhiZuoBuXS(ban.guilei, ban.shejilx, ban.zuotufangshi, ban.zuogaofangshi, ban.yinshualb, ban.xilieLb, "" & System.Convert.ToString(ban.pzs), "" & System.Convert.ToString(ban.zhshu), ban.khming, "H")
+            If isImage = 1 Then
                 TxGongYi = getZhiZuoBuXS(ban.guilei, ban.shejilx, ban.zuotufangshi, ban.zuogaofangshi, ban.yinshualb, ban.xilieLb, "" & System.Convert.ToString(ban.pzs), "" & System.Convert.ToString(ban.zhshu), ban.khming, "P")
             End If
         Catch
@@ -288,9 +288,9 @@ Partial Public Class TBan2_0
             For index As Integer = 0 To indexArr.Length - 1
                 For index2 As Integer = 0 To indexArr.Length - 1 - index - 1
                     If ban.jcxDetail(indexArr(index2)).posX > ban.jcxDetail(indexArr(index2 + 1)).posX Then
-                        Dim zs As Integer = indexArr(index2)
+                        Dim t As Integer = indexArr(index2)
                         indexArr(index2) = indexArr(index2 + 1)
-                        indexArr(index2 + 1) = zs
+                        indexArr(index2 + 1) = t
                     End If
                 Next
             Next
@@ -484,7 +484,7 @@ Partial Public Class TBan2_0
         Next i
 
         jgxh = ""
-        baof = 0
+        jgzs = 0
 
         For I = 0 To ban.SeXu.Length - 1
             If ban.SeXu(I).bs <> "0" AndAlso ban.SeXu(I).bs <> "" Then
@@ -497,7 +497,7 @@ Partial Public Class TBan2_0
                     Else
                         jgxh = jgxh + "," + ban.SeXu(I).xh
                     End If
-                    baof = baof + System.Convert.ToInt32(ban.SeXu(I).bs)
+                    jgzs = jgzs + System.Convert.ToInt32(ban.SeXu(I).bs)
                 End If
             End If
         Next
@@ -525,10 +525,10 @@ Partial Public Class TBan2_0
         Tools.SetTxtValue("hetongbh", ban.hetongbh)
         Tools.SetTxtValue("yuanbanhao", ban.yuanbanhao)
         Tools.SetNumValue("zhshu", System.Convert.ToDouble(ban.zhshu))
-        Tools.SetTxtValue("xh", ck)
-        Tools.SetTxtValue("yanse", ppp7)
-        Tools.SetNumValue("gongyi", rjzz)
-        Tools.SetTxtValue("diaokegongyi", ppp9)
+        Tools.SetTxtValue("xh", xhList)
+        Tools.SetTxtValue("yanse", yanseList)
+        Tools.SetNumValue("gongyi", zhzbXs)
+        Tools.SetTxtValue("diaokegongyi", ddgyList)
         Tools.SetTxtValue("pming", ban.pming)
         Tools.SetTxtValue("khming", ban.khming)
         Tools.SetTxtValue("banlei", ban.banlei)
@@ -548,7 +548,7 @@ Partial Public Class TBan2_0
         Tools.SetTxtValue("ccxtzs", Nothing)
         Tools.SetTxtValue("daixing", ban.daixing)
         Tools.SetTxtValue("yinshuafs", yinshuafs2_0)
-        Tools.SetTxtValue("chengyinwu", ppp8)
+        Tools.SetTxtValue("chengyinwu", chengyinwu)
         Tools.SetTxtValue("youme", ban.youme)
         Tools.SetTxtValue("shejilx", ban.shejilx)
         Tools.SetTxtValue("shejiren", ban.shejiren)
@@ -557,17 +557,17 @@ Partial Public Class TBan2_0
         Tools.SetTxtValue("danyuancc", dxgg)
         Tools.SetTxtValue("toumingbian", Nothing)
         Tools.SetTxtValue("makexian", makexMain)
-        Tools.SetTxtValue("zhibanziliao", zznn)
+        Tools.SetTxtValue("zhibanziliao", zhibanziliao)
         Tools.SetNumValue("bchang", ban.bchang)
         Tools.SetNumValue("zhchang", ban.zhchang)
         Tools.SetNumValue("dizeng", ban.dizeng)
         Tools.SetNumValue("zhjing", ban.zhijing)
-        Tools.SetTxtValue("bangunly", xinzhongzhuangzhi)
+        Tools.SetTxtValue("bangunly", bangunly)
         Tools.SetNumValue("zidailiaozs", System.Convert.ToDouble(ban.zidailiao_zs))
         Tools.SetTxtValue("zidailiaoxh", ban.zidailiao_bs)
         Tools.SetTxtValue("zidailiaowz", ban.zidailiao_wz)
-        Tools.SetTxtValue("dutou", tianchong)
-        Tools.SetTxtValue("jiancao", xinshidiaokuai)
+        Tools.SetTxtValue("dutou", dutou)
+        Tools.SetTxtValue("jiancao", jiancao)
         Tools.SetNumValue("bihouyq", ban.xinliao_gbh)
         Tools.SetTxtValue("dongpinghegqy", ban.dongpinghengyq)
         Tools.SetTxtValue("banleibie", ban.banleibie)
@@ -619,10 +619,10 @@ Partial Public Class TBan2_0
         Tools.SetTxtValue("gylp", Nothing)
         Tools.SetTxtValue("wygy", Nothing)
         Tools.SetTxtValue("zjgy", Nothing)
-        Tools.SetTxtValue("diaokeshendu", ppp10)
+        Tools.SetTxtValue("diaokeshendu", dksdList)
         Tools.SetTxtValue("company", sCompany)
 
-        Tools.SetTxtValue("llcc", ssk)
+        Tools.SetTxtValue("llcc", llccList)
         Tools.SetTxtValue("chcc", chccs)
         Tools.SetNumValue("zhangli", ban.zhangli)
         Tools.SetNumValue("libian", ban.libian)
@@ -632,7 +632,7 @@ Partial Public Class TBan2_0
         Tools.SetTxtValue("dengji", Nothing)
         Tools.SetTxtValue("ywName", ban.ywy)
         Tools.SetTxtValue("ywTel", ban.dianhua)
-        Tools.SetTxtValue("isImage", gd.ToString())
+        Tools.SetTxtValue("isImage", isImage.ToString())
         Tools.SetNumValue("IsKanYang", ban.kanyang)
         Tools.SetNumValue("TxGongyi", TxGongYi)
         Tools.SetTxtValue("ZuoTuFangShi", ban.zuotufangshi)
@@ -646,7 +646,7 @@ Partial Public Class TBan2_0
         End If
         Tools.SetNumValue("BanType", 1)
         Tools.SetNumValue("xinliaozs", ban.xinliao_zs)
-        Tools.SetTxtValue("gybh", ppp2)
+        Tools.SetTxtValue("gybh", gybhList)
         Tools.SetTxtValue("guangdianys", GdFashe)
         Tools.SetTxtValue("guangdiantb", TuoBaiqk)
         Tools.SetTxtValue("infor", SheetInfo)
@@ -661,7 +661,7 @@ Partial Public Class TBan2_0
         Tools.SetTxtValue("jcxTuoBai", jcxTuobai)
         Tools.SetTxtValue("jcxWangCheng", jcxWangCheng)
         Tools.SetTxtValue("jgxh", jgxh)
-        Tools.SetNumValue("jgzs", baof)
+        Tools.SetNumValue("jgzs", jgzs)
         sql = Tools.ComposetoStr("insert", "WorkSystem", "")
         ' begin ... end only joins the WorkSystem insert and the sa_jeiyong insert into one batch.
         ' It is not a transaction, so the first row can remain if the second insert fails.
