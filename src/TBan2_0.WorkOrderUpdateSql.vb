@@ -8,68 +8,24 @@ Partial Public Class TBan2_0
     ''' </summary>
     Public Function GetUpdateSql(ByVal ban As CBan2_0, ByVal jiehuoren As String, ByVal zzbPlanTime As String) As String
         Dim xhStr As String = "", yanse As String = "", ddgy As String = "", geshu As String = ""
-        Dim bhStr As String = "", hxStr As String = "", llchcc As String = "", chchcc As String = ""
-        Dim ywyOption As Integer = 0, chengyinwu As String = "", dygg As String = "", makexian As String = ""
-        Dim diaokeqy As String = "", chicun As String = "", qianhoufukou As String = "", chuanformatnamedata As String = ""
-        Dim xinliao_zs As Integer = 0, yuangun_zs As Integer = 0, yongliao As String = ""
-        Dim zhibanziliao As String = "", dutou As String = "", jiancao As String = "", diaokeshendu As String = ""
-        Dim zhenghao As String = "", bangunly As String = "", jiancexian As String = ""
-        Dim guangdian As String = "", jiancexianwz As String = "", dyks As String = "", dygg2 As String = ""
-        Dim yangpdizt As String = "", yanse2 As String = "", ddgy2 As String = "", guangdianys As String = ""
-        Dim zishejx As String = "", zuotufs As String = "", xiluhuozh As String = "", diaokeqy2 As String = ""
-        Dim yipeiliao As String = "", hengpai As String = "", shupai As String = "", bmyq As Integer = 0
-        Dim bchang As Double = 0, zhchang As Double = 0, dizeng As Double = 0, zhijing As Double = 0
-        Dim bangnbl As String = "", zidailiaoh As String = "", zidailiaowz As String = "", zzry As String = ""
-        Dim khmc As String = ""
-        Dim ghdw As String = "", daiox As String = "", zuogaodd As String = "", ysfs As String = ""
-        Dim tzsj As String = "", jgyaoqiu As String = "", diaokeqy1 As String = "", yfrq As String = "", shejilx As String = "", shejiren As String = "", tiaomabh As String = ""
-        Dim zhifang As String = "", jgjb As String = "", jijiayq As String = "", dutongqy As String = "", dugeqy As String = "", dayangqy As String = ""
-        Dim fabanyq As String = "", jijiafs As String = "", dahfs As String = "", paiban As String = ""
-        Dim rgpb As String = "", beihouyq As String = "", xilieLb As String = "", yixinHouname As String = "", zuogaoyq As String = "", dongpinghegqy As String = ""
-        Dim jiaohuofs As String = "", yinshua As String = "", lsYanse As String = ""
-        Dim lianxiren As String = "", dianhua As String = "", yuanbanhao As String = ""
-        Dim makexianweiz As String = "", jianbaohd As String = "", bs As String = "", qiehuikg As String = ""
-        Dim banhoustr As String = "", chcc As String = "", lcd As String = "", bbd As String = "", markCount As Long = 0
-        Dim bcxBancai As String = "", bcxVarnish As String = "", bcxMouldProof As String = "", bcxThickness As String = "", hetongbh As String = ""
-        Dim bmkxwz As String = "", tongguang As String = "", yzxbyx As String = "", cpxy As String = "", bdmkx As Integer = 0
-        Dim gengdkx As String = "", zhuanpkx As String = ""
-        Dim zkhzpgy As String = "", zdyzbyx As String = "", zkhzpgyms As String = "", gengddp As String = ""
-        Dim gengddi As String = "", dpgy As String = "", xlfcl As Double = 0, tpmf As String = ""
-        Dim lzgyrqmxbh As String = "", haixh As String = "", haixhzt As String = "", makeList As ArrayList
-        Dim ssbhStr As String = "", tsjyb As String = "", qsqkwzStr As String = "", chaotuqk As String = "", kbbh As String = ""
-        Dim qsqkbsStr As String = "", lxStr As String = "", jchb As String = "", jgbh As String = "", comName As String = ""
+        Dim chengyinwu As String = "", dygg As String = "", makexian As String = ""
+        Dim chicun As String = "", qianhoufukou As String = ""
+        Dim yongliao As String = ""
+        Dim zhibanziliao As String = "", dutou As String = "", jiancao As String = ""
+        Dim bangunly As String = "", jiancexian As String = ""
+        Dim guangdian As String = "", jiancexianwz As String = ""
+        Dim guangdianys As String = ""
+        Dim bangnbl As String = ""
+        Dim makexianweiz As String = "", bs As String = ""
+        Dim banhoustr As String = ""
+        Dim tsjyb As String = "", kbbh As String = ""
         Dim dt As DataTable, dt_ban As DataTable, dt_dizeng As DataTable
-        Dim dutou_jinghou As String = "", cugxx As String = "", wgs As String = ""
         Dim YWY As String = ""
-        Dim dou As String = "", guifanming As String = "", bcx As String = ""
-        Dim zuotutk As String = ""
-        Dim waijixx As String = "", waijifs As String = "", wgzbh As String = ""
-        Dim zuoTuYQ As String = ""
-        Dim zpys As String = ""
-        '最后,其它特殊需求
-        Dim TeShuXuQiu As String = ""
-        Dim IsKanYang As Integer = 0  '是否勘样
         Dim TxGongyi As Double = 0
         Dim zhzbXs As Double = 0
         Dim IsImage As Integer = 0
 
-        'ChuanFormatName，单面或者双面,2003 5 20
-        chuanformatnamedata = ""
-
-        'ywyOption,发排信息中业务员是否变更，默认为0：未改变，2003 5 28
-        ywyOption = 0
-        yinshua = ""
-        lsYanse = ""
-        Dim yzs As String = "0"
-        Dim yzs1 As String = "0"
-        Dim yzs2 As String = "0"
-        bbd = ""
-        Dim gongyihao As String = ""
-        Dim gyhwz As String = ""
         Dim guangdianId As String = ""
-        yanse2 = ""
-
-        Dim Feature37 As String = ""
 
         'form2003年5月22日19时24分03秒
         '将控件中的值的不要在字符中先有逗号。
@@ -463,15 +419,9 @@ Partial Public Class TBan2_0
 
         Dim banhao As String = ""
         Dim mark As String = ""
-        Dim fbbh As String = ""
-        Dim banming As String = ""
         Dim DanYuanDaXiao As String = ""
 
         '得到版号.
-
-
-        Dim XiaoBanHao As String = ""
-        '将小版号写到背景单元中.
 
         banhao = "select distinct IFL09 from PRDIFL where IFL02= '" & System.Convert.ToString(ban.banhao).Replace("'", "''") & "' and isnull(IFL18,0)=0"
         ' Distinct sub-board codes (IFL09) among non-background rows, where IFL18 is null or
@@ -579,7 +529,6 @@ Partial Public Class TBan2_0
         Dim itema As String
         Dim i11 As Integer = 0
         For i11 = 0 To dt.Rows.Count - 1
-            itema = ""
             itema = "<br>名称:" & dt.Rows(i11).Item("名称").ToString
             itema = itema & "<br>大小:" & dt.Rows(i11).Item("大小").ToString
             itema = itema & "<br>位置:" & dt.Rows(i11).Item("位置").ToString
@@ -597,7 +546,6 @@ Partial Public Class TBan2_0
         Dim itemb As String
         Dim i12 As Integer = 0
         For i12 = 0 To dt.Rows.Count - 1
-            itemb = ""
             itemb = "<br>名称:" & dt.Rows(i12).Item("名称").ToString
             itemb = itemb & "<br>大小:" & dt.Rows(i12).Item("大小").ToString
             itemb = itemb & "<br>位置:" & dt.Rows(i12).Item("位置").ToString
@@ -629,14 +577,9 @@ Partial Public Class TBan2_0
 
         'form2003年5月21日15时48分12秒
 
-        Dim ywyNext As String = "" ''下一级业务员的编号
         ' This company name is part of the WHERE clause of the final UPDATE.
         gsbh = g_Data.GetOneResult("select [cDeptName] from [sb_Department] where [cDeptCode]='001'")
         Dim scb As String = ""
-        Dim gysm As String = ""
-        Dim youhszt As String = ""
-
-        Dim groupid As String = ""
 
         ' The 业务员 written to "bsc" comes from cFeature30 of the person row for ban.ywybh.
         YWY = g_Data.GetOneResult("select [cFeature30] from [sb_Person2_0] where [sysPerID]='" & System.Convert.ToString(ban.ywybh).Replace("'", "''") & "'")  '业务员
@@ -649,13 +592,7 @@ Partial Public Class TBan2_0
             yinshuafs = "表印"
         End If
 
-        Dim diaokefs As String '雕刻方式--现在没有，默认为电雕
-        diaokefs = ""
-        Dim makexianTemp As String
-        makexianTemp = ""
-        banhoustr = ""
 
-        Dim myarray As New ArrayList
         '一个对象包括占位符和实际替换值
         Call InitcomposeStr()
 
