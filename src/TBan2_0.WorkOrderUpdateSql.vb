@@ -7,25 +7,25 @@ Partial Public Class TBan2_0
     ''' lookups run against the database while the statement is built.
     ''' </summary>
     Public Function GetUpdateSql(ByVal ban As CBan2_0, ByVal jiehuoren As String, ByVal zzbPlanTime As String) As String
-        Dim xhStr As String = "", yanse As String = "", ddgy As String = "", geshu As String = ""
+        Dim xhStr As String = "", yanse As String = "", ddgy As String = "", dksdList As String = ""
         Dim chengyinwu As String = "", dygg As String = "", makexian As String = ""
         Dim chicun As String = "", qianhoufukou As String = ""
-        Dim yongliao As String = ""
+        Dim gybhList As String = ""
         Dim zhibanziliao As String = "", dutou As String = "", jiancao As String = ""
         Dim bangunly As String = "", jiancexian As String = ""
         Dim guangdian As String = "", jiancexianwz As String = ""
         Dim guangdianys As String = ""
         Dim bangnbl As String = ""
-        Dim makexianweiz As String = "", bs As String = ""
+        Dim makexianweiz As String = "", ysfsList As String = ""
         Dim banhoustr As String = ""
-        Dim tsjyb As String = "", kbbh As String = ""
+        Dim jcxTuobai As String = "", jcxWangCheng As String = ""
         Dim dt As DataTable, dt_ban As DataTable, dt_dizeng As DataTable
         Dim YWY As String = ""
         Dim TxGongyi As Double = 0
         Dim zhzbXs As Double = 0
         Dim IsImage As Integer = 0
 
-        Dim guangdianId As String = ""
+        Dim guangdianTuobai As String = ""
 
         'form2003年5月22日19时24分03秒
         '将控件中的值的不要在字符中先有逗号。
@@ -50,7 +50,7 @@ Partial Public Class TBan2_0
                     End If
                 End If
                 ' yanse and ddgy take only non-empty values, so their positions can drift from
-                ' SeXu. geshu, yongliao, qianhoufukou and bs always get one entry per SeXu
+                ' SeXu. dksdList, gybhList, qianhoufukou and ysfsList always get one entry per SeXu
                 ' element.
                 If ban.SeXu(i).yanse <> "" Then
                     yanse = ban.SeXu(i).yanse
@@ -58,10 +58,10 @@ Partial Public Class TBan2_0
                 If ban.SeXu(i).ddgy <> "" Then
                     ddgy = ban.SeXu(i).ddgy
                 End If
-                geshu = ban.SeXu(i).dksd.ToString
-                yongliao = ban.SeXu(i).gybh.ToString
+                dksdList = ban.SeXu(i).dksd.ToString
+                gybhList = ban.SeXu(i).gybh.ToString
                 qianhoufukou = ban.SeXu(i).hxsf.ToString
-                bs = ban.SeXu(i).yinshuafsh.ToString
+                ysfsList = ban.SeXu(i).yinshuafsh.ToString
 
             Else
                 If ban.SeXu(i).xh <> "" And ban.SeXu(i).bs <> "" And ban.SeXu(i).bs <> "0" Then
@@ -81,11 +81,11 @@ Partial Public Class TBan2_0
                 If ban.SeXu(i).ddgy <> "" Then
                     ddgy = ddgy + "," + ban.SeXu(i).ddgy
                 End If
-                geshu = geshu + "," + ban.SeXu(i).dksd.ToString
-                yongliao = yongliao + "," + ban.SeXu(i).gybh.ToString
+                dksdList = dksdList + "," + ban.SeXu(i).dksd.ToString
+                gybhList = gybhList + "," + ban.SeXu(i).gybh.ToString
                 qianhoufukou = qianhoufukou + "," + ban.SeXu(i).hxsf.ToString
 
-                bs = bs + "," + ban.SeXu(i).yinshuafsh.ToString
+                ysfsList = ysfsList + "," + ban.SeXu(i).yinshuafsh.ToString
             End If
         Next
 
@@ -294,8 +294,8 @@ Partial Public Class TBan2_0
         '检侧线
         jiancexian = ""
         jiancexianwz = ""
-        tsjyb = ""
-        kbbh = ""
+        jcxTuobai = ""
+        jcxWangCheng = ""
 
         'form2003年5月23日17时58分31秒
         If ban.jcx = 1 Then
@@ -346,23 +346,23 @@ Partial Public Class TBan2_0
                     jiancexianwz = jiancexianwz & "," & g_Data.GetOneResult("select COL04 from sb_color where COL01='" & System.Convert.ToString(ban.jcxDetail(x(k1)).color).Replace("'", "''") & "'")
                 End If
                 If ban.jcxDetail(x(k1)).tuobai = True Then
-                    If tsjyb = "" Then
-                        tsjyb = "是"
+                    If jcxTuobai = "" Then
+                        jcxTuobai = "是"
                     Else
-                        tsjyb = tsjyb & ",是"
+                        jcxTuobai = jcxTuobai & ",是"
                     End If
                 Else
-                    If tsjyb = "" Then
-                        tsjyb = "否"
+                    If jcxTuobai = "" Then
+                        jcxTuobai = "否"
                     Else
-                        tsjyb = tsjyb & ",否"
+                        jcxTuobai = jcxTuobai & ",否"
                     End If
                 End If
 
-                If kbbh = "" Then
-                    kbbh = System.Convert.ToString(ban.jcxDetail(x(k1)).wangc)
+                If jcxWangCheng = "" Then
+                    jcxWangCheng = System.Convert.ToString(ban.jcxDetail(x(k1)).wangc)
                 Else
-                    kbbh = kbbh & "," & System.Convert.ToString(ban.jcxDetail(x(k1)).wangc)
+                    jcxWangCheng = jcxWangCheng & "," & System.Convert.ToString(ban.jcxDetail(x(k1)).wangc)
                 End If
 
 
@@ -374,7 +374,7 @@ Partial Public Class TBan2_0
 
         guangdian = ""
         guangdianys = ""
-        guangdianId = ""
+        guangdianTuobai = ""
         If ban.gd = 1 Then
             guangdian = System.Convert.ToString(ban.gdDetail.width) & "*" & System.Convert.ToString(ban.gdDetail.height)  '光点
             'Form200305月22日12时28分38秒
@@ -409,33 +409,32 @@ Partial Public Class TBan2_0
                 End If
             Next
             guangdianys = yanseStr
-            ' guangdianId holds 是 or 否, not an id.
             If ban.gdDetail.tuobai = True Then
-                guangdianId = "是"
+                guangdianTuobai = "是"
             Else
-                guangdianId = "否"
+                guangdianTuobai = "否"
             End If
         End If
 
-        Dim banhao As String = ""
+        Dim sql As String = ""
         Dim mark As String = ""
         Dim DanYuanDaXiao As String = ""
 
         '得到版号.
 
-        banhao = "select distinct IFL09 from PRDIFL where IFL02= '" & System.Convert.ToString(ban.banhao).Replace("'", "''") & "' and isnull(IFL18,0)=0"
+        sql = "select distinct IFL09 from PRDIFL where IFL02= '" & System.Convert.ToString(ban.banhao).Replace("'", "''") & "' and isnull(IFL18,0)=0"
         ' Distinct sub-board codes (IFL09) among non-background rows, where IFL18 is null or
         ' 0.
-        dt_ban = g_Data.GetDataTable(banhao)
+        dt_ban = g_Data.GetDataTable(sql)
 
         ' IFL07 1 maps to H and 2 maps to B, and anything else maps to '0'. The numeric 顺序
         ' ordering puts H before B within each IFL09.
-        banhao = "select distinct IFL09,(case when IFL07=1 then 'H' when IFL07=2 then 'B' else '0' end) as IFL07,IFL07 as 顺序 from PRDIFL where IFL02= '" & System.Convert.ToString(ban.banhao).Replace("'", "''") & "' and isnull(IFL18,0)=0 order by IFL09,顺序"
-        dt = g_Data.GetDataTable(banhao)
+        sql = "select distinct IFL09,(case when IFL07=1 then 'H' when IFL07=2 then 'B' else '0' end) as IFL07,IFL07 as 顺序 from PRDIFL where IFL02= '" & System.Convert.ToString(ban.banhao).Replace("'", "''") & "' and isnull(IFL18,0)=0 order by IFL09,顺序"
+        dt = g_Data.GetDataTable(sql)
         ' Rows with IFL07 above 2 mark sub-boards that also need their plain name, with no H/B
         ' suffix.
-        banhao = "select * from PRDIFL where IFL02= '" & System.Convert.ToString(ban.banhao).Replace("'", "''") & "' and isnull(IFL18,0)=0 and IFL07>2"
-        dt_dizeng = g_Data.GetDataTable(banhao)
+        sql = "select * from PRDIFL where IFL02= '" & System.Convert.ToString(ban.banhao).Replace("'", "''") & "' and isnull(IFL18,0)=0 and IFL07>2"
+        dt_dizeng = g_Data.GetDataTable(sql)
 
         Dim dr(), dr_dizeng() As DataRow
 
@@ -500,31 +499,31 @@ Partial Public Class TBan2_0
         Dim wsize As String = ""
         ' Casting to float before varchar drops trailing decimal zeros. Example: sizes 120.50
         ' and 80.00 give "[120.5,80]".
-        banhao = "select '[' + cast(cast(IFE03 as float) as varchar(20)) + ',' +  cast(cast(IFE04 as float) as varchar(20)) + ']' from PRDIFE where IFE02= '" & System.Convert.ToString(ban.banhao).Replace("'", "''") & "'"
-        wsize = g_Data.GetOneResult(banhao)
+        sql = "select '[' + cast(cast(IFE03 as float) as varchar(20)) + ',' +  cast(cast(IFE04 as float) as varchar(20)) + ']' from PRDIFE where IFE02= '" & System.Convert.ToString(ban.banhao).Replace("'", "''") & "'"
+        wsize = g_Data.GetOneResult(sql)
 
         ' mark is a <br>-separated text block that is saved into the "infor" field.
         mark = "名称:" & banA & "<br>单元:" & wsize
 
         '判断是否有背景单元,如果有,得到背景单元的名称,和纸张大小,
 
-        banhao = "select '[' + cast(cast(IFL13 as float) as varchar(20)) + ',' +  cast(cast(IFL14 as float) as varchar(20)) + ']' as 大小 from PRDIFL where IFL02= '" & System.Convert.ToString(ban.banhao).Replace("'", "''") & "' and isnull(IFL18,0)=1"
+        sql = "select '[' + cast(cast(IFL13 as float) as varchar(20)) + ',' +  cast(cast(IFL14 as float) as varchar(20)) + ']' as 大小 from PRDIFL where IFL02= '" & System.Convert.ToString(ban.banhao).Replace("'", "''") & "' and isnull(IFL18,0)=1"
         ' Background units are the rows with IFL18 = 1. When one exists, it is listed as
         ' banhao followed by "BJ".
-        DanYuanDaXiao = g_Data.GetOneResult(banhao)
+        DanYuanDaXiao = g_Data.GetOneResult(sql)
 
         If DanYuanDaXiao <> "" Then
             mark = mark & "<br>背景单元:" & System.Convert.ToString(ban.banhao) & "BJ,大小:" & DanYuanDaXiao
         End If
 
 
-        banhao = "select IFM05 as 名称,"
-        banhao = banhao & " '[' + cast(cast(IFM06 as float) as varchar(20)) + ',' +  cast(cast(IFM07 as float) as varchar(20)) + ']' as 大小, "
-        banhao = banhao & " '[' + cast(cast(IFM08 as float) as varchar(20)) + ',' +  cast(cast(IFM09 as float) as varchar(20)) + ']' as 位置 "
+        sql = "select IFM05 as 名称,"
+        sql = sql & " '[' + cast(cast(IFM06 as float) as varchar(20)) + ',' +  cast(cast(IFM07 as float) as varchar(20)) + ']' as 大小, "
+        sql = sql & " '[' + cast(cast(IFM08 as float) as varchar(20)) + ',' +  cast(cast(IFM09 as float) as varchar(20)) + ']' as 位置 "
         ' Items are listed in order of their IFM08 position value.
-        banhao = banhao & " from PRDIFM where IFM02= '" & System.Convert.ToString(ban.banhao).Replace("'", "''") & "' order by IFM08"
+        sql = sql & " from PRDIFM where IFM02= '" & System.Convert.ToString(ban.banhao).Replace("'", "''") & "' order by IFM08"
 
-        dt = g_Data.GetDataTable(banhao)
+        dt = g_Data.GetDataTable(sql)
 
         Dim itema As String
         Dim i11 As Integer = 0
@@ -535,13 +534,13 @@ Partial Public Class TBan2_0
             mark = mark & itema
         Next
 
-        banhao = "select IFR04 as 名称,"
+        sql = "select IFR04 as 名称,"
         ' The size pairs IFR05 with IFJ04 from PRDIFJ. More than one PRDIFJ row for this
         ' banhao would make the scalar subquery fail.
-        banhao = banhao & "  '[' + cast(cast(IFR05 as float) as varchar(20)) + ',' +  (select cast(cast(IFJ04 as float) as varchar(20)) from PRDIFJ where IFJ02='" & System.Convert.ToString(ban.banhao).Replace("'", "''") & "') + ']' as 大小, "
-        banhao = banhao & "  '[' + cast(cast(IFR06 as float) as varchar(20)) + ',' +  cast(cast(IFR07 as float) as varchar(20)) + ']' as 位置  "
-        banhao = banhao & "  from PRDIFR where IFR02= '" & System.Convert.ToString(ban.banhao).Replace("'", "''") & "' order by IFR06"
-        dt = g_Data.GetDataTable(banhao)
+        sql = sql & "  '[' + cast(cast(IFR05 as float) as varchar(20)) + ',' +  (select cast(cast(IFJ04 as float) as varchar(20)) from PRDIFJ where IFJ02='" & System.Convert.ToString(ban.banhao).Replace("'", "''") & "') + ']' as 大小, "
+        sql = sql & "  '[' + cast(cast(IFR06 as float) as varchar(20)) + ',' +  cast(cast(IFR07 as float) as varchar(20)) + ']' as 位置  "
+        sql = sql & "  from PRDIFR where IFR02= '" & System.Convert.ToString(ban.banhao).Replace("'", "''") & "' order by IFR06"
+        dt = g_Data.GetDataTable(sql)
 
         Dim itemb As String
         Dim i12 As Integer = 0
@@ -669,7 +668,7 @@ Partial Public Class TBan2_0
         ' Three different people fields are written. "ywy" is the jiehuoren argument, "ywName"
         ' is ban.ywy, and "bsc" is the looked-up YWY.
         Call SetTxtValue("ywy", jiehuoren)
-        Call SetTxtValue("diaokeshendu", geshu)
+        Call SetTxtValue("diaokeshendu", dksdList)
         Call SetTxtValue("llcc", bangnbl)
         Call SetTxtValue("chcc", chicun)
         Call SetNumValue("zhangli", ban.zhangli)
@@ -685,9 +684,9 @@ Partial Public Class TBan2_0
         Call SetTxtValue("ZuoGaoFanShi", ban.zuogaofangshi)
         Call SetTxtValue("xiliehuoMain", ban.xllZbh)
         Call SetNumValue("xinliaozs", ban.xinliao_zs)
-        Call SetTxtValue("gybh", yongliao)
+        Call SetTxtValue("gybh", gybhList)
         Call SetTxtValue("guangdianys", guangdianys)
-        Call SetTxtValue("guangdiantb", guangdianId)
+        Call SetTxtValue("guangdiantb", guangdianTuobai)
         Call SetTxtValue("infor", mark)
 
         '新增字段.
@@ -696,14 +695,14 @@ Partial Public Class TBan2_0
         Call SetTxtValue("yuangunwz", ban.yuangun_wz)
 
         Call SetTxtValue("hxsf", qianhoufukou)
-        Call SetTxtValue("ysfs", bs)
+        Call SetTxtValue("ysfs", ysfsList)
 
         ' The same width and colour lists are written a second time under these field names,
         ' alongside jiancexian and jiancexianwz.
         Call SetTxtValue("jcxwidth", jiancexian)
         Call SetTxtValue("jcxColor", jiancexianwz)
-        Call SetTxtValue("jcxTuoBai", tsjyb)
-        Call SetTxtValue("jcxWangCheng", kbbh)
+        Call SetTxtValue("jcxTuoBai", jcxTuobai)
+        Call SetTxtValue("jcxWangCheng", jcxWangCheng)
 
         Call SetTxtValue("jgxh", jgxh)
         Call SetNumValue("jgzs", jgzs)
