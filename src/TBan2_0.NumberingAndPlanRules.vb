@@ -763,8 +763,7 @@ Partial Public Class TBan2_0
             ' The column must exist in sb_NormalType.
             ex = "SELECT cCode,isnull([" & cul.Replace("]", "]]") & "],dbo.sb_NormalType.cText) as cText FROM dbo.[sb_NormalType]  WHERE cType = '" & SqlText(type) & "' order by cCode"
         End If
-        Dim dt As DataTable = g_Data.GetDataTable(ex)
-        Return dt
+        Return g_Data.GetDataTable(ex)
     End Function
 
     Private Shared Function SqlText(ByVal value As String) As String

@@ -17,7 +17,6 @@ Partial Public Class TBan2_0
         Dim guangdianys As String = ""
         Dim bangnbl As String = ""
         Dim makexianweiz As String = "", ysfsList As String = ""
-        Dim banhoustr As String = ""
         Dim jcxTuobai As String = "", jcxWangCheng As String = ""
         Dim dt As DataTable, dt_ban As DataTable, dt_dizeng As DataTable
         Dim YWY As String = ""
@@ -708,8 +707,6 @@ Partial Public Class TBan2_0
         Call SetNumValue("jgzs", jgzs)
 
         ' Quotes in both key values are doubled before they go into the WHERE text.
-        banhoustr = ComposetoStr("update", "WorkSystem", "banhao='" & System.Convert.ToString(ban.banhao).Replace("'", "''") & "' and company='" & gsbh.Replace("'", "''") & "'")
-
-        Return banhoustr
+        Return ComposetoStr("update", "WorkSystem", "banhao='" & System.Convert.ToString(ban.banhao).Replace("'", "''") & "' and company='" & gsbh.Replace("'", "''") & "'")
     End Function
 End Class
