@@ -146,7 +146,6 @@ Partial Public Class TBan2_0
         Dim banleilx As String
         Dim liushui As String
         Dim banleilxStr() As String
-        banhn = ""
 
         '版号类别 要存在 于2张 版号规则表中
         banleilxStr = banlei.Split("_")
@@ -156,9 +155,6 @@ Partial Public Class TBan2_0
             liushui = banleilxStr(1)
         End If
 
-        sql = ""
-        '另一张 版号规则表
-        othersql = ""
         sql = "select [版辊类别] from [生产_版号规则] where isnull([是否隐藏],0)=0"
         If pinzhong <> "" Then
             sql = sql & " and [产品品种]='" & SqlText(pinzhong) & "'"
@@ -167,7 +163,6 @@ Partial Public Class TBan2_0
         Try
             dt1 = g_Data.GetDataTable(sql)
         Catch ex As Exception
-            t_newBan = ""
             Return ""
         End Try
 
@@ -203,8 +198,6 @@ Partial Public Class TBan2_0
 
         '判断是否自动生成
         If dt1.Rows(0)("生成方式").ToString.ToLower <> "true" Then
-            Dim newstr As String
-
             ' The loop retries until the candidate is absent from both 生产_产品资料主表 and 版号表.
             Do While (True)
                 Dim ran As New Random()
@@ -326,7 +319,6 @@ Partial Public Class TBan2_0
         Dim dt As DataTable
         Dim bbh, bh, bhlastnum As Integer
         bbh = 0
-        Dim qianzhui As String = ""
         Dim nums As String = Nothing
         Dim G_index As Integer = 0
         Dim banI As Integer = 0
@@ -540,7 +532,6 @@ Partial Public Class TBan2_0
 
 
         fdate = Date.Parse(jgrqi)
-        Gdate = Nothing
 
         srrq = fdate.ToString("yyyy-M-d")
 
@@ -568,8 +559,6 @@ Partial Public Class TBan2_0
                 End If
             Next
         End If
-
-        Gdate = fdate.AddDays(3)
 
         Try
             ttt = srrq & " " & yysj
@@ -709,10 +698,6 @@ Partial Public Class TBan2_0
         Dim zzbjgsj, hgjgsj, txjgsj, dfjgsj As String
         Dim jhTime As struBanJh
 
-        zzbjgsj = ""
-        hgjgsj = ""
-        txjgsj = ""
-        dfjgsj = ""
         ' iZhQA holds the interval in hours for 制作部 (010), 画稿 (01011), 图像 (01012) and 电分 (01013).
         ' A missing value counts as 0, so that plan equals the base time.
         zzbjgsj = g_Data.GetOneResult("select [iZhQA] from [sb_Department] where [cDeptCode]='010'")
