@@ -41,8 +41,8 @@ Partial Public Class TBan2_0
 
         kh = ""
         Try
-            Dim ex As String = "SELECT sb_CompInfo.CIN20 FROM sb_Company INNER JOIN sb_CompInfo ON sb_Company.sysCompID = sb_CompInfo.CIN02 WHERE sb_Company.cCompName = N'" & SqlText(pkhmc) & "'"
-            kh = g_Data.GetOneResult(ex)
+            Dim sql As String = "SELECT sb_CompInfo.CIN20 FROM sb_Company INNER JOIN sb_CompInfo ON sb_Company.sysCompID = sb_CompInfo.CIN02 WHERE sb_Company.cCompName = N'" & SqlText(pkhmc) & "'"
+            kh = g_Data.GetOneResult(sql)
         Catch
         End Try
 
@@ -135,8 +135,8 @@ Partial Public Class TBan2_0
         '另一张 版号规则表
         Dim sql As String
         Dim t_newBan As String
-        Dim sql1 As String
-        Dim sql2 As String
+        Dim maxNum As String
+        Dim otherMax As String
         Dim dt1 As DataTable
         Dim hn1 As String
         Dim hn2 As String
@@ -249,20 +249,20 @@ Partial Public Class TBan2_0
         othersql = othersql & "from (select cast(substring([版号]," & BHLen + 1 & ",len([版号])-" & BHLen & ") as decimal(18,0)) as [版号] from [版号表] where [版号] like '" & SqlText(liushui) & banhiaozu & "' and 1=isnumeric(substring([版号]," & BHLen + 1 & ",len([版号])-" & BHLen & "))) T"
 
 
-        sql1 = g_Data.GetOneResult(sql)
-        sql2 = g_Data.GetOneResult(othersql)
+        maxNum = g_Data.GetOneResult(sql)
+        otherMax = g_Data.GetOneResult(othersql)
 
 
-        If sql1 = "" Then
-            sql1 = "0"
+        If maxNum = "" Then
+            maxNum = "0"
         End If
 
-        If sql2 = "" Then
-            sql2 = "0"
+        If otherMax = "" Then
+            otherMax = "0"
         End If
 
-        If Double.Parse(sql1) < Double.Parse(sql2) Then
-            sql1 = sql2
+        If Double.Parse(maxNum) < Double.Parse(otherMax) Then
+            maxNum = otherMax
         End If
 
         '到版号临时表中 找一圈
@@ -281,13 +281,13 @@ Partial Public Class TBan2_0
 
         ' The next number must be higher than the highest found in the main table, in 版号表 and in
         ' 版号临时表, so a number reserved in any of them is not issued again.
-        If Double.Parse(sql1) < Double.Parse(hn1) Then
-            sql1 = hn1
+        If Double.Parse(maxNum) < Double.Parse(hn1) Then
+            maxNum = hn1
         End If
 
 
         '都假定存在 然后加载 中找出最大的 版号
-        banhn = sql1
+        banhn = maxNum
         If banhn = "0" OrElse banhn = "" Then
             '从1开始
             banhn = "1"
@@ -317,7 +317,7 @@ Partial Public Class TBan2_0
         Dim banhao As String = ""
         Dim sql As String
         Dim dt As DataTable
-        Dim bbh, bh, bhlastnum As Integer
+        Dim bbh, rowIndex, bhlastnum As Integer
         bbh = 0
         Dim nums As String = Nothing
         Dim G_index As Integer = 0
@@ -331,8 +331,8 @@ Partial Public Class TBan2_0
 
         dt = g_Data.GetDataTable(sql)
         Dim dr As DataRow
-        For bh = 0 To dt.Rows.Count - 1
-            dr = dt.Rows(bh)
+        For rowIndex = 0 To dt.Rows.Count - 1
+            dr = dt.Rows(rowIndex)
             banhao = dr("版号").ToString().ToUpper()
 
             '思路 截取 版号 没有 G的 版号 就是第一版 不用 拼接 G1
@@ -526,7 +526,7 @@ Partial Public Class TBan2_0
         Dim srrq As String
         Dim sql As String
         Dim dt As DataTable
-        Dim xztianshu, gbtianshu As Integer
+        Dim xzHours, gbHours As Integer
         Dim i As Integer
         Dim yysj, ttt As String
 
@@ -571,25 +571,25 @@ Partial Public Class TBan2_0
         End Try
 
         ' If no rule row exists or a column is null, the default is 72 hours.
-        xztianshu = 72
-        gbtianshu = 72
+        xzHours = 72
+        gbHours = 72
         ' 版辊类别+'_'+首字符 matches the banlei form that BuildBH splits.
         sql = "select [新制周期],[改版周期] from [生产_版号规则] where [产品品种]='" & SqlText(pinzhong) & "' and [版辊类别]+'_'+[首字符]='" & SqlText(banlei) & "'"
         dt = g_Data.GetDataTable(sql)
         If dt IsNot Nothing And dt.Rows.Count > 0 Then
             If dt.Rows(0)("新制周期") IsNot Nothing And Not dt.Rows(0)("新制周期") Is DBNull.Value Then
-                xztianshu = Convert.ToInt32(dt.Rows(0)("新制周期"))
+                xzHours = Convert.ToInt32(dt.Rows(0)("新制周期"))
             End If
 
             If dt.Rows(0)("改版周期") IsNot Nothing And Not dt.Rows(0)("改版周期") Is DBNull.Value Then
-                gbtianshu = Convert.ToInt32(dt.Rows(0)("改版周期"))
+                gbHours = Convert.ToInt32(dt.Rows(0)("改版周期"))
             End If
         End If
         '新0:制 1:改版
         If zbfsh = "1" Then
-            Gdate = Gdate.AddHours(gbtianshu)
+            Gdate = Gdate.AddHours(gbHours)
         Else
-            Gdate = Gdate.AddHours(xztianshu)
+            Gdate = Gdate.AddHours(xzHours)
         End If
 
         yysj = Gdate.ToString("yyyy-M-d") & " 2:00:00"
@@ -739,16 +739,16 @@ Partial Public Class TBan2_0
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Shared Function GetNormalType(ByVal type As String, ByVal cul As String) As DataTable
-        Dim ex As String = ""
+        Dim sql As String = ""
         If cul.ToLower = "zh-cn" Then
             '默认编码顺 序
-            ex = "SELECT cCode,cText FROM dbo.[sb_NormalType]  WHERE cType = '" & SqlText(type) & "' order by cCode"
+            sql = "SELECT cCode,cText FROM dbo.[sb_NormalType]  WHERE cType = '" & SqlText(type) & "' order by cCode"
         Else
             ' Other cultures read the column named by cul and fall back to cText when it is null.
             ' The column must exist in sb_NormalType.
-            ex = "SELECT cCode,isnull([" & cul.Replace("]", "]]") & "],dbo.sb_NormalType.cText) as cText FROM dbo.[sb_NormalType]  WHERE cType = '" & SqlText(type) & "' order by cCode"
+            sql = "SELECT cCode,isnull([" & cul.Replace("]", "]]") & "],dbo.sb_NormalType.cText) as cText FROM dbo.[sb_NormalType]  WHERE cType = '" & SqlText(type) & "' order by cCode"
         End If
-        Return g_Data.GetDataTable(ex)
+        Return g_Data.GetDataTable(sql)
     End Function
 
     Private Shared Function SqlText(ByVal value As String) As String
