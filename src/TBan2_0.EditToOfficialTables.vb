@@ -103,7 +103,7 @@ Partial Public Class TBan2_0
         Next
 
         '------------------------------------处理版信息------------------------------------
-        '拼接印刷辅料 20140122
+        '拼接印刷辅料
         dzmc = g_Data.GetOneResult("select isnull(ZDT07,'') from sb_ZhiDai where ZDT01 = " & ToSqlNumber(ban.daixingbh) & "")
         '拼接订单长与宽
         cyw_mc = g_Data.GetOneResult("select isnull(CYW07,'') from sb_ChengYinWu where CYW01 = " & ToSqlNumber(ban.chengyinwubh) & "")

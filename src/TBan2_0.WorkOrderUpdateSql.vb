@@ -26,7 +26,6 @@ Partial Public Class TBan2_0
 
         Dim guangdianTuobai As String = ""
 
-        'form2003年5月22日19时24分03秒
         '将控件中的值的不要在字符中先有逗号。
         Dim i As Integer = 0
         ' Each SeXu entry keeps its own slot in xhStr. A usable entry (xh set, bs neither
@@ -188,7 +187,6 @@ Partial Public Class TBan2_0
         ' Any exception leaves the failed coefficient at 0. The "H" factor is always computed.
         ' The "P" factor is computed only when a layout drawing exists.
         Try
-            'form2003年5月27日08时10分04秒
             zhzbXs = getZhiZuoBuXS(ban.guilei, ban.shejilx, ban.zuotufangshi, ban.zuogaofangshi, ban.yinshualb, ban.xilieLb, "" & System.Convert.ToString(ban.pzs), "" & System.Convert.ToString(ban.zhshu), ban.khming, "H")
             If IsImage = 1 Then
                 TxGongyi = getZhiZuoBuXS(ban.guilei, ban.shejilx, ban.zuotufangshi, ban.zuogaofangshi, ban.yinshualb, ban.xilieLb, "" & System.Convert.ToString(ban.pzs), "" & System.Convert.ToString(ban.zhshu), ban.khming, "P")
@@ -197,7 +195,6 @@ Partial Public Class TBan2_0
         End Try
 
         'qmkx 
-        'form2003年5月21日19时33分25秒
         makexian = ""
 
         ' Only the first detail entry of each kind is looked up, in the order front, back,
@@ -217,7 +214,6 @@ Partial Public Class TBan2_0
         makexianweiz = ""
         Dim qian As Integer = 0, zheng As Integer = 0, hou As Integer = 0 '各图下的唛克线为兼具型时，要在布色部位上表示出来
 
-        'Form 2003年5月28日13时46分34秒
         If ban.qmkx <> 0 OrElse ban.hmkx <> 0 OrElse ban.zmkx <> 0 Then '唛克线的布的前中后明加！
 
             ' These bounds come from the first and last ban.dy entries, so ban.dy must have at
@@ -296,7 +292,6 @@ Partial Public Class TBan2_0
         jcxTuobai = ""
         jcxWangCheng = ""
 
-        'form2003年5月23日17时58分31秒
         If ban.jcx = 1 Then
             '对检测线排序.
             '创建一个数组
@@ -376,7 +371,6 @@ Partial Public Class TBan2_0
         guangdianTuobai = ""
         If ban.gd = 1 Then
             guangdian = System.Convert.ToString(ban.gdDetail.width) & "*" & System.Convert.ToString(ban.gdDetail.height)  '光点
-            'Form200305月22日12时28分38秒
 
             Dim yanseStr As String = ""
             ' Only the first colour is checked for "0", so gdDetail.color needs at least one
@@ -571,9 +565,6 @@ Partial Public Class TBan2_0
         Next
 
         Dim gsbh As String '公司
-
-
-        'form2003年5月21日15时48分12秒
 
         ' This company name is part of the WHERE clause of the final UPDATE.
         gsbh = g_Data.GetOneResult("select [cDeptName] from [sb_Department] where [cDeptCode]='001'")
