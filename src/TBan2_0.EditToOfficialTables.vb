@@ -9,22 +9,22 @@ Partial Public Class TBan2_0
         Dim successStatus As String
 
         '拼接信息
-        Dim j, c, qsys_tmp, v, xh_sx, dk_tmp As String, r_tmp As Integer
+        Dim dygg, jcxWidth, qsys_tmp, jcchicun, xh_sx, dk_tmp As String, r_tmp As Integer
         Dim tzmc As String
         Dim dzmc, dmc, cyw_mc As String
         Dim namelist, jc, gd, gd_tuobai As String
-        Dim u_gtd, s_gtd As Integer
+        Dim zhong, qian As Integer
         Dim m_kx As String
-        Dim Ps As Integer
+        Dim hou As Integer
         Dim jcw As Integer
-        Dim yzzs As String
-        Dim yuangun_zs As Integer
+        Dim llcc As String
+        Dim zidailiao_zs As Integer
         Dim zidailiao_xinghao, xinliao_status As String
         Dim zidailiao_wz, dutou As String
-        Dim luena_zhengmian As String
+        Dim chcc As String
         Dim j_4 As Integer
-        Dim jcbs_old As Double
-        Dim sysj As Double
+        Dim lastX As Double
+        Dim firstX As Double
         Dim pp As Integer
         Dim gd_s As String
         Dim i_6 As Integer
@@ -35,7 +35,7 @@ Partial Public Class TBan2_0
         qsys_tmp = ""
         dmc = ""
         dk_tmp = ""
-        For ps = 0 To ban.SeXu.Length - 1
+        For idx As Integer = 0 To ban.SeXu.Length - 1
             ' After index 0 xh_sx is never empty, so this branch only seeds the lists from the
             ' first entry.
             If xh_sx = "" Then
@@ -43,61 +43,61 @@ Partial Public Class TBan2_0
                 ' "0", leave an empty slot, so positions still line up. Commas inside xh become
                 ' ";" so they cannot split a slot. Example: "A", a skipped entry, "B,C" gives
                 ' "A,,B;C".
-                If ban.SeXu(ps).xh <> "" And ban.SeXu(ps).bs <> "" And ban.SeXu(ps).bs <> "0" Then
-                    If ps = ban.SeXu.Length - 1 Then
-                        xh_sx = ban.SeXu(ps).xh.Replace(",", ";")
+                If ban.SeXu(idx).xh <> "" And ban.SeXu(idx).bs <> "" And ban.SeXu(idx).bs <> "0" Then
+                    If idx = ban.SeXu.Length - 1 Then
+                        xh_sx = ban.SeXu(idx).xh.Replace(",", ";")
                     Else
-                        xh_sx = ban.SeXu(ps).xh.Replace(",", ";") & ","
+                        xh_sx = ban.SeXu(idx).xh.Replace(",", ";") & ","
                     End If
                 Else
-                    If ps <> ban.SeXu.Length - 1 Then
+                    If idx <> ban.SeXu.Length - 1 Then
                         xh_sx = ","
                     End If
                 End If
 
-                If ban.SeXu(ps).yanse <> "" Then
-                    qsys_tmp = ban.SeXu(ps).yanse
+                If ban.SeXu(idx).yanse <> "" Then
+                    qsys_tmp = ban.SeXu(idx).yanse
                 End If
-                dmc = Tools.GetTxt(ban.SeXu(ps).ddgycode)
-                dk_tmp = ban.SeXu(ps).dksd.ToString
+                dmc = Tools.GetTxt(ban.SeXu(idx).ddgycode)
+                dk_tmp = ban.SeXu(idx).dksd.ToString
             Else
-                If ban.SeXu(ps).xh <> "" And ban.SeXu(ps).bs <> "" And ban.SeXu(ps).bs <> "0" Then
-                    If ps = ban.SeXu.Length - 1 Then
-                        xh_sx = xh_sx & ban.SeXu(ps).xh.Replace(",", ";")
+                If ban.SeXu(idx).xh <> "" And ban.SeXu(idx).bs <> "" And ban.SeXu(idx).bs <> "0" Then
+                    If idx = ban.SeXu.Length - 1 Then
+                        xh_sx = xh_sx & ban.SeXu(idx).xh.Replace(",", ";")
                     Else
-                        xh_sx = xh_sx & ban.SeXu(ps).xh.Replace(",", ";") & ","
+                        xh_sx = xh_sx & ban.SeXu(idx).xh.Replace(",", ";") & ","
                     End If
                 Else
-                    If ps <> ban.SeXu.Length - 1 Then
+                    If idx <> ban.SeXu.Length - 1 Then
                         xh_sx = xh_sx & ","
                     End If
                 End If
 
-                If ban.SeXu(ps).yanse <> "" Then
-                    qsys_tmp = qsys_tmp & "," & ban.SeXu(ps).yanse
+                If ban.SeXu(idx).yanse <> "" Then
+                    qsys_tmp = qsys_tmp & "," & ban.SeXu(idx).yanse
                 End If
                 ' dmc and dk_tmp get one item per entry. qsys_tmp only gets entries whose yanse is
                 ' set.
-                dmc = dmc & "," & Tools.GetTxt(ban.SeXu(ps).ddgycode)
-                dk_tmp = dk_tmp & "," & ban.SeXu(ps).dksd.ToString
+                dmc = dmc & "," & Tools.GetTxt(ban.SeXu(idx).ddgycode)
+                dk_tmp = dk_tmp & "," & ban.SeXu(idx).dksd.ToString
             End If
         Next
 
         '拼接成品长与成品宽(4bs)
-        yzzs = ""
-        luena_zhengmian = ""
-        ' yzzs holds llcc and luena_zhengmian holds chcc, one item per chicun in the same order.
+        llcc = ""
+        chcc = ""
+        ' llcc and chcc get one item per chicun, in the same order.
         ' An empty array leaves both "".
-        For ps = 0 To ban.chicun.Length - 1
-            If yzzs = "" Then
-                yzzs = ban.chicun(ps).llcc.ToString
+        For idx As Integer = 0 To ban.chicun.Length - 1
+            If llcc = "" Then
+                llcc = ban.chicun(idx).llcc.ToString
             Else
-                yzzs = yzzs & "," & ban.chicun(ps).llcc.ToString
+                llcc = llcc & "," & ban.chicun(idx).llcc.ToString
             End If
-            If luena_zhengmian = "" Then
-                luena_zhengmian = ban.chicun(ps).chcc.ToString
+            If chcc = "" Then
+                chcc = ban.chicun(idx).chcc.ToString
             Else
-                luena_zhengmian = luena_zhengmian & "," & ban.chicun(ps).chcc.ToString
+                chcc = chcc & "," & ban.chicun(idx).chcc.ToString
             End If
 
         Next
@@ -109,7 +109,7 @@ Partial Public Class TBan2_0
         cyw_mc = g_Data.GetOneResult("select isnull(CYW07,'') from sb_ChengYinWu where CYW01 = " & ToSqlNumber(ban.chengyinwubh) & "")
         cyw_mc = Tools.GetTxt(cyw_mc) + "/" + Tools.GetTxt(ban.chengyinwukd)
 
-        j = System.Convert.ToString(ban.dygg_hx) & "*" & System.Convert.ToString(ban.dygg_zx)
+        dygg = System.Convert.ToString(ban.dygg_hx) & "*" & System.Convert.ToString(ban.dygg_zx)
         namelist = ""
         For j_4 = 0 To ban.zhibanziliao.Length - 1
             If namelist = "" Then
@@ -123,7 +123,7 @@ Partial Public Class TBan2_0
         '拼接自带料编号
         xinliao_status = "0"
 
-        yuangun_zs = ban.yuangun_zs + ban.zidailiao_zs
+        zidailiao_zs = ban.yuangun_zs + ban.zidailiao_zs
 
         zidailiao_xinghao = ""
         zidailiao_wz = ""
@@ -152,34 +152,34 @@ Partial Public Class TBan2_0
 
 
         '拼接自带料参数,包含是否有新料
-        If (ban.xinliao_zs = 0 And yuangun_zs <> 0) Then
+        If (ban.xinliao_zs = 0 And zidailiao_zs <> 0) Then
             xinliao_status = "1"
         End If
-        If (ban.xinliao_zs <> 0 And yuangun_zs <> 0) Then
+        If (ban.xinliao_zs <> 0 And zidailiao_zs <> 0) Then
             xinliao_status = "2"
         End If
 
         '拼接头矩尺寸和牙矩尺寸
         dutou = System.Convert.ToString(ban.dutou_waijing) & "," & System.Convert.ToString(ban.dutou_neijing) & "," & System.Convert.ToString(ban.dutou_xiedu) & "," & System.Convert.ToString(ban.dutou_houdu)
 
-        v = "" '检测尺寸
+        jcchicun = "" '检测尺寸
 
         ' Format is W*H/n/m. n is taken from the first true flag of jcsj, jcdz, jcdy, else 4. m is
         ' 5 or empty. Example: 100*50 with only jcdz set gives "100*50/2/".
-        v = System.Convert.ToString(ban.jcWidth) + "*" + System.Convert.ToString(ban.jcheight)
+        jcchicun = System.Convert.ToString(ban.jcWidth) + "*" + System.Convert.ToString(ban.jcheight)
         If ban.jcsj = True Then
-            v = v & "/1"
+            jcchicun = jcchicun & "/1"
         ElseIf ban.jcdz = True Then
-            v = v & "/2"
+            jcchicun = jcchicun & "/2"
         ElseIf ban.jcdy = True Then
-            v = v & "/3"
+            jcchicun = jcchicun & "/3"
         Else
-            v = v & "/4"
+            jcchicun = jcchicun & "/4"
         End If
         If ban.jczj = True Then
-            v = v & "/5"
+            jcchicun = jcchicun & "/5"
         Else
-            v = v & "/"
+            jcchicun = jcchicun & "/"
         End If
 
         r_tmp = 0
@@ -235,12 +235,9 @@ Partial Public Class TBan2_0
 
         '缺烂口方向处理
         jc = ""
-        s_gtd = 0
-        u_gtd = 0
-
-        ' VB names ignore case, so Ps is the same variable the colour loop used as its counter. It
-        ' must be reset here before it is reused as the back-notch flag.
-        Ps = 0
+        qian = 0
+        zhong = 0
+        hou = 0
         ' Or on these numeric flags is bitwise, so the block runs when any of qmkx, hmkx or zmkx
         ' is nonzero. The single-flag tests below also treat any nonzero value as true, unlike the
         ' "= 1" test for qmkx above.
@@ -248,66 +245,66 @@ Partial Public Class TBan2_0
             ' Requires dy to have at least one element. Positions below the first unit are front
             ' and those strictly between the first and last units are middle. Anything else,
             ' including a position exactly equal to the first unit, counts as back.
-            sysj = ban.dy(0).unitX
-            jcbs_old = ban.dy(ban.dy.Length - 1).unitX
+            firstX = ban.dy(0).unitX
+            lastX = ban.dy(ban.dy.Length - 1).unitX
             If ban.qmkx Then
                 For j_4 = 0 To ban.qmkxDetail.Length - 1
-                    If ban.qmkxDetail(j_4).posX < sysj Then
+                    If ban.qmkxDetail(j_4).posX < firstX Then
                         ''前烂口
-                        s_gtd = 1
-                    ElseIf ban.qmkxDetail(j_4).posX > sysj And ban.qmkxDetail(j_4).posX < jcbs_old Then
+                        qian = 1
+                    ElseIf ban.qmkxDetail(j_4).posX > firstX And ban.qmkxDetail(j_4).posX < lastX Then
                         ''中烂口
-                        u_gtd = 1
+                        zhong = 1
                     Else
                         ''后烂口
-                        ps = 1
+                        hou = 1
                     End If
                 Next
             End If
 
             If ban.hmkx Then
                 For j_4 = 0 To ban.hmkxDetail.Length - 1
-                    If ban.hmkxDetail(j_4).posX < sysj Then
+                    If ban.hmkxDetail(j_4).posX < firstX Then
                         ''前烂口
-                        s_gtd = 1
-                    ElseIf ban.hmkxDetail(j_4).posX > sysj And ban.hmkxDetail(j_4).posX < jcbs_old Then
+                        qian = 1
+                    ElseIf ban.hmkxDetail(j_4).posX > firstX And ban.hmkxDetail(j_4).posX < lastX Then
                         ''中烂口
-                        u_gtd = 1
+                        zhong = 1
                     Else
                         ''后烂口
-                        ps = 1
+                        hou = 1
                     End If
                 Next
             End If
 
             If ban.zmkx Then
                 For j_4 = 0 To ban.zmkxDetail.Length - 1
-                    If ban.zmkxDetail(j_4).posX < sysj Then
+                    If ban.zmkxDetail(j_4).posX < firstX Then
                         ''前烂口
-                        s_gtd = 1
-                    ElseIf ban.zmkxDetail(j_4).posX > sysj And ban.zmkxDetail(j_4).posX < jcbs_old Then
+                        qian = 1
+                    ElseIf ban.zmkxDetail(j_4).posX > firstX And ban.zmkxDetail(j_4).posX < lastX Then
                         ''中烂口
-                        u_gtd = 1
+                        zhong = 1
                     Else
                         ''后烂口
-                        ps = 1
+                        hou = 1
                     End If
                 Next
             End If
 
             ' The text is always built in front, middle, back order whatever order the details
             ' come in, e.g. "前后".
-            If s_gtd = 1 And jc = "" Then
+            If qian = 1 And jc = "" Then
                 jc = "前"
             End If
-            If u_gtd = 1 Then
+            If zhong = 1 Then
                 If jc = "" Then
                     jc = "中"
                 Else
                     jc = jc & "中"
                 End If
             End If
-            If Ps = 1 Then
+            If hou = 1 Then
                 If jc = "" Then
                     jc = "后"
                 Else
@@ -320,13 +317,13 @@ Partial Public Class TBan2_0
         m_kx = m_kx & "/" & jc
 
 
-        c = ""
+        jcxWidth = ""
         tzmc = ""
 
         '加大夹持
         If ban.jcx = 1 Then
 
-            c = Convert.ToString(ban.jcxDetail(0).width)
+            jcxWidth = Convert.ToString(ban.jcxDetail(0).width)
             ' This writes "全色" back into the caller's ban object.
             If ban.jcxDetail(0).color = "0" Then ban.jcxDetail(0).color = "全色"
             Try
@@ -368,35 +365,33 @@ Partial Public Class TBan2_0
 
                 End If
             Next
-            ' gd_tuobai takes the colour list and gd_s is reused for the yes/no flag. Example:
-            ' 300*20, colours 红,蓝, tuobai true gives "300*20/红,蓝/是". When gd is not 1 the field is
-            ' "//".
-            gd_tuobai = gd_s
+            ' gd_s holds the colour list and gd_tuobai the yes/no flag. Example: 300*20, colours
+            ' 红,蓝, tuobai true gives "300*20/红,蓝/是". When gd is not 1 the field is "//".
             If ban.gdDetail.tuobai = True Then
-                gd_s = "是"
+                gd_tuobai = "是"
             Else
-                gd_s = "否"
+                gd_tuobai = "否"
             End If
         End If
-        gd = gd & "/" & gd_tuobai & "/" & gd_s
+        gd = gd & "/" & gd_s & "/" & gd_tuobai
 
         Dim procedureCmdString As String = "HD_sp_SaveBan"
 
         ' Arguments go by position, so inserting or moving one shifts every later value. zhshu and
         ' ywybh are each passed at two positions.
         successStatus = g_Data.GetOneResultByProcedure(cmd, procedureCmdString, "修改", "网上登记", ban.zhshu, r_tmp, ban.libian, dk_tmp, _
-                                                       ban.diaokekuandu, yzzs, luena_zhengmian, dmc, "" _
+                                                       ban.diaokekuandu, llcc, chcc, dmc, "" _
                                                        , "", toolsfrm.GetServerTime(), "", ban.kanyang, "", "", ban.ywybh, ban.ywy, ban.hetongbh _
                                                        , ban.fenleiCode, ban.banleiCode, ban.banhao, ban.yuanbanhao, ban.KHID, ban.lianxiren, ban.dianhua _
                                                        , ban.pming, ban.jgrqi, ban.jiaohuofscode, ban.yfrqi, ban.zhshu, ban.xllZbh, ban.yinshualbcode, ban.pzs _
-                                                       , dzmc, ban.xilieLbcode, j, "" _
+                                                       , dzmc, ban.xilieLbcode, dygg, "" _
                                                        , ban.zhangli, pp, qsys_tmp, xh_sx, ban.qsys, ban.yinshufs, cyw_mc, ban.youme, namelist _
-                                                       , ban.shejilxcode, ban.shejirenbh, ban.tiaomabh, ban.zhenghao, c _
+                                                       , ban.shejilxcode, ban.shejirenbh, ban.tiaomabh, ban.zhenghao, jcxWidth _
                                                        , tzmc, "" _
                                                        , m_kx, "", ban.bmpl_hx, ban.bmpl_zx, "", "", "", "", "" _
                                                        , gd, "", "" _
-                                                       , ban.PaiBanTu, ban.bchang, ban.zhchang, ban.dizeng, xinliao_status, yuangun_zs, zidailiao_xinghao, zidailiao_wz _
-                                                       , dutou, v, ban.xinliao_gbh, ban.dongpinghengyq, ban.zhijing, ban.banleibiecode, ban.tuzhihao, ban.ywybh, jcw _
+                                                       , ban.PaiBanTu, ban.bchang, ban.zhchang, ban.dizeng, xinliao_status, zidailiao_zs, zidailiao_xinghao, zidailiao_wz _
+                                                       , dutou, jcchicun, ban.xinliao_gbh, ban.dongpinghengyq, ban.zhijing, ban.banleibiecode, ban.tuzhihao, ban.ywybh, jcw _
                                                        , 0, ban.zuogaoyq, ban.diaokeyq, ban.jijiayq, ban.dutongyq, ban.dugeyq, ban.dayangyq, ban.fabanyq, ban.zuotufangshi, ban.zuogaofangshi, Nothing _
                                                        , 0, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, "")
 
