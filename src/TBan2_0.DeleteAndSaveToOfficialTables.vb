@@ -207,7 +207,6 @@ Partial Public Class TBan2_0
 
         ' Fixed order: outer diameter, inner diameter, then xiedu and houdu.
         dutou = Convert.ToString(ban.dutou_waijing) & "," & Convert.ToString(ban.dutou_neijing) & "," & Convert.ToString(ban.dutou_xiedu) & "," & Convert.ToString(ban.dutou_houdu)
-        jcchicun = ""
         ' The first true flag wins, in the order jcsj, jcdz, jcdy, and 4 is used when none is
         ' true. For example, width 120, height 80, jcdz and jczj set give "120*80/2/5". Without
         ' jczj it is "120*80/2/".
@@ -338,7 +337,7 @@ Partial Public Class TBan2_0
             jiaoxue = Convert.ToString(ban.jcxDetail(0).width)
             If ban.jcxDetail(0).color = "0" Then ban.jcxDetail(0).color = "全色"
             Try
-                Dim co As Integer = Convert.ToInt32(ban.jcxDetail(0).color)
+                Convert.ToInt32(ban.jcxDetail(0).color)
                 zhiban = g_Data.GetOneResult("select COL04 from sb_color where COL01=" & ban.jcxDetail(0).color & "")
             Catch
                 zhiban = ban.jcxDetail(0).color
@@ -359,14 +358,14 @@ Partial Public Class TBan2_0
                 If ban.gdDetail.color(i).status = True Then
                     If ys1 = "" Then
                         Try
-                            Dim co As Integer = Convert.ToInt32(ban.gdDetail.color(i).name)
+                            Convert.ToInt32(ban.gdDetail.color(i).name)
                             ys1 = g_Data.GetOneResult("select COL04 from sb_color where COL01=" & ban.gdDetail.color(i).name & "")
                         Catch
                             ys1 = ban.gdDetail.color(i).name
                         End Try
                     Else
                         Try
-                            Dim co As Integer = Convert.ToInt32(ban.gdDetail.color(i).name)
+                            Convert.ToInt32(ban.gdDetail.color(i).name)
                             ys1 &= "," & g_Data.GetOneResult("select COL04 from sb_color where COL01=" & ban.gdDetail.color(i).name & "")
                         Catch
                             ys1 &= "," & ban.gdDetail.color(i).name

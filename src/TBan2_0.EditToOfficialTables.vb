@@ -162,8 +162,6 @@ Partial Public Class TBan2_0
         '拼接头矩尺寸和牙矩尺寸
         dutou = System.Convert.ToString(ban.dutou_waijing) & "," & System.Convert.ToString(ban.dutou_neijing) & "," & System.Convert.ToString(ban.dutou_xiedu) & "," & System.Convert.ToString(ban.dutou_houdu)
 
-        jcchicun = "" '检测尺寸
-
         ' Format is W*H/n/m. n is taken from the first true flag of jcsj, jcdz, jcdy, else 4. m is
         ' 5 or empty. Example: 100*50 with only jcdz set gives "100*50/2/".
         jcchicun = System.Convert.ToString(ban.jcWidth) + "*" + System.Convert.ToString(ban.jcheight)
