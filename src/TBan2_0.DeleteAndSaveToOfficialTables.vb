@@ -94,49 +94,49 @@ Partial Public Class TBan2_0
         Dim gyg As String
         Dim gdxinxi As String
         Dim yanse As String = ""
-        Dim ys As String = ""
-        Dim gybh As String = ""
+        Dim xhList As String = ""
+        Dim ddgyCodes As String = ""
         Dim dksd As String = ""
         Dim i As Integer = 0
 
-        ' Builds parallel comma lists, one slot per SeXu entry. ys keeps an empty slot for entries
+        ' Builds parallel comma lists, one slot per SeXu entry. xhList keeps an empty slot for entries
         ' with no xh, no bs or bs "0", and changes commas inside xh to semicolons so they cannot
         ' split slots. For example, entries ("A,B", bs 2), (empty), ("C", bs 1) give "A;B,,C".
-        ' gybh and dksd also keep one slot per entry, but yanse skips empty colours.
+        ' ddgyCodes and dksd also keep one slot per entry, but yanse skips empty colours.
         For i = 0 To ban.SeXu.Length - 1
-            If ys = "" Then
+            If xhList = "" Then
                 If ban.SeXu(i).xh <> "" And ban.SeXu(i).bs <> "" And ban.SeXu(i).bs <> "0" Then
                     If i = ban.SeXu.Length - 1 Then
-                        ys = ban.SeXu(i).xh.Replace(",", ";")
+                        xhList = ban.SeXu(i).xh.Replace(",", ";")
                     Else
-                        ys = ban.SeXu(i).xh.Replace(",", ";") & ","
+                        xhList = ban.SeXu(i).xh.Replace(",", ";") & ","
                     End If
                 Else
                     If i <> ban.SeXu.Length - 1 Then
-                        ys = ","
+                        xhList = ","
                     End If
                 End If
                 If ban.SeXu(i).yanse <> "" Then
                     yanse = ban.SeXu(i).yanse
                 End If
-                gybh = Tools.GetTxt(ban.SeXu(i).ddgycode)
+                ddgyCodes = Tools.GetTxt(ban.SeXu(i).ddgycode)
                 dksd = ban.SeXu(i).dksd.ToString
             Else
                 If ban.SeXu(i).xh <> "" And ban.SeXu(i).bs <> "" And ban.SeXu(i).bs <> "0" Then
                     If i = ban.SeXu.Length - 1 Then
-                        ys &= ban.SeXu(i).xh.Replace(",", ";")
+                        xhList &= ban.SeXu(i).xh.Replace(",", ";")
                     Else
-                        ys &= ban.SeXu(i).xh.Replace(",", ";") & ","
+                        xhList &= ban.SeXu(i).xh.Replace(",", ";") & ","
                     End If
                 Else
                     If i <> ban.SeXu.Length - 1 Then
-                        ys &= ","
+                        xhList &= ","
                     End If
                 End If
                 If ban.SeXu(i).yanse <> "" Then
                     yanse &= "," & ban.SeXu(i).yanse
                 End If
-                gybh &= "," & Tools.GetTxt(ban.SeXu(i).ddgycode)
+                ddgyCodes &= "," & Tools.GetTxt(ban.SeXu(i).ddgycode)
                 dksd &= "," & ban.SeXu(i).dksd.ToString
             End If
         Next
@@ -255,13 +255,13 @@ Partial Public Class TBan2_0
             qita = g_Data.GetOneResult("select MKX03 from sb_CustomerMKX where MKX01 = " & "" & ToSqlInteger(ban.zmkxDetail(0).MarkType) & "")
         End If
 
-        Dim s1 As String = ""
-        Dim num1 As Integer = 0
-        Dim num2 As Integer = 0
-        Dim f1 As Integer = 0
+        Dim posText As String = ""
+        Dim qian As Integer = 0
+        Dim hou As Integer = 0
+        Dim zhong As Integer = 0
 
         ' Marks are placed relative to the first and last dy unitX, so dy must not be empty. A
-        ' position exactly equal to pos1 or pos2 counts as after. s1 always lists 前, 中, 后 in that
+        ' position exactly equal to pos1 or pos2 counts as after. posText always lists 前, 中, 后 in that
         ' order, whichever mark list set them.
         If ban.qmkx <> 0 Or ban.hmkx <> 0 Or ban.zmkx <> 0 Then
             Dim pos1 As Double
@@ -272,11 +272,11 @@ Partial Public Class TBan2_0
             If ban.qmkx <> 0 Then
                 For i = 0 To ban.qmkxDetail.Length - 1
                     If ban.qmkxDetail(i).posX < pos1 Then
-                        num1 = 1
+                        qian = 1
                     ElseIf ban.qmkxDetail(i).posX > pos1 And ban.qmkxDetail(i).posX < pos2 Then
-                        f1 = 1
+                        zhong = 1
                     Else
-                        num2 = 1
+                        hou = 1
                     End If
                 Next
             End If
@@ -284,11 +284,11 @@ Partial Public Class TBan2_0
             If ban.hmkx <> 0 Then
                 For i = 0 To ban.hmkxDetail.Length - 1
                     If ban.hmkxDetail(i).posX < pos1 Then
-                        num1 = 1
+                        qian = 1
                     ElseIf ban.hmkxDetail(i).posX > pos1 And ban.hmkxDetail(i).posX < pos2 Then
-                        f1 = 1
+                        zhong = 1
                     Else
-                        num2 = 1
+                        hou = 1
                     End If
                 Next
             End If
@@ -296,39 +296,39 @@ Partial Public Class TBan2_0
             If ban.zmkx <> 0 Then
                 For i = 0 To ban.zmkxDetail.Length - 1
                     If ban.zmkxDetail(i).posX < pos1 Then
-                        num1 = 1
+                        qian = 1
                     ElseIf ban.zmkxDetail(i).posX > pos1 And ban.zmkxDetail(i).posX < pos2 Then
-                        f1 = 1
+                        zhong = 1
                     Else
-                        num2 = 1
+                        hou = 1
                     End If
                 Next
             End If
 
-            If num1 = 1 Then
-                If s1 = "" Then s1 = "前"
+            If qian = 1 Then
+                If posText = "" Then posText = "前"
             End If
 
-            If f1 = 1 Then
-                If s1 = "" Then
-                    s1 = "中"
+            If zhong = 1 Then
+                If posText = "" Then
+                    posText = "中"
                 Else
-                    s1 &= "中"
+                    posText &= "中"
                 End If
             End If
 
-            If num2 = 1 Then
-                If s1 = "" Then
-                    s1 = "后"
+            If hou = 1 Then
+                If posText = "" Then
+                    posText = "后"
                 Else
-                    s1 &= "后"
+                    posText &= "后"
                 End If
             End If
 
         End If
 
         ' With no marks qita is still "/". The slash is always present.
-        qita = qita & "/" & s1
+        qita = qita & "/" & posText
         jiaoxue = ""
         zhiban = ""
         ' "0" is turned into 全色 so that Convert.ToInt32 fails and the text is kept as is. A
@@ -390,10 +390,10 @@ Partial Public Class TBan2_0
 
         ' The arguments are positional, so their order must match the parameter list of
         ' HD_sp_SaveBan. ban.zhshu and ban.ywybh are each passed in two positions.
-        Dim rtn As String = g_Data.GetOneResultByProcedure(cmd, procedureName, "创建", "网上登记", ban.zhshu, guilei1, ban.libian, dksd, ban.diaokekuandu, llcc, chcc, gybh, _
+        Dim rtn As String = g_Data.GetOneResultByProcedure(cmd, procedureName, "创建", "网上登记", ban.zhshu, guilei1, ban.libian, dksd, ban.diaokekuandu, llcc, chcc, ddgyCodes, _
                       "", "", toolsfrm.GetServerTime(), "", ban.kanyang, "", "", ban.ywybh, ban.ywy, ban.hetongbh, ban.fenleiCode, ban.banleiCode, ban.banhao, ban.yuanbanhao, ban.KHID, ban.lianxiren, _
                       ban.dianhua, ban.pming, ban.jgrqi, ban.jiaohuofscode, ban.yfrqi, ban.zhshu, ban.xllZbh, ban.yinshualbcode, ban.pzs, pzsx, ban.xilieLbcode, gygbh, "", _
-                      ban.zhangli, guilei2, yanse, ys, ban.qsys, ban.yinshufs, paiguan, ban.youme, shejiyq, ban.shejilxcode, ban.shejirenbh, ban.tiaomabh, ban.zhenghao, _
+                      ban.zhangli, guilei2, yanse, xhList, ban.qsys, ban.yinshufs, paiguan, ban.youme, shejiyq, ban.shejilxcode, ban.shejirenbh, ban.tiaomabh, ban.zhenghao, _
                       jiaoxue, zhiban, "", qita, "", _
                       ban.bmpl_hx, ban.bmpl_zx, "", "", "", "", "", gdxinxi, "", "", ban.PaiBanTu, ban.bchang, ban.zhchang, ban.dizeng, liubiyaojin, hebinggongxu, xinliao_bs, xinliao_wz, dutou, _
                       jcchicun, _
