@@ -184,35 +184,35 @@ Partial Public Class TBan2_0
             Next
         End If
 
-        Dim disexu As DataTable = dSet.Tables(3)   '色序
-        Dim dichicun As DataTable = dSet.Tables(4)   '尺寸
+        Dim dichicun As DataTable = dSet.Tables(3)   '尺寸
+        Dim disexu As DataTable = dSet.Tables(4)   '色序
         Dim drs() As DataRow
         Dim ji As Integer
         Dim si As Integer
         Dim bf As Integer
         Dim sx As String
         Dim str As String
-        If disexu Is Nothing = False And disexu.Rows.Count <> 0 Then '色序
+        If dichicun Is Nothing = False And dichicun.Rows.Count <> 0 Then '色序
             ' SeXu gets one slot per row of table 4, and chicun gets one slot per row of table
             ' 3. Each table 4 row collects the table 3 rows that have the same IFD04. si
             ' places those rows in chicun one after another across all sequences. So each
             ' table 3 row may match at most one table 4 row, or si runs past the end of
             ' chicun.
-            ReDim oBan.SeXu(dichicun.Rows.Count - 1)
-            ReDim oBan.chicun(disexu.Rows.Count - 1)
+            ReDim oBan.SeXu(disexu.Rows.Count - 1)
+            ReDim oBan.chicun(dichicun.Rows.Count - 1)
             ' si is not reset for each sequence. It is the running write position in chicun.
             si = 0
             bf = 0
-            For i = 0 To dichicun.Rows.Count - 1
+            For i = 0 To disexu.Rows.Count - 1
                 ' bf starts again at 0 for each colour sequence, so each bs holds only the
                 ' digits of its own size rows.
                 bf = 0
-                sx = dichicun.Rows(i)("IFD04").ToString
+                sx = disexu.Rows(i)("IFD04").ToString
                 ' Select filters the size rows in memory by IFD04. Doubling the quotes keeps a
                 ' ' in the sequence text from breaking the filter expression.
-                drs = disexu.Select("IFD04 = '" & Replace(sx, "'", "''") & "'")
+                drs = dichicun.Select("IFD04 = '" & Replace(sx, "'", "''") & "'")
                 oBan.SeXu(i) = New SeXu
-                oBan.SeXu(i).yansecode = GetTxt(dichicun.Rows(i)("IFD05"))
+                oBan.SeXu(i).yansecode = GetTxt(disexu.Rows(i)("IFD05"))
                 Try
                     If cul.ToLower = "zh-cn" Then
                         oBan.SeXu(i).yanse = g_Data.GetOneResult("select COL04 from sb_color where COL01='" & Replace(oBan.SeXu(i).yansecode, "'", "''") & "'")
@@ -432,15 +432,15 @@ Partial Public Class TBan2_0
             Next
         End If
 
-        Dim zhangli As DataTable = dSet.Tables(10)
-        If zhangli Is Nothing = False And zhangli.Rows.Count <> 0 Then
-            ReDim oBan.pzsDetail(zhangli.Rows.Count - 1)
-            For i = 0 To zhangli.Rows.Count - 1
+        Dim pzsDT As DataTable = dSet.Tables(10)
+        If pzsDT Is Nothing = False And pzsDT.Rows.Count <> 0 Then
+            ReDim oBan.pzsDetail(pzsDT.Rows.Count - 1)
+            For i = 0 To pzsDT.Rows.Count - 1
                 oBan.pzsDetail(i) = New pzsDetail
-                oBan.pzsDetail(i).name = GetTxt(zhangli.Rows(i)("IFG04"))
-                oBan.pzsDetail(i).heng = GetNum(zhangli.Rows(i)("IFG05"))
-                oBan.pzsDetail(i).gao = GetNum(zhangli.Rows(i)("IFG06"))
-                oBan.pzsDetail(i).pailie = GetNum(zhangli.Rows(i)("IFG07"))
+                oBan.pzsDetail(i).name = GetTxt(pzsDT.Rows(i)("IFG04"))
+                oBan.pzsDetail(i).heng = GetNum(pzsDT.Rows(i)("IFG05"))
+                oBan.pzsDetail(i).gao = GetNum(pzsDT.Rows(i)("IFG06"))
+                oBan.pzsDetail(i).pailie = GetNum(pzsDT.Rows(i)("IFG07"))
             Next
         End If
 
