@@ -11,7 +11,7 @@ Partial Public Class TBan2_0
     ''' is rolled back and the exception is raised again.
     ''' </summary>
     Public Function saveban(ByVal ban As CBan2_0) As Integer
-        Dim UpdateTuZhiSql As String
+        Dim tuzhiPath As String
 
         Dim realFileName As String
         Dim startInt As Integer
@@ -23,11 +23,10 @@ Partial Public Class TBan2_0
         Dim reflag As String = "0"
 
         Dim listSql As ArrayList = New ArrayList
-        Dim errorsql As String = ""
+        Dim stmt As String = ""
 
         ' Each record follows the same pattern: InitcomposeStr, the Set calls for that record's
-        ' columns, then ComposetoStr to produce the insert text. errorsql is reused to hold each
-        ' statement before it is added.
+        ' columns, then ComposetoStr to produce the insert text, which goes into listSql.
         DataBase.Tools.InitcomposeStr()
         DataBase.Tools.SetTxtValue("IFA02", ban.banhao)
         DataBase.Tools.SetTxtValue("IFA03", ban.yuanbanhao)
@@ -100,8 +99,8 @@ Partial Public Class TBan2_0
         DataBase.Tools.SetNumValue("IFA37", ban.manbanbai)
         DataBase.Tools.SetTxtValue("IFA38", ban.manbanbaiFile)
 
-        errorsql = DataBase.Tools.ComposetoStr("insert", "PRDIFA", "")
-        listSql.Add(errorsql)
+        stmt = DataBase.Tools.ComposetoStr("insert", "PRDIFA", "")
+        listSql.Add(stmt)
 
         DataBase.Tools.InitcomposeStr()
         DataBase.Tools.SetTxtValue("IFB02", ban.banhao)
@@ -114,8 +113,8 @@ Partial Public Class TBan2_0
         DataBase.Tools.SetTxtValue("IFB09", ban.hetongbh)
         DataBase.Tools.SetTxtValue("IFB10", ban.khBanhao)
 
-        errorsql = DataBase.Tools.ComposetoStr("insert", "PRDIFB", "")
-        listSql.Add(errorsql)
+        stmt = DataBase.Tools.ComposetoStr("insert", "PRDIFB", "")
+        listSql.Add(stmt)
 
         ' Each material becomes one PRDIFC row, and an empty array adds none.
         For i = 0 To ban.zhibanziliao.Length - 1
@@ -126,8 +125,8 @@ Partial Public Class TBan2_0
             DataBase.Tools.SetTxtValue("IFC05", ban.zhibanziliao(i).unit)
             DataBase.Tools.SetNumValue("IFC06", ban.zhibanziliao(i).num)
 
-            errorsql = DataBase.Tools.ComposetoStr("insert", "PRDIFC", "")
-            listSql.Add(errorsql)
+            stmt = DataBase.Tools.ComposetoStr("insert", "PRDIFC", "")
+            listSql.Add(stmt)
         Next
 
         ' j counts across all SeXu entries and all of their split parts, so chicun needs at least
@@ -167,8 +166,8 @@ Partial Public Class TBan2_0
                     DataBase.Tools.SetNumValue("IFD13", 1)
                 End If
                 DataBase.Tools.SetNumValue("IFD15", ban.SeXu(k).hxsf)
-                errorsql = DataBase.Tools.ComposetoStr("insert", "PRDIFD", "")
-                listSql.Add(errorsql)
+                stmt = DataBase.Tools.ComposetoStr("insert", "PRDIFD", "")
+                listSql.Add(stmt)
                 j = j + 1
             Next
 
@@ -273,8 +272,8 @@ Partial Public Class TBan2_0
         DataBase.Tools.SetNumValue("IFE36", ban.wfjz)
         DataBase.Tools.SetTxtValue("IFEA0", ban.PaiBanTu)
 
-        errorsql = DataBase.Tools.ComposetoStr("insert", "PRDIFE", "")
-        listSql.Add(errorsql)
+        stmt = DataBase.Tools.ComposetoStr("insert", "PRDIFE", "")
+        listSql.Add(stmt)
 
         ' IFF03 marks the source of each PRDIFF row: 1 for pbcx colours, 2 for dycxDetail, 3 for
         ' gdcx and 4 for gd colours. Only colours whose status is set are written for types 1 and
@@ -285,8 +284,8 @@ Partial Public Class TBan2_0
                 DataBase.Tools.SetTxtValue("IFF02", ban.banhao)
                 DataBase.Tools.SetNumValue("IFF03", 1)
                 DataBase.Tools.SetTxtValue("IFF05", ban.pbcx_color(i).name)
-                errorsql = DataBase.Tools.ComposetoStr("insert", "PRDIFF", "")
-                listSql.Add(errorsql)
+                stmt = DataBase.Tools.ComposetoStr("insert", "PRDIFF", "")
+                listSql.Add(stmt)
             End If
         Next
         ' Starts at 1 and stops at Length - 2, so the first and last dycxDetail entries get no
@@ -298,8 +297,8 @@ Partial Public Class TBan2_0
             DataBase.Tools.SetNumValue("IFF03", 2)
             DataBase.Tools.SetNumValue("IFF04", i)
             DataBase.Tools.SetTxtValue("IFF05", ban.dycxDetail(i).color)
-            errorsql = DataBase.Tools.ComposetoStr("insert", "PRDIFF", "")
-            listSql.Add(errorsql)
+            stmt = DataBase.Tools.ComposetoStr("insert", "PRDIFF", "")
+            listSql.Add(stmt)
         Next
         ' VB's And evaluates both sides, so gdDetail.cx is read even when gd is not 1. gdDetail
         ' must therefore be set whatever gd holds.
@@ -310,8 +309,8 @@ Partial Public Class TBan2_0
                 DataBase.Tools.SetNumValue("IFF03", 3)
                 DataBase.Tools.SetNumValue("IFF04", i)
                 DataBase.Tools.SetTxtValue("IFF05", ban.gdDetail.gdcx(i).color)
-                errorsql = DataBase.Tools.ComposetoStr("insert", "PRDIFF", "")
-                listSql.Add(errorsql)
+                stmt = DataBase.Tools.ComposetoStr("insert", "PRDIFF", "")
+                listSql.Add(stmt)
             Next
         End If
         If ban.gd = 1 Then
@@ -321,8 +320,8 @@ Partial Public Class TBan2_0
                     DataBase.Tools.SetTxtValue("IFF02", ban.banhao)
                     DataBase.Tools.SetNumValue("IFF03", 4)
                     DataBase.Tools.SetTxtValue("IFF05", ban.gdDetail.color(i).name)
-                    errorsql = DataBase.Tools.ComposetoStr("insert", "PRDIFF", "")
-                    listSql.Add(errorsql)
+                    stmt = DataBase.Tools.ComposetoStr("insert", "PRDIFF", "")
+                    listSql.Add(stmt)
                 End If
             Next
         End If
@@ -334,8 +333,8 @@ Partial Public Class TBan2_0
             DataBase.Tools.SetTxtValue("IFG02", ban.banhao)
             DataBase.Tools.SetNumValue("IFG05", ban.dygg_hx)
             DataBase.Tools.SetNumValue("IFG06", ban.dygg_zx)
-            errorsql = DataBase.Tools.ComposetoStr("insert", "PRDIFG", "")
-            listSql.Add(errorsql)
+            stmt = DataBase.Tools.ComposetoStr("insert", "PRDIFG", "")
+            listSql.Add(stmt)
         End If
 
         For i = 0 To ban.pzsDetail.Length - 1
@@ -346,8 +345,8 @@ Partial Public Class TBan2_0
             DataBase.Tools.SetNumValue("IFG05", ban.pzsDetail(i).heng)
             DataBase.Tools.SetNumValue("IFG06", ban.pzsDetail(i).gao)
             DataBase.Tools.SetNumValue("IFG07", ban.pzsDetail(i).pailie)
-            errorsql = DataBase.Tools.ComposetoStr("insert", "PRDIFG", "")
-            listSql.Add(errorsql)
+            stmt = DataBase.Tools.ComposetoStr("insert", "PRDIFG", "")
+            listSql.Add(stmt)
         Next
         DataBase.Tools.InitcomposeStr()
         DataBase.Tools.SetTxtValue("IFH02", ban.banhao)
@@ -362,8 +361,8 @@ Partial Public Class TBan2_0
             i = 0
         End If
         DataBase.Tools.SetNumValue("IFH08", i)
-        errorsql = DataBase.Tools.ComposetoStr("insert", "PRDIFH", "")
-        listSql.Add(errorsql)
+        stmt = DataBase.Tools.ComposetoStr("insert", "PRDIFH", "")
+        listSql.Add(stmt)
         ' dycxDetail fills PRDIFH type 2 with one row per entry, and IFH04 is the entry's index.
         ' The first entry writes only IFH05 from num.num. Middle entries write IFH05 to IFH07 from
         ' num1 to num3. The last entry writes only IFH07 from num.num. With 4 entries the rows get
@@ -381,8 +380,8 @@ Partial Public Class TBan2_0
             Else
                 DataBase.Tools.SetNumValue("IFH08", 0)
             End If
-            errorsql = DataBase.Tools.ComposetoStr("insert", "PRDIFH", "")
-            listSql.Add(errorsql)
+            stmt = DataBase.Tools.ComposetoStr("insert", "PRDIFH", "")
+            listSql.Add(stmt)
             For i = 1 To ban.dycxDetail.Length - 2
                 DataBase.Tools.InitcomposeStr()
                 DataBase.Tools.SetTxtValue("IFH02", ban.banhao)
@@ -396,8 +395,8 @@ Partial Public Class TBan2_0
                 Else
                     DataBase.Tools.SetNumValue("IFH08", 0)
                 End If
-                errorsql = DataBase.Tools.ComposetoStr("insert", "PRDIFH", "")
-                listSql.Add(errorsql)
+                stmt = DataBase.Tools.ComposetoStr("insert", "PRDIFH", "")
+                listSql.Add(stmt)
             Next
             DataBase.Tools.InitcomposeStr()
             DataBase.Tools.SetTxtValue("IFH02", ban.banhao)
@@ -409,8 +408,8 @@ Partial Public Class TBan2_0
             Else
                 DataBase.Tools.SetNumValue("IFH08", 0)
             End If
-            errorsql = DataBase.Tools.ComposetoStr("insert", "PRDIFH", "")
-            listSql.Add(errorsql)
+            stmt = DataBase.Tools.ComposetoStr("insert", "PRDIFH", "")
+            listSql.Add(stmt)
         End If
         ' In gdcx, the first entry stores num.num in IFH05 and the last stores num.num in IFH07.
         ' Middle entries store num1 and num2. A single entry takes the first branch. Unlike
@@ -436,8 +435,8 @@ Partial Public Class TBan2_0
                 Else
                     DataBase.Tools.SetNumValue("IFH08", 0)
                 End If
-                errorsql = DataBase.Tools.ComposetoStr("insert", "PRDIFH", "")
-                listSql.Add(errorsql)
+                stmt = DataBase.Tools.ComposetoStr("insert", "PRDIFH", "")
+                listSql.Add(stmt)
             Next
         End If
         ' Axial rows store the entry's own weizhi as IFI04. Horizontal rows, below, store their
@@ -448,8 +447,8 @@ Partial Public Class TBan2_0
             DataBase.Tools.SetNumValue("IFI03", 1)
             DataBase.Tools.SetNumValue("IFI04", ban.pbcwzhouxiang(i).weizhi)
             DataBase.Tools.SetNumValue("IFI05", ban.pbcwzhouxiang(i).num)
-            errorsql = DataBase.Tools.ComposetoStr("insert", "PRDIFI", "")
-            listSql.Add(errorsql)
+            stmt = DataBase.Tools.ComposetoStr("insert", "PRDIFI", "")
+            listSql.Add(stmt)
         Next
         For i = 0 To ban.pbcwhengxiang.Length - 1
             DataBase.Tools.InitcomposeStr()
@@ -457,8 +456,8 @@ Partial Public Class TBan2_0
             DataBase.Tools.SetNumValue("IFI03", 2)
             DataBase.Tools.SetNumValue("IFI04", i + 1)
             DataBase.Tools.SetNumValue("IFI05", ban.pbcwhengxiang(i).num)
-            errorsql = DataBase.Tools.ComposetoStr("insert", "PRDIFI", "")
-            listSql.Add(errorsql)
+            stmt = DataBase.Tools.ComposetoStr("insert", "PRDIFI", "")
+            listSql.Add(stmt)
         Next
 
         DataBase.Tools.InitcomposeStr()
@@ -517,8 +516,8 @@ Partial Public Class TBan2_0
         DataBase.Tools.SetNumValue("IFJ27", ban.banleibiecode)
         DataBase.Tools.SetTxtValue("IFJ28", ban.tuzhihao)
 
-        errorsql = DataBase.Tools.ComposetoStr("insert", "PRDIFJ", "")
-        listSql.Add(errorsql)
+        stmt = DataBase.Tools.ComposetoStr("insert", "PRDIFJ", "")
+        listSql.Add(stmt)
 
         DataBase.Tools.InitcomposeStr()
         DataBase.Tools.SetTxtValue("IFK02", ban.banhao)
@@ -530,8 +529,8 @@ Partial Public Class TBan2_0
         DataBase.Tools.SetTxtValue("IFK07", ban.dutongyq)
         DataBase.Tools.SetTxtValue("IFK08", ban.dugeyq)
         DataBase.Tools.SetTxtValue("IFK09", ban.fabanyq)
-        errorsql = DataBase.Tools.ComposetoStr("insert", "PRDIFK", "")
-        listSql.Add(errorsql)
+        stmt = DataBase.Tools.ComposetoStr("insert", "PRDIFK", "")
+        listSql.Add(stmt)
 
         ' Regular units get IFL18 = 0 and a 1-based IFL03. The single tsdy unit below gets IFL18 =
         ' 1 and no IFL03.
@@ -554,8 +553,8 @@ Partial Public Class TBan2_0
             DataBase.Tools.SetNumValue("IFL16", ban.dy(i).Mirror)
             DataBase.Tools.SetNumValue("IFL17", ban.dy(i).standard)
             DataBase.Tools.SetNumValue("IFL18", 0)
-            errorsql = DataBase.Tools.ComposetoStr("insert", "PRDIFL", "")
-            listSql.Add(errorsql)
+            stmt = DataBase.Tools.ComposetoStr("insert", "PRDIFL", "")
+            listSql.Add(stmt)
         Next
         If ban.tsdy = 1 Then
             DataBase.Tools.InitcomposeStr()
@@ -565,8 +564,8 @@ Partial Public Class TBan2_0
             DataBase.Tools.SetNumValue("IFL13", ban.tsdy_w)
             DataBase.Tools.SetNumValue("IFL14", ban.tsdy_h)
             DataBase.Tools.SetNumValue("IFL18", 1)
-            errorsql = DataBase.Tools.ComposetoStr("insert", "PRDIFL", "")
-            listSql.Add(errorsql)
+            stmt = DataBase.Tools.ComposetoStr("insert", "PRDIFL", "")
+            listSql.Add(stmt)
         End If
 
         ' IFM03 separates the three mark sets in PRDIFM: 1 for qmkx, 2 for zmkx and 3 for hmkx.
@@ -620,8 +619,8 @@ Partial Public Class TBan2_0
             DataBase.Tools.SetNumValue("IFM36", ban.qmkxDetail(i).SZJuZhong)
             DataBase.Tools.SetNumValue("IFM37", ban.qmkxDetail(i).SZJuZuo)
             DataBase.Tools.SetNumValue("IFM38", ban.qmkxDetail(i).SZPositionY)
-            errorsql = DataBase.Tools.ComposetoStr("insert", "PRDIFM", "")
-            listSql.Add(errorsql)
+            stmt = DataBase.Tools.ComposetoStr("insert", "PRDIFM", "")
+            listSql.Add(stmt)
         Next
 
         For i = 0 To ban.zmkxDetail.Length - 1
@@ -670,8 +669,8 @@ Partial Public Class TBan2_0
             DataBase.Tools.SetNumValue("IFM36", ban.zmkxDetail(i).SZJuZhong)
             DataBase.Tools.SetNumValue("IFM37", ban.zmkxDetail(i).SZJuZuo)
             DataBase.Tools.SetNumValue("IFM38", ban.zmkxDetail(i).SZPositionY)
-            errorsql = DataBase.Tools.ComposetoStr("insert", "PRDIFM", "")
-            listSql.Add(errorsql)
+            stmt = DataBase.Tools.ComposetoStr("insert", "PRDIFM", "")
+            listSql.Add(stmt)
         Next
         For i = 0 To ban.hmkxDetail.Length - 1
             DataBase.Tools.InitcomposeStr()
@@ -719,8 +718,8 @@ Partial Public Class TBan2_0
             DataBase.Tools.SetNumValue("IFM36", ban.hmkxDetail(i).SZJuZhong)
             DataBase.Tools.SetNumValue("IFM37", ban.hmkxDetail(i).SZJuZuo)
             DataBase.Tools.SetNumValue("IFM38", ban.hmkxDetail(i).SZPositionY)
-            errorsql = DataBase.Tools.ComposetoStr("insert", "PRDIFM", "")
-            listSql.Add(errorsql)
+            stmt = DataBase.Tools.ComposetoStr("insert", "PRDIFM", "")
+            listSql.Add(stmt)
         Next
 
 
@@ -741,8 +740,8 @@ Partial Public Class TBan2_0
         DataBase.Tools.SetNumValue("IFO18", 1)
         DataBase.Tools.SetNumValue("IFO19", 0)
         DataBase.Tools.SetTxtValue("IFO21", ban.user)
-        errorsql = DataBase.Tools.ComposetoStr("insert", "PRDIFO", "")
-        listSql.Add(errorsql)
+        stmt = DataBase.Tools.ComposetoStr("insert", "PRDIFO", "")
+        listSql.Add(stmt)
 
         For i = 0 To ban.jcxDetail.Length - 1
             DataBase.Tools.InitcomposeStr()
@@ -786,23 +785,23 @@ Partial Public Class TBan2_0
             End If
 
 
-            errorsql = DataBase.Tools.ComposetoStr("insert", "PRDIFR", "")
-            listSql.Add(errorsql)
+            stmt = DataBase.Tools.ComposetoStr("insert", "PRDIFR", "")
+            listSql.Add(stmt)
         Next
 
         ' Single quotes in the text are doubled so the SQL string literal stays closed.
-        errorsql = "update 版号表 set version = 1 where 版号 = '" & Convert.ToString(ban.banhao).Replace("'", "''") & " '"
-        listSql.Add(errorsql)
+        stmt = "update 版号表 set version = 1 where 版号 = '" & Convert.ToString(ban.banhao).Replace("'", "''") & " '"
+        listSql.Add(stmt)
         ' Only guilei codes 0 and 3 with a non-empty shejiName link the design record to this
         ' order number. SheJi3003 then takes getdate(), the database server's time.
         If ban.guileiCode = 0 Or ban.guileiCode = 3 Then
             If ban.shejiName = "" Then
 
             Else
-                errorsql = "update PRD_SheJi set SheJi004 = '" & Convert.ToString(ban.banhao).Replace("'", "''") + "' where SheJi001 = '" & Convert.ToString(ban.shejiName).Replace("'", "''") & "'"
-                listSql.Add(errorsql)
-                errorsql = "insert into PRD_SheJi3 (SheJi3001,SheJi3002,SheJi3003) values ('" & Convert.ToString(ban.shejiName).Replace("'", "''") + "','" & Convert.ToString(ban.banhao).Replace("'", "''") + "',getdate())"
-                listSql.Add(errorsql)
+                stmt = "update PRD_SheJi set SheJi004 = '" & Convert.ToString(ban.banhao).Replace("'", "''") + "' where SheJi001 = '" & Convert.ToString(ban.shejiName).Replace("'", "''") & "'"
+                listSql.Add(stmt)
+                stmt = "insert into PRD_SheJi3 (SheJi3001,SheJi3002,SheJi3003) values ('" & Convert.ToString(ban.shejiName).Replace("'", "''") + "','" & Convert.ToString(ban.banhao).Replace("'", "''") + "',getdate())"
+                listSql.Add(stmt)
             End If
         End If
         ' The image id is the file name between the last "/" and the last "." of tuzhi, and it
@@ -810,34 +809,33 @@ Partial Public Class TBan2_0
         ' 11, so the text is "000123" and the id is 123. A name that is not numeric, or a path
         ' with no "." after the last "/", throws here, before any connection is opened, so nothing
         ' is written.
-        UpdateTuZhiSql = ban.tuzhi
+        tuzhiPath = ban.tuzhi
         With ban
-            If UpdateTuZhiSql <> "" Then
-                startInt = UpdateTuZhiSql.LastIndexOf("/") + 1
-                endint = UpdateTuZhiSql.LastIndexOf(".")
-                realFileName = UpdateTuZhiSql.Substring(startInt, endint - startInt)
+            If tuzhiPath <> "" Then
+                startInt = tuzhiPath.LastIndexOf("/") + 1
+                endint = tuzhiPath.LastIndexOf(".")
+                realFileName = tuzhiPath.Substring(startInt, endint - startInt)
                 realFileName = CLng(realFileName).ToString()
 
 
                 ' The check for an existing sa_BanJpg row runs now through g_Data, outside the
                 ' transaction below. It decides between update and insert before anything else is
                 ' saved. An empty tuzhi skips the check and always inserts with id 1.
-                errorsql = "select 1 from sa_BanJpg where iBanID = '" & Convert.ToString(.banhao).Replace("'", "''") & "'"
-                errorsql = g_Data.GetOneResult(errorsql)
-                If errorsql = "1" Then
-                    errorsql = "update sa_BanJPG set iJpgID= " & realFileName & _
+                stmt = "select 1 from sa_BanJpg where iBanID = '" & Convert.ToString(.banhao).Replace("'", "''") & "'"
+                If g_Data.GetOneResult(stmt) = "1" Then
+                    stmt = "update sa_BanJPG set iJpgID= " & realFileName & _
                      "  where iBanID='" & Convert.ToString(.banhao).Replace("'", "''") & "'"
                 Else
-                    errorsql = "insert into sa_BanJPG values ('" & _
+                    stmt = "insert into sa_BanJPG values ('" & _
                        Convert.ToString(.banhao).Replace("'", "''") & "'," & realFileName & ")"
                 End If
             Else
 
-                errorsql = "insert into sa_BanJPG values ('" & _
+                stmt = "insert into sa_BanJPG values ('" & _
                  Convert.ToString(.banhao).Replace("'", "''") & "',1)"
             End If
 
-            listSql.Add(errorsql)
+            listSql.Add(stmt)
 
 
 
