@@ -12,15 +12,15 @@ Partial Public Class TBan2_0
         ' Holds the SQL text of every statement in run order. Nothing here is written until the
         ' transaction at the end. Only the GetOneResult lookups reach the database earlier, and
         ' they run outside the transaction.
-        Dim array As ArrayList
+        Dim sqlList As ArrayList
         Dim cmd As SqlCommand
         Dim conn As SqlConnection
         Dim retStr As String = "0"
         Dim i As Integer, j As Integer, k As Integer
         Dim splitstring() As String, splitchar() As Char
-        Dim strlist As String = ""
+        Dim sql As String = ""
 
-        array = New ArrayList
+        sqlList = New ArrayList
         ' Every statement starts with InitcomposeStr before its Set calls; keep that pattern when
         ' adding one.
         InitcomposeStr()
@@ -93,9 +93,9 @@ Partial Public Class TBan2_0
         ' PRDIFA, PRDIFB, PRDIFE, PRDIFJ, PRDIFK and PRDIFO are updated in place, so their rows
         ' for this plate must already exist. An update that matches no row does not fail, because
         ' the count from ExecuteNonQuery is ignored.
-        strlist = ComposetoStr("update", "PRDIFA", "IFA02='" & QuoteSqlText(ban.banhao) & "'")
+        sql = ComposetoStr("update", "PRDIFA", "IFA02='" & QuoteSqlText(ban.banhao) & "'")
 
-        array.Add(strlist)
+        sqlList.Add(sql)
 
         InitcomposeStr()
 
@@ -110,13 +110,13 @@ Partial Public Class TBan2_0
         SetTxtValue("IFB09", ban.hetongbh)
         SetTxtValue("IFB10", ban.khBanhao)
 
-        strlist = ComposetoStr("update", "PRDIFB", "IFB02='" & QuoteSqlText(ban.banhao) & "'")
-        array.Add(strlist)
+        sql = ComposetoStr("update", "PRDIFB", "IFB02='" & QuoteSqlText(ban.banhao) & "'")
+        sqlList.Add(sql)
 
         ' Child tables are replaced wholesale. The delete is queued before the inserts and the
         ' list runs in order, so an insert moved ahead of its delete would be removed again.
-        strlist = "delete from PRDIFC where IFC02 = '" & QuoteSqlText(ban.banhao) & "'"
-        array.Add(strlist)
+        sql = "delete from PRDIFC where IFC02 = '" & QuoteSqlText(ban.banhao) & "'"
+        sqlList.Add(sql)
 
         For i = 0 To ban.zhibanziliao.Length - 1
 
@@ -126,13 +126,13 @@ Partial Public Class TBan2_0
             SetTxtValue("IFC04", ban.zhibanziliao(i).name)
             SetTxtValue("IFC05", ban.zhibanziliao(i).unit)
             SetNumValue("IFC06", ban.zhibanziliao(i).num)
-            strlist = ComposetoStr("insert", "PRDIFC")
-            array.Add(strlist)
+            sql = ComposetoStr("insert", "PRDIFC")
+            sqlList.Add(sql)
 
         Next
 
-        strlist = "delete from PRDIFD where IFD02 = '" & QuoteSqlText(ban.banhao) & "'"
-        array.Add(strlist)
+        sql = "delete from PRDIFD where IFD02 = '" & QuoteSqlText(ban.banhao) & "'"
+        sqlList.Add(sql)
         ' j walks chicun across every ";"-separated part of every SeXu entry, so chicun needs one
         ' entry per part, in that order. Example: xh "1;2" and "3" use chicun(0), (1) and (2). An
         ' empty xh still splits into one empty part and uses one entry.
@@ -164,8 +164,8 @@ Partial Public Class TBan2_0
                 SetNumValue("IFD15", ban.SeXu(i).hxsf)
 
 
-                strlist = ComposetoStr("insert", "PRDIFD")
-                array.Add(strlist)
+                sql = ComposetoStr("insert", "PRDIFD")
+                sqlList.Add(sql)
 
                 j = j + 1
 
@@ -223,11 +223,11 @@ Partial Public Class TBan2_0
         SetTxtValue("IFEA0", ban.PaiBanTu)
 
 
-        strlist = ComposetoStr("update", "PRDIFE", "IFE02='" & QuoteSqlText(ban.banhao) & "'")
-        array.Add(strlist)
+        sql = ComposetoStr("update", "PRDIFE", "IFE02='" & QuoteSqlText(ban.banhao) & "'")
+        sqlList.Add(sql)
 
-        strlist = "delete from PRDIFF where IFF02 = '" & QuoteSqlText(ban.banhao) & "'"
-        array.Add(strlist)
+        sql = "delete from PRDIFF where IFF02 = '" & QuoteSqlText(ban.banhao) & "'"
+        sqlList.Add(sql)
 
         ' IFF03 tells the source of the row: 1 checked plate colours, 2 dycxDetail, 3 gdcx, 4
         ' checked gd colours. PRDIFH uses 1 to 3 the same way.
@@ -237,8 +237,8 @@ Partial Public Class TBan2_0
                 SetTxtValue("IFF02", ban.banhao)
                 SetNumValue("IFF03", 1)
                 SetTxtValue("IFF05", ban.pbcx_color(i).name)
-                strlist = ComposetoStr("insert", "PRDIFF")
-                array.Add(strlist)
+                sql = ComposetoStr("insert", "PRDIFF")
+                sqlList.Add(sql)
             End If
         Next
 
@@ -250,8 +250,8 @@ Partial Public Class TBan2_0
             SetNumValue("IFF03", 2)
             SetNumValue("IFF04", i)
             SetTxtValue("IFF05", ban.dycxDetail(i).color)
-            strlist = ComposetoStr("insert", "PRDIFF")
-            array.Add(strlist)
+            sql = ComposetoStr("insert", "PRDIFF")
+            sqlList.Add(sql)
         Next
 
         ' And evaluates both sides, so gdDetail must not be Nothing even when gd is not 1.
@@ -264,8 +264,8 @@ Partial Public Class TBan2_0
                 SetNumValue("IFF04", i)
                 SetTxtValue("IFF05", ban.gdDetail.gdcx(i).color)
 
-                strlist = ComposetoStr("insert", "PRDIFF")
-                array.Add(strlist)
+                sql = ComposetoStr("insert", "PRDIFF")
+                sqlList.Add(sql)
 
             Next
         End If
@@ -280,8 +280,8 @@ Partial Public Class TBan2_0
                     SetNumValue("IFF03", 4)
                     SetTxtValue("IFF05", ban.gdDetail.color(i).name)
 
-                    strlist = ComposetoStr("insert", "PRDIFF")
-                    array.Add(strlist)
+                    sql = ComposetoStr("insert", "PRDIFF")
+                    sqlList.Add(sql)
 
                 End If
 
@@ -289,10 +289,10 @@ Partial Public Class TBan2_0
         End If
         '判别橡皮位置跟离缝
 
-        strlist = "delete from PRDIFG where IFG02 = '" & QuoteSqlText(ban.banhao) & "'"
+        sql = "delete from PRDIFG where IFG02 = '" & QuoteSqlText(ban.banhao) & "'"
         ' With pzs of 0 or 1, a single row built from the unit sizes is stored without IFG03. The
         ' pzsDetail rows are still added after it, numbered from 1.
-        array.Add(strlist)
+        sqlList.Add(sql)
         If ban.pzs <= 1 Then
 
             InitcomposeStr()
@@ -300,8 +300,8 @@ Partial Public Class TBan2_0
             SetNumValue("IFG05", ban.dygg_hx)
             SetNumValue("IFG06", ban.dygg_zx)
 
-            strlist = ComposetoStr("insert", "PRDIFG")
-            array.Add(strlist)
+            sql = ComposetoStr("insert", "PRDIFG")
+            sqlList.Add(sql)
 
         End If
 
@@ -314,13 +314,13 @@ Partial Public Class TBan2_0
             SetNumValue("IFG05", ban.pzsDetail(i).heng)
             SetNumValue("IFG06", ban.pzsDetail(i).gao)
             SetNumValue("IFG07", ban.pzsDetail(i).pailie)
-            strlist = ComposetoStr("insert", "PRDIFG")
-            array.Add(strlist)
+            sql = ComposetoStr("insert", "PRDIFG")
+            sqlList.Add(sql)
 
         Next
 
-        strlist = "delete from PRDIFH where IFH02 = '" & QuoteSqlText(ban.banhao) & "'"
-        array.Add(strlist)
+        sql = "delete from PRDIFH where IFH02 = '" & QuoteSqlText(ban.banhao) & "'"
+        sqlList.Add(sql)
 
         InitcomposeStr()
         SetTxtValue("IFH02", ban.banhao)
@@ -331,8 +331,8 @@ Partial Public Class TBan2_0
         ' pbcx_color must have at least one entry; only its first entry decides IFH08.
         If ban.pbcx_color(0).status = False Then k = 0
         SetNumValue("IFH08", k)
-        strlist = ComposetoStr("insert", "PRDIFH")
-        array.Add(strlist)
+        sql = ComposetoStr("insert", "PRDIFH")
+        sqlList.Add(sql)
 
         ' These rows get IFH04 from 0 to Length - 1. The first uses num.num as IFH05, the middle
         ' ones num1 to num3, and the last num.num as IFH07. A single entry gives two rows, both
@@ -350,8 +350,8 @@ Partial Public Class TBan2_0
             Else
                 SetNumValue("IFH08", 0)
             End If
-            strlist = ComposetoStr("insert", "PRDIFH")
-            array.Add(strlist)
+            sql = ComposetoStr("insert", "PRDIFH")
+            sqlList.Add(sql)
 
             For i = 1 To ban.dycxDetail.Length - 2
                 InitcomposeStr()
@@ -366,8 +366,8 @@ Partial Public Class TBan2_0
                 Else
                     SetNumValue("IFH08", 0)
                 End If
-                strlist = ComposetoStr("insert", "PRDIFH")
-                array.Add(strlist)
+                sql = ComposetoStr("insert", "PRDIFH")
+                sqlList.Add(sql)
             Next
 
             InitcomposeStr()
@@ -380,8 +380,8 @@ Partial Public Class TBan2_0
             Else
                 SetNumValue("IFH08", 0)
             End If
-            strlist = ComposetoStr("insert", "PRDIFH")
-            array.Add(strlist)
+            sql = ComposetoStr("insert", "PRDIFH")
+            sqlList.Add(sql)
 
         End If
 
@@ -407,8 +407,8 @@ Partial Public Class TBan2_0
                 Else
                     SetNumValue("IFH08", 0)
                 End If
-                strlist = ComposetoStr("insert", "PRDIFH")
-                array.Add(strlist)
+                sql = ComposetoStr("insert", "PRDIFH")
+                sqlList.Add(sql)
 
             Next
         End If
@@ -416,8 +416,8 @@ Partial Public Class TBan2_0
         '判别压线
 
 
-        strlist = "delete from PRDIFI where IFI02 = '" & QuoteSqlText(ban.banhao) & "'"
-        array.Add(strlist)
+        sql = "delete from PRDIFI where IFI02 = '" & QuoteSqlText(ban.banhao) & "'"
+        sqlList.Add(sql)
 
 
         For i = 0 To ban.pbcwzhouxiang.Length - 1
@@ -429,8 +429,8 @@ Partial Public Class TBan2_0
             ' + 1.
             SetNumValue("IFI04", ban.pbcwzhouxiang(i).weizhi)
             SetNumValue("IFI05", ban.pbcwzhouxiang(i).num)
-            strlist = ComposetoStr("insert", "PRDIFI")
-            array.Add(strlist)
+            sql = ComposetoStr("insert", "PRDIFI")
+            sqlList.Add(sql)
 
 
         Next
@@ -442,8 +442,8 @@ Partial Public Class TBan2_0
 
             SetNumValue("IFI04", i + 1)
             SetNumValue("IFI05", ban.pbcwhengxiang(i).num)
-            strlist = ComposetoStr("insert", "PRDIFI")
-            array.Add(strlist)
+            sql = ComposetoStr("insert", "PRDIFI")
+            sqlList.Add(sql)
 
 
         Next
@@ -497,8 +497,8 @@ Partial Public Class TBan2_0
         SetTxtValue("IFJ26", ban.dongpinghengyq)
         SetNumValue("IFJ27", ban.banleibiecode)
         SetTxtValue("IFJ28", ban.tuzhihao)
-        strlist = ComposetoStr("update", "PRDIFJ", "IFJ02='" & QuoteSqlText(ban.banhao) & "'")
-        array.Add(strlist)
+        sql = ComposetoStr("update", "PRDIFJ", "IFJ02='" & QuoteSqlText(ban.banhao) & "'")
+        sqlList.Add(sql)
 
         '%%%修改下料要求
 
@@ -512,13 +512,13 @@ Partial Public Class TBan2_0
         SetTxtValue("IFK08", ban.dugeyq)
         SetTxtValue("IFK09", ban.fabanyq)
 
-        strlist = ComposetoStr("update", "PRDIFK", "IFK02='" & QuoteSqlText(ban.banhao) & "'")
-        array.Add(strlist)
+        sql = ComposetoStr("update", "PRDIFK", "IFK02='" & QuoteSqlText(ban.banhao) & "'")
+        sqlList.Add(sql)
 
         '*********************修改定位线信息**********************
 
-        strlist = "delete from PRDIFL where IFL02 = '" & QuoteSqlText(ban.banhao) & "'"
-        array.Add(strlist)
+        sql = "delete from PRDIFL where IFL02 = '" & QuoteSqlText(ban.banhao) & "'"
+        sqlList.Add(sql)
 
         For i = 0 To ban.dy.Length - 1
 
@@ -542,8 +542,8 @@ Partial Public Class TBan2_0
             SetNumValue("IFL16", ban.dy(i).Mirror)
             SetNumValue("IFL17", ban.dy(i).standard)
             SetNumValue("IFL18", 0)
-            strlist = ComposetoStr("insert", "PRDIFL")
-            array.Add(strlist)
+            sql = ComposetoStr("insert", "PRDIFL")
+            sqlList.Add(sql)
         Next
 
         ' This extra row is marked IFL18 = 1 and has no IFL03, unlike the numbered rows above,
@@ -556,12 +556,12 @@ Partial Public Class TBan2_0
             SetNumValue("IFL13", ban.tsdy_w)
             SetNumValue("IFL14", ban.tsdy_h)
             SetNumValue("IFL18", 1)
-            strlist = ComposetoStr("insert", "PRDIFL")
-            array.Add(strlist)
+            sql = ComposetoStr("insert", "PRDIFL")
+            sqlList.Add(sql)
         End If
 
-        strlist = "delete from PRDIFM where IFM02 = '" & QuoteSqlText(ban.banhao) & "'"
-        array.Add(strlist)
+        sql = "delete from PRDIFM where IFM02 = '" & QuoteSqlText(ban.banhao) & "'"
+        sqlList.Add(sql)
 
 
         For i = 0 To ban.qmkxDetail.Length - 1
@@ -613,8 +613,8 @@ Partial Public Class TBan2_0
             SetNumValue("IFM37", ban.qmkxDetail(i).SZJuZuo)
             SetNumValue("IFM38", ban.qmkxDetail(i).SZPositionY)
 
-            strlist = ComposetoStr("insert", "PRDIFM")
-            array.Add(strlist)
+            sql = ComposetoStr("insert", "PRDIFM")
+            sqlList.Add(sql)
         Next
 
         For i = 0 To ban.zmkxDetail.Length - 1
@@ -664,8 +664,8 @@ Partial Public Class TBan2_0
             SetNumValue("IFM37", ban.zmkxDetail(i).SZJuZuo)
             SetNumValue("IFM38", ban.zmkxDetail(i).SZPositionY)
 
-            strlist = ComposetoStr("insert", "PRDIFM")
-            array.Add(strlist)
+            sql = ComposetoStr("insert", "PRDIFM")
+            sqlList.Add(sql)
         Next
 
         For i = 0 To ban.hmkxDetail.Length - 1
@@ -716,8 +716,8 @@ Partial Public Class TBan2_0
             SetNumValue("IFM37", ban.hmkxDetail(i).SZJuZuo)
             SetNumValue("IFM38", ban.hmkxDetail(i).SZPositionY)
 
-            strlist = ComposetoStr("insert", "PRDIFM")
-            array.Add(strlist)
+            sql = ComposetoStr("insert", "PRDIFM")
+            sqlList.Add(sql)
         Next
 
         InitcomposeStr()
@@ -736,11 +736,11 @@ Partial Public Class TBan2_0
         SetNumValue("IFO17", 0)
         SetNumValue("IFO18", 1)
 
-        strlist = ComposetoStr("update", "PRDIFO", "IFO02='" & QuoteSqlText(ban.banhao) & "'")
-        array.Add(strlist)
+        sql = ComposetoStr("update", "PRDIFO", "IFO02='" & QuoteSqlText(ban.banhao) & "'")
+        sqlList.Add(sql)
 
-        strlist = "delete from PRDIFR where IFR02 = '" & QuoteSqlText(ban.banhao) & "'"
-        array.Add(strlist)
+        sql = "delete from PRDIFR where IFR02 = '" & QuoteSqlText(ban.banhao) & "'"
+        sqlList.Add(sql)
         For i = 0 To ban.jcxDetail.Length - 1
             InitcomposeStr()
             SetTxtValue("IFR02", ban.banhao)
@@ -776,22 +776,22 @@ Partial Public Class TBan2_0
             SetNumValue("IFR24", ban.jcxDetail(i).wangc)
             SetNumValue("IFR25", ban.jcxDetail(i).JCXType)
             If ban.jcxDetail(i).tuobai Then SetNumValue("IFR27", 1) Else SetNumValue("IFR27", 0)
-            strlist = ComposetoStr("insert", "PRDIFR")
-            array.Add(strlist)
+            sql = ComposetoStr("insert", "PRDIFR")
+            sqlList.Add(sql)
         Next
 
         If ban.guileiCode = 0 OrElse ban.guileiCode = 3 Then
             ' The old link must be cleared before the new one is set. In reverse order, keeping
             ' the same design would leave SheJi004 empty.
-            strlist = "update PRD_SheJi set SheJi004 = '' where SheJi004 = '" & QuoteSqlText(ban.banhao) & "'"
-            array.Add(strlist)
-            strlist = "update PRD_SheJi set SheJi004 = '" & QuoteSqlText(ban.banhao) & "' where SheJi001 = '" & QuoteSqlText(ban.shejiName) & "'"
-            array.Add(strlist)
-            strlist = "delete from  PRD_SheJi3 where SheJi3002 = '" & QuoteSqlText(ban.banhao) & "'"
-            array.Add(strlist)
+            sql = "update PRD_SheJi set SheJi004 = '' where SheJi004 = '" & QuoteSqlText(ban.banhao) & "'"
+            sqlList.Add(sql)
+            sql = "update PRD_SheJi set SheJi004 = '" & QuoteSqlText(ban.banhao) & "' where SheJi001 = '" & QuoteSqlText(ban.shejiName) & "'"
+            sqlList.Add(sql)
+            sql = "delete from  PRD_SheJi3 where SheJi3002 = '" & QuoteSqlText(ban.banhao) & "'"
+            sqlList.Add(sql)
             ' getdate() here and below takes the database server's time.
-            strlist = "insert into PRD_SheJi3 (SheJi3001,SheJi3002,SheJi3003) values ('" & QuoteSqlText(ban.shejiName) & "','" & QuoteSqlText(ban.banhao) & "',getdate())"
-            array.Add(strlist)
+            sql = "insert into PRD_SheJi3 (SheJi3001,SheJi3002,SheJi3003) values ('" & QuoteSqlText(ban.shejiName) & "','" & QuoteSqlText(ban.banhao) & "',getdate())"
+            sqlList.Add(sql)
         End If
 
         If ban.Operate = 2 Then
@@ -864,18 +864,18 @@ Partial Public Class TBan2_0
             ' to 总价. The quantity column takes zhshu and does not affect the amount.
             If guicount <> "0" And (Convert.ToDouble(shuliang1) <> Convert.ToDouble(dBc) OrElse Convert.ToDouble(shuliang2) <> Convert.ToDouble(dZc)) Then
 
-                strlist = "insert into 版费明细表(版号,项目,序号,支数,单价,金额,备注,修改人,修改时间) values('" & QuoteSqlText(ban.banhao) & "','修改辊尺寸','" & QuoteSqlText(XuHao) & "'," & System.Convert.ToString(ban.zhshu) & ",100," & 100 * Convert.ToDouble(guicount) & ",'此套版下料后，客户要求修改了辊子尺寸。','" & QuoteSqlText(modifyerName) & "',getdate())"
-                array.Add(strlist)
-                strlist = "update 财务表 set 总价=总价+" & 100 * Convert.ToDouble(guicount) & " where 版号='" & QuoteSqlText(ban.banhao) & "'"
-                array.Add(strlist)
+                sql = "insert into 版费明细表(版号,项目,序号,支数,单价,金额,备注,修改人,修改时间) values('" & QuoteSqlText(ban.banhao) & "','修改辊尺寸','" & QuoteSqlText(XuHao) & "'," & System.Convert.ToString(ban.zhshu) & ",100," & 100 * Convert.ToDouble(guicount) & ",'此套版下料后，客户要求修改了辊子尺寸。','" & QuoteSqlText(modifyerName) & "',getdate())"
+                sqlList.Add(sql)
+                sql = "update 财务表 set 总价=总价+" & 100 * Convert.ToDouble(guicount) & " where 版号='" & QuoteSqlText(ban.banhao) & "'"
+                sqlList.Add(sql)
             End If
 
             '********************添加起始
             Try
                 ' This Try covers only building the text. A failed insert at run time still rolls
                 ' back the whole save.
-                strlist = "insert into [生产_生产记录表]([版号],[序号],[生产支数],[出活部门],[接活部门],[日期],[备注]) values('" & QuoteSqlText(ban.banhao) & "', '" & QuoteSqlText(XuHao) & "'," & System.Convert.ToString(ban.zhshu) & ", '', '', getdate(), '厂内修改版信息')"
-                array.Add(strlist)
+                sql = "insert into [生产_生产记录表]([版号],[序号],[生产支数],[出活部门],[接活部门],[日期],[备注]) values('" & QuoteSqlText(ban.banhao) & "', '" & QuoteSqlText(XuHao) & "'," & System.Convert.ToString(ban.zhshu) & ", '', '', getdate(), '厂内修改版信息')"
+                sqlList.Add(sql)
             Catch
                 '更新工艺信息后，写入生产记录表失败！
             End Try
@@ -890,8 +890,8 @@ Partial Public Class TBan2_0
 
                 ' The address is the first one DNS returns for this host. If the lookup throws,
                 ' the log line is left out and the rest is still saved.
-                strlist = "insert into [日志表]([日期],[部门],[人员],[人员编号],[日志],[ip地址]) values(getdate(),'" & QuoteSqlText(deptCode) & "','" & QuoteSqlText(modifyerName) & "','" & QuoteSqlText(modifyer) & "','" & QuoteSqlText(strLog) & "','" & System.Net.Dns.GetHostEntry(System.Net.Dns.GetHostName).AddressList(0).ToString() & "')"
-                array.Add(strlist)
+                sql = "insert into [日志表]([日期],[部门],[人员],[人员编号],[日志],[ip地址]) values(getdate(),'" & QuoteSqlText(deptCode) & "','" & QuoteSqlText(modifyerName) & "','" & QuoteSqlText(modifyer) & "','" & QuoteSqlText(strLog) & "','" & System.Net.Dns.GetHostEntry(System.Net.Dns.GetHostName).AddressList(0).ToString() & "')"
+                sqlList.Add(sql)
             Catch
                 '更新工艺信息成功！写入日志失败！
             End Try
@@ -912,11 +912,11 @@ Partial Public Class TBan2_0
             nPosBegin = strFile.LastIndexOf("/") + 1
             nPosEnd = strFile.LastIndexOf(".")
             strPicID = strFile.Substring(nPosBegin, nPosEnd - nPosBegin)
-            strlist = "update sa_BanJPG set iJpgID= '" & QuoteSqlText(strPicID) & "'  where iBanID='" & QuoteSqlText(ban.banhao) & "'"
+            sql = "update sa_BanJPG set iJpgID= '" & QuoteSqlText(strPicID) & "'  where iBanID='" & QuoteSqlText(ban.banhao) & "'"
         Else
-            strlist = "update sa_BanJPG set iJpgID = 1  where iBanID='" & QuoteSqlText(ban.banhao) & "'"
+            sql = "update sa_BanJPG set iJpgID = 1  where iBanID='" & QuoteSqlText(ban.banhao) & "'"
         End If
-        array.Add(strlist)
+        sqlList.Add(sql)
 
 
         conn = New SqlClient.SqlConnection
@@ -941,8 +941,8 @@ Partial Public Class TBan2_0
 
                 ' Statements run strictly in list order, which is what keeps each delete ahead of
                 ' its inserts.
-                For i = 0 To array.Count - 1
-                    cmd.CommandText = array(i).ToString
+                For i = 0 To sqlList.Count - 1
+                    cmd.CommandText = sqlList(i).ToString
                     cmd.ExecuteNonQuery()
                 Next
 
