@@ -862,7 +862,7 @@ Partial Public Class TBan2_0
             ' The charge is booked only when such records exist and bchang or zhchang differs from
             ' the stored value. The amount is 100 per record: 3 records give 300 in 金额 and add 300
             ' to 总价. The quantity column takes zhshu and does not affect the amount.
-            If guicount <> "0" And (Convert.ToDouble(shuliang1) <> Convert.ToDouble(dBc) OrElse Convert.ToDouble(shuliang2) <> Convert.ToDouble(dZc)) Then
+            If guicount <> "0" And (Convert.ToDouble(shuliang1) <> dBc OrElse Convert.ToDouble(shuliang2) <> dZc) Then
 
                 sql = "insert into 版费明细表(版号,项目,序号,支数,单价,金额,备注,修改人,修改时间) values('" & QuoteSqlText(ban.banhao) & "','修改辊尺寸','" & QuoteSqlText(XuHao) & "'," & System.Convert.ToString(ban.zhshu) & ",100," & 100 * Convert.ToDouble(guicount) & ",'此套版下料后，客户要求修改了辊子尺寸。','" & QuoteSqlText(modifyerName) & "',getdate())"
                 sqlList.Add(sql)
