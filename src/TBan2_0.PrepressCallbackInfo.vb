@@ -13,26 +13,26 @@ Partial Public Class TBan2_0
         cul = Replace(cul, "]", "]]")
         wu = Replace(wu, "'", "''")
         Dim proNo As String
-        Dim cuid As String
+        Dim banleiCode As String
         Dim sql As String = ""
         Dim dt As New DataTable
 
         proNo = ModCommonVariable.g_Data.GetOneResult("select IFA07 from PRDIFA where IFA02='" & banhao & "'") '产品编码
         proNo = Replace(proNo, "'", "''")
-        cuid = ModCommonVariable.g_Data.GetOneResult("select IFA09 from PRDIFA where IFA02='" & banhao & "'") '版辊类别
-        cuid = Replace(cuid, "'", "''")
+        banleiCode = ModCommonVariable.g_Data.GetOneResult("select IFA09 from PRDIFA where IFA02='" & banhao & "'") '版辊类别
+        banleiCode = Replace(banleiCode, "'", "''")
         Dim yblx As String '印版类型
         yblx = ModCommonVariable.g_Data.GetOneResult("select IFA36 from PRDIFA where IFA02='" & banhao & "'")
         yblx = Replace(yblx, "'", "''")
         Dim zdlx As String
-        Dim f3 As String
+        Dim customerId As String
         Dim kf As String
         Dim proType As String '产品类型
         zdlx = ModCommonVariable.g_Data.GetOneResult("select IFA19 from PRDIFA where IFA02='" & banhao & "'")
         zdlx = Replace(zdlx, "'", "''")
-        f3 = ModCommonVariable.g_Data.GetOneResult("select IFB03 from PRDIFB where IFB02='" & banhao & "'")
-        f3 = Replace(f3, "'", "''")
-        kf = ModCommonVariable.g_Data.GetOneResult("select cCompName from sb_Company where sysCompID='" & f3 & "'")
+        customerId = ModCommonVariable.g_Data.GetOneResult("select IFB03 from PRDIFB where IFB02='" & banhao & "'")
+        customerId = Replace(customerId, "'", "''")
+        kf = ModCommonVariable.g_Data.GetOneResult("select cCompName from sb_Company where sysCompID='" & customerId & "'")
         kf = Replace(kf, "'", "''")
         proType = ModCommonVariable.g_Data.GetOneResult("select IFA24 from PRDIFA where IFA02='" & banhao & "'")
         proType = Replace(proType, "'", "''")
@@ -84,11 +84,11 @@ Partial Public Class TBan2_0
 
         '印数颜色
         If cul.ToLower() = "zh-cn" Then
-            sql = "select COL01,COL04,COL05 from sb_Color where COL02='" & proNo & "' and COL03='" & cuid & "' union all " & _
+            sql = "select COL01,COL04,COL05 from sb_Color where COL02='" & proNo & "' and COL03='" & banleiCode & "' union all " & _
                "select COL01,COL04,COL05 from sb_Color where COL02='" & proNo & "' and  isnull(COL03,'')='' union all " & _
                 "select COL01,COL04,COL05 from sb_Color where isnull(COL02,'')='' and isnull(COL03,'')='' order by COL05"
         Else
-            sql = "select COL01,isnull([" & cul & "],COL04) as COL04,COL05 from sb_Color where COL02='" & proNo & "' and COL03='" & cuid & "' union all " & _
+            sql = "select COL01,isnull([" & cul & "],COL04) as COL04,COL05 from sb_Color where COL02='" & proNo & "' and COL03='" & banleiCode & "' union all " & _
                 "select COL01,isnull([" & cul & "],COL04) as COL04,COL05 from sb_Color where COL02='" & proNo & "' and  isnull(COL03,'')='' union all " & _
                 "select COL01,isnull([" & cul & "],COL04) as COL04,COL05 from sb_Color where isnull(COL02,'')='' and isnull(COL03,'')='' order by COL05"
         End If
@@ -113,7 +113,7 @@ Partial Public Class TBan2_0
             " union all " & _
               "select COL01,COL05 FROM [sb_Color] where COL06=1 and COL02='" & proNo & "' and isnull(COL03,'')=''" & _
               " union all " & _
-              "select COL01,COL05 FROM [sb_Color] where COL06=1 and COL02='" & proNo & "' and COL03='" & cuid & "'" & _
+              "select COL01,COL05 FROM [sb_Color] where COL06=1 and COL02='" & proNo & "' and COL03='" & banleiCode & "'" & _
               " order by COL05"
 
         dt = g_Data.GetDataTable(sql)
@@ -166,7 +166,7 @@ Partial Public Class TBan2_0
         '衬印物
         If cul.ToLower() = "zh-cn" Then
 
-            sql = "select CYW01,CYW04,CYW05,isnull(CYW80,'') as CYW80,CYW06  from sb_ChengYinWu where CYW02='" & proNo & "' and CYW03='" & cuid & "' and (CYW05='" & yblx & "' or CYW05='2')" & _
+            sql = "select CYW01,CYW04,CYW05,isnull(CYW80,'') as CYW80,CYW06  from sb_ChengYinWu where CYW02='" & proNo & "' and CYW03='" & banleiCode & "' and (CYW05='" & yblx & "' or CYW05='2')" & _
                   " union all " & _
                   "select CYW01,CYW04,CYW05,isnull(CYW80,'') as CYW80,CYW06  from sb_ChengYinWu where CYW02='" & proNo & "' and isnull(CYW03,'')='' and (CYW05='" & yblx & "' or CYW05='2') " & _
                   " union all " & _
@@ -174,7 +174,7 @@ Partial Public Class TBan2_0
                   " order by CYW06"
 
         Else
-            sql = "select CYW01,isnull([" & cul & "],CYW04) as CYW04,CYW05,isnull(CYW80,'') as CYW80,CYW06  from sb_ChengYinWu where CYW02='" & proNo & "' and CYW03='" & cuid & "' and (CYW05='" & yblx & "' or CYW05='2')" & _
+            sql = "select CYW01,isnull([" & cul & "],CYW04) as CYW04,CYW05,isnull(CYW80,'') as CYW80,CYW06  from sb_ChengYinWu where CYW02='" & proNo & "' and CYW03='" & banleiCode & "' and (CYW05='" & yblx & "' or CYW05='2')" & _
                   " union all " & _
                   "select CYW01,isnull([" & cul & "],CYW04) as CYW04,CYW05,isnull(CYW80,'') as CYW80,CYW06  from sb_ChengYinWu where CYW02='" & proNo & "' and isnull(CYW03,'')='' and (CYW05='" & yblx & "' or CYW05='2') " & _
                   " union all " & _
@@ -199,11 +199,11 @@ Partial Public Class TBan2_0
 
         '制袋种类
         If cul.ToLower() = "zh-cn" Then
-            sql = "select ZDT01,ZDT04,ZDT06 from sb_ZhiDai where ZDT02='" & proNo & "' and ZDT03='" & cuid & "' union all " & _
+            sql = "select ZDT01,ZDT04,ZDT06 from sb_ZhiDai where ZDT02='" & proNo & "' and ZDT03='" & banleiCode & "' union all " & _
                   "select ZDT01,ZDT04,ZDT06 from sb_ZhiDai where ZDT02='" & proNo & "' and isnull(ZDT03,'')=''  union all " & _
                   "select ZDT01,ZDT04,ZDT06 from sb_ZhiDai where isnull(ZDT02,'')='' and isnull(ZDT03,'')='' order by ZDT06"
         Else
-            sql = "select ZDT01,isnull([" & cul & "],ZDT04) as ZDT04,ZDT06 from sb_ZhiDai where ZDT02='" & proNo & "' and ZDT03='" & cuid & "' union all " & _
+            sql = "select ZDT01,isnull([" & cul & "],ZDT04) as ZDT04,ZDT06 from sb_ZhiDai where ZDT02='" & proNo & "' and ZDT03='" & banleiCode & "' union all " & _
                "select ZDT01,isnull([" & cul & "],ZDT04) as ZDT04,ZDT06 from sb_ZhiDai where ZDT02='" & proNo & "' and isnull(ZDT03,'')=''  union all " & _
                "select ZDT01,isnull([" & cul & "],ZDT04) as ZDT04,ZDT06 from sb_ZhiDai where isnull(ZDT02,'')='' and isnull(ZDT03,'')='' order by ZDT06"
         End If
@@ -260,10 +260,10 @@ Partial Public Class TBan2_0
 
         '前面密控线
         If cul.ToLower() = "zh-cn" Then
-            sql = "select 0 as id,'0' as 编号,'无' as 名称,null as 图片,0 as 长度 union all select MKX01 as id,MKX03 as 编号,ISNULL([MKX03],'') as 名称,MKX07 as 图片,datalength(MKX07) as 长度 from sb_CustomerMKX where MKX04=0 and MKX08=1 union all select MKX01 as id,'0' as 编号,MKX03 as 名称,MKX07 as 图片,datalength(MKX07) as 长度 from sb_CustomerMKX where MKX02='" & f3 & "' and MKX04 = 0 and MKX08 = 0"
+            sql = "select 0 as id,'0' as 编号,'无' as 名称,null as 图片,0 as 长度 union all select MKX01 as id,MKX03 as 编号,ISNULL([MKX03],'') as 名称,MKX07 as 图片,datalength(MKX07) as 长度 from sb_CustomerMKX where MKX04=0 and MKX08=1 union all select MKX01 as id,'0' as 编号,MKX03 as 名称,MKX07 as 图片,datalength(MKX07) as 长度 from sb_CustomerMKX where MKX02='" & customerId & "' and MKX04 = 0 and MKX08 = 0"
 
         Else
-            sql = "select 0 as id,'0' as 编号,'" & wu & "' as 名称,null as 图片,0 as 长度 union all select MKX01 as id,MKX03 as 编号,ISNULL([MKX03],'') as 名称,MKX07 as 图片,datalength(MKX07) as 长度 from sb_CustomerMKX where MKX04=0 and MKX08=1 union all select MKX01 as id,'0' as 编号,isnull([" & cul & "],MKX03) as 名称,MKX07 as 图片,datalength(MKX07) as 长度 from sb_CustomerMKX where MKX02='" & f3 & "' and MKX04 = 0 and MKX08 = 0"
+            sql = "select 0 as id,'0' as 编号,'" & wu & "' as 名称,null as 图片,0 as 长度 union all select MKX01 as id,MKX03 as 编号,ISNULL([MKX03],'') as 名称,MKX07 as 图片,datalength(MKX07) as 长度 from sb_CustomerMKX where MKX04=0 and MKX08=1 union all select MKX01 as id,'0' as 编号,isnull([" & cul & "],MKX03) as 名称,MKX07 as 图片,datalength(MKX07) as 长度 from sb_CustomerMKX where MKX02='" & customerId & "' and MKX04 = 0 and MKX08 = 0"
 
         End If
 
@@ -292,10 +292,10 @@ Partial Public Class TBan2_0
 
         '左密控线
         If cul.ToLower() = "zh-cn" Then
-            sql = "select 0 as id,'0' as 编号,'无' as 名称,null as 图片,0 as 长度 union all select MKX01 as id,MKX03 as 编号,ISNULL([MKX03],'') as 名称,MKX07 as 图片,datalength(MKX07) as 长度 from sb_CustomerMKX where MKX04=2 and MKX08=1 union all select MKX01 as id,'0' as 编号,MKX03 as 名称,MKX07 as 图片,datalength(MKX07) as 长度 from sb_CustomerMKX where MKX02='" & f3 & "' and MKX04 = 2 and MKX08 = 0"
+            sql = "select 0 as id,'0' as 编号,'无' as 名称,null as 图片,0 as 长度 union all select MKX01 as id,MKX03 as 编号,ISNULL([MKX03],'') as 名称,MKX07 as 图片,datalength(MKX07) as 长度 from sb_CustomerMKX where MKX04=2 and MKX08=1 union all select MKX01 as id,'0' as 编号,MKX03 as 名称,MKX07 as 图片,datalength(MKX07) as 长度 from sb_CustomerMKX where MKX02='" & customerId & "' and MKX04 = 2 and MKX08 = 0"
 
         Else
-            sql = "select 0 as id,'0' as 编号,'" & wu & "' as 名称,null as 图片,0 as 长度 union all select MKX01 as id,MKX03 as 编号,ISNULL([MKX03],'') as 名称,MKX07 as 图片,datalength(MKX07) as 长度 from sb_CustomerMKX where MKX04=2 and MKX08=1 union all select MKX01 as id,'0' as 编号,isnull([" & cul & "],MKX03) as 名称,MKX07 as 图片,datalength(MKX07) as 长度 from sb_CustomerMKX where MKX02='" & f3 & "' and MKX04 = 2 and MKX08 = 0"
+            sql = "select 0 as id,'0' as 编号,'" & wu & "' as 名称,null as 图片,0 as 长度 union all select MKX01 as id,MKX03 as 编号,ISNULL([MKX03],'') as 名称,MKX07 as 图片,datalength(MKX07) as 长度 from sb_CustomerMKX where MKX04=2 and MKX08=1 union all select MKX01 as id,'0' as 编号,isnull([" & cul & "],MKX03) as 名称,MKX07 as 图片,datalength(MKX07) as 长度 from sb_CustomerMKX where MKX02='" & customerId & "' and MKX04 = 2 and MKX08 = 0"
 
         End If
 
@@ -324,10 +324,10 @@ Partial Public Class TBan2_0
 
         '后密控线
         If cul.ToLower() = "zh-cn" Then
-            sql = "select 0 as id,'0' as 编号,'无' as 名称,null as 图片,0 as 长度 union all select MKX01 as id,MKX03  as 编号,ISNULL([MKX03],'') as 名称,MKX07 as 图片,datalength(MKX07) as 长度 from sb_CustomerMKX where MKX04=1 and MKX08=1 union all select MKX01 as id,'0' as 编号,MKX03 as 名称,MKX07 as 图片,datalength(MKX07) as 长度 from sb_CustomerMKX where MKX02='" & f3 & "' and MKX04 = 1 and MKX08 = 0"
+            sql = "select 0 as id,'0' as 编号,'无' as 名称,null as 图片,0 as 长度 union all select MKX01 as id,MKX03  as 编号,ISNULL([MKX03],'') as 名称,MKX07 as 图片,datalength(MKX07) as 长度 from sb_CustomerMKX where MKX04=1 and MKX08=1 union all select MKX01 as id,'0' as 编号,MKX03 as 名称,MKX07 as 图片,datalength(MKX07) as 长度 from sb_CustomerMKX where MKX02='" & customerId & "' and MKX04 = 1 and MKX08 = 0"
 
         Else
-            sql = "select 0 as id,'0' as 编号,'" & wu & "' as 名称,null as 图片,0 as 长度 union all select MKX01 as id,MKX03  as 编号,ISNULL([MKX03],'') as 名称,MKX07 as 图片,datalength(MKX07) as 长度 from sb_CustomerMKX where MKX04=1 and MKX08=1 union all select MKX01 as id,'0' as 编号,isnull([" & cul & "],MKX03) as 名称,MKX07 as 图片,datalength(MKX07) as 长度 from sb_CustomerMKX where MKX02='" & f3 & "' and MKX04 = 1 and MKX08 = 0"
+            sql = "select 0 as id,'0' as 编号,'" & wu & "' as 名称,null as 图片,0 as 长度 union all select MKX01 as id,MKX03  as 编号,ISNULL([MKX03],'') as 名称,MKX07 as 图片,datalength(MKX07) as 长度 from sb_CustomerMKX where MKX04=1 and MKX08=1 union all select MKX01 as id,'0' as 编号,isnull([" & cul & "],MKX03) as 名称,MKX07 as 图片,datalength(MKX07) as 长度 from sb_CustomerMKX where MKX02='" & customerId & "' and MKX04 = 1 and MKX08 = 0"
 
         End If
 
@@ -354,7 +354,7 @@ Partial Public Class TBan2_0
         End If
 
         '图纸
-        sql = "select '' as [ID],'" & wu & "' as [图纸名称] union select [ID],[cJpgName] as [图纸名称] from [sa_CustomJpg] where [iCustID]='" & f3 & "'"
+        sql = "select '' as [ID],'" & wu & "' as [图纸名称] union select [ID],[cJpgName] as [图纸名称] from [sa_CustomJpg] where [iCustID]='" & customerId & "'"
         dt = g_Data.GetDataTable(sql)
 
         If dt IsNot Nothing And dt.Rows.Count > 0 Then

@@ -117,8 +117,8 @@ Partial Public Class TBan2_0
             Dim sJingDu As String = g_Data.GetOneResult(sql)
             If sJingDu = "" Then sJingDu = "3"
             nfi.NumberDecimalDigits = TELLEVAN.DataBase.Tools.GetNum(sJingDu)
-            Dim fLength As Double = TELLEVAN.DataBase.Tools.GetNum(rp.Item("直径"))
-            p.zhijing = TELLEVAN.DataBase.Tools.GetNum(fLength.ToString("N", nfi))
+            Dim fZhiJing As Double = TELLEVAN.DataBase.Tools.GetNum(rp.Item("直径"))
+            p.zhijing = TELLEVAN.DataBase.Tools.GetNum(fZhiJing.ToString("N", nfi))
             p.xinliao_zs = TELLEVAN.DataBase.Tools.GetNum(rp.Item("新料支数"))
             p.yuangun_zs = TELLEVAN.DataBase.Tools.GetNum(rp.Item("原辊支数"))
             p.zidailiao_zs = TELLEVAN.DataBase.Tools.GetNum(rp.Item("自带料支数"))
