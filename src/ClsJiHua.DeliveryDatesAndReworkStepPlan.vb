@@ -161,10 +161,8 @@ Partial Public Class ClsJiHua
         ' step.
         Dim strtemp() As String = subglc.Split(":")
         Dim b_name As String
-        Dim m_strInfoBase As String
 
         If strtemp.Length > 1 Then '@这里只选取车间部门这一部分，后面的工序不考虑
-            m_strInfoBase = strtemp(0)
             b_name = strtemp(1)
             strtemp = b_name.Split(",")
         End If
@@ -180,20 +178,18 @@ Partial Public Class ClsJiHua
         Dim m As Date
 
 
-        Dim banfa As New ClsEmployee
         Dim emp(strtemp.Length - 1) As ClsEmployee
         For i As Integer = 0 To strtemp.Length - 1
             emp(i) = ClsEmployee.getBumenByNumI(cmd, strtemp(i))
         Next
         m = ClsCommon.GetServerTime
-        Dim dtlz As Date = m
         ' ss counts skipped entries. A Nothing entry is skipped with m and jh kept as they are.
         ' Once ss reaches emp.Length the sub ends.
         Dim ss As Integer = 1
         For i As Integer = index_xl To emp.Length - 1
             If emp(i) Is Nothing Then
                 If ss = emp.Length Then
-                    GoTo ll1
+                    Exit Sub
                 Else
                     ss += 1
                     Continue For
@@ -386,7 +382,6 @@ Partial Public Class ClsJiHua
 
             ' 退 and 修 add no hours. They only move m up to the base time.
             If emp(i).departmentName Like "*退*" Then
-                Dim bdtt As Date = m.AddHours(1)
                 If jhBase.tjh = "" Then
                 Else
                     If jhBase.tjh > m Then
@@ -398,7 +393,6 @@ Partial Public Class ClsJiHua
             End If
 
             If emp(i).departmentName Like "*修*" Then
-                Dim bdt1 As Date = m.AddHours(1)
                 If jhBase.xjh = "" Then
                 Else
                     If jhBase.xjh > m Then
@@ -449,6 +443,5 @@ Partial Public Class ClsJiHua
 
             End If
         Next
-ll1:
     End Sub
 End Class

@@ -127,10 +127,6 @@ Partial Public Class ClsJiHua
             sctj(0).xiangmu = "接活"
             sctj(0).hjzs = dt.Rows(0)("套数")
         End If
-        Dim dazs, xiaozs, zhzs5500 As Double
-        xiaozs = 0
-        dazs = 0
-        zhzs5500 = 0
         With Me
             ' Only sets whose 状态 is 入库 or 发版 count as finished.
             strSql = "select count(*) as 套数 from 生产_产品资料主表 where 入库时间 between '" + strq.ToString + "'  and '" + edrq.ToString + "' and (归类='0' or 归类='1')  And (dbo.[生产_产品资料主表].[State] =0 or dbo.[生产_产品资料主表].[State] is null) " + " and 分类 like '%" + Replace(banlei, "'", "''") + "%'" + "  and (状态='入库' or 状态='发版') "

@@ -5,7 +5,6 @@ Partial Public Class ClsJiHua
 
     '工序计划发货
     Public Sub getGxJhfg(ByVal cmd As SqlCommand, ByVal banhao As String, ByVal glc As String, ByVal subglc As String, ByVal jhbase As ClsBan.struBanJh, ByRef jh As ClsBan.struBanJh, ByVal gx As String, ByVal gdFlag As Boolean, ByVal gdcj As String)
-        Dim ccn As New ClsBan
         Dim a(), Mypart, groupStr As String
         Dim glStr() As String
         Dim jic, i, tznum As Integer

@@ -8,11 +8,9 @@ Partial Public Class ClsJiHua
     ''' earlier than its time in jhBase. The incoming jgrqi is replaced by the server time.
     ''' </summary>
     Public Sub getJhfg(ByVal cmd As System.Data.SqlClient.SqlCommand, ByVal banhao As String, ByVal glc As String, ByVal plc As String, ByVal jgrqi As String, ByVal yfrqi As String, ByVal jhBase As ClsBan.struBanJh, ByRef jh As ClsBan.struBanJh, ByVal chejian As String, ByVal gdFlag As Boolean) '更改计划 
-        Dim bajhk As New ClsBan
         Dim gj As ClsEmployee
         Dim worklist() As ClsEmployee
         Dim worklist_gj() As String
-        Dim nowgj As ClsEmployee
         Dim ddg, ggg As Double
         Dim dateg As Date
         Dim bzfb As Double
@@ -31,7 +29,6 @@ Partial Public Class ClsJiHua
         xianzhi = ClsCommon.GetServerTime()
         jgrqi = xianzhi
         zjsj = jgrqi
-        nowgj = New ClsEmployee
         tmp = 0
         If chejian <> "" Then
 

@@ -58,11 +58,8 @@ Partial Public Class ClsJiHua
     ''' nonzero.
     ''' </summary>
     Public Sub getJh(ByVal banhao As String, ByVal glc As String, ByVal plc As String, ByVal jgrqi As Date, ByVal yfrqi As Date, ByRef jh As ClsBan.struBanJh, Optional ByVal cmd As SqlClient.SqlCommand = Nothing)
-        Dim ban As New ClsBan
         Dim dep() As ClsEmployee
         Dim dp() As String
-        Dim nemployee As New ClsEmployee
-        Dim t As Date = "6:00:00"
         Dim rq As Date = jgrqi
         Dim jiagongShiChang As Double
         Dim GYS As ClsEmployee
@@ -186,13 +183,10 @@ Partial Public Class ClsJiHua
     ''' through getDayCjjh/AutoCjjh, and that result becomes the next stage's start.
     ''' </summary>
     Public Sub getJh(ByVal banhao As String, ByVal glc As String, ByVal plc As String, ByVal jgrqi As String, ByVal yfrqi As String, ByRef jh As ClsBan.struBanJh)
-        Dim ban As New ClsBan
         Dim dep() As ClsEmployee
         Dim dp() As String
         Dim rqi() As DateTime
         Dim partHour As Double
-        Dim nemployee As New ClsEmployee
-        Dim t As Date = "6:00:00"
         Dim GYS As ClsEmployee
         Dim jiaogongShichang As Integer = 0
         Dim w As Integer
@@ -354,7 +348,6 @@ Partial Public Class ClsJiHua
     ''' </summary>
     Public Sub fangong(ByVal cmd As SqlClient.SqlCommand, ByVal banhao As String, ByVal zs As Integer, ByVal xh As String, ByVal pw As String, ByVal pwsx As Integer, ByVal gw As String, ByVal gwsx As Integer, ByVal subgw As String, ByVal fgyy As String)
         Dim ban As ClsBan
-        Dim curTime As String = ClsCommon.GetServerTime
 
         Tools.InitcomposeStr()
         ' For prepress rework, the 画稿 and 图像 coefficients are zeroed.

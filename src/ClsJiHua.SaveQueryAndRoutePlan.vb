@@ -164,7 +164,6 @@ Partial Public Class ClsJiHua
         strSql = ""
 
 
-        Dim ban As New ClsBan
         Dim fss As Double
         Dim bumens() As ClsEmployee
         Dim ar1() As String
@@ -175,7 +174,6 @@ Partial Public Class ClsJiHua
         Dim aksum As Integer = 0
 
 
-        Dim sjfbrqi As Date = "6:00:00"
 
 
 

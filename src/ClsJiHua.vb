@@ -39,17 +39,13 @@ Partial Public Class ClsJiHua
         jh.txjh = ""
     End Sub
     Public Sub getJh1(banhao As String, glc As String, plc As String, jgrqi As String, yfrqi As String, ByRef jh As struBanJh)
-        Dim fg As New ClsBan
         Dim ygsj As Double
         Dim herf As Integer = 0
         Dim i As Integer
         Dim yg() As ClsEmployee
-        Dim yg1 As New ClsEmployee
-        Dim zb As Date
         Dim xh() As String
         Dim zzb As Date '制作部完成时间
 
-        zb = CDate("6:00:00")
         ' Nothing is treated as an empty route so Replace and Like do not fail.
         If glc Is Nothing Then
             glc = ""
