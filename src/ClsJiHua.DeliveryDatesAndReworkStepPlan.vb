@@ -160,11 +160,11 @@ Partial Public Class ClsJiHua
         ' subglc is "base:step,step,...". Without a colon the whole string is taken as a single
         ' step.
         Dim strtemp() As String = subglc.Split(":")
-        Dim b_name As String
+        Dim steps As String
 
         If strtemp.Length > 1 Then '@这里只选取车间部门这一部分，后面的工序不考虑
-            b_name = strtemp(1)
-            strtemp = b_name.Split(",")
+            steps = strtemp(1)
+            strtemp = steps.Split(",")
         End If
 
         Dim index_xl As Integer = 0

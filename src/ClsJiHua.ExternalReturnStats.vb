@@ -18,7 +18,7 @@ Partial Public Class ClsJiHua
 
         ' There are 51 slots, 0 to 50. Going past index 50 throws, so the number of codes kept by
         ' the filters below must stay within that.
-        Dim tu(50) As ClsBan.StruscTj
+        Dim result(50) As ClsBan.StruscTj
 
         ' Doubling single quotes keeps banlei inside the LIKE literal. % and _ in banlei still act
         ' as wildcards, and an empty banlei matches every non-null 分类.
@@ -29,7 +29,7 @@ Partial Public Class ClsJiHua
                     & " where (a.[State] =0 or a.[State] is null) and  a.状态='在制' and (a.归类='2') and a.分类 like '%" & banlei & "%'  "
         strSql = strSql & " group by b.辊位置2,版类  order by b.辊位置2,版类"
         dt = g_Data.GetDataTable(strSql)
-        tu(0).xiangmu = ""
+        result(0).xiangmu = ""
         biaozhi = ""
         ' A new slot opens only when the key changes, so this relies on the ORDER BY keeping rows
         ' with the same key together. Each key has one row per 版类, and those rows are summed into
@@ -45,23 +45,23 @@ Partial Public Class ClsJiHua
             End Select
             If biaozhi <> GetTxt(drow.Item("工序")) Then
                 j = j + 1
-                tu(j).xiangmu = GetTxt(drow.Item("工序"))
+                result(j).xiangmu = GetTxt(drow.Item("工序"))
                 ' Rows of 版类 BZ00001 add to xiaozs, and every other 版类 adds to dazs. The same
                 ' split is used in every section below.
                 If GetTxt(drow.Item("版类")) = "BZ00001" Then
-                    tu(j).xiaozs = tu(j).xiaozs + GetNum(drow.Item("生产支数"))
+                    result(j).xiaozs = result(j).xiaozs + GetNum(drow.Item("生产支数"))
                 Else
-                    tu(j).dazs = tu(j).dazs + GetNum(drow.Item("生产支数"))
+                    result(j).dazs = result(j).dazs + GetNum(drow.Item("生产支数"))
                 End If
-                tu(j).zhzs5500 = tu(j).zhzs5500 + GetNum(drow.Item("折合支数5500"))
+                result(j).zhzs5500 = result(j).zhzs5500 + GetNum(drow.Item("折合支数5500"))
                 biaozhi = GetTxt(drow.Item("工序"))
             Else
                 If GetTxt(drow.Item("版类")) = "BZ00001" Then
-                    tu(j).xiaozs = tu(j).xiaozs + GetNum(drow.Item("生产支数"))
+                    result(j).xiaozs = result(j).xiaozs + GetNum(drow.Item("生产支数"))
                 Else
-                    tu(j).dazs = tu(j).dazs + GetNum(drow.Item("生产支数"))
+                    result(j).dazs = result(j).dazs + GetNum(drow.Item("生产支数"))
                 End If
-                tu(j).zhzs5500 = tu(j).zhzs5500 + GetNum(drow.Item("折合支数5500"))
+                result(j).zhzs5500 = result(j).zhzs5500 + GetNum(drow.Item("折合支数5500"))
             End If
         Next i
 
@@ -69,7 +69,7 @@ Partial Public Class ClsJiHua
                     & " where (a.[State] =0 or a.[State] is null) and  a.状态='在制' and (a.归类='2') and a.分类 like '%" & banlei & "%' "
         strSql = strSql & " group by b.辊位置,版类  order by b.辊位置,版类"
         dt = g_Data.GetDataTable(strSql)
-        tu(0).xiangmu = ""
+        result(0).xiangmu = ""
         ' Resetting biaozhi matters if a code could appear in both sections; without the reset,
         ' its rows would be added to the previous section's slot.
         biaozhi = ""
@@ -81,21 +81,21 @@ Partial Public Class ClsJiHua
             If chejian <> "011" AndAlso chejian <> "0110" Then Continue For
             If biaozhi <> GetTxt(drow.Item("车间")) Then
                 j = j + 1
-                tu(j).xiangmu = GetTxt(drow.Item("车间"))
+                result(j).xiangmu = GetTxt(drow.Item("车间"))
                 If GetTxt(drow.Item("版类")) = "BZ00001" Then
-                    tu(j).xiaozs = tu(j).xiaozs + GetNum(drow.Item("生产支数"))
+                    result(j).xiaozs = result(j).xiaozs + GetNum(drow.Item("生产支数"))
                 Else
-                    tu(j).dazs = tu(j).dazs + GetNum(drow.Item("生产支数"))
+                    result(j).dazs = result(j).dazs + GetNum(drow.Item("生产支数"))
                 End If
-                tu(j).zhzs5500 = tu(j).zhzs5500 + GetNum(drow.Item("折合支数5500"))
+                result(j).zhzs5500 = result(j).zhzs5500 + GetNum(drow.Item("折合支数5500"))
                 biaozhi = GetTxt(drow.Item("车间"))
             Else
                 If GetTxt(drow.Item("版类")) = "BZ00001" Then
-                    tu(j).xiaozs = tu(j).xiaozs + GetNum(drow.Item("生产支数"))
+                    result(j).xiaozs = result(j).xiaozs + GetNum(drow.Item("生产支数"))
                 Else
-                    tu(j).dazs = tu(j).dazs + GetNum(drow.Item("生产支数"))
+                    result(j).dazs = result(j).dazs + GetNum(drow.Item("生产支数"))
                 End If
-                tu(j).zhzs5500 = tu(j).zhzs5500 + GetNum(drow.Item("折合支数5500"))
+                result(j).zhzs5500 = result(j).zhzs5500 + GetNum(drow.Item("折合支数5500"))
             End If
         Next i
 
@@ -119,21 +119,21 @@ Partial Public Class ClsJiHua
             drow = dt.Rows(i)
             If biaozhi <> GetTxt(drow.Item("车间")) Then
                 j = j + 1
-                tu(j).xiangmu = GetTxt(drow.Item("车间"))
+                result(j).xiangmu = GetTxt(drow.Item("车间"))
                 If GetTxt(drow.Item("版类")) = "BZ00001" Then
-                    tu(j).xiaozs = tu(j).xiaozs + GetNum(drow.Item("支数"))
+                    result(j).xiaozs = result(j).xiaozs + GetNum(drow.Item("支数"))
                 Else
-                    tu(j).dazs = tu(j).dazs + GetNum(drow.Item("支数"))
+                    result(j).dazs = result(j).dazs + GetNum(drow.Item("支数"))
                 End If
-                tu(j).zhzs5500 = tu(j).zhzs5500 + GetNum(drow.Item("折合支数5500"))
+                result(j).zhzs5500 = result(j).zhzs5500 + GetNum(drow.Item("折合支数5500"))
                 biaozhi = GetTxt(drow.Item("车间"))
             Else
                 If GetTxt(drow.Item("版类")) = "BZ00001" Then
-                    tu(j).xiaozs = tu(j).xiaozs + GetNum(drow.Item("支数"))
+                    result(j).xiaozs = result(j).xiaozs + GetNum(drow.Item("支数"))
                 Else
-                    tu(j).dazs = tu(j).dazs + GetNum(drow.Item("支数"))
+                    result(j).dazs = result(j).dazs + GetNum(drow.Item("支数"))
                 End If
-                tu(j).zhzs5500 = tu(j).zhzs5500 + GetNum(drow.Item("折合支数5500"))
+                result(j).zhzs5500 = result(j).zhzs5500 + GetNum(drow.Item("折合支数5500"))
             End If
         Next i
 
@@ -148,15 +148,15 @@ Partial Public Class ClsJiHua
         ' The 凹样辊 slot is always added, even when the query returns no rows, and then it shows
         ' zeros.
         j = j + 1
-        tu(j).xiangmu = "凹样辊"
+        result(j).xiangmu = "凹样辊"
         For i = 0 To dt.Rows.Count - 1 Step 1
             drow = dt.Rows(i)
             If GetTxt(drow.Item("版类")) = "BZ00001" Then
-                tu(j).xiaozs = tu(j).xiaozs + GetNum(drow.Item("生产支数"))
+                result(j).xiaozs = result(j).xiaozs + GetNum(drow.Item("生产支数"))
             Else
-                tu(j).dazs = tu(j).dazs + GetNum(drow.Item("生产支数"))
+                result(j).dazs = result(j).dazs + GetNum(drow.Item("生产支数"))
             End If
-            tu(j).zhzs5500 = tu(j).zhzs5500 + GetNum(drow.Item("折合支数5500"))
+            result(j).zhzs5500 = result(j).zhzs5500 + GetNum(drow.Item("折合支数5500"))
         Next i
 
         ' Filters on 015 for both 辊位置 and 片位置 in 生产_生产进度表, and counts a.支数 instead of rollers.
@@ -170,21 +170,21 @@ Partial Public Class ClsJiHua
                 drow = dt.Rows(i)
                 If biaozhi <> GetTxt(drow.Item("车间")) Then
                     j = j + 1
-                    tu(j).xiangmu = GetTxt(drow.Item("车间"))
+                    result(j).xiangmu = GetTxt(drow.Item("车间"))
                     If GetTxt(drow.Item("版类")) = "BZ00001" Then
-                        tu(j).xiaozs = tu(j).xiaozs + GetNum(drow.Item("支数"))
+                        result(j).xiaozs = result(j).xiaozs + GetNum(drow.Item("支数"))
                     Else
-                        tu(j).dazs = tu(j).dazs + GetNum(drow.Item("支数"))
+                        result(j).dazs = result(j).dazs + GetNum(drow.Item("支数"))
                     End If
-                    tu(j).zhzs5500 = tu(j).zhzs5500 + GetNum(drow.Item("折合支数5500"))
+                    result(j).zhzs5500 = result(j).zhzs5500 + GetNum(drow.Item("折合支数5500"))
                     biaozhi = GetTxt(drow.Item("车间"))
                 Else
                     If GetTxt(drow.Item("版类")) = "BZ00001" Then
-                        tu(j).xiaozs = tu(j).xiaozs + GetNum(drow.Item("支数"))
+                        result(j).xiaozs = result(j).xiaozs + GetNum(drow.Item("支数"))
                     Else
-                        tu(j).dazs = tu(j).dazs + GetNum(drow.Item("支数"))
+                        result(j).dazs = result(j).dazs + GetNum(drow.Item("支数"))
                     End If
-                    tu(j).zhzs5500 = tu(j).zhzs5500 + GetNum(drow.Item("折合支数5500"))
+                    result(j).zhzs5500 = result(j).zhzs5500 + GetNum(drow.Item("折合支数5500"))
                 End If
             End If
         Next i
@@ -195,15 +195,15 @@ Partial Public Class ClsJiHua
         dt = g_Data.GetDataTable(strSql)
         ' In a single-line If, every statement after Then is conditional. So when there are no
         ' rows, no 电雕 slot is added and j is unchanged.
-        If dt.Rows.Count > 0 Then j = j + 1 : tu(j).xiangmu = "电雕" : biaozhi = "电雕"
+        If dt.Rows.Count > 0 Then j = j + 1 : result(j).xiangmu = "电雕" : biaozhi = "电雕"
         For i = 0 To dt.Rows.Count - 1 Step 1
             drow = dt.Rows(i)
             If GetTxt(drow.Item("版类")) = "BZ00001" Then
-                tu(j).xiaozs = tu(j).xiaozs + GetNum(drow.Item("生产支数"))
+                result(j).xiaozs = result(j).xiaozs + GetNum(drow.Item("生产支数"))
             Else
-                tu(j).dazs = tu(j).dazs + GetNum(drow.Item("生产支数"))
+                result(j).dazs = result(j).dazs + GetNum(drow.Item("生产支数"))
             End If
-            tu(j).zhzs5500 = tu(j).zhzs5500 + GetNum(drow.Item("折合支数5500"))
+            result(j).zhzs5500 = result(j).zhzs5500 + GetNum(drow.Item("折合支数5500"))
         Next i
 
         strSql = "select sum(a.版长*a.周长*b.生产支数/5500) as 折合支数5500,sum(支数) as 支数,sum(b.生产支数) as 生产支数,版类 from 生产_产品资料表 a inner join (select 版号, count(*) as 生产支数,辊位置 from  生产_辊位置表 where (dbo.[生产_辊位置表].[State] =0 or dbo.[生产_辊位置表].[State] is null) and  ( 辊位置='014' ) group by 版号,辊位置) b on a.版号=b.版号 " _
@@ -213,27 +213,27 @@ Partial Public Class ClsJiHua
         strSql = strSql & " group by 版类  order by 版类"
         dt = g_Data.GetDataTable(strSql)
         ' As with 电雕, the 光雕 slot exists only when the query returns rows.
-        If dt.Rows.Count > 0 Then j = j + 1 : tu(j).xiangmu = "光雕" : biaozhi = "光雕"
+        If dt.Rows.Count > 0 Then j = j + 1 : result(j).xiangmu = "光雕" : biaozhi = "光雕"
         For i = 0 To dt.Rows.Count - 1 Step 1
             drow = dt.Rows(i)
             If GetTxt(drow.Item("版类")) = "BZ00001" Then
-                tu(j).xiaozs = tu(j).xiaozs + GetNum(drow.Item("生产支数"))
+                result(j).xiaozs = result(j).xiaozs + GetNum(drow.Item("生产支数"))
             Else
-                tu(j).dazs = tu(j).dazs + GetNum(drow.Item("生产支数"))
+                result(j).dazs = result(j).dazs + GetNum(drow.Item("生产支数"))
             End If
-            tu(j).zhzs5500 = tu(j).zhzs5500 + GetNum(drow.Item("折合支数5500"))
+            result(j).zhzs5500 = result(j).zhzs5500 + GetNum(drow.Item("折合支数5500"))
         Next i
 
         j = j + 1
         ' 结束 marks the end of the rows. Slots after it keep their default values.
-        tu(j).xiangmu = "结束"
+        result(j).xiangmu = "结束"
         ' Runs over all 51 slots, so empty slots end up with zhzs = 0.
-        For i = 0 To tu.Length - 1
+        For i = 0 To result.Length - 1
             ' zhzs = dazs + xiaozs / 2. For example, dazs 10 and xiaozs 6 give 13.
-            tu(i).zhzs = GetNum(tu(i).dazs) + GetNum(tu(i).xiaozs / 2)
+            result(i).zhzs = GetNum(result(i).dazs) + GetNum(result(i).xiaozs / 2)
         Next
 
-        tjQueryChejianWF = tu
+        tjQueryChejianWF = result
     End Function
 
 End Class

@@ -15,9 +15,9 @@ Partial Public Class ClsJiHua
         Dim utlb() As ClsEmployee
         Dim tstr() As String
         Dim rdxbmTmp As ClsEmployee
-        Dim xs1 As Double
-        Dim xs2 As Double
-        Dim xs3 As Double
+        Dim pjHours As Double
+        Dim hgHours As Double
+        Dim txHours As Double
         Dim tmpstr As String
         Dim xs As Double
         Dim tmpjh As Date
@@ -144,23 +144,23 @@ Partial Public Class ClsJiHua
                 If Not (utlb(i) Is Nothing) Then
                     xs = GetNum(utlb(i).fangongAge)
                     If utlb(i).departmentName Like "*画稿*" Then
-                        xs2 = xs
+                        hgHours = xs
                     End If
                     If utlb(i).departmentName Like "*图像*" Then
-                        xs3 = xs
+                        txHours = xs
                     End If
                     '片检
                     If utlb(i).departmentName Like "*片检*" Then
                         ' Film inspection hours count only if 010B is an active department and the
-                        ' 是否过片检 parameter is exactly "yes"; otherwise xs1 stays 0.
-                        xs1 = 0
+                        ' 是否过片检 parameter is exactly "yes"; otherwise pjHours stays 0.
+                        pjHours = 0
                         strSql = "select cDeptCode from sb_Department where cDeptCode='010B' and bUse=1"
                         tmpstr = ModCommonVariable.g_Data.GetOneResult(cmd, strSql)
                         If tmpstr <> "" Then
                             strSql = "select 参数 from 参数表 where 参数名称='是否过片检'"
                             tmpstr = ModCommonVariable.g_Data.GetOneResult(cmd, strSql)
                             If tmpstr = "yes" Then
-                                xs1 = xs
+                                pjHours = xs
                             End If
                         End If
 
@@ -169,11 +169,11 @@ Partial Public Class ClsJiHua
             Next
             tmpjh = jh.zzbjh
 
-            ' Only half of the artwork hours come before imaging. Example: zzbjh 18:00, xs1 = 4,
-            ' xs2 = 8, xs3 = 6 gives hgjh 14:00, txjh 10:00, dfjh 04:00.
-            jh.hgjh = tmpjh.AddHours(-xs1)
-            jh.txjh = tmpjh.AddHours(-xs1 - xs2 / 2)
-            jh.dfjh = tmpjh.AddHours(-xs1 - xs2 / 2 - xs3)
+            ' Only half of the artwork hours come before imaging. Example: zzbjh 18:00, pjHours = 4,
+            ' hgHours = 8, txHours = 6 gives hgjh 14:00, txjh 10:00, dfjh 04:00.
+            jh.hgjh = tmpjh.AddHours(-pjHours)
+            jh.txjh = tmpjh.AddHours(-pjHours - hgHours / 2)
+            jh.dfjh = tmpjh.AddHours(-pjHours - hgHours / 2 - txHours)
 
             If jhBase.hgjh <> "" Then
                 If CDate(jhBase.hgjh) > CDate(jh.hgjh) Then

@@ -287,11 +287,11 @@ Partial Public Class ClsJiHua
     Public Sub getPzJhfg2(ByVal cmd As SqlCommand, ByVal banhao As String, ByVal plc As String, ByVal jhBase As ClsBan.struBanJh, ByRef jh As ClsBan.struBanJh, ByVal pwz As String)
         Dim a(), b As String
         Dim tpc() As ClsEmployee
-        Dim tjsxs, hgsxs As Double
-        Dim gxday As Double
+        Dim tjsxs, pjHours As Double
+        Dim hgHours As Double
         Dim i As Integer
         Dim bumen As New ClsEmployee
-        Dim dpjsxsout As Double
+        Dim txHours As Double
         Dim zzbrsj As Date
         Dim today, djsj2 As Date
         Dim gzjsj As Double = 0
@@ -355,13 +355,13 @@ Partial Public Class ClsJiHua
                 tpc(i) = bumen.getBumenByNumI(cmd, u(i))
                 If Not (tpc(i) Is Nothing) Then
                     gzjsj = GetNum(tpc(i).fangongAge)
-                    If tpc(i).departmentName Like "*画稿*" Then gxday = gzjsj
-                    If tpc(i).departmentName Like "*图像*" Then dpjsxsout = gzjsj
+                    If tpc(i).departmentName Like "*画稿*" Then hgHours = gzjsj
+                    If tpc(i).departmentName Like "*图像*" Then txHours = gzjsj
                     ' The film-check time counts only when department 010B is in use and the
-                    ' parameter 是否过片检 is exactly "yes". Otherwise hgsxs stays 0 and hgjh
+                    ' parameter 是否过片检 is exactly "yes". Otherwise pjHours stays 0 and hgjh
                     ' equals zzbjh.
                     If tpc(i).departmentName Like "*片检*" Then
-                        hgsxs = 0
+                        pjHours = 0
                         '要根据实际情况从指定的数据库库表中动态取得是否过片检
                         strSql = "select cDeptCode from sb_Department where cDeptCode='010B' and bUse=1"
                         b = g_Data.GetOneResult(cmd, strSql)
@@ -369,19 +369,19 @@ Partial Public Class ClsJiHua
                             strSql = "select 参数 from 参数表 where 参数名称='是否过片检'"
                             b = g_Data.GetOneResult(cmd, strSql)
                             If b = "yes" Then
-                                hgsxs = gzjsj
+                                pjHours = gzjsj
                             End If
                         End If
                     End If
                 End If
             Next
             zzbrsj = CDate(jh.zzbjh)
-            jh.hgjh = zzbrsj.AddHours(-hgsxs)
+            jh.hgjh = zzbrsj.AddHours(-pjHours)
             ' Preparation dates run backwards from the plate-making date zzbjh, and only half
-            ' of gxday is subtracted. Example: zzbjh 18:00, film check 2, gxday 8 and
-            ' dpjsxsout 3 give hgjh 16:00, txjh 12:00 and dfjh 09:00.
-            jh.txjh = zzbrsj.AddHours(-hgsxs - gxday / 2)
-            jh.dfjh = zzbrsj.AddHours(-hgsxs - gxday / 2 - dpjsxsout)
+            ' of hgHours is subtracted. Example: zzbjh 18:00, film check 2, hgHours 8 and
+            ' txHours 3 give hgjh 16:00, txjh 12:00 and dfjh 09:00.
+            jh.txjh = zzbrsj.AddHours(-pjHours - hgHours / 2)
+            jh.dfjh = zzbrsj.AddHours(-pjHours - hgHours / 2 - txHours)
             ' Manual dates replace the backward ones only when later, so they can push a
             ' preparation step past zzbjh.
             If jhBase.hgjh <> "" Then

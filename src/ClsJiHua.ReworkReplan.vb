@@ -17,7 +17,7 @@ Partial Public Class ClsJiHua
         Dim ia As Integer
         Dim hourj As Integer = 0
         Dim zjsj As Date
-        Dim tmp As Integer
+        Dim startIdx As Integer
         Dim xianzhi As Date
         ddg = 0
         ggg = 0
@@ -29,20 +29,20 @@ Partial Public Class ClsJiHua
         xianzhi = ClsCommon.GetServerTime()
         jgrqi = xianzhi
         zjsj = jgrqi
-        tmp = 0
+        startIdx = 0
         If chejian <> "" Then
 
             ' If the workshop is not on the route, the whole route is replanned from the server
             ' time.
-            tmp = Array.IndexOf(worklist_gj, chejian)
-            If tmp < 0 Then
-                tmp = 0
+            startIdx = Array.IndexOf(worklist_gj, chejian)
+            If startIdx < 0 Then
+                startIdx = 0
             Else
                 Select Case chejian
                     ' For these workshop codes, planning resumes after that stage, starting from
                     ' its existing plan time in jh.
                     Case "011", "0121", "014", "0122", "017"
-                        tmp = tmp + 1
+                        startIdx = startIdx + 1
                         Select Case chejian
                             Case "011"
                                 jgrqi = jh.jjjh
@@ -77,7 +77,7 @@ Partial Public Class ClsJiHua
                         ' With gdFlag set, both engraving plans are recomputed from now. The loop
                         ' resumes from the later of the two.
                         If gdFlag = True Then
-                            tmp = tmp + 1
+                            startIdx = startIdx + 1
                             gj = ClsEmployee.getBumenByNumI(cmd, "013")
                             bzfb = Tools.GetNum(gj.fangongAge)
                             jh.ddjh = zjsj.AddHours(bzfb)
@@ -107,14 +107,14 @@ Partial Public Class ClsJiHua
 
         End If
 
-        ' Entries before tmp stay Nothing and are never read.
+        ' Entries before startIdx stay Nothing and are never read.
         ReDim worklist(worklist_gj.Length - 1)
         zjsj = jgrqi
 
         ' dateg holds the finish of the last sequential stage. Both engraving stages start from
         ' it, so they run side by side rather than one after the other.
         dateg = zjsj
-        For ia = tmp To worklist_gj.Length - 1
+        For ia = startIdx To worklist_gj.Length - 1
             ' Route entry "机加" is looked up as "机加工".
             If worklist_gj(ia) = "机加" Then worklist_gj(ia) = "机加工"
             worklist(ia) = ClsEmployee.getBumenByNumI(cmd, worklist_gj(ia))

@@ -164,14 +164,14 @@ Partial Public Class ClsJiHua
         strSql = ""
 
 
-        Dim fss As Double
+        Dim stepHours As Double
         Dim bumens() As ClsEmployee
         Dim ar1() As String
         Dim ar2() As String
         Dim i As Integer
 
 
-        Dim aksum As Integer = 0
+        Dim totalHours As Integer = 0
 
 
 
@@ -187,52 +187,52 @@ Partial Public Class ClsJiHua
         ReDim bumens(ar1.Length - 1)
         For i = 0 To ar1.Length - 1
             bumens(i) = ClsEmployee.getBumenByNumI(ar1(i))
-            ' Codes with no department record stay Nothing and add no hours to aksum.
+            ' Codes with no department record stay Nothing and add no hours to totalHours.
             If bumens(i) IsNot Nothing Then
-                aksum = aksum + Tools.GetNum(bumens(i).jiagongAge)
+                totalHours = totalHours + Tools.GetNum(bumens(i).jiagongAge)
             End If
         Next
         Dim crqi As Date = jgrqi
         For i = 0 To bumens.Length - 1
             If yfrqi = "" Then
                 If bumens(i) IsNot Nothing Then
-                    fss = Tools.GetNum(bumens(i).jiagongAge)
+                    stepHours = Tools.GetNum(bumens(i).jiagongAge)
                 End If
             Else
                 If bumens(i) IsNot Nothing Then
                     ' With a delivery date, the whole-hour span from jgrqi to yfrqi is split in
                     ' proportion to each department's hours. Example: 48 hours and route hours 2,
-                    ' 4 and 6 give aksum 12 and shares of 8, 16 and 24 hours. Without a delivery
+                    ' 4 and 6 give totalHours 12 and shares of 8, 16 and 24 hours. Without a delivery
                     ' date each department just takes its own hours.
-                    fss = DateDiff(DateInterval.Hour, CDate(jgrqi), CDate(yfrqi)) / aksum * Tools.GetNum(bumens(i).jiagongAge)
+                    stepHours = DateDiff(DateInterval.Hour, CDate(jgrqi), CDate(yfrqi)) / totalHours * Tools.GetNum(bumens(i).jiagongAge)
                 Else
-                    fss = 0
+                    stepHours = 0
                 End If
             End If
 
             ' crqi accumulates along the route, so each plan time is the end of every earlier
             ' listed department and the route order decides the result. Departments whose code is
-            ' not tested below still count in aksum but never advance crqi, so the last plan can
+            ' not tested below still count in totalHours but never advance crqi, so the last plan can
             ' fall before yfrqi.
             If bumens(i) IsNot Nothing Then
                 If bumens(i).departmentNum = "009" Then
-                    crqi = crqi.AddHours(fss)
+                    crqi = crqi.AddHours(stepHours)
                     jh.gjjh = crqi
                 End If
 
                 If bumens(i).departmentNum = "0116" Then
-                    crqi = crqi.AddHours(fss)
+                    crqi = crqi.AddHours(stepHours)
                     jh.lkjh = crqi
                 End If
 
 
                 If bumens(i).departmentNum = "011" Then
-                    crqi = crqi.AddHours(fss)
+                    crqi = crqi.AddHours(stepHours)
                     jh.jjjh = crqi
                 End If
 
                 If bumens(i).departmentNum = "0121" Then
-                    crqi = crqi.AddHours(fss)
+                    crqi = crqi.AddHours(stepHours)
                     jh.dtjh = crqi
 
 
@@ -249,29 +249,29 @@ Partial Public Class ClsJiHua
                 End If
 
                 If bumens(i).departmentNum = "013" Then
-                    crqi = crqi.AddHours(fss)
+                    crqi = crqi.AddHours(stepHours)
                     jh.ddjh = crqi
                 End If
 
                 If bumens(i).departmentNum = "014" Then
-                    crqi = crqi.AddHours(fss)
+                    crqi = crqi.AddHours(stepHours)
                     jh.gdjh = crqi
                 End If
 
                 If bumens(i).departmentNum = "0122" Then
-                    crqi = crqi.AddHours(fss)
+                    crqi = crqi.AddHours(stepHours)
                     jh.dljh = crqi
                 End If
                 If bumens(i).departmentNum = "015" Then
-                    crqi = crqi.AddHours(fss)
+                    crqi = crqi.AddHours(stepHours)
                     jh.wyjh = crqi
                 End If
                 If bumens(i).departmentNum = "016" Then
-                    crqi = crqi.AddHours(fss)
+                    crqi = crqi.AddHours(stepHours)
                     jh.zjjh = crqi
                 End If
                 If bumens(i).departmentNum = "017" Then
-                    crqi = crqi.AddHours(fss)
+                    crqi = crqi.AddHours(stepHours)
                     jh.bzfbjh = crqi
                 End If
 
@@ -308,12 +308,12 @@ Partial Public Class ClsJiHua
             ar1(0) = "01012"
             ar1(1) = "01013"
             ar1(2) = "01011"
-            aksum = 0
+            totalHours = 0
             crqi = drq
             For i = 0 To ar1.Length - 1
                 bumens(i) = ClsEmployee.getBumenByNumI(ar1(i))
                 If bumens(i) IsNot Nothing Then
-                    aksum = aksum + Tools.GetNum(bumens(i).jiagongAge)
+                    totalHours = totalHours + Tools.GetNum(bumens(i).jiagongAge)
                 End If
             Next
             For i = 0 To bumens.Length - 1
@@ -324,27 +324,27 @@ Partial Public Class ClsJiHua
                 ' takes its own hours.
                 If jh.zzbjh = "" Then
                     If bumens(i) IsNot Nothing Then
-                        fss = Tools.GetNum(bumens(i).jiagongAge)
+                        stepHours = Tools.GetNum(bumens(i).jiagongAge)
                     End If
                 Else
                     If bumens(i) IsNot Nothing Then
-                        fss = DateDiff(DateInterval.Hour, CDate(drq), CDate(jh.zzbjh)) / aksum * Tools.GetNum(bumens(i).jiagongAge)
+                        stepHours = DateDiff(DateInterval.Hour, CDate(drq), CDate(jh.zzbjh)) / totalHours * Tools.GetNum(bumens(i).jiagongAge)
                     Else
-                        fss = 0
+                        stepHours = 0
                     End If
                 End If
                 If bumens(i) IsNot Nothing Then
                     If bumens(i).departmentNum = "01013" Then
-                        crqi = crqi.AddHours(fss)
+                        crqi = crqi.AddHours(stepHours)
                         jh.dfjh = crqi
                     End If
 
                     If bumens(i).departmentNum = "01012" Then
-                        crqi = crqi.AddHours(fss)
+                        crqi = crqi.AddHours(stepHours)
                         jh.txjh = crqi
                     End If
                     If bumens(i).departmentNum = "01011" Then
-                        crqi = crqi.AddHours(fss)
+                        crqi = crqi.AddHours(stepHours)
                         ' This replaces the hgjh set above, so the drawing plan ends at the 01011
                         ' step while zzbjh keeps the overall deadline.
                         jh.hgjh = crqi

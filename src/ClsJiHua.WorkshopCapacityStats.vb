@@ -6,11 +6,11 @@ Partial Public Class ClsJiHua
     Function tjQueryChejian(ByVal banlei As String) As ClsBan.StruscTj()
         Dim i, m As Integer
         Dim bz As String
-        Dim temp1() As ClsBan.StruscTj
+        Dim result() As ClsBan.StruscTj
         ' Fixed at 51 entries (0 to 50). Entry 0 is never filled because m is raised before every
         ' write. At most 30 entries get used: 9 from the three Case lists and 21 fixed or
         ' conditional rows.
-        ReDim temp1(50)
+        ReDim result(50)
         ' Single quotes are doubled because banlei is concatenated into the SQL text of the
         ' category-filtered queries below.
         banlei = Replace(banlei, "'", "''")
@@ -21,7 +21,7 @@ Partial Public Class ClsJiHua
         ' below depends on that: without the order, one stage could open two entries.
         strSql = strSql & " group by b.辊位置2,版类  order by b.辊位置2,版类"
         dt = g_Data.GetDataTable(strSql)
-        temp1(0).xiangmu = ""
+        result(0).xiangmu = ""
         bz = ""
         For i = 0 To dt.Rows.Count - 1
             drow = dt.Rows(i)
@@ -33,29 +33,29 @@ Partial Public Class ClsJiHua
                     ' first row opens a new entry and the second adds into it.
                     If bz <> Tools.GetTxt(drow("工序")) Then
                         m = m + 1
-                        temp1(m).xiangmu = Tools.GetTxt(drow("工序"))
+                        result(m).xiangmu = Tools.GetTxt(drow("工序"))
                         If Tools.GetTxt(drow("版类")) = "BZ00001" Then
-                            temp1(m).xiaozs = temp1(m).xiaozs + Tools.GetNum(drow("生产支数"))
+                            result(m).xiaozs = result(m).xiaozs + Tools.GetNum(drow("生产支数"))
                         Else
-                            temp1(m).dazs = temp1(m).dazs + Tools.GetNum(drow("生产支数"))
+                            result(m).dazs = result(m).dazs + Tools.GetNum(drow("生产支数"))
                         End If
-                        temp1(m).zhzs5500 = temp1(m).zhzs5500 + Tools.GetNum(drow("折合支数5500"))
+                        result(m).zhzs5500 = result(m).zhzs5500 + Tools.GetNum(drow("折合支数5500"))
                         bz = Tools.GetTxt(drow("工序"))
                     Else
 
                         If Tools.GetTxt(drow("版类")) = "BZ00001" Then
-                            temp1(m).xiaozs = temp1(m).xiaozs + Tools.GetNum(drow("生产支数"))
+                            result(m).xiaozs = result(m).xiaozs + Tools.GetNum(drow("生产支数"))
                         Else
-                            temp1(m).dazs = temp1(m).dazs + Tools.GetNum(drow("生产支数"))
+                            result(m).dazs = result(m).dazs + Tools.GetNum(drow("生产支数"))
                         End If
-                        temp1(m).zhzs5500 = temp1(m).zhzs5500 + Tools.GetNum(drow("折合支数5500"))
+                        result(m).zhzs5500 = result(m).zhzs5500 + Tools.GetNum(drow("折合支数5500"))
                     End If
             End Select
         Next
         strSql = "select sum(a.版长*a.周长*b.生产支数/5500) as 折合支数5500,sum(a.支数) as 支数,sum(b.生产支数) as 生产支数, b.辊位置 as 车间,a.版类 from 生产_产品资料表 a left  outer join (select 版号, count(*) as 生产支数,辊位置 from  生产_辊位置表 where (dbo.[生产_辊位置表].[State] =0 or dbo.[生产_辊位置表].[State] is null) group by 版号,辊位置) b on a.版号=b.版号 COLLATE Chinese_PRC_CI_AS  where (a.[State] =0 or a.[State] is null) and  a.状态='在制' and (a.归类='0' or a.归类='1') and a.分类 = '" & banlei & "' "
         strSql = strSql & " group by b.辊位置,版类  order by b.辊位置,版类"
         dt = g_Data.GetDataTable(strSql)
-        temp1(0).xiangmu = ""
+        result(0).xiangmu = ""
         bz = ""
         For i = 0 To dt.Rows.Count - 1
             drow = dt.Rows(i)
@@ -63,21 +63,21 @@ Partial Public Class ClsJiHua
                 Case "011", "0116", "0171"
                     If bz <> Tools.GetTxt(drow("车间")) Then
                         m = m + 1
-                        temp1(m).xiangmu = Tools.GetTxt(drow("车间"))
+                        result(m).xiangmu = Tools.GetTxt(drow("车间"))
                         If Tools.GetTxt(drow("版类")) = "BZ00001" Then
-                            temp1(m).xiaozs = temp1(m).xiaozs + Tools.GetNum(drow("生产支数"))
+                            result(m).xiaozs = result(m).xiaozs + Tools.GetNum(drow("生产支数"))
                         Else
-                            temp1(m).dazs = temp1(m).dazs + Tools.GetNum(drow("生产支数"))
+                            result(m).dazs = result(m).dazs + Tools.GetNum(drow("生产支数"))
                         End If
-                        temp1(m).zhzs5500 = temp1(m).zhzs5500 + Tools.GetNum(drow("折合支数5500"))
+                        result(m).zhzs5500 = result(m).zhzs5500 + Tools.GetNum(drow("折合支数5500"))
                         bz = Tools.GetTxt(drow("车间"))
                     Else
                         If Tools.GetTxt(drow("版类")) = "BZ00001" Then
-                            temp1(m).xiaozs = temp1(m).xiaozs + Tools.GetNum(drow("生产支数"))
+                            result(m).xiaozs = result(m).xiaozs + Tools.GetNum(drow("生产支数"))
                         Else
-                            temp1(m).dazs = temp1(m).dazs + Tools.GetNum(drow("生产支数"))
+                            result(m).dazs = result(m).dazs + Tools.GetNum(drow("生产支数"))
                         End If
-                        temp1(m).zhzs5500 = temp1(m).zhzs5500 + Tools.GetNum(drow("折合支数5500"))
+                        result(m).zhzs5500 = result(m).zhzs5500 + Tools.GetNum(drow("折合支数5500"))
                     End If
             End Select
         Next
@@ -96,21 +96,21 @@ Partial Public Class ClsJiHua
                     drow = dt.Rows(i)
                     If bz <> Tools.GetTxt(drow("车间")) Then
                         m = m + 1
-                        temp1(m).xiangmu = Tools.GetTxt(drow("车间"))
+                        result(m).xiangmu = Tools.GetTxt(drow("车间"))
                         If Tools.GetTxt(drow("版类")) = "BZ00001" Then
-                            temp1(m).xiaozs = temp1(m).xiaozs + Tools.GetNum(drow("支数"))
+                            result(m).xiaozs = result(m).xiaozs + Tools.GetNum(drow("支数"))
                         Else
-                            temp1(m).dazs = temp1(m).dazs + Tools.GetNum(drow("支数"))
+                            result(m).dazs = result(m).dazs + Tools.GetNum(drow("支数"))
                         End If
-                        temp1(m).zhzs5500 = temp1(m).zhzs5500 + Tools.GetNum(drow("折合支数5500"))
+                        result(m).zhzs5500 = result(m).zhzs5500 + Tools.GetNum(drow("折合支数5500"))
                         bz = Tools.GetTxt(drow("车间"))
                     Else
                         If Tools.GetTxt(drow("版类")) = "BZ00001" Then
-                            temp1(m).xiaozs = temp1(m).xiaozs + Tools.GetNum(drow("支数"))
+                            result(m).xiaozs = result(m).xiaozs + Tools.GetNum(drow("支数"))
                         Else
-                            temp1(m).dazs = temp1(m).dazs + Tools.GetNum(drow("支数"))
+                            result(m).dazs = result(m).dazs + Tools.GetNum(drow("支数"))
                         End If
-                        temp1(m).zhzs5500 = temp1(m).zhzs5500 + Tools.GetNum(drow("折合支数5500"))
+                        result(m).zhzs5500 = result(m).zhzs5500 + Tools.GetNum(drow("折合支数5500"))
                     End If
             End Select
         Next
@@ -119,15 +119,15 @@ Partial Public Class ClsJiHua
         dt = g_Data.GetDataTable(strSql)
         ' Added before the query runs, so the entry exists even when no rollers are at 015.
         m = m + 1
-        temp1(m).xiangmu = "凹样辊"
+        result(m).xiangmu = "凹样辊"
         For i = 0 To dt.Rows.Count - 1
             drow = dt.Rows(i)
             If Tools.GetTxt(drow("版类")) = "BZ00001" Then
-                temp1(m).xiaozs = temp1(m).xiaozs + Tools.GetNum(drow("生产支数"))
+                result(m).xiaozs = result(m).xiaozs + Tools.GetNum(drow("生产支数"))
             Else
-                temp1(m).dazs = temp1(m).dazs + Tools.GetNum(drow("生产支数"))
+                result(m).dazs = result(m).dazs + Tools.GetNum(drow("生产支数"))
             End If
-            temp1(m).zhzs5500 = temp1(m).zhzs5500 + Tools.GetNum(drow("折合支数5500"))
+            result(m).zhzs5500 = result(m).zhzs5500 + Tools.GetNum(drow("折合支数5500"))
         Next
         strSql = "select sum(a.版长*a.周长*a.支数/5500) as 折合支数5500,sum(支数) as 支数,b.片位置 as 车间,版类 from 生产_产品资料表 a inner join (select 版号,片位置 from  生产_生产进度表 where (dbo.[生产_生产进度表].[State] =0 or dbo.[生产_生产进度表].[State] is null) and  ( 片位置='015')) b on a.版号=b.版号 COLLATE Chinese_PRC_CI_AS where (a.[State] =0 or a.[State] is null) and  状态='在制'and (归类='0' or 归类='1') and a.分类 = '" & banlei & "'"
         strSql = strSql & " group by b.片位置,版类  order by b.片位置,版类"
@@ -140,21 +140,21 @@ Partial Public Class ClsJiHua
                     drow = dt.Rows(i)
                     If bz <> Tools.GetTxt(drow("车间")) Then
                         m = m + 1
-                        temp1(m).xiangmu = "凹样片"
+                        result(m).xiangmu = "凹样片"
                         If Tools.GetTxt(drow("版类")) = "BZ00001" Then
-                            temp1(m).xiaozs = temp1(m).xiaozs + Tools.GetNum(drow("支数"))
+                            result(m).xiaozs = result(m).xiaozs + Tools.GetNum(drow("支数"))
                         Else
-                            temp1(m).dazs = temp1(m).dazs + Tools.GetNum(drow("支数"))
+                            result(m).dazs = result(m).dazs + Tools.GetNum(drow("支数"))
                         End If
-                        temp1(m).zhzs5500 = temp1(m).zhzs5500 + Tools.GetNum(drow("折合支数5500"))
+                        result(m).zhzs5500 = result(m).zhzs5500 + Tools.GetNum(drow("折合支数5500"))
                         bz = Tools.GetTxt(drow("车间"))
                     Else
                         If Tools.GetTxt(drow("版类")) = "BZ00001" Then
-                            temp1(m).xiaozs = temp1(m).xiaozs + Tools.GetNum(drow("支数"))
+                            result(m).xiaozs = result(m).xiaozs + Tools.GetNum(drow("支数"))
                         Else
-                            temp1(m).dazs = temp1(m).dazs + Tools.GetNum(drow("支数"))
+                            result(m).dazs = result(m).dazs + Tools.GetNum(drow("支数"))
                         End If
-                        temp1(m).zhzs5500 = temp1(m).zhzs5500 + Tools.GetNum(drow("折合支数5500"))
+                        result(m).zhzs5500 = result(m).zhzs5500 + Tools.GetNum(drow("折合支数5500"))
                     End If
             End Select
         Next
@@ -165,15 +165,15 @@ Partial Public Class ClsJiHua
         strSql = "select a.版类,a.支数,c.生产支数,a.折合支数5500*c.生产支数 as 折合支数5500 from (select 版号,版类,sum(版长*周长/5500) as 折合支数5500,sum(支数)as 支数 from dbo.生产_产品资料表 where (dbo.[生产_产品资料表].[State] =0 or dbo.[生产_产品资料表].[State] is null) and  状态='在制' and (归类='1' or 归类='0') and 分类 = '" & banlei & "' group by 版号,版类) a inner join (select 版号,片位置 from  生产_生产进度表 where (生产_生产进度表.[State] =0 or 生产_生产进度表.[State] is null) and  ( 片位置='015')) b on a.版号=b.版号 inner join (select 版号, count(*) as 生产支数,辊位置 from  生产_辊位置表 where (dbo.[生产_辊位置表].[State] =0 or dbo.[生产_辊位置表].[State] is null) and (辊位置='015') group by 版号,辊位置) c on a.版号=b.版号 and a.版号=c.版号"
         dt = g_Data.GetDataTable(strSql)
         m = m + 1
-        temp1(m).xiangmu = "015"
+        result(m).xiangmu = "015"
         For i = 0 To dt.Rows.Count - 1
             drow = dt.Rows(i)
             If Tools.GetTxt(drow("版类")) = "BZ00001" Then
-                temp1(m).xiaozs = temp1(m).xiaozs + Tools.GetNum(drow("生产支数"))
+                result(m).xiaozs = result(m).xiaozs + Tools.GetNum(drow("生产支数"))
             Else
-                temp1(m).dazs = temp1(m).dazs + Tools.GetNum(drow("生产支数"))
+                result(m).dazs = result(m).dazs + Tools.GetNum(drow("生产支数"))
             End If
-            temp1(m).zhzs5500 = temp1(m).zhzs5500 + Tools.GetNum(drow("折合支数5500"))
+            result(m).zhzs5500 = result(m).zhzs5500 + Tools.GetNum(drow("折合支数5500"))
         Next
         ' Only plates that also have a progress row with 片位置 013 or 014 are counted.
         strSql = "select sum(a.版长*a.周长*b.生产支数/5500) as 折合支数5500,sum(支数) as 支数,sum(b.生产支数) as 生产支数,版类 from 生产_产品资料表 a inner join (select 版号, count(*) as 生产支数,辊位置 from  生产_辊位置表 where (dbo.[生产_辊位置表].[State] =0 or dbo.[生产_辊位置表].[State] is null) and  (辊位置='013' ) group by 版号,辊位置) b on a.版号=b.版号 where exists (select 1 from 生产_生产进度表 c where (c.[State] =0 or c.[State] is null) and  a.版号=c.版号 and (c.片位置='013' or c.片位置='014')) and  (a.[State] =0 or a.[State] is null) and a.状态='在制'  and (归类='0' or 归类='1') and a.分类 = '" & banlei & "'"
@@ -183,17 +183,17 @@ Partial Public Class ClsJiHua
         ' returns rows. 凹样辊, 015 and the rows from 雕前 on are always added, even with zero counts.
         If dt.Rows.Count > 0 Then
             m = m + 1
-            temp1(m).xiangmu = "013"
+            result(m).xiangmu = "013"
             bz = "013"
         End If
         For i = 0 To dt.Rows.Count - 1
             drow = dt.Rows(i)
             If Tools.GetTxt(drow("版类")) = "BZ00001" Then
-                temp1(m).xiaozs = temp1(m).xiaozs + Tools.GetNum(drow("生产支数"))
+                result(m).xiaozs = result(m).xiaozs + Tools.GetNum(drow("生产支数"))
             Else
-                temp1(m).dazs = temp1(m).dazs + Tools.GetNum(drow("生产支数"))
+                result(m).dazs = result(m).dazs + Tools.GetNum(drow("生产支数"))
             End If
-            temp1(m).zhzs5500 = temp1(m).zhzs5500 + Tools.GetNum(drow("折合支数5500"))
+            result(m).zhzs5500 = result(m).zhzs5500 + Tools.GetNum(drow("折合支数5500"))
         Next
 
         strSql = "select sum(a.版长*a.周长*a.支数/5500) as 折合支数5500,sum(支数) as 支数,b.片位置 as 车间,版类 from 生产_产品资料表 a inner join (select 版号,片位置 from  生产_生产进度表 where (dbo.[生产_生产进度表].[State] =0 or dbo.[生产_生产进度表].[State] is null) and  (片位置='013' or 片位置='014')) b on a.版号=b.版号 COLLATE Chinese_PRC_CI_AS where (a.[State] =0 or a.[State] is null) and  状态='在制'and (归类='0' or 归类='1') and a.分类 = '" & banlei & "'"
@@ -201,17 +201,17 @@ Partial Public Class ClsJiHua
         dt = g_Data.GetDataTable(strSql)
         If dt.Rows.Count > 0 Then
             m = m + 1
-            temp1(m).xiangmu = "电雕片"
+            result(m).xiangmu = "电雕片"
             bz = "电雕片"
         End If
         For i = 0 To dt.Rows.Count - 1
             drow = dt.Rows(i)
             If Tools.GetTxt(drow("版类")) = "BZ00001" Then
-                temp1(m).xiaozs = temp1(m).xiaozs + Tools.GetNum(drow("支数"))
+                result(m).xiaozs = result(m).xiaozs + Tools.GetNum(drow("支数"))
             Else
-                temp1(m).dazs = temp1(m).dazs + Tools.GetNum(drow("支数"))
+                result(m).dazs = result(m).dazs + Tools.GetNum(drow("支数"))
             End If
-            temp1(m).zhzs5500 = temp1(m).zhzs5500 + Tools.GetNum(drow("折合支数5500"))
+            result(m).zhzs5500 = result(m).zhzs5500 + Tools.GetNum(drow("折合支数5500"))
         Next
         '0103非本色
         strSql = "select sum(a.版长*a.周长*a.支数/5500) as 折合支数5500,sum(支数) as 支数,b.片位置 as 车间,版类 from 生产_产品资料表 a inner join (select 版号,片位置 from  生产_生产进度表 where ( 生产_生产进度表.[State] =0 or  生产_生产进度表.[State] is null) and  (片位置='0103' and 辊位置='013')) b on a.版号=b.版号 COLLATE Chinese_PRC_CI_AS where (a.[State] =0 or a.[State] is null) and  状态='在制'and (归类='0' or 归类='1') and a.分类 = '" & banlei & "'"
@@ -219,17 +219,17 @@ Partial Public Class ClsJiHua
         dt = g_Data.GetDataTable(strSql)
         If dt.Rows.Count > 0 Then
             m = m + 1
-            temp1(m).xiangmu = "拼版片"
+            result(m).xiangmu = "拼版片"
             bz = "拼版片"
         End If
         For i = 0 To dt.Rows.Count - 1
             drow = dt.Rows(i)
             If Tools.GetTxt(drow("版类")) = "BZ00001" Then
-                temp1(m).xiaozs = temp1(m).xiaozs + Tools.GetNum(drow("支数"))
+                result(m).xiaozs = result(m).xiaozs + Tools.GetNum(drow("支数"))
             Else
-                temp1(m).dazs = temp1(m).dazs + Tools.GetNum(drow("支数"))
+                result(m).dazs = result(m).dazs + Tools.GetNum(drow("支数"))
             End If
-            temp1(m).zhzs5500 = temp1(m).zhzs5500 + Tools.GetNum(drow("折合支数5500"))
+            result(m).zhzs5500 = result(m).zhzs5500 + Tools.GetNum(drow("折合支数5500"))
         Next
 
         strSql = "select sum(a.版长*a.周长*b.生产支数/5500) as 折合支数5500,sum(支数) as 支数,sum(b.生产支数) as 生产支数,版类 from 生产_产品资料表 a inner join (select 版号, count(*) as 生产支数,辊位置 from  生产_辊位置表 where (dbo.[生产_辊位置表].[State] =0 or dbo.[生产_辊位置表].[State] is null) and  ( 辊位置='014' ) group by 版号,辊位置) b on a.版号=b.版号  where (a.[State] =0 or a.[State] is null) and  a.状态='在制'  and (归类='0' or 归类='1') and a.分类 = '" & banlei & "'"
@@ -237,17 +237,17 @@ Partial Public Class ClsJiHua
         dt = g_Data.GetDataTable(strSql)
         If dt.Rows.Count > 0 Then
             m = m + 1
-            temp1(m).xiangmu = "014"
+            result(m).xiangmu = "014"
             bz = "014"
         End If
         For i = 0 To dt.Rows.Count - 1
             drow = dt.Rows(i)
             If Tools.GetTxt(drow("版类")) = "BZ00001" Then
-                temp1(m).xiaozs = temp1(m).xiaozs + Tools.GetNum(drow("生产支数"))
+                result(m).xiaozs = result(m).xiaozs + Tools.GetNum(drow("生产支数"))
             Else
-                temp1(m).dazs = temp1(m).dazs + Tools.GetNum(drow("生产支数"))
+                result(m).dazs = result(m).dazs + Tools.GetNum(drow("生产支数"))
             End If
-            temp1(m).zhzs5500 = temp1(m).zhzs5500 + Tools.GetNum(drow("折合支数5500"))
+            result(m).zhzs5500 = result(m).zhzs5500 + Tools.GetNum(drow("折合支数5500"))
         Next
         ' Only plates with 归类 3 are counted here, unlike the 0 or 1 used everywhere else. 支数 here
         ' is the roller count at 01221.
@@ -256,20 +256,20 @@ Partial Public Class ClsJiHua
         dt = g_Data.GetDataTable(strSql)
         If dt.Rows.Count > 0 Then
             m = m + 1
-            temp1(m).xiangmu = "镀铬退镀"
+            result(m).xiangmu = "镀铬退镀"
             bz = "镀铬退镀"
         End If
         For i = 0 To dt.Rows.Count - 1
             drow = dt.Rows(i)
             If Tools.GetTxt(drow("版类")) = "BZ00001" Then
-                temp1(m).xiaozs = temp1(m).xiaozs + Tools.GetNum(drow("支数"))
+                result(m).xiaozs = result(m).xiaozs + Tools.GetNum(drow("支数"))
             Else
-                temp1(m).dazs = temp1(m).dazs + Tools.GetNum(drow("支数"))
+                result(m).dazs = result(m).dazs + Tools.GetNum(drow("支数"))
             End If
-            temp1(m).zhzs5500 = temp1(m).zhzs5500 + Tools.GetNum(drow("折合支数5500"))
+            result(m).zhzs5500 = result(m).zhzs5500 + Tools.GetNum(drow("折合支数5500"))
         Next
         m = m + 1
-        temp1(m).xiangmu = "雕前"
+        result(m).xiangmu = "雕前"
         ' Cylinders before engraving are counted by roller position across these five codes.
         strSql = "select sum(a.版长*a.周长*b.生产支数/5500) as 折合支数5500,sum(b.生产支数) as 支数,版类 from 生产_产品资料表 a inner join (select 版号, count(*) as 生产支数,辊位置 from  生产_辊位置表 where (dbo.[生产_辊位置表].[State] =0 or dbo.[生产_辊位置表].[State] is null) and  (辊位置='0116' or 辊位置='011'  or 辊位置='009'  or 辊位置='01212' or 辊位置='01313') group by 版号,辊位置) b on a.版号=b.版号  where (a.[State] =0 or a.[State] is null) and  a.状态='在制'  and (归类='0' or 归类='1') and a.分类 = '" & banlei & "' "
         strSql = strSql & " group by 版类 "
@@ -281,16 +281,16 @@ Partial Public Class ClsJiHua
             If banlei1 = "BZ00001" Then
                 ' Grouping by 版类 returns at most one BZ00001 row, so assigning instead of adding
                 ' loses nothing.
-                temp1(m).xiaozs = drow("支数")
+                result(m).xiaozs = drow("支数")
             Else
-                temp1(m).dazs += drow("支数")
+                result(m).dazs += drow("支数")
             End If
-            temp1(m).zhzs5500 = temp1(m).zhzs5500 + Tools.GetNum(drow("折合支数5500"))
+            result(m).zhzs5500 = result(m).zhzs5500 + Tools.GetNum(drow("折合支数5500"))
 
         Next
 
         m = m + 1
-        temp1(m).xiangmu = "电雕辊"
+        result(m).xiangmu = "电雕辊"
         ' Engraving counts rollers at 013 or 014. The 013 and 014 entries above split the same
         ' rollers by code.
         strSql = "select sum(a.版长*a.周长*b.生产支数/5500) as 折合支数5500,sum(支数) as 支数,sum(b.生产支数) as 生产支数,版类 from 生产_产品资料表 a inner join (select 版号, count(*) as 生产支数,辊位置 from  生产_辊位置表 where (dbo.[生产_辊位置表].[State] =0 or dbo.[生产_辊位置表].[State] is null) and  (辊位置='013' or 辊位置='014' ) group by 版号,辊位置) b on a.版号=b.版号  where (a.[State] =0 or a.[State] is null) and  a.状态='在制'  and (归类='0' or 归类='1') and a.分类 = '" & banlei & "'"
@@ -300,16 +300,16 @@ Partial Public Class ClsJiHua
             drow = dt.Rows(i)
             banlei1 = drow("版类").ToString
             If banlei1 = "BZ00001" Then
-                temp1(m).xiaozs = drow("生产支数")
+                result(m).xiaozs = drow("生产支数")
             Else
-                temp1(m).dazs += drow("生产支数")
+                result(m).dazs += drow("生产支数")
             End If
-            temp1(m).zhzs5500 = temp1(m).zhzs5500 + Tools.GetNum(drow("折合支数5500"))
+            result(m).zhzs5500 = result(m).zhzs5500 + Tools.GetNum(drow("折合支数5500"))
 
         Next
 
         m = m + 1
-        temp1(m).xiangmu = "雕后"
+        result(m).xiangmu = "雕后"
         ' Cylinders after engraving are counted by roller position across these four codes.
         strSql = "select sum(a.版长*a.周长*b.生产支数/5500) as 折合支数5500,sum(b.生产支数) as 支数,版类 from 生产_产品资料表 a inner join (select 版号, count(*) as 生产支数,辊位置 from  生产_辊位置表 where (dbo.[生产_辊位置表].[State] =0 or dbo.[生产_辊位置表].[State] is null) and  (辊位置='01221' or 辊位置='015' or 辊位置='016' or 辊位置='007' )  group by 版号,辊位置) b on a.版号=b.版号  where (a.[State] =0 or a.[State] is null) and  a.状态='在制'  and (归类='0' or 归类='1') and a.分类 = '" & banlei & "'"
         strSql = strSql & " group by 版类 "
@@ -318,17 +318,17 @@ Partial Public Class ClsJiHua
             drow = dt.Rows(i)
             banlei1 = drow("版类").ToString
             If banlei1 = "BZ00001" Then
-                temp1(m).xiaozs = drow("支数")
+                result(m).xiaozs = drow("支数")
             Else
-                temp1(m).dazs += drow("支数")
+                result(m).dazs += drow("支数")
             End If
-            temp1(m).zhzs5500 = temp1(m).zhzs5500 + Tools.GetNum(drow("折合支数5500"))
+            result(m).zhzs5500 = result(m).zhzs5500 + Tools.GetNum(drow("折合支数5500"))
 
         Next
 
 
         m = m + 1
-        temp1(m).xiangmu = "合计"
+        result(m).xiangmu = "合计"
         ' This total counts every work-in-progress plate of the category by its own 支数, whatever
         ' its position.
         strSql = "select sum(版长*周长*支数/5500) as 折合支数5500,sum(支数) as 支数,版类 from 生产_产品资料表 where (dbo.[生产_产品资料表].[State] =0 or dbo.[生产_产品资料表].[State] is null) and  状态='在制' and (归类='0' or 归类='1') and 分类 = '" & banlei & "'"
@@ -338,15 +338,15 @@ Partial Public Class ClsJiHua
             drow = dt.Rows(i)
             banlei1 = drow("版类").ToString
             If banlei1 = "BZ00001" Then
-                temp1(m).xiaozs = drow("支数")
+                result(m).xiaozs = drow("支数")
             Else
-                temp1(m).dazs += drow("支数")
+                result(m).dazs += drow("支数")
             End If
-            temp1(m).zhzs5500 = temp1(m).zhzs5500 + Tools.GetNum(drow("折合支数5500"))
+            result(m).zhzs5500 = result(m).zhzs5500 + Tools.GetNum(drow("折合支数5500"))
 
         Next
         m = m + 1
-        temp1(m).xiangmu = "停制"
+        result(m).xiangmu = "停制"
         ' Only stopped plates received within the last 30 days are counted. 停制累计 below drops the
         ' date limit.
         strSql = "select sum(版长*周长*支数/5500) as 折合支数5500,sum(支数) as 支数,版类 from 生产_产品资料表 where (dbo.[生产_产品资料表].[State] =0 or dbo.[生产_产品资料表].[State] is null) and  状态='停制' and 接稿日期>getdate()-30 and (归类='0' or 归类='1') and 分类 = '" & banlei & "' "
@@ -356,15 +356,15 @@ Partial Public Class ClsJiHua
             drow = dt.Rows(i)
             banlei1 = drow("版类").ToString
             If banlei1 = "BZ00001" Then
-                temp1(m).xiaozs = drow("支数")
+                result(m).xiaozs = drow("支数")
             Else
-                temp1(m).dazs += drow("支数")
+                result(m).dazs += drow("支数")
             End If
-            temp1(m).zhzs5500 = temp1(m).zhzs5500 + Tools.GetNum(drow("折合支数5500"))
+            result(m).zhzs5500 = result(m).zhzs5500 + Tools.GetNum(drow("折合支数5500"))
 
         Next
         m = m + 1
-        temp1(m).xiangmu = "停制累计"
+        result(m).xiangmu = "停制累计"
         strSql = "select sum(版长*周长*支数/5500) as 折合支数5500,sum(支数) as 支数,版类 from 生产_产品资料表 where (dbo.[生产_产品资料表].[State] =0 or dbo.[生产_产品资料表].[State] is null) and  状态='停制' and (归类='0' or 归类='1') and 分类 = '" & banlei & "' "
         strSql = strSql & " group by 版类 "
         dt = g_Data.GetDataTable(strSql)
@@ -372,15 +372,15 @@ Partial Public Class ClsJiHua
             drow = dt.Rows(i)
             banlei1 = drow("版类").ToString
             If banlei1 = "BZ00001" Then
-                temp1(m).xiaozs = drow("支数")
+                result(m).xiaozs = drow("支数")
             Else
-                temp1(m).dazs += drow("支数")
+                result(m).dazs += drow("支数")
             End If
-            temp1(m).zhzs5500 = temp1(m).zhzs5500 + Tools.GetNum(drow("折合支数5500"))
+            result(m).zhzs5500 = result(m).zhzs5500 + Tools.GetNum(drow("折合支数5500"))
 
         Next
         m = m + 1
-        temp1(m).xiangmu = "超期"
+        result(m).xiangmu = "超期"
         ' Overdue means still in progress with 预付日期 earlier than now.
         strSql = "select sum(版长*周长*支数/5500) as 折合支数5500,sum(支数) as 支数,版类 from  生产_产品资料表 where (dbo.[生产_产品资料表].[State] =0 or dbo.[生产_产品资料表].[State] is null) and  状态='在制' and (归类='0' or 归类='1') and 预付日期<getdate() and 分类 = '" & banlei & "'"
         strSql = strSql & " group by 版类 "
@@ -389,44 +389,44 @@ Partial Public Class ClsJiHua
             drow = dt.Rows(i)
             banlei1 = drow("版类").ToString
             If banlei1 = "BZ00001" Then
-                temp1(m).xiaozs = drow("支数")
+                result(m).xiaozs = drow("支数")
             Else
-                temp1(m).dazs += drow("支数")
+                result(m).dazs += drow("支数")
             End If
-            temp1(m).zhzs5500 = temp1(m).zhzs5500 + Tools.GetNum(drow("折合支数5500"))
+            result(m).zhzs5500 = result(m).zhzs5500 + Tools.GetNum(drow("折合支数5500"))
 
         Next
         m = m + 1
-        temp1(m).xiangmu = "停制套"
+        result(m).xiangmu = "停制套"
         ' The 套 rows count plate records, not cylinders. COUNT(支数) skips records whose 支数 is null.
         ' The result goes into hjzs, while xiaozs and dazs stay at zero.
         strSql = "select count(支数) as 套数 from 生产_产品资料表 where (dbo.[生产_产品资料表].[State] =0 or dbo.[生产_产品资料表].[State] is null) and  状态='停制' and 接稿日期>getdate()-30 and (归类='0' or 归类='1') and 分类 = '" & banlei & "' "
         dt = g_Data.GetDataTable(strSql)
-        If dt.Rows.Count > 0 Then temp1(m).hjzs = dt.Rows(0).Item("套数")
+        If dt.Rows.Count > 0 Then result(m).hjzs = dt.Rows(0).Item("套数")
 
         m = m + 1
-        temp1(m).xiangmu = "停制累计套"
+        result(m).xiangmu = "停制累计套"
         strSql = "select count(支数) as 套数  from 生产_产品资料表 where (dbo.[生产_产品资料表].[State] =0 or dbo.[生产_产品资料表].[State] is null) and  状态='停制' and (归类='0' or 归类='1') and 分类 = '" & banlei & "' "
         dt = g_Data.GetDataTable(strSql)
-        If dt.Rows.Count > 0 Then temp1(m).hjzs = dt.Rows(0).Item("套数")
+        If dt.Rows.Count > 0 Then result(m).hjzs = dt.Rows(0).Item("套数")
 
         m = m + 1
-        temp1(m).xiangmu = "超期套"
+        result(m).xiangmu = "超期套"
         strSql = "select count(支数) as 套数 from  生产_产品资料表 where (dbo.[生产_产品资料表].[State] =0 or dbo.[生产_产品资料表].[State] is null) and  状态='在制' and (归类='0' or 归类='1') and 预付日期<getdate() and 分类 = '" & banlei & "'"
         dt = g_Data.GetDataTable(strSql)
-        If dt.Rows.Count > 0 Then temp1(m).hjzs = dt.Rows(0).Item("套数")
+        If dt.Rows.Count > 0 Then result(m).hjzs = dt.Rows(0).Item("套数")
 
 
         m = m + 1
-        temp1(m).xiangmu = "特急套"
+        result(m).xiangmu = "特急套"
         ' The rush rows join through the progress table, so a plate with several progress rows is
         ' counted once per row.
         strSql = "select count(*) as 套数  from 生产_生产进度表 a inner join 生产_产品资料表 b on a.版号=b.版号  where (a.[State] =0 or a.[State] is null) and  (b.[State] =0 or b.[State] is null) and  (a.特急='1'or a.特急='0') and b.状态='在制'"
         dt = g_Data.GetDataTable(strSql)
-        If dt.Rows.Count > 0 Then temp1(m).hjzs = dt.Rows(0).Item("套数")
+        If dt.Rows.Count > 0 Then result(m).hjzs = dt.Rows(0).Item("套数")
 
         m = m + 1
-        temp1(m).xiangmu = "特急"
+        result(m).xiangmu = "特急"
         strSql = "select sum(b.版长*b.周长*b.支数/5500) as 折合支数5500,sum(支数) as 支数,版类  from 生产_生产进度表 a inner join 生产_产品资料表 b on a.版号=b.版号  where (a.[State] =0 or a.[State] is null) and  (b.[State] =0 or b.[State] is null) and  (a.特急='1' or a.特急='0')  and b.状态='在制'"
         strSql = strSql & " group by 版类 "
         dt = g_Data.GetDataTable(strSql)
@@ -434,26 +434,26 @@ Partial Public Class ClsJiHua
             drow = dt.Rows(i)
             banlei1 = drow("版类").ToString
             If banlei1 = "BZ00001" Then
-                temp1(m).xiaozs = drow("支数")
+                result(m).xiaozs = drow("支数")
             Else
-                temp1(m).dazs += drow("支数")
+                result(m).dazs += drow("支数")
             End If
-            temp1(m).zhzs5500 = temp1(m).zhzs5500 + Tools.GetNum(drow("折合支数5500"))
+            result(m).zhzs5500 = result(m).zhzs5500 + Tools.GetNum(drow("折合支数5500"))
 
         Next
         m = m + 1
         ' Marks where the filled entries end. Entries after it keep their default values apart
         ' from zhzs.
-        temp1(m).xiangmu = "结束"
+        result(m).xiangmu = "结束"
 
-        For i = 0 To temp1.Length - 1
+        For i = 0 To result.Length - 1
             ' Small cylinders count as half a standard one: 4 large plus 6 small give 4 + 6/2 = 7,
             ' and 5 small alone give 2.5 before Tools.GetNum. The loop runs over all 51 entries,
             ' so unused ones end with zhzs 0.
-            temp1(i).zhzs = Tools.GetNum(temp1(i).dazs) + Tools.GetNum(temp1(i).xiaozs / 2)
+            result(i).zhzs = Tools.GetNum(result(i).dazs) + Tools.GetNum(result(i).xiaozs / 2)
         Next
         ' The whole 51-entry array is returned, including entry 0 and the unused entries after 结束.
-        tjQueryChejian = temp1
+        tjQueryChejian = result
 
     End Function
 

@@ -268,7 +268,7 @@ Partial Public Class ClsJiHua
     Private Function getDayCjjh(ByVal xday As DateTime, ByVal cj As String, Optional ByVal cmd As SqlClient.SqlCommand = Nothing) As DateTime()
         ' Stays Nothing when cj is empty or no row matches. Callers must handle Nothing as well as
         ' an array.
-        Dim str() As DateTime = Nothing
+        Dim planTimes() As DateTime = Nothing
         '函数===========================================================================================================开始
         Dim dayStart As DateTime = xday
         dayStart = dayStart.AddHours(-dayStart.Hour)
@@ -300,16 +300,16 @@ Partial Public Class ClsJiHua
         If dt1.Rows.Count > 0 Then
             ' The array is sized only when rows exist. An empty result therefore returns Nothing,
             ' not a zero-length array.
-            ReDim str(dt1.Rows.Count - 1)
+            ReDim planTimes(dt1.Rows.Count - 1)
         End If
 
         Dim n As Integer
         For n = 0 To dt1.Rows.Count - 1
             ' The values come back newest first, following the desc order in the query.
-            str(n) = CDate(dt1.Rows(n).Item(cj & "计划"))
+            planTimes(n) = CDate(dt1.Rows(n).Item(cj & "计划"))
         Next
         '函数===========================================================================================================开始
-        Return str
+        Return planTimes
     End Function
 
     '函数说明:获取某台设备几点可用的 

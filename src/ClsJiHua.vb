@@ -40,11 +40,11 @@ Partial Public Class ClsJiHua
     End Sub
     Public Sub getJh1(banhao As String, glc As String, plc As String, jgrqi As String, yfrqi As String, ByRef jh As struBanJh)
         Dim ygsj As Double
-        Dim herf As Integer = 0
+        Dim totalHours As Integer = 0
         Dim i As Integer
         Dim yg() As ClsEmployee
         Dim xh() As String
-        Dim zzb As Date '制作部完成时间
+        Dim stepEnd As Date
 
         ' Nothing is treated as an empty route so Replace and Like do not fail.
         If glc Is Nothing Then
@@ -68,11 +68,11 @@ Partial Public Class ClsJiHua
             ' and gets no deadline.
             yg(i) = getBumenByNumI(xh(i))
             If Not yg(i) Is Nothing Then
-                herf = herf + GetNum(yg(i).jiagongAge)
+                totalHours = totalHours + GetNum(yg(i).jiagongAge)
 
             End If
         Next
-        zzb = CDate(jgrqi)
+        stepEnd = CDate(jgrqi)
 
         '获取制作部计划
         For i = 0 To yg.Length - 1
@@ -86,7 +86,7 @@ Partial Public Class ClsJiHua
                     ' Splits the start-to-delivery span by each department's share of total
                     ' hours. Example: 48 whole hours, total 16, this department 4 gives 12
                     ' hours.
-                    ygsj = DateDiff(DateInterval.Hour, CDate(jgrqi), CDate(yfrqi)) / herf * GetNum(yg(i).jiagongAge)
+                    ygsj = DateDiff(DateInterval.Hour, CDate(jgrqi), CDate(yfrqi)) / totalHours * GetNum(yg(i).jiagongAge)
                 Else
                     ygsj = 0
                 End If
@@ -96,33 +96,33 @@ Partial Public Class ClsJiHua
 
                     ' Each step starts from the previous step's deadline, so the order of the
                     ' route string sets the order of the deadlines.
-                    Dim myDate As Date = zzb.AddHours(ygsj)
+                    Dim myDate As Date = stepEnd.AddHours(ygsj)
                     Dim sj As Date() = getDayCjjh(myDate, "生产工艺部", Nothing)
-                    zzb = AutoCjjh(sj, 0, myDate)
-                    jh.gjjh = zzb
+                    stepEnd = AutoCjjh(sj, 0, myDate)
+                    jh.gjjh = stepEnd
                 End If
 
                 If yg(i).departmentName Like "*料库*" Then
 
-                    Dim myDate As Date = zzb.AddHours(ygsj)
+                    Dim myDate As Date = stepEnd.AddHours(ygsj)
                     Dim sj As Date() = getDayCjjh(myDate, "料库", Nothing)
-                    zzb = AutoCjjh(sj, 0, myDate)
-                    jh.lkjh = zzb
+                    stepEnd = AutoCjjh(sj, 0, myDate)
+                    jh.lkjh = stepEnd
                 End If
                 If yg(i).departmentName Like "*机加*" Then
 
-                    Dim myDate As Date = zzb.AddHours(ygsj)
+                    Dim myDate As Date = stepEnd.AddHours(ygsj)
                     Dim sj As Date() = getDayCjjh(myDate, "机加工", Nothing)
-                    zzb = AutoCjjh(sj, 0, myDate)
-                    jh.jjjh = zzb
+                    stepEnd = AutoCjjh(sj, 0, myDate)
+                    jh.jjjh = stepEnd
                 End If
 
                 If yg(i).departmentName Like "*镀铜*" Then
 
-                    Dim myDate As Date = zzb.AddHours(ygsj)
+                    Dim myDate As Date = stepEnd.AddHours(ygsj)
                     Dim sj As Date() = getDayCjjh(myDate, "镀铜", Nothing)
-                    zzb = AutoCjjh(sj, 0, myDate)
-                    jh.dtjh = zzb
+                    stepEnd = AutoCjjh(sj, 0, myDate)
+                    jh.dtjh = stepEnd
                     ' A plate-making route ties the plate-making deadlines to the copper
                     ' plating deadline. A non-empty route without it clears them. An empty
                     ' route leaves them as they were.
@@ -137,38 +137,38 @@ Partial Public Class ClsJiHua
                 End If
                 If yg(i).departmentName Like "*电雕*" Then
 
-                    Dim myDate As Date = zzb.AddHours(ygsj)
+                    Dim myDate As Date = stepEnd.AddHours(ygsj)
                     Dim sj As Date() = getDayCjjh(myDate, "电雕", Nothing)
-                    zzb = AutoCjjh(sj, 0, myDate)
-                    jh.ddjh = zzb
+                    stepEnd = AutoCjjh(sj, 0, myDate)
+                    jh.ddjh = stepEnd
                 End If
                 If yg(i).departmentName Like "*光雕*" Then
 
-                    Dim myDate As Date = zzb.AddHours(ygsj)
+                    Dim myDate As Date = stepEnd.AddHours(ygsj)
                     Dim sj As Date() = getDayCjjh(myDate, "光雕", Nothing)
-                    zzb = AutoCjjh(sj, 0, myDate)
-                    jh.gdjh = zzb
+                    stepEnd = AutoCjjh(sj, 0, myDate)
+                    jh.gdjh = stepEnd
                 End If
                 If yg(i).departmentName Like "*镀铬*" Then
 
-                    Dim myDate As Date = zzb.AddHours(ygsj)
+                    Dim myDate As Date = stepEnd.AddHours(ygsj)
                     Dim sj As Date() = getDayCjjh(myDate, "镀铬", Nothing)
-                    zzb = AutoCjjh(sj, 0, myDate)
-                    jh.dljh = zzb
+                    stepEnd = AutoCjjh(sj, 0, myDate)
+                    jh.dljh = stepEnd
                 End If
                 If yg(i).departmentName Like "*凹样*" Then
 
-                    Dim myDate As Date = zzb.AddHours(ygsj)
+                    Dim myDate As Date = stepEnd.AddHours(ygsj)
                     Dim sj As Date() = getDayCjjh(myDate, "凹样", Nothing)
-                    zzb = AutoCjjh(sj, 0, myDate)
-                    jh.wyjh = zzb
+                    stepEnd = AutoCjjh(sj, 0, myDate)
+                    jh.wyjh = stepEnd
                 End If
                 If yg(i).departmentName Like "*总检*" Then
 
-                    Dim myDate As Date = zzb.AddHours(ygsj)
+                    Dim myDate As Date = stepEnd.AddHours(ygsj)
                     Dim sj As Date() = getDayCjjh(myDate, "总检", Nothing)
-                    zzb = AutoCjjh(sj, 0, myDate)
-                    jh.zjjh = zzb
+                    stepEnd = AutoCjjh(sj, 0, myDate)
+                    jh.zjjh = stepEnd
                 End If
             End If
         Next
@@ -207,12 +207,12 @@ Partial Public Class ClsJiHua
 
             ' Total and running time are reset so the first pass does not carry into the
             ' sub-step split.
-            herf = 0
-            zzb = CDate(zzbStart)
+            totalHours = 0
+            stepEnd = CDate(zzbStart)
             For i = 0 To name.Length - 1
                 zz(i) = getBumenByNumI(name(i))
                 If Not zz(i) Is Nothing Then
-                    herf = herf + GetNum(zz(i).jiagongAge)
+                    totalHours = totalHours + GetNum(zz(i).jiagongAge)
                 End If
             Next
 
@@ -223,7 +223,7 @@ Partial Public Class ClsJiHua
                     End If
                 Else
                     If Not zz(i) Is Nothing Then
-                        ygsj = DateDiff(DateInterval.Hour, CDate(zzbStart), CDate(jh.zzbjh)) / herf * GetNum(zz(i).jiagongAge)
+                        ygsj = DateDiff(DateInterval.Hour, CDate(zzbStart), CDate(jh.zzbjh)) / totalHours * GetNum(zz(i).jiagongAge)
                     Else
                         ygsj = 0
                     End If
@@ -231,19 +231,19 @@ Partial Public Class ClsJiHua
                 If Not zz(i) Is Nothing Then
                     If zz(i).departmentName Like "*电分*" Then
 
-                        Dim myDate As Date = zzb.AddHours(ygsj)
+                        Dim myDate As Date = stepEnd.AddHours(ygsj)
                         Dim sj As Date() = getDayCjjh(myDate, "电分", Nothing)
-                        zzb = AutoCjjh(sj, 0, myDate)
-                        jh.dfjh = zzb
+                        stepEnd = AutoCjjh(sj, 0, myDate)
+                        jh.dfjh = stepEnd
                     End If
 
 
                     If zz(i).departmentName Like "*图像*" Then
 
-                        Dim myDate As Date = zzb.AddHours(ygsj)
+                        Dim myDate As Date = stepEnd.AddHours(ygsj)
                         Dim sj As Date() = getDayCjjh(myDate, "图像", Nothing)
-                        zzb = AutoCjjh(sj, 0, myDate)
-                        jh.txjh = zzb
+                        stepEnd = AutoCjjh(sj, 0, myDate)
+                        jh.txjh = stepEnd
                     End If
 
                 End If
