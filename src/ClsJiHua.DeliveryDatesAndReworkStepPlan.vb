@@ -95,7 +95,7 @@ Partial Public Class ClsJiHua
     ''' time while isuseJh returns True for it against the times in tt.
     ''' </summary>
     Public Function getFhjh(ByVal lb As String, ByVal jgrqi As String, ByVal ttime As String()) As Date
-        Dim fhjh, jh_temp As Date
+        Dim fhjh As Date
         Dim itime As String
         If (ttime Is Nothing) Then
             itime = CDate(jgrqi).Hour & ":" & CDate(jgrqi).Minute & ":" & CDate(jgrqi).Second
@@ -145,8 +145,7 @@ Partial Public Class ClsJiHua
         While (isuseJh(tt, fhjh))
             fhjh = fhjh.AddMinutes(-1)
         End While
-        jh_temp = fhjh
-        Return jh_temp
+        Return fhjh
     End Function
     ''' <summary>
     ''' Fills jh with a planned time for each workshop step. It starts from the server clock and

@@ -230,7 +230,7 @@ Partial Public Class ClsJiHua
         ' Runs over all 51 slots, so empty slots end up with zhzs = 0.
         For i = 0 To result.Length - 1
             ' zhzs = dazs + xiaozs / 2. For example, dazs 10 and xiaozs 6 give 13.
-            result(i).zhzs = GetNum(result(i).dazs) + GetNum(result(i).xiaozs / 2)
+            result(i).zhzs = result(i).dazs + result(i).xiaozs / 2
         Next
 
         tjQueryChejianWF = result

@@ -56,15 +56,13 @@ Partial Public Class ClsJiHua
     End Sub
     '业务员接入数量--开始时间--结束时间--查询条件
     Public Function queryBHLh(ByVal strq As Date, ByVal edrq As Date, ByVal tj As String) As DataTable
-        Dim retTable As DataTable
         strSql = "select 接稿日期,版号,支数,品名,版长,周长," & _
                  "(select 客户名称 from 权限_客户管理表 where 权限_客户管理表.客户名称 = 生产_产品资料主表.客户名称) as 客户名称," & _
                  "业务员,cast((版长*周长*支数)/1000000 as decimal(20,2)) as 面积,cast((版长*周长*支数)/550000 as decimal(20,2)) as 标准版支数 " & _
                  "from 生产_产品资料主表 where ( 归类 not like '退镀%' and 归类 not like '外返%') and " & tj & " and 接稿日期 between '" & strq & _
                  "' and '" & edrq & _
                  "' And (dbo.[生产_产品资料主表].[State] =0 or dbo.[生产_产品资料主表].[State] is null)  order by 接稿日期 "
-        retTable = g_Data.GetDataTable(strSql)
-        Return retTable
+        Return g_Data.GetDataTable(strSql)
     End Function
     '公司发版--分日志表
     '-->按每日输出数据
@@ -169,7 +167,6 @@ Partial Public Class ClsJiHua
         Else
             strCName = "isnull([" & g_CurrentCultureName & "],cDeptName) "
         End If
-        Dim retTable As DataTable
         If groupby = "客户名称" Then
             groupby = "(select 客户名称 from 权限_客户管理表 where 权限_客户管理表.id = a.客户名称) as 客户名称"
             strSql = "SELECT " & groupby & ", sum(支数) AS 接版数, SUM(折合数*支数) AS 折合数,cast(sum(版长*周长*支数)/1000000 as decimal(20,2)) as 接版面积," & _
@@ -205,7 +202,6 @@ Partial Public Class ClsJiHua
                      "where ( 归类 <>'3' and 归类 <> '2') And (dbo.[生产_产品资料主表].[State] =0 or dbo.[生产_产品资料主表].[State] is null) and " & tj & " and 接稿日期 between '" & strq & "' and '" & edrq & "') a " & _
                      "GROUP BY 业务员编号 order by 折合数 desc"
         End If
-        retTable = g_Data.GetDataTable(strSql)
-        Return retTable
+        Return g_Data.GetDataTable(strSql)
     End Function
 End Class

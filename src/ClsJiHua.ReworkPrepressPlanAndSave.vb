@@ -24,10 +24,8 @@ Partial Public Class ClsJiHua
         Dim i As Integer
         Dim pwzxh As Integer
         Dim tmpjh_jK As Date
-        Dim xsJk As Double
         Dim dtServer As Date
         xs = 0
-        xsJk = 0
         dtServer = ClsCommon.GetServerTime()
         ' Full-width commas are turned into ASCII ones so both separators split the flow.
         plc = plc.Replace("，", ",")
@@ -108,8 +106,7 @@ Partial Public Class ClsJiHua
                 If jh.pbjh <> "" Then
                     If Not (utlb(i) Is Nothing) Then
                         xs = GetNum(utlb(i).fangongAge)
-                        xsJk = xs
-                        tmpjh_jK = tmpjh_jK.AddHours(-xsJk)
+                        tmpjh_jK = tmpjh_jK.AddHours(-xs)
                         jh.zzbjh = tmpjh_jK
                         If jhBase.zzbjh <> "" Then
                             If jhBase.zzbjh > tmpjh_jK Then

@@ -287,7 +287,7 @@ Partial Public Class ClsJiHua
     Public Sub getPzJhfg2(ByVal cmd As SqlCommand, ByVal banhao As String, ByVal plc As String, ByVal jhBase As ClsBan.struBanJh, ByRef jh As ClsBan.struBanJh, ByVal pwz As String)
         Dim a(), b As String
         Dim tpc() As ClsEmployee
-        Dim tjsxs, pjHours As Double
+        Dim pjHours As Double
         Dim hgHours As Double
         Dim i As Integer
         Dim bumen As New ClsEmployee
@@ -296,7 +296,6 @@ Partial Public Class ClsJiHua
         Dim today, djsj2 As Date
         Dim gzjsj As Double = 0
         Dim u() As String
-        tjsxs = 0
         today = ClsCommon.GetServerTime()
         ' Full-width commas are normalised so that both separators split the list.
         plc = plc.Replace("，", ",")
@@ -316,9 +315,7 @@ Partial Public Class ClsJiHua
             If a(i) = "010C" Then
                 tpc(i) = bumen.getBumenByNumI(cmd, "010C")
                 If Not (tpc(i) Is Nothing) Then
-                    gzjsj = GetNum(tpc(i).fangongAge)
-                    tjsxs = gzjsj
-                    djsj2 = djsj2.AddHours(tjsxs)
+                    djsj2 = djsj2.AddHours(GetNum(tpc(i).fangongAge))
                     If jhBase.pbjh <> "" Then
                         If CDate(jhBase.pbjh) > djsj2 Then djsj2 = jhBase.pbjh
                     End If
@@ -328,9 +325,7 @@ Partial Public Class ClsJiHua
             If a(i) = "010" Then
                 tpc(i) = bumen.getBumenByNumI(cmd, "010")
                 If Not (tpc(i) Is Nothing) Then
-                    gzjsj = GetNum(tpc(i).fangongAge)
-                    tjsxs = gzjsj
-                    djsj2 = djsj2.AddHours(tjsxs)
+                    djsj2 = djsj2.AddHours(GetNum(tpc(i).fangongAge))
                     If jhBase.zzbjh <> "" Then
                         If CDate(jhBase.zzbjh) > djsj2 Then djsj2 = CDate(jhBase.zzbjh)
                     End If

@@ -15,10 +15,8 @@ Partial Public Class ClsJiHua
         Dim dateg As Date
         Dim bzfb As Double
         Dim ia As Integer
-        Dim hourj As Integer = 0
         Dim zjsj As Date
         Dim startIdx As Integer
-        Dim xianzhi As Date
         ddg = 0
         ggg = 0
         If glc Is Nothing Then glc = ""
@@ -26,8 +24,7 @@ Partial Public Class ClsJiHua
         ' Full-width commas are normalised so the route splits on either kind.
         glc = glc.Replace("，", ",")
         worklist_gj = glc.Split(",")
-        xianzhi = ClsCommon.GetServerTime()
-        jgrqi = xianzhi
+        jgrqi = ClsCommon.GetServerTime()
         zjsj = jgrqi
         startIdx = 0
         If chejian <> "" Then
@@ -122,8 +119,7 @@ Partial Public Class ClsJiHua
             If worklist(ia) IsNot Nothing Then
                 ' CInt rounds to whole hours, with halves going to even: 2.5 becomes 2 and 3.5
                 ' becomes 4.
-                hourj = CInt(Tools.GetNum(worklist(ia).fangongAge))
-                bzfb = hourj
+                bzfb = CInt(Tools.GetNum(worklist(ia).fangongAge))
                 ' A department name can match several patterns, and each matching block adds its
                 ' hours in turn.
                 If worklist(ia).departmentName Like "*料库*" Then

@@ -448,9 +448,9 @@ Partial Public Class ClsJiHua
 
         For i = 0 To result.Length - 1
             ' Small cylinders count as half a standard one: 4 large plus 6 small give 4 + 6/2 = 7,
-            ' and 5 small alone give 2.5 before Tools.GetNum. The loop runs over all 51 entries,
+            ' and 5 small alone give 2.5. The loop runs over all 51 entries,
             ' so unused ones end with zhzs 0.
-            result(i).zhzs = Tools.GetNum(result(i).dazs) + Tools.GetNum(result(i).xiaozs / 2)
+            result(i).zhzs = result(i).dazs + result(i).xiaozs / 2
         Next
         ' The whole 51-entry array is returned, including entry 0 and the unused entries after 结束.
         tjQueryChejian = result
