@@ -161,7 +161,8 @@ Partial Public Class ClsJiHua
         Dim strtemp() As String = subglc.Split(":")
         Dim steps As String
 
-        If strtemp.Length > 1 Then '@这里只选取车间部门这一部分，后面的工序不考虑
+        ' Only the steps after the colon are kept; the base part before it is dropped.
+        If strtemp.Length > 1 Then
             steps = strtemp(1)
             strtemp = steps.Split(",")
         End If

@@ -36,8 +36,6 @@ Partial Public Class ClsJiHua
         ' the same slot.
         For i = 0 To dt.Rows.Count - 1 Step 1
             drow = dt.Rows(i)
-            '1/9/12日暂时去掉工序
-            '20160222，发现存在530、515口，所以412加上了
             Select Case GetTxt(drow.Item("工序"))
                 Case "01212", "01213", "01221"
                 Case Else
@@ -75,8 +73,6 @@ Partial Public Class ClsJiHua
         biaozhi = ""
         For i = 0 To dt.Rows.Count - 1 Step 1
             drow = dt.Rows(i)
-            '1/9/12日之前018和019（锁定车间）都显示在刻辊数里，现在018和019（锁定车间）、017（雕刻车间）从刻辊里分离
-            '20160222，发现存在530、515口，所以001可以放到锁定里
             chejian = GetTxt(drow.Item("车间"))
             If chejian <> "011" AndAlso chejian <> "0110" Then Continue For
             If biaozhi <> GetTxt(drow.Item("车间")) Then
@@ -108,8 +104,6 @@ Partial Public Class ClsJiHua
         ' here differ from those, the first kept row always opens a new slot.
         For i = 0 To dt.Rows.Count - 1 Step 1
             drow = dt.Rows(i)
-            '2015/1/8新上铜钉车间，需要单列
-            '20160216，这个地方玩笑开大了，因为锁版车间是用这些片位置标的，所以取消铜钉车间的说法
             Select Case GetTxt(drow.Item("车间"))
                 Case "009", "010", "016"
                 Case Else

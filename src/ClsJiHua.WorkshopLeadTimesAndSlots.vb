@@ -269,7 +269,6 @@ Partial Public Class ClsJiHua
         ' Stays Nothing when cj is empty or no row matches. Callers must handle Nothing as well as
         ' an array.
         Dim planTimes() As DateTime = Nothing
-        '函数===========================================================================================================开始
         Dim dayStart As DateTime = xday
         dayStart = dayStart.AddHours(-dayStart.Hour)
         dayStart = dayStart.AddMinutes(-dayStart.Minute)
@@ -308,14 +307,12 @@ Partial Public Class ClsJiHua
             ' The values come back newest first, following the desc order in the query.
             planTimes(n) = CDate(dt1.Rows(n).Item(cj & "计划"))
         Next
-        '函数===========================================================================================================开始
         Return planTimes
     End Function
 
     '函数说明:获取某台设备几点可用的 
     '相关参数：已有计划、时间长度、上一计划时间
     Private Function AutoCjjh(ByVal cjjh() As Date, ByVal cjTimeLength As Double, ByVal percjJh As DateTime) As DateTime
-        '函数===========================================================================================================开始
         percjJh = percjJh.AddHours(cjTimeLength)
 
         ' With no existing plans for the day, the earliest slot is the previous plan plus the lead
@@ -331,7 +328,6 @@ Partial Public Class ClsJiHua
             percjJh = percjJh.AddMilliseconds(10)
         Loop
         Return percjJh
-        '函数===========================================================================================================开始
     End Function
 
     ''' <summary>
