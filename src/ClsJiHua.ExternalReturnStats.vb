@@ -110,7 +110,6 @@ Partial Public Class ClsJiHua
                     Continue For
             End Select
 
-            drow = dt.Rows(i)
             If biaozhi <> GetTxt(drow.Item("车间")) Then
                 j = j + 1
                 result(j).xiangmu = GetTxt(drow.Item("车间"))
@@ -161,7 +160,6 @@ Partial Public Class ClsJiHua
             drow = dt.Rows(i)
             chejian = GetTxt(drow.Item("车间"))
             If chejian = "015" Then
-                drow = dt.Rows(i)
                 If biaozhi <> GetTxt(drow.Item("车间")) Then
                     j = j + 1
                     result(j).xiangmu = GetTxt(drow.Item("车间"))

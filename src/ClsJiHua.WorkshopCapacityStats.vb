@@ -93,7 +93,6 @@ Partial Public Class ClsJiHua
             ' opens a new entry.
             Select Case Tools.GetTxt(drow("车间"))
                 Case "009", "010", "016"
-                    drow = dt.Rows(i)
                     If bz <> Tools.GetTxt(drow("车间")) Then
                         m = m + 1
                         result(m).xiangmu = Tools.GetTxt(drow("车间"))
@@ -137,7 +136,6 @@ Partial Public Class ClsJiHua
             ' The query already restricts 片位置 to 015, so every row reaches this Case.
             Select Case Tools.GetTxt(drow("车间"))
                 Case "015"
-                    drow = dt.Rows(i)
                     If bz <> Tools.GetTxt(drow("车间")) Then
                         m = m + 1
                         result(m).xiangmu = "凹样片"

@@ -234,7 +234,6 @@ Partial Public Class ClsJiHua
                         If b.guilei = "改版" Or b.guilei = "外返版" Or b.zt.fgbzhi Then cjtime = 2
                 End Select
             Case "磨床", "机加"
-                cjtime = 4
                 cjtime = 5
                 Select Case b.banlei
                     Case "包装版"
