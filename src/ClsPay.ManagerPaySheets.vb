@@ -185,7 +185,6 @@ Partial Public Class ClsPay
         Next
 
         Dim shouldShowStartDate As Date = ShouldShowFinanceBeginDate
-        Dim shouldShowEndDate As Date = ShouldShowFinanceEndDate
 
         ' When no employee matches, nothing is written and Nothing is returned.
         If allRen IsNot Nothing Then

@@ -61,8 +61,6 @@ Partial Public Class ClsPay
             ' on that day's row having been visited earlier in this loop.
             If theRow("车间") = "电镀" Then theArr(theDay) = theRow("当日完成")
             If theRow("车间") = "电镀" Then
-                theDate = CDate(theRow("日期"))
-                theDay = theDate.Day
 
                 ' On the 26th of the start month, the comparison value comes from a separate query
                 ' for the day before startDate, not from theArr.

@@ -275,7 +275,6 @@ Partial Public Class ClsPay
 
 #Region "************/根据部门编号获取直属的所有员工基本信息/"
     Public Function getEmployeeInforByCheJianBianH(Optional ByVal chejianBH As String = "") As ClsRenInformation()
-        Dim renyuaninf As New ClsEmployee
         Dim theListArray As New ArrayList
         Dim dtSun As DataTable = getEmployeeS(chejianBH)
         Dim theRenyuan As ClsRenInformation

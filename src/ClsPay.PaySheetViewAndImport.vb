@@ -182,7 +182,6 @@ Partial Public Class ClsPay
         Dim gatherWorkTbl, gatherQuanlityTbl, jixiaoTbl As DataTable
         Dim intI As Integer
         Dim drNJ() As DataRow = Nothing, drGX() As DataRow, dr As DataRow, drs() As DataRow = Nothing
-        Dim tempAl As New ArrayList
         Dim startDate, endDate As Date
         ' Work counts, quality and performance all use these same machining-month bounds.
         startDate = SingleMonthMachiningBeginDate(strDate)

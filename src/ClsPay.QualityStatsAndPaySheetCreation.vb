@@ -40,7 +40,6 @@ Partial Public Class ClsPay
         tmptbl = queryQuanlity(chejian, startDate, endDate, name, banhao)
         persons = New ArrayList
         Dim allchejians As String = getallChejians(chejian)
-        Dim tmpMoney1, tmpMoney2 As Double
         friArr = allchejians.Split(",")
         For tmpInt = 0 To tmptbl.Rows.Count - 1
             tmpRow = tmptbl.Rows(tmpInt)
@@ -199,7 +198,7 @@ Partial Public Class ClsPay
 
     Public Function creatGzBB(ByVal chejian As String, ByVal strDate As String, Optional ByVal theStype As Boolean = False) As DataTable
         Dim tmpRow As DataRow
-        Dim objBeginDate, objEndDate As DateTime
+        Dim objBeginDate As DateTime
         Dim strsql As String
         Dim tmpTable, tmpTable1 As DataTable
         Dim tmpPod1 As DataColumn
@@ -220,10 +219,7 @@ Partial Public Class ClsPay
         Next
         Dim tmpint As Integer
         objBeginDate = ModCommon.ShouldShowFinanceBeginDate
-        objEndDate = ModCommon.ShouldShowFinanceEndDate
-        Dim tmpRenyuan As New ClsPayRenYuan.basicInfo
         Dim tmpRenyuan1 As ClsPayRenYuan.basicInfo
-        Dim tmpRenyuan2 As New ClsPay.basicInfo
         Dim tmpRenyuan3 As ClsPay.basicInfo
         If Not tmpArr Is Nothing Then
             Try

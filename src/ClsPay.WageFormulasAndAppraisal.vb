@@ -270,9 +270,7 @@ Partial Public Class ClsPay
     '查询绩效工资
     Public Function queryPerformance(ByVal startDate As String, ByVal endDate As String, Optional ByVal chejian As String = "") As DataTable
         '查询要计算子项目
-        Dim itemList As ArrayList = New ArrayList()
         Dim recordId As String
-        recordId = "select 参数 from 参数表 where 参数名称='工资考核对应项'"
         If chejian = "" Then
             ' BETWEEN includes both ends, which fits the 08:29:59 end produced by setDate.
             recordId = "select " & detailItems & " from 考核 where 日期 between '" & Replace(startDate, "'", "''") & "'and '" & Replace(endDate, "'", "''") & "'"

@@ -22,9 +22,6 @@ Public Class ClsPerformance
 
     Public Function queryPerformance(ByVal startDate As String, ByVal endDate As String, Optional ByVal chejian As String = "") As DataTable
         Dim tmpStr As String
-        Dim tmpArrList As New ArrayList
-
-        tmpStr = "select 参数 from 参数表 where 参数名称='工资考核对应项'"
 
         If chejian = "" Then
             ' BETWEEN includes both the start and the end date.
