@@ -21,30 +21,30 @@ Partial Public Class ClsPay
         Dim totalList2 As New ArrayList
 
         Dim dt As DataTable
-        Dim ftr As String
-        Dim fldr As String
+        Dim deptFilter As String
+        Dim sql As String
         Dim beginDate As DateTime
         Dim endDate As DateTime
         beginDate = SingleMonthMachiningBeginDate(strdate)
         endDate = SingleMonthMachiningEndDate(strdate)
-        Dim isher As Integer = 0
+        Dim separateLk As Integer = 0
         Dim s As String = "select * from 参数表 where 参数名称='是否将料库从机加工中分离'"
         Dim tdt As DataTable = g_Data.GetDataTable(s)
-        ' A missing parameter row leaves isher at 0, so no separation is applied.
+        ' A missing parameter row leaves separateLk at 0, so no separation is applied.
         If tdt.Rows.Count > 0 Then
-            isher = CInt(TELLEVAN.DataBase.Tools.GetNum(tdt.Rows(0).Item("参数")))
+            separateLk = CInt(TELLEVAN.DataBase.Tools.GetNum(tdt.Rows(0).Item("参数")))
         End If
-        Dim datlist As New ClsPayRenYuan
+        Dim payRenYuan As New ClsPayRenYuan
         ' For "011" people are matched by 工序 in 记工_机加工, so no sub-department list is built and
         ' AllChejian stays Nothing.
         If chejian <> "011" Then
             AllChejian = getAllChejiansByNum(chejian)
         End If
-        totalList = datlist.getRenYuansNumAndName(chejian)
+        totalList = payRenYuan.getRenYuansNumAndName(chejian)
         Dim table As String
         ' After RemoveAt the next item shifts into slot i, so i and rows both step back by one to
         ' test that slot again.
-        If chejian = "011" AndAlso isher <> 0 Then '车间一和车间二合并,添加了一个0、下面这部分是为了去掉"料库"
+        If chejian = "011" AndAlso separateLk <> 0 Then '车间一和车间二合并,添加了一个0、下面这部分是为了去掉"料库"
             i = 0
             rows = totalList.Count
             Do While i <= rows - 1
@@ -75,21 +75,21 @@ Partial Public Class ClsPay
             Select Case chejian
                 Case "011"
                     table = "记工_机加工"
-                    Dim stf As String
-                    If isher <> 0 Then
+                    Dim timeFilter As String
+                    If separateLk <> 0 Then
                         ' With the stock room separated, 工序 '0110' is left out here and is read
                         ' only by the "0110" case.
-                        stf = " 输入时间 > '" & beginDate & "' and 输入时间 <= '" & endDate & "' and 工序<>'0110'"
+                        timeFilter = " 输入时间 > '" & beginDate & "' and 输入时间 <= '" & endDate & "' and 工序<>'0110'"
                     Else
-                        stf = " 输入时间 > '" & beginDate & "' and 输入时间 <= '" & endDate & "'"
+                        timeFilter = " 输入时间 > '" & beginDate & "' and 输入时间 <= '" & endDate & "'"
                     End If
-                    fldr = "select 员工编号, 姓名,工序  from " & table & " where " & stf & " group by 员工编号,姓名,工序 "
+                    sql = "select 员工编号, 姓名,工序  from " & table & " where " & timeFilter & " group by 员工编号,姓名,工序 "
                 Case "0110"
                     table = "记工_机加工"
-                    Dim stf As String
+                    Dim timeFilter As String
                     ' Like the other branches, this uses > beginDate and <= endDate.
-                    stf = " 输入时间 > '" & beginDate & "' and 输入时间 <= '" & endDate & "'  and 工序='0110'"
-                    fldr = "select 员工编号, 姓名,工序  from " & table & " where " & stf & " group by 员工编号,姓名,工序 "
+                    timeFilter = " 输入时间 > '" & beginDate & "' and 输入时间 <= '" & endDate & "'  and 工序='0110'"
+                    sql = "select 员工编号, 姓名,工序  from " & table & " where " & timeFilter & " group by 员工编号,姓名,工序 "
                 Case Else
                     table = "记工表"
                     Dim condition As String = "车间='" & Replace(chejian, "'", "''") & "'"
@@ -102,15 +102,15 @@ Partial Public Class ClsPay
                         Next
                     End If
                     If condition = "" Then
-                        ftr = " 时间 > '" & beginDate & "'and 时间 <= '" & endDate & "'"
+                        deptFilter = " 时间 > '" & beginDate & "'and 时间 <= '" & endDate & "'"
                     Else
-                        ftr = "(" & condition & ") and  时间 > '" & beginDate & "'and 时间 <= '" & endDate & "'"
+                        deptFilter = "(" & condition & ") and  时间 > '" & beginDate & "'and 时间 <= '" & endDate & "'"
                     End If
                     ' Grouping also by 车间 and 工序 can yield several rows per employee; the
                     ' totalList2 check keeps one entry per chejian and number.
-                    fldr = "select 员工编号,姓名,车间,工序 from " + table + " where " + ftr + " group by 姓名,员工编号,车间,工序 "
+                    sql = "select 员工编号,姓名,车间,工序 from " + table + " where " + deptFilter + " group by 姓名,员工编号,车间,工序 "
             End Select
-            dt = g_Data.GetDataTable(fldr)
+            dt = g_Data.GetDataTable(sql)
             '*********************************查询结束
             Select Case chejian
                 Case "011", "0110"
@@ -170,9 +170,9 @@ Partial Public Class ClsPay
     ''通过车间名称获取人员列表（车间一显示包括料库的人员)
     Public Function getRenYuan(ByVal chejian As String) As ArrayList
 
-        Dim datlist As New ClsPayRenYuan
+        Dim payRenYuan As New ClsPayRenYuan
         Dim totalList As ArrayList
-        totalList = datlist.getRenYuansNumAndName(chejian)
+        totalList = payRenYuan.getRenYuansNumAndName(chejian)
         Return totalList
     End Function
 
@@ -181,14 +181,14 @@ Partial Public Class ClsPay
     ''' visited. The starting department itself is not included.
     ''' </summary>
     Private Sub getallChejians(ByRef chejianArray As ClsCheJianInfo(), Optional ByVal chejianbh As String = "")
-        Dim sun() As ClsCheJianInfo
+        Dim childDepts() As ClsCheJianInfo
         Dim chejian As ClsCheJianInfo
-        sun = getBuMenInfo(chejianbh)
+        childDepts = getBuMenInfo(chejianbh)
         ' getBuMenInfo returns a zero-length array when there are no sub-departments, which ends
         ' the recursion.
-        If sun.Length = 0 Then Return
-        addChejians(chejianArray, sun)
-        For Each chejian In sun
+        If childDepts.Length = 0 Then Return
+        addChejians(chejianArray, childDepts)
+        For Each chejian In childDepts
             getallChejians(chejianArray, chejian.departmentNum)
         Next
     End Sub
@@ -212,16 +212,16 @@ Partial Public Class ClsPay
 
 #Region "******""根据部门编码获取下属所有车间列表(不含自己和自己的子部门)./"
     Public Function getBuMenInfo(Optional ByVal bumenNum As String = "") As ClsCheJianInfo()
-        Dim kongli As DataTable = ClsEmployee.getAllSubBumenByNum(bumenNum)
+        Dim subDeptTbl As DataTable = ClsEmployee.getAllSubBumenByNum(bumenNum)
         Dim theBumen As ClsCheJianInfo
         Dim i As Integer
         Dim theArray() As ClsCheJianInfo
         Dim bumenArray As New ArrayList
-        If kongli Is Nothing Then
+        If subDeptTbl Is Nothing Then
             Return Nothing
         End If
-        For i = 0 To kongli.Rows.Count - 1
-            Dim row As DataRow = kongli.Rows(i)
+        For i = 0 To subDeptTbl.Rows.Count - 1
+            Dim row As DataRow = subDeptTbl.Rows(i)
             If CInt(row.Item("iLevel")) <> 1 Then Continue For ' the children only: the callers recurse into them
             theBumen = New ClsCheJianInfo
             theBumen.departmentNum = CStr(row.Item("cDeptCode"))
@@ -249,12 +249,12 @@ Partial Public Class ClsPay
     ''' child.
     ''' </summary>
     Private Sub getAllEmployees(ByRef renArray As ClsRenInformation(), Optional ByVal chejianBH As String = "")
-        Dim sun() As ClsCheJianInfo
+        Dim childDepts() As ClsCheJianInfo
         Dim chejian As ClsCheJianInfo
         addEmPloyees(renArray, getEmployeeInforByCheJianBianH(chejianBH))
-        sun = getBuMenInfo(chejianBH)
-        If sun.Length = 0 Then Return
-        For Each chejian In sun
+        childDepts = getBuMenInfo(chejianBH)
+        If childDepts.Length = 0 Then Return
+        For Each chejian In childDepts
             getAllEmployees(renArray, chejian.departmentNum)
         Next
     End Sub

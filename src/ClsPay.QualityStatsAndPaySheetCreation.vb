@@ -21,7 +21,7 @@ Partial Public Class ClsPay
         Dim persons As ArrayList
         Dim tmpStr As String
         Dim tmpNum1, tmpNum2 As Double
-        Dim friArr() As String
+        Dim subDeptCodes() As String
         Dim tmpInt As Integer
 
         tmpPerson = New personStruc
@@ -40,19 +40,19 @@ Partial Public Class ClsPay
         tmptbl = queryQuanlity(chejian, startDate, endDate, name, banhao)
         persons = New ArrayList
         Dim allchejians As String = getallChejians(chejian)
-        friArr = allchejians.Split(",")
+        subDeptCodes = allchejians.Split(",")
         For tmpInt = 0 To tmptbl.Rows.Count - 1
             tmpRow = tmptbl.Rows(tmpInt)
-            ' The codes in friArr keep their single quotes, so the code is wrapped in quotes
+            ' The codes in subDeptCodes keep their single quotes, so the code is wrapped in quotes
             ' before the lookup. A match from any sub-department is rewritten to chejian, so it
             ' counts as this workshop.
             tmpStr = "'" & GetTxt(tmpRow.Item("责任车间编号")) & "'"
 
-            If Array.IndexOf(friArr, tmpStr) >= 0 Then
+            If Array.IndexOf(subDeptCodes, tmpStr) >= 0 Then
                 tmpRow.Item("责任车间编号") = chejian
             End If
             tmpStr = "'" & GetTxt(tmpRow.Item("输入部门编号")) & "'"
-            If Array.IndexOf(friArr, tmpStr) >= 0 Then
+            If Array.IndexOf(subDeptCodes, tmpStr) >= 0 Then
                 tmpRow.Item("输入部门编号") = chejian
             End If
 

@@ -21,14 +21,14 @@ Partial Public Class ClsPay
     Private Sub computeBaoxian(ByVal currenttbl As DataTable)
         Dim ibaoxianse As Integer
         Dim baoXianYnegjilv As Double
-        Dim recordID As String = "select 参数值 from 系统参数 where id=17"
-        Dim paras As DataTable = g_Data.GetDataTable(recordID)
+        Dim sql As String = "select 参数值 from 系统参数 where id=17"
+        Dim paras As DataTable = g_Data.GetDataTable(sql)
         If paras.Rows.Count > 0 Then
             ibaoxianse = GetNum(paras.Rows(0)("参数值"))
         End If
         '保险费率
-        recordID = "select 参数值 from 系统参数 where id=3"
-        paras = g_Data.GetDataTable(recordID)
+        sql = "select 参数值 from 系统参数 where id=3"
+        paras = g_Data.GetDataTable(sql)
         If paras.Rows.Count > 0 Then
             baoXianYnegjilv = GetNum(paras.Rows(0)("参数值"))
         End If
@@ -73,22 +73,22 @@ Partial Public Class ClsPay
         If theSetting = "" Then
             Exit Sub
         End If
-        Dim one As String, tempStr() As String, temp As String
+        Dim item As String, tempStr() As String, typesText As String
         Dim sumSelect As String
-        Dim temps() As String
+        Dim types() As String
         ' The setting is "item=type1+type2;item2=type3". Every part must contain "=", or
         ' Split("=")(1) throws. Each item must also be a column of gongziTbl.
         tempStr = theSetting.Split(";")
         For counter1 = 0 To tempStr.Length - 1
-            one = tempStr(counter1).Split("=")(0)
-            temp = tempStr(counter1).Split("=")(1)
-            temps = temp.Split("+")
+            item = tempStr(counter1).Split("=")(0)
+            typesText = tempStr(counter1).Split("=")(1)
+            types = typesText.Split("+")
             sumSelect = ""
-            For counter2 = 0 To temps.Length - 1
+            For counter2 = 0 To types.Length - 1
                 If sumSelect = "" Then
-                    sumSelect = "(考核类型='" & temps(counter2) & "'"
+                    sumSelect = "(考核类型='" & types(counter2) & "'"
                 Else
-                    sumSelect = sumSelect & " or " & "考核类型='" & temps(counter2) & "'"
+                    sumSelect = sumSelect & " or " & "考核类型='" & types(counter2) & "'"
                 End If
             Next
             sumSelect = sumSelect & ")"
@@ -96,7 +96,7 @@ Partial Public Class ClsPay
                 If gongziTbl.Rows(counter3).RowState <> DataRowState.Deleted Then
                     ' Every live row is overwritten with the summed rewards and penalties matching
                     ' both the person's name and their employee number.
-                    gongziTbl.Rows(counter3)(one) = GetNum(jixiaoTbl.Compute("Sum(奖罚汇总)", sumSelect & " and 被考核人='" & Replace(GetTxt(gongziTbl.Rows(counter3)("姓名")), "'", "''") & "' and 被考核人编号='" & GetTxt(gongziTbl.Rows(counter3)("员工编号")) & "'"))
+                    gongziTbl.Rows(counter3)(item) = GetNum(jixiaoTbl.Compute("Sum(奖罚汇总)", sumSelect & " and 被考核人='" & Replace(GetTxt(gongziTbl.Rows(counter3)("姓名")), "'", "''") & "' and 被考核人编号='" & GetTxt(gongziTbl.Rows(counter3)("员工编号")) & "'"))
                 End If
 
             Next
@@ -109,14 +109,14 @@ Partial Public Class ClsPay
         Dim theCounter As Integer
         Dim counter2 As Integer
         theCounter = 0
-        Dim itemList, outPutList As ArrayList, recordID As String
+        Dim itemList, outPutList As ArrayList, sql As String
         itemList = New ArrayList
         outPutList = New ArrayList
         Dim fomularTbl As DataTable
         Dim calcultor As CSExpressionCalculatorClassLibrary.Calculator
         calcultor = New CSExpressionCalculatorClassLibrary.Calculator
-        recordID = "select 项目公式 from 工资项目公式表 where 车间='" & Replace(chejian, "'", "''") & "' and 工资项目='工资定额'"
-        fomularTbl = g_Data.GetDataTable(recordID)
+        sql = "select 项目公式 from 工资项目公式表 where 车间='" & Replace(chejian, "'", "''") & "' and 工资项目='工资定额'"
+        fomularTbl = g_Data.GetDataTable(sql)
         If fomularTbl.Rows.Count > 0 Then
             For counter As Integer = 0 To currentTbl.Rows.Count - 1
                 ' counter2 is still 0 here, so the first formula row applies to every live row.
@@ -132,8 +132,8 @@ Partial Public Class ClsPay
             ' Runs after the workshop-wide value, so a sub-department formula overrides it for
             ' rows whose 工序编号 equals that department code.
             For counter2 = 0 To subBumen.Rows.Count - 1
-                recordID = "select 项目公式 from 工资项目公式表 where 车间='" & subBumen.Rows(counter2)("cDeptCode") & "' and 工资项目='工资定额'"
-                fomularTbl = g_Data.GetDataTable(recordID)
+                sql = "select 项目公式 from 工资项目公式表 where 车间='" & subBumen.Rows(counter2)("cDeptCode") & "' and 工资项目='工资定额'"
+                fomularTbl = g_Data.GetDataTable(sql)
                 If fomularTbl.Rows.Count > 0 Then
                     For counter As Integer = 0 To currentTbl.Rows.Count - 1
                         If currentTbl.Rows(counter).RowState <> DataRowState.Deleted AndAlso GetTxt(currentTbl.Rows(counter).Item("工序编号")) = GetTxt(subBumen.Rows(counter2)("cDeptCode")) Then
@@ -146,8 +146,8 @@ Partial Public Class ClsPay
 
         ' 应发工资 is always fixed as 生产工资+非生产工资. Any configured 应发工资 or 工资定额 formula is excluded from
         ' this step.
-        recordID = "select '应发工资' as 工资项目,'生产工资+非生产工资' as 项目公式 union select 工资项目,项目公式 from 工资项目公式表 where 车间='" & Replace(chejian, "'", "''") & "' and (not (项目公式 is null)) and  项目公式<>'' and 工资项目<>'工资定额' and 工资项目<>'应发工资'"
-        fomular = g_Data.GetDataTable(recordID)
+        sql = "select '应发工资' as 工资项目,'生产工资+非生产工资' as 项目公式 union select 工资项目,项目公式 from 工资项目公式表 where 车间='" & Replace(chejian, "'", "''") & "' and (not (项目公式 is null)) and  项目公式<>'' and 工资项目<>'工资定额' and 工资项目<>'应发工资'"
+        fomular = g_Data.GetDataTable(sql)
         If fomular.Rows.Count > 0 Then
             ReDim theFomulars(0 To fomular.Rows.Count - 1)
             Dim theRow As DataRow
@@ -270,14 +270,14 @@ Partial Public Class ClsPay
     '查询绩效工资
     Public Function queryPerformance(ByVal startDate As String, ByVal endDate As String, Optional ByVal chejian As String = "") As DataTable
         '查询要计算子项目
-        Dim recordId As String
+        Dim sql As String
         If chejian = "" Then
             ' BETWEEN includes both ends, which fits the 08:29:59 end produced by setDate.
-            recordId = "select " & detailItems & " from 考核 where 日期 between '" & Replace(startDate, "'", "''") & "'and '" & Replace(endDate, "'", "''") & "'"
+            sql = "select " & detailItems & " from 考核 where 日期 between '" & Replace(startDate, "'", "''") & "'and '" & Replace(endDate, "'", "''") & "'"
         Else
-            recordId = "select " & detailItems & " from 考核 where 日期 between '" & Replace(startDate, "'", "''") & "'and '" & Replace(endDate, "'", "''") & "' and 被考核人部门='" & Replace(chejian, "'", "''") & "'"
+            sql = "select " & detailItems & " from 考核 where 日期 between '" & Replace(startDate, "'", "''") & "'and '" & Replace(endDate, "'", "''") & "' and 被考核人部门='" & Replace(chejian, "'", "''") & "'"
         End If
-        Return g_Data.GetDataTable(recordId)
+        Return g_Data.GetDataTable(sql)
     End Function
 
 End Class
