@@ -35,8 +35,6 @@ Partial Public Class ClsPay
     ''' stays DBNull when the salesperson has no fee, payment or discount in the range.
     ''' </summary>
     Function getPenalty(ByVal personList As ArrayList, ByVal startDate As DateTime, ByVal endDate As DateTime) As DataTable
-        Dim startTime As DateTime = startDate
-        Dim endTime As DateTime = endDate
         Dim dt_Temp As New DataTable
 
         dt_Temp.Columns.Add("人员编号", Type.GetType("System.String"))
@@ -47,7 +45,7 @@ Partial Public Class ClsPay
             Dim dr_Temp As DataRow = dt_Temp.NewRow()
             dr_Temp("人员编号") = "" '行赋值
             dr_Temp("业务员") = personList(i) '行赋值
-            dt = Searchywy(CStr(personList(i)), startTime, endTime)
+            dt = Searchywy(CStr(personList(i)), startDate, endDate)
             If dt.Rows.Count > 0 Then
                 ' Searchywy filters by this one name, so row 0 holds the whole total.
                 dr_Temp("欠款") = Tools.GetNum(dt.Rows(0).Item("欠款"))
@@ -355,7 +353,6 @@ Partial Public Class ClsPay
         ' valid SQL list syntax.
         Dim chejians As String = getallChejians(chejian)
 
-        Dim dt As DataTable
         Dim sql As String
 
         ' A rework record is listed when the workshop is either the responsible workshop or
@@ -364,8 +361,7 @@ Partial Public Class ClsPay
         ' non-blank, and otherwise from the stored 责任工序.
         sql = "select  [wtlxing] as [制单人工序],[版长],[版号],[版类],[部门编号],[车间出错支数],[出错支数],[递增],[电雕机号],[罚款],[返工方式],[返工类别],[返工类型],[返工日期],[返工性质],[返工原因],[奖励],[客户名称],[品名],(select cDeptName from dbo.sb_Department where cDeptCode=市场部 and cFeeType = 'LB0005') as [市场部],(select cDeptName from dbo.sb_Department where cDeptCode=输入部门 and cFeeType = 'LB0005') as [输入部门],[输入部门] as [输入部门编号],[序号],(select cDeptName from dbo.sb_Department where cDeptCode=责任车间 and cFeeType = 'LB0005') as [责任车间],[责任车间] as [责任车间编号],isnull((select top 1 case when T.[Station] is null or rtrim(T.[Station])='' then [责任工序] else T.[Station] end from (select [cPerFeature2] as [EmpName],[cPerFeature28] as [Dept],[cPerFeature26] as [Station] from sb_person) T where T.[Dept]=[部门编号] and T.[EmpName]=[责任人]),[责任工序])  as [责任工序],[责任人] as [责任人编号],(select cPerFeature2 from sb_person where cPerFeature1 = 责任人) as [责任人],[支数],[直径],[制单人] as [制单人编号],(select cPerFeature2 from sb_person where cPerFeature1 = 制单人) as [制单人],[周长],(select cPerFeature2 from sb_person where cPerFeature1 = 总检责任人) as [总检责任人]  from 质管 where (dbo.[质管].[State] =0 or dbo.[质管].[State] is null) and  (责任车间 in  (" & chejians & ") or 输入部门 in (" & chejians & "))and 返工日期 between '" & startDate & "' and '" & endDate & "'"
 
-        dt = g_Data.GetDataTable(sql)
-        Return dt
+        Return g_Data.GetDataTable(sql)
 
     End Function
 

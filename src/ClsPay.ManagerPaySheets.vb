@@ -244,10 +244,8 @@ Partial Public Class ClsPay
     ''' </summary>
     Private Function getSuperRenYuan(ByVal zhiwu As String) As ClsRenInformation()
         Dim clsRen As New ClsPayRenYuan
-        Dim tmpArr As ClsRenInformation()
-        tmpArr = clsRen.getRenYuansByZhiwu(zhiwu)
+        Return clsRen.getRenYuansByZhiwu(zhiwu)
 
-        Return tmpArr
     End Function
 
     ''' <summary>

@@ -223,7 +223,6 @@ Partial Public Class ClsPay
     ByVal theTbl1 As DataTable, ByVal theTbl2 As DataTable, _
     ByVal theTbl3 As DataTable, ByVal theTbl4 As DataTable) As DataTable
         Dim theTbl As New DataTable
-        Dim result As DataTable = Nothing
         theTbl.Columns.Add("人员编号", GetType(System.String))
         theTbl.Columns.Add("业务员", GetType(System.String))
         theTbl.Columns.Add("版费", GetType(System.Double))
@@ -268,7 +267,7 @@ Partial Public Class ClsPay
             Next
             Return theTbl
         End If
-        Return result
+        Return Nothing
     End Function
 
     ''' <summary>
@@ -313,8 +312,7 @@ Partial Public Class ClsPay
             & "FROM 财务表 " _
             & "WHERE (输入日期 BETWEEN '" & startDate & "' AND '" & endDate & "' and 业务员='" & Replace(thePerson, "'", "''") & "')"
         Dim banTbl As DataTable = g_Data.GetDataTable(sqlStr)
-        Dim banFee As Double = Tools.GetNum(banTbl.Rows(0)("本月版费"))
-        Return banFee
+        Return Tools.GetNum(banTbl.Rows(0)("本月版费"))
     End Function
 
     ''' <summary>
@@ -359,8 +357,7 @@ Partial Public Class ClsPay
             & "FROM 优惠表 " _
             & "WHERE (dbo.[优惠表].[State] =0 or dbo.[优惠表].[State] is null) and  (优惠日期 BETWEEN '" & startDate.ToString("yyyyMMdd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "' AND '" & endDate.ToString("yyyyMMdd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "' and 业务员='" & Replace(thePerson, "'", "''") & "') "
         Dim theRows As DataTable = g_Data.GetDataTable(sqlStr)
-        Dim theNum As Double = Tools.GetNum(theRows.Rows(0)("优惠金额"))
-        Return theNum
+        Return Tools.GetNum(theRows.Rows(0)("优惠金额"))
     End Function
     Public Function getFunds(ByVal personList As ArrayList, _
     ByVal startDate As Date, ByVal endDate As Date) As DataTable
@@ -393,8 +390,7 @@ Partial Public Class ClsPay
         ' The range excludes startDate itself (>) and includes endDate (<=), unlike the BETWEEN
         ' used for plate fees and discounts. Each result row is one salesperson and customer pair.
         sqlStr = "select 业务员,客户名称,sum(回款金额) as 回款金额 from 回款表 where (回款日期 > '" & startDate.ToString("yyyyMMdd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "' AND 回款日期 <= '" & endDate.ToString("yyyyMMdd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "') group by 业务员,客户名称"
-        Dim theTbl As DataTable = g_Data.GetDataTable(sqlStr)
-        Return theTbl
+        Return g_Data.GetDataTable(sqlStr)
     End Function
 
     ''' <summary>

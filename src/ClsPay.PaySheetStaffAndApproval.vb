@@ -171,9 +171,7 @@ Partial Public Class ClsPay
     Public Function getRenYuan(ByVal chejian As String) As ArrayList
 
         Dim payRenYuan As New ClsPayRenYuan
-        Dim totalList As ArrayList
-        totalList = payRenYuan.getRenYuansNumAndName(chejian)
-        Return totalList
+        Return payRenYuan.getRenYuansNumAndName(chejian)
     End Function
 
     ''' <summary>
@@ -318,8 +316,7 @@ Partial Public Class ClsPay
         Else
             fcd = "select * from sb_person where cPerFeature28 in( '" & chejianBH & "')"
         End If
-        Dim dt As DataTable = g_Data.GetDataTable(fcd)
-        Return dt
+        Return g_Data.GetDataTable(fcd)
     End Function
 
 #End Region
@@ -363,10 +360,9 @@ Partial Public Class ClsPay
 #Region "************根据车间名称获取它下属的所有车间，包括子部门      针对车间的，一般水平"
 
     Public Function getAllChejiansByName(ByVal chejianName As String) As ClsCheJianInfo()
-        Dim nullValue As ClsCheJianInfo() = Nothing
         Dim allBuMen As ClsCheJianInfo() = Nothing
         If ClsEmployee.getAllBumenByNum(chejianName).Rows.Count = 0 Then
-            Return nullValue
+            Return Nothing
         End If
         ' The code is taken from the first row of the lookup. The result is Nothing when no row
         ' matches or when the department has no sub-departments.

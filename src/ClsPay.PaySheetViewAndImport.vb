@@ -75,8 +75,7 @@ Partial Public Class ClsPay
                         " 备注, id,车间 as 车间编号,工序 as 工序编号,职务 as 职务编号,非生产工资 FROM dbo.工资_辊线 where 车间='" & Replace(chejian, "'", "''") & "' and 月='" & Replace(strDate, "'", "''") & "' and (职务 not  like '%3%' and  职务 not  like '%9%')"
                 End If
             End If
-            Dim currentTbl As DataTable = g_Data.GetDataTable(strSql)
-            Return currentTbl
+            Return g_Data.GetDataTable(strSql)
         Catch ex As Exception
             ' Errors are shown to the user and Nothing is returned, so callers must check for
             ' Nothing.
@@ -142,8 +141,7 @@ Partial Public Class ClsPay
                         "where 提交 = '1' and 车间='" & Replace(chejian, "'", "''") & "' and 月='" & Replace(strDate, "'", "''") & "' and (职务 not like '%3%' and 职务 not  like '%9%')"
                 End If
             End If
-            Dim currentTbl As DataTable = g_Data.GetDataTable(strSql)
-            Return currentTbl
+            Return g_Data.GetDataTable(strSql)
         Catch ex As Exception
             MsgBox(ex.Message)
             Return Nothing

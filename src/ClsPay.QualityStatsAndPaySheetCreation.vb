@@ -99,7 +99,7 @@ Partial Public Class ClsPay
                 tmpNum2 = GetNum(tmptbl.Compute("Sum(罚款)", "责任人编号='" & GetTxt(CType(persons(tmpInt), personStruc).theId) & "' and 返工类别='4'"))
                 ' This is the maker's type-4 reward plus the person's type-4 fine, e.g. a reward
                 ' of 10 and a fine of 5 give 15.
-                tmpRow.Item("记条奖励") = GetNum((tmpNum1) + tmpNum2)
+                tmpRow.Item("记条奖励") = tmpNum1 + tmpNum2
 
                 result.Rows.Add(tmpRow)
             Next
