@@ -119,9 +119,8 @@ Partial Public Class ClsPay
         fomularTbl = g_Data.GetDataTable(sql)
         If fomularTbl.Rows.Count > 0 Then
             For counter As Integer = 0 To currentTbl.Rows.Count - 1
-                ' counter2 is still 0 here, so the first formula row applies to every live row.
                 If currentTbl.Rows(counter).RowState <> DataRowState.Deleted Then
-                    currentTbl.Rows(counter).Item("工资定额") = calcultor.Calculate(GetTxt(fomularTbl.Rows(counter2)("项目公式")))
+                    currentTbl.Rows(counter).Item("工资定额") = calcultor.Calculate(GetTxt(fomularTbl.Rows(0)("项目公式")))
                 End If
             Next
         End If
