@@ -144,17 +144,7 @@ Public Class ClsStore
                                     Optional ByVal theLx$ = "") As Boolean
         Dim theClsGoods As New ClsGoods
         Dim strSql$
-        Dim decSyQuantity As Decimal  '实物库存余量
-        Dim deczmQuantity As Decimal  ' 库存余量
-        Dim decTotal As Decimal  '金额余额
         If theClsGoods.getInformation(theID) Then
-            decSyQuantity = theClsGoods.physicalQuantity - quantity
-            deczmQuantity = theClsGoods.inventedQuantity - quantity
-            decTotal = theClsGoods.totalMoney - dblMoney
-            If decSyQuantity = 0 Then
-                decTotal = 0
-            End If
-
             If theLx = "" Then theLx = theClsGoods.theType
 
             '更新库存表，物品总数量：减去领用数量，如果当前库存数量=0，那么所有的总价也是0（扣除尾差）
@@ -188,17 +178,9 @@ Public Class ClsStore
     Public Shared Function OutStore(ByVal cmd As SqlCommand, ByVal theID As String, ByVal quantity As Decimal, ByVal money As Decimal, ByVal department As String, ByVal remark As String, ByVal theTaker As String, ByVal theApprover As String, ByVal outTime As Date, ByVal theCompany$, Optional ByVal theRecord As Integer = 0, Optional ByVal theLx$ = "") As Boolean
         Dim theClsGoods As New ClsGoods
         Dim strSql$
-        Dim decSyQuantity As Single  '实物库存余量
-        Dim deczmQuantity As Single  ' 库存余量
-        Dim decTotal As Single  '金额余额
         If theClsGoods.getInformation(theID) Then
-            decSyQuantity = theClsGoods.physicalQuantity - quantity
-            deczmQuantity = theClsGoods.inventedQuantity - quantity
-            decTotal = theClsGoods.totalMoney - money
-
             Dim total# = g_DataStore.GetOneResult("select 实物数量 from 库存表 where 料号='" & theID & "'")
             If total# = quantity Then
-                decTotal = 0
                 money = theClsGoods.KCmoney
             End If
 
@@ -253,14 +235,8 @@ Public Class ClsStore
                                     Optional ByVal theLx$ = "") As Boolean
         Dim theClsGoods As New ClsGoods
         Dim strSql$
-        Dim decSyQuantity As Single  '实物库存余量
-        Dim deczmQuantity As Single  ' 库存余量
         Dim decTotal As Decimal  '金额余额
-        Dim SingleMoney As Single
         If theClsGoods.getInformation(theID) Then
-            decSyQuantity = theClsGoods.physicalQuantity - quantity
-            deczmQuantity = theClsGoods.inventedQuantity - quantity
-            SingleMoney = theClsGoods.totalMoney - GetNum(quantity) * GetNum(theClsGoods.perPrice)
             decTotal = GetNum(quantity) * GetNum(theClsGoods.perPrice)
 
             If theLx = "" Then theLx = theClsGoods.theType
@@ -379,16 +355,7 @@ Public Class ClsStore
     Public Shared Function OutStoreWithCheJian(ByVal cmd As SqlCommand, ByVal theID As String, ByVal quantity As Decimal, ByVal dblMoney As Decimal, ByVal department As String, ByVal remark As String, ByVal theTaker As String, ByVal theApprover As String, ByVal banlei As String, ByVal banzhong As String, ByVal banhao As String, ByVal outTime As Date, ByVal theCompany$, Optional ByVal RecordIDs$ = "") As Boolean
         Dim theClsGoods As New ClsGoods
         Dim strSql$
-        Dim decSyQuantity As Double  '实物库存余量
-        Dim deczmQuantity As Double  ' 库存余量
-        Dim decTotal As Double  '金额余额
         If theClsGoods.getInformation(cmd, theID) Then
-            decSyQuantity = theClsGoods.physicalQuantity - quantity
-            deczmQuantity = theClsGoods.inventedQuantity - quantity
-            decTotal = theClsGoods.totalMoney - GetNum(dblMoney)
-            If decSyQuantity = 0 Then
-                decTotal = 0
-            End If
             '更新库存表，物品总数量：减去领用数量，如果当前库存数量=0，那么所有的总价也是0（扣除尾差）
             strSql = "update dbStore.dbo.库存表 set 实物数量=实物数量-(cast(" & quantity & " as decimal(18,4))),总额=(case 实物数量-(cast(" & quantity & " as decimal(18,4))) when 0 then 0 else 总额-(cast(" & dblMoney & " as decimal(18,2))) end),使用频率=isnull(使用频率,0)+1,最后使用时间=getdate() where 料号='" & theID & "'"
             g_DataStore.ExecuteNonQuery(cmd, strSql)
@@ -415,17 +382,10 @@ Public Class ClsStore
                                                ByVal outTime As Date, ByVal theCompany$, Optional ByVal RecordIDs$ = "") As Boolean
         Dim theClsGoods As New ClsGoods
         Dim strSql$
-        Dim decSyQuantity As Single  '实物库存余量
-        Dim deczmQuantity As Single  ' 库存余量
-        Dim decTotal As Single  '金额余额
         If theClsGoods.getInformation(cmd, theID) Then
-            decSyQuantity = theClsGoods.physicalQuantity - quantity
-            deczmQuantity = theClsGoods.inventedQuantity - quantity
-            decTotal = theClsGoods.totalMoney - money
 
             Dim total# = g_DataStore.GetOneResult(cmd, "select 实物数量 from 库存表 where 料号='" & theID & "'")
             If total# = quantity Then
-                decTotal = 0
                 money = theClsGoods.KCmoney
             End If
 
@@ -462,17 +422,7 @@ Public Class ClsStore
                                                ByVal outTime As Date, ByVal theCompany$, Optional ByVal RecordIDs$ = "") As Boolean
         Dim theClsGoods As New ClsGoods
         Dim strSql$
-        Dim decSyQuantity As Single  '实物库存余量
-        Dim deczmQuantity As Single  ' 库存余量
-        Dim decTotal As Single  '金额余额
         If theClsGoods.getInformation(theID) Then
-            decSyQuantity = theClsGoods.physicalQuantity - quantity
-            deczmQuantity = theClsGoods.inventedQuantity - quantity
-            If decSyQuantity = 0 Then
-                decTotal = 0
-            Else
-                decTotal = theClsGoods.totalMoney - GetNum(quantity) * GetNum(theClsGoods.perPrice)
-            End If
             strSql = "update dbStore.dbo.库存表 set 实物数量=实物数量-(cast(" & quantity & " as decimal(18,4))),总额=(case 实物数量-(cast(" & quantity & " as decimal(18,4))) when 0 then 0 else 总额-(cast(cast(" & quantity & " as decimal(18,4))*cast(平均单价 as decimal(18,4)) as decimal(18,2))) end),使用频率=isnull(使用频率,0)+1,最后使用时间=getdate() where 料号='" & theID & "'"
             g_DataStore.ExecuteNonQuery(cmd, strSql)
 
@@ -550,7 +500,6 @@ Public Class ClsStore
     Public Function InStore(ByVal cmd As SqlCommand, ByVal theID As String, ByVal quantity As Decimal, ByVal purchaser As String, ByVal keeper As String, ByVal provider As String, ByVal remark As String, ByVal inTime As Date) As Boolean
         Dim theClsGoods As New ClsGoods
         If theClsGoods.getInformation(theID) Then
-            Dim syl As Decimal = Decimal.Add(Decimal.Round(theClsGoods.physicalQuantity, 4), Decimal.Round(quantity, 4))
             strsql = "update 库存表 set 实物数量=实物数量+(cast(" & quantity & " as decimal(18,4))) where 料号='" & theID & "'"
             g_Data.ExecuteNonQuery(cmd, strsql)
             strsql = "INSERT INTO 库房入库表 (料号, 入库日期, 入库数量, 经手人, 保管,供应商,库房,备注) VALUES ('" & theID & "','" & inTime & "',cast(" & quantity & " as decimal(18,4)),'" & purchaser & "','" & keeper & "','" & provider & "','" & theClsGoods.theHouse & "','" & remark & "')"
@@ -1214,7 +1163,6 @@ Public Class ClsStore
                 If dayy("料号") = hour("料号") Then
                     hour("出库总数量") = GetNum(dayy("出库总数量"))
                     hour("出库总金额") = GetNum(dayy("出库总金额"))
-                    hour("数量差值") = GetNum(hour("入库总数量")) - GetNum(dayy("出库总数量"))
                     hour("数量差值") = GetNum(hour("入库总数量")) - GetNum(dayy("出库总数量"))
                     hour("金额差值") = GetNum(hour("入库总金额")) - GetNum(dayy("出库总金额"))
                     Exit For
