@@ -792,28 +792,28 @@ Public Class ClsStore
             Return Nothing
         Else
             Dim dr As DataRow
-            For ii As Integer = 0 To dt.Rows.Count - 1
-                dr = dt.Rows(ii)
+            For srcIdx As Integer = 0 To dt.Rows.Count - 1
+                dr = dt.Rows(srcIdx)
                 If GetTxt(dr("材料类型")) <> "" Then
                     If Not newdt.Columns.Contains(GetTxt(dr("材料类型"))) Then
                         newdt.Columns.Add(GetTxt(dr("材料类型")))
                     End If
                 End If
 
-                Dim ijj As Integer
-                For ijj = 0 To newdt.Rows.Count - 1
-                    If GetTxt(newdt.Rows(ijj)("车间")) = GetTxt(dr("车间")) Then
+                Dim matchIdx As Integer
+                For matchIdx = 0 To newdt.Rows.Count - 1
+                    If GetTxt(newdt.Rows(matchIdx)("车间")) = GetTxt(dr("车间")) Then
                         If GetTxt(dr("材料类型")) = "" Then
-                            newdt.Rows(ijj)("其它") = GetNum(newdt.Rows(ijj)("其它")) + GetNum(dr("金额"))
+                            newdt.Rows(matchIdx)("其它") = GetNum(newdt.Rows(matchIdx)("其它")) + GetNum(dr("金额"))
                         Else
-                            newdt.Rows(ijj)(GetTxt(dr("材料类型"))) = GetNum(dr("金额"))
+                            newdt.Rows(matchIdx)(GetTxt(dr("材料类型"))) = GetNum(dr("金额"))
                         End If
                         Exit For
                     End If
                 Next
 
 
-                If ijj > newdt.Rows.Count - 1 Then
+                If matchIdx > newdt.Rows.Count - 1 Then
                     newdr = newdt.NewRow
                     newdr("车间") = GetTxt(dr("车间"))
                     If GetTxt(dr("材料类型")) <> "" Then
@@ -826,26 +826,26 @@ Public Class ClsStore
             Next
 
             newdt.Columns.Add("车间汇总")
-            Dim east As Single
-            For jkl As Integer = 0 To newdt.Rows.Count - 1
-                east = 0
-                For lim As Integer = 1 To newdt.Columns.Count - 2
-                    east = east + GetNum(newdt.Rows(jkl)(lim))
+            Dim sum As Single
+            For r As Integer = 0 To newdt.Rows.Count - 1
+                sum = 0
+                For colIdx As Integer = 1 To newdt.Columns.Count - 2
+                    sum = sum + GetNum(newdt.Rows(r)(colIdx))
                 Next
-                newdt.Rows(jkl)("公司") = companyname
-                newdt.Rows(jkl)("车间汇总") = east
+                newdt.Rows(r)("公司") = companyname
+                newdt.Rows(r)("车间汇总") = sum
             Next
 
             newdr = newdt.NewRow
             newdr("车间") = "合计"
             newdt.Rows.Add(newdr)
-            Dim lyq As Integer
-            For lnk As Integer = 2 To newdt.Columns.Count - 1
-                east = 0
-                For lyq = 0 To newdt.Rows.Count - 2
-                    east = east + GetNum(newdt.Rows(lyq)(lnk))
+            Dim rowIdx As Integer
+            For colIdx As Integer = 2 To newdt.Columns.Count - 1
+                sum = 0
+                For rowIdx = 0 To newdt.Rows.Count - 2
+                    sum = sum + GetNum(newdt.Rows(rowIdx)(colIdx))
                 Next
-                newdt.Rows(lyq)(lnk) = east
+                newdt.Rows(rowIdx)(colIdx) = sum
             Next
 
             Return newdt
@@ -1014,28 +1014,28 @@ Public Class ClsStore
             Return Nothing
         Else
             Dim dr As DataRow
-            For ii As Integer = 0 To dt.Rows.Count - 1
-                dr = dt.Rows(ii)
+            For srcIdx As Integer = 0 To dt.Rows.Count - 1
+                dr = dt.Rows(srcIdx)
                 If GetTxt(dr("材料用途")) <> "" Then
                     If Not newdt.Columns.Contains(GetTxt(dr("材料用途"))) Then
                         newdt.Columns.Add(GetTxt(dr("材料用途")))
                     End If
                 End If
 
-                Dim ijj As Integer
-                For ijj = 0 To newdt.Rows.Count - 1
-                    If GetTxt(newdt.Rows(ijj)("车间")) = GetTxt(dr("车间")) Then
+                Dim matchIdx As Integer
+                For matchIdx = 0 To newdt.Rows.Count - 1
+                    If GetTxt(newdt.Rows(matchIdx)("车间")) = GetTxt(dr("车间")) Then
                         If GetTxt(dr("材料用途")) = "" Then
-                            newdt.Rows(ijj)("其它") = GetNum(newdt.Rows(ijj)("其它")) + GetNum(dr("金额"))
+                            newdt.Rows(matchIdx)("其它") = GetNum(newdt.Rows(matchIdx)("其它")) + GetNum(dr("金额"))
                         Else
-                            newdt.Rows(ijj)(GetTxt(dr("材料用途"))) = GetNum(dr("金额"))
+                            newdt.Rows(matchIdx)(GetTxt(dr("材料用途"))) = GetNum(dr("金额"))
                         End If
                         Exit For
                     End If
                 Next
 
 
-                If ijj > newdt.Rows.Count - 1 Then
+                If matchIdx > newdt.Rows.Count - 1 Then
                     newdr = newdt.NewRow
                     newdr("车间") = GetTxt(dr("车间"))
                     If GetTxt(dr("材料用途")) <> "" Then
@@ -1048,26 +1048,26 @@ Public Class ClsStore
             Next
 
             newdt.Columns.Add("车间汇总")
-            Dim east As Single
-            For jkl As Integer = 0 To newdt.Rows.Count - 1
-                east = 0
-                For lim As Integer = 1 To newdt.Columns.Count - 2
-                    east = east + GetNum(newdt.Rows(jkl)(lim))
+            Dim sum As Single
+            For r As Integer = 0 To newdt.Rows.Count - 1
+                sum = 0
+                For colIdx As Integer = 1 To newdt.Columns.Count - 2
+                    sum = sum + GetNum(newdt.Rows(r)(colIdx))
                 Next
-                newdt.Rows(jkl)("公司") = companyname
-                newdt.Rows(jkl)("车间汇总") = east
+                newdt.Rows(r)("公司") = companyname
+                newdt.Rows(r)("车间汇总") = sum
             Next
 
             newdr = newdt.NewRow
             newdr("车间") = "合计"
             newdt.Rows.Add(newdr)
-            Dim lyq As Integer
-            For lnk As Integer = 2 To newdt.Columns.Count - 1
-                east = 0
-                For lyq = 0 To newdt.Rows.Count - 2
-                    east = east + GetNum(newdt.Rows(lyq)(lnk))
+            Dim rowIdx As Integer
+            For colIdx As Integer = 2 To newdt.Columns.Count - 1
+                sum = 0
+                For rowIdx = 0 To newdt.Rows.Count - 2
+                    sum = sum + GetNum(newdt.Rows(rowIdx)(colIdx))
                 Next
-                newdt.Rows(lyq)(lnk) = east
+                newdt.Rows(rowIdx)(colIdx) = sum
             Next
 
             Return newdt
@@ -1139,64 +1139,64 @@ Public Class ClsStore
             " from HD_StoreServer.dbStore.dbo.财务入库表 a left join HD_StoreServer.dbStore.dbo.库存表 b on a.料号=b.料号" &
             " where a.入库日期 between '" & time1 & "' and '" & time2 & "' and b.库房 like N'%" & thehouse & "%' and b.材料类型 like '%" & thetype & "%'" &
             "group by a.料号,b.物品名称,b.规格,b.型号,b.材料类型,b.库房"
-        Dim table1 As DataTable = g_Data.GetDataTable(strsql)
+        Dim inTbl As DataTable = g_Data.GetDataTable(strsql)
         '查询库存中在一段时间出库的数量、金额等信息
         strsql = "select a.料号,b.物品名称,b.规格,b.型号,(SELECT " & IIf(g_CurrentCultureName = "zh-CN", "dbZhiBan.dbo.费用名称表.费用名称", "isnull(dbZhiBan.dbo.费用名称表.[" & g_CurrentCultureName & "],dbZhiBan.dbo.费用名称表.费用名称)") & " as 费用名称 FROM dbZhiBan.dbo.费用名称表 WHERE 当前节点编号 = b.材料类型) as 材料类型,b.库房,sum(a.出库数量) as 出库总数量,sum(a.金额) as 出库总金额" &
            " from HD_StoreServer.dbStore.dbo.出库表 a left join HD_StoreServer.dbStore.dbo.库存表 b on a.料号=b.料号" &
            " where a.出库日期 between '" & time1 & "' and '" & time2 & "' and b.库房 like N'%" & thehouse & "%' and b.材料类型 like '%" & thetype & "%' group by a.料号,b.物品名称,b.规格,b.型号,b.材料类型,b.库房"
-        Dim table2 As DataTable = g_Data.GetDataTable(strsql)
+        Dim outTbl As DataTable = g_Data.GetDataTable(strsql)
         '用一个实际用到的库存数据表格来填充 ，另加一列“数量差值”和“金额差值”
-        table1.Columns.Add("出库总数量", System.Type.GetType("System.Single"))
-        table1.Columns.Add("出库总金额", System.Type.GetType("System.Single"))
-        table1.Columns.Add("数量差值", System.Type.GetType("System.Single"))
-        table1.Columns.Add("金额差值", System.Type.GetType("System.Single"))
+        inTbl.Columns.Add("出库总数量", System.Type.GetType("System.Single"))
+        inTbl.Columns.Add("出库总金额", System.Type.GetType("System.Single"))
+        inTbl.Columns.Add("数量差值", System.Type.GetType("System.Single"))
+        inTbl.Columns.Add("金额差值", System.Type.GetType("System.Single"))
 
         Dim i As Integer
         Dim j As Integer
-        Dim day As DataRow
-        Dim dayy As DataRow
-        Dim hour As DataRow
-        For i = 0 To table1.Rows.Count - 1
-            hour = table1.Rows(i)
-            For j = 0 To table2.Rows.Count - 1
-                dayy = table2.Rows(j)
-                If dayy("料号") = hour("料号") Then
-                    hour("出库总数量") = GetNum(dayy("出库总数量"))
-                    hour("出库总金额") = GetNum(dayy("出库总金额"))
-                    hour("数量差值") = GetNum(hour("入库总数量")) - GetNum(dayy("出库总数量"))
-                    hour("金额差值") = GetNum(hour("入库总金额")) - GetNum(dayy("出库总金额"))
+        Dim newRow As DataRow
+        Dim outRow As DataRow
+        Dim inRow As DataRow
+        For i = 0 To inTbl.Rows.Count - 1
+            inRow = inTbl.Rows(i)
+            For j = 0 To outTbl.Rows.Count - 1
+                outRow = outTbl.Rows(j)
+                If outRow("料号") = inRow("料号") Then
+                    inRow("出库总数量") = GetNum(outRow("出库总数量"))
+                    inRow("出库总金额") = GetNum(outRow("出库总金额"))
+                    inRow("数量差值") = GetNum(inRow("入库总数量")) - GetNum(outRow("出库总数量"))
+                    inRow("金额差值") = GetNum(inRow("入库总金额")) - GetNum(outRow("出库总金额"))
                     Exit For
                 End If
             Next
         Next
 
         '假设某种物品在时间段内只有出没有入，那么也将其记录添加到库存上
-        For i = 0 To table2.Rows.Count - 1
-            dayy = table2.Rows(i)
-            For j = 0 To table1.Rows.Count - 1
-                hour = table1.Rows(j)
-                If hour("料号") = dayy("料号") Then
+        For i = 0 To outTbl.Rows.Count - 1
+            outRow = outTbl.Rows(i)
+            For j = 0 To inTbl.Rows.Count - 1
+                inRow = inTbl.Rows(j)
+                If inRow("料号") = outRow("料号") Then
                     Exit For
                 End If
             Next
-            If j > table1.Rows.Count - 1 Then
-                day = table1.NewRow
-                day("料号") = GetTxt(dayy("料号"))
-                day("物品名称") = GetTxt(dayy("物品名称"))
-                day("规格") = GetTxt(dayy("规格"))
-                day("型号") = GetTxt(dayy("型号"))
-                day("材料类型") = GetTxt(dayy("材料类型"))
-                day("入库总数量") = 0
-                day("入库总金额") = 0
-                day("出库总数量") = GetNum(dayy("出库总数量"))
-                day("出库总金额") = GetNum(dayy("出库总金额"))
-                day("数量差值") = GetNum(day("入库总数量")) - GetNum(day("出库总数量"))
-                day("金额差值") = GetNum(day("入库总金额")) - GetNum(day("出库总金额"))
-                table1.Rows.Add(day)
+            If j > inTbl.Rows.Count - 1 Then
+                newRow = inTbl.NewRow
+                newRow("料号") = GetTxt(outRow("料号"))
+                newRow("物品名称") = GetTxt(outRow("物品名称"))
+                newRow("规格") = GetTxt(outRow("规格"))
+                newRow("型号") = GetTxt(outRow("型号"))
+                newRow("材料类型") = GetTxt(outRow("材料类型"))
+                newRow("入库总数量") = 0
+                newRow("入库总金额") = 0
+                newRow("出库总数量") = GetNum(outRow("出库总数量"))
+                newRow("出库总金额") = GetNum(outRow("出库总金额"))
+                newRow("数量差值") = GetNum(newRow("入库总数量")) - GetNum(newRow("出库总数量"))
+                newRow("金额差值") = GetNum(newRow("入库总金额")) - GetNum(newRow("出库总金额"))
+                inTbl.Rows.Add(newRow)
             End If
         Next
 
-        Return table1
+        Return inTbl
     End Function
     Private Function getBanMon2(ByVal thehouse As String, ByVal thetype As String, ByVal time1 As Date, ByVal time2 As Date) As DataTable
         ' 时段数量、金额总计
@@ -1204,60 +1204,60 @@ Public Class ClsStore
         " where a.入库日期 between '" & time1 & "' and '" & time2 & "' and b.库房 like N'%" & thehouse & "%' and b.材料类型 like '%" & thetype &
         "%' group by b.材料类型,b.库房"
         '查询库存中在一段时间入库的数量、金额等信息
-        Dim table1 As DataTable = g_DataStore.GetDataTable(strsql)
+        Dim inTbl As DataTable = g_DataStore.GetDataTable(strsql)
         '查询库存中在一段时间出库的数量、金额等信息
         strsql = "select b.材料类型,b.库房,sum(出库数量) as 出库总数量,sum(金额) as 出库总金额 from 出库表 a left join 库存表 b on a.料号=b.料号" &
        " where a.出库日期 between '" & time1 & "' and '" & time2 & "' and b.库房 like N'%" & thehouse & "%' and b.材料类型 like '%" & thetype & "%' group by b.材料类型,b.库房"
-        Dim table2 As DataTable = g_DataStore.GetDataTable(strsql)
+        Dim outTbl As DataTable = g_DataStore.GetDataTable(strsql)
         '用一个实际用到的库存数据表格来填充 ，另加一列“数量差值”和“金额差值”
-        table1.Columns.Add("出库总数量", System.Type.GetType("System.Single"))
-        table1.Columns.Add("出库总金额", System.Type.GetType("System.Single"))
-        table1.Columns.Add("数量差值", System.Type.GetType("System.Single"))
-        table1.Columns.Add("金额差值", System.Type.GetType("System.Single"))
+        inTbl.Columns.Add("出库总数量", System.Type.GetType("System.Single"))
+        inTbl.Columns.Add("出库总金额", System.Type.GetType("System.Single"))
+        inTbl.Columns.Add("数量差值", System.Type.GetType("System.Single"))
+        inTbl.Columns.Add("金额差值", System.Type.GetType("System.Single"))
 
         Dim i As Integer
         Dim j As Integer
-        Dim day As DataRow
-        Dim dayy As DataRow
-        Dim hour As DataRow
-        For i = 0 To table1.Rows.Count - 1
-            hour = table1.Rows(i)
-            For j = 0 To table2.Rows.Count - 1
-                dayy = table2.Rows(j)
-                If dayy("材料类型") = hour("材料类型") And dayy("库房") = hour("库房") Then
-                    hour("出库总数量") = dayy("出库总数量")
-                    hour("出库总金额") = dayy("出库总金额")
-                    hour("数量差值") = hour("入库总数量") - dayy("出库总数量")
-                    hour("金额差值") = hour("入库总金额") - dayy("出库总金额")
+        Dim newRow As DataRow
+        Dim outRow As DataRow
+        Dim inRow As DataRow
+        For i = 0 To inTbl.Rows.Count - 1
+            inRow = inTbl.Rows(i)
+            For j = 0 To outTbl.Rows.Count - 1
+                outRow = outTbl.Rows(j)
+                If outRow("材料类型") = inRow("材料类型") And outRow("库房") = inRow("库房") Then
+                    inRow("出库总数量") = outRow("出库总数量")
+                    inRow("出库总金额") = outRow("出库总金额")
+                    inRow("数量差值") = inRow("入库总数量") - outRow("出库总数量")
+                    inRow("金额差值") = inRow("入库总金额") - outRow("出库总金额")
                     Exit For
                 End If
             Next
         Next
 
         '假设某种物品在时间段内只有出没有入，那么也将其记录添加到库存上
-        For i = 0 To table2.Rows.Count - 1
-            dayy = table2.Rows(i)
-            For j = 0 To table1.Rows.Count - 1
-                hour = table1.Rows(j)
-                If hour("材料类型") = dayy("材料类型") And hour("库房") = dayy("库房") Then
+        For i = 0 To outTbl.Rows.Count - 1
+            outRow = outTbl.Rows(i)
+            For j = 0 To inTbl.Rows.Count - 1
+                inRow = inTbl.Rows(j)
+                If inRow("材料类型") = outRow("材料类型") And inRow("库房") = outRow("库房") Then
                     Exit For
                 End If
             Next
-            If j > table1.Rows.Count - 1 Then
-                day = table1.NewRow
-                day("材料类型") = dayy("材料类型")
-                day("库房") = dayy("库房")
-                day("入库总数量") = 0
-                day("入库总金额") = 0
-                day("出库总数量") = dayy("出库总数量")
-                day("出库总金额") = dayy("出库总金额")
-                day("数量差值") = day("入库总数量") - day("出库总数量")
-                day("金额差值") = day("入库总金额") - day("出库总金额")
-                table1.Rows.Add(day)
+            If j > inTbl.Rows.Count - 1 Then
+                newRow = inTbl.NewRow
+                newRow("材料类型") = outRow("材料类型")
+                newRow("库房") = outRow("库房")
+                newRow("入库总数量") = 0
+                newRow("入库总金额") = 0
+                newRow("出库总数量") = outRow("出库总数量")
+                newRow("出库总金额") = outRow("出库总金额")
+                newRow("数量差值") = newRow("入库总数量") - newRow("出库总数量")
+                newRow("金额差值") = newRow("入库总金额") - newRow("出库总金额")
+                inTbl.Rows.Add(newRow)
             End If
         Next
 
-        Return table1
+        Return inTbl
     End Function
 #End Region
 End Class
