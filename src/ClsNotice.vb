@@ -3,9 +3,7 @@
 ''' </summary>
 Public Class ClsNotice
     Dim strSql As String
-    Dim drow As DataRow
     Dim dt As DataTable
-    Dim ds As DataSet
     Public Sub AddNotice(ByVal Cj As String, ByVal NoticeContent As String)
         strSql = "select * from 车间通知 where 车间名称='" & Replace(Cj, "'", "''") & "'"
         dt = g_Data.GetDataTable(strSql)

@@ -156,7 +156,6 @@ Public Class ClsPayRenYuan
     End Sub
 
     Public Function getEmployeeInforByCheJianBianH(Optional ByVal chejianBH As String = "") As ClsRenInformation()
-        Dim clsOurE As New ClsEmployee
         Dim EmployeeTbl As DataTable = getEmployeeS(chejianBH)
 
         Dim arrList As New ArrayList
@@ -243,7 +242,6 @@ Public Class ClsPayRenYuan
     End Function
 
     Public Function getEmployeeInforByZhiwu(ByVal zhiwu As String) As ClsRenInformation()
-        Dim clsOurE As New ClsEmployee
         Dim EmployeeTbl As DataTable = getEmployeesByZhiwu(zhiwu)
 
         Dim arrList As New ArrayList

@@ -56,7 +56,7 @@ Public Class ClsWork
     ''' ends, so an endDate at midnight leaves out records entered later on that day.
     ''' </summary>
     Public Function getSql(ByVal chejian As String, ByVal startDate As Date, ByVal endDate As Date) As String
-        Dim theItem, theTbl, timeRange, staffWhere As String
+        Dim theItem, theTbl, timeRange As String
         Dim bumenTbl As System.Data.DataTable = Nothing
         Dim rowNum As Integer
         Select Case chejian

@@ -6,7 +6,6 @@ Imports System.Data.SqlClient
 Public Class Clsjigong
     Dim strSql As String
     Dim dt As DataTable
-    Dim cmd As SqlCommand
 
     Private Shared Function SqlStr(ByVal value As String) As String
         If value Is Nothing Then Return ""

@@ -38,7 +38,6 @@ Public Class ClsQuality
         Dim zhuang As Double
         Dim liu As Double
         Dim lun As Double
-        Dim zhsum As Integer
         Dim j As Integer
         Dim returntype As String
         Dim struct() As StruQuality = Nothing
@@ -72,7 +71,6 @@ Public Class ClsQuality
                 If chejian = "" Then chejian = Tools.GetTxt(dv.Item(i).Item("车间"))
                 struct(i).chejian = chejian
                 struct(i).zs = Tools.GetNum(dv.Item(i).Item("zhshuofsum"))
-                zhsum += struct(i).zs
             Next
         End If
 
@@ -121,11 +119,9 @@ Public Class ClsQuality
 
 
     Public Function queryQualityTao(ByVal strq As Date, ByVal edrq As Date, ByVal banlei As String) As StruQuality()
-        Dim chejian As String
         Dim zhuang As Double
         Dim liu As Double
         Dim lun As Double
-        Dim zhsum As Integer
         Dim j As Integer
         Dim returntype As String
         Dim struct() As StruQuality = Nothing
@@ -352,8 +348,6 @@ Public Class ClsQuality
     ''' controls the connection and any transaction.
     ''' </summary>
     Public Sub fangong(ByVal cmd As SqlClient.SqlCommand, ByVal banhao As String, ByVal zs As Integer, ByVal xh As String, ByVal pw As String, ByVal pwsx As Integer, ByVal gw As String, ByVal gwsx As Integer, ByVal subgw As String, ByVal fgyy As String, ByVal subpw As String)
-        Dim dt As String
-        dt = ClsCommon.GetServerTime()
         Tools.InitcomposeStr()
         ' For piece position 010, both coefficients are reset to zero on the progress row.
         If pw = "010" Then

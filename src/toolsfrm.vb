@@ -10,10 +10,6 @@ Public Class toolsfrm
 #Region "变量声明"
    Private Shared DefInstance As toolsfrm
 
-   Private composeStrA As String
-   Private composeStrB As String
-   Private composeStr As String
-
    '整个工作簿的cellStyle
    Private c1CellStyle As CellStyleCollection
 
@@ -453,7 +449,7 @@ Public Class toolsfrm
       grid.Cols(0).Width = 16
       '创建列
       '第一步删除原有的列
-      Dim i, j, row As Integer
+      Dim i, j As Integer
       Dim col As Column
 
       ' Removing index 1 Count-1 times leaves only the fixed column 0.
@@ -479,7 +475,6 @@ Public Class toolsfrm
 
 
       '第四步 加入记录
-      row = 1
       ' Redraw stays off while rows are added, so the grid is painted once at the end.
       grid.Redraw = False
 
