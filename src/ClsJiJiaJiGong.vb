@@ -54,13 +54,13 @@ Public Class ClsJiJiaJiGong
             jigongData.工序(i).工序名称 = subCj(i)
         Next
 
-        Dim bans As New ClsBan, bh As struBan = bans.queryBanBasicInfo(banhao, Nothing)
+        Dim bans As New ClsBan, banInfo As struBan = bans.queryBanBasicInfo(banhao, Nothing)
         ' Full-width separators are normalised first. Both "," and ";" then split serials, so
         ' "1，2;3" becomes 1, 2 and 3.
-        bh.xh = bh.xh.Replace("，", ",")
-        bh.xh = bh.xh.Replace("；", ";")
+        banInfo.xh = banInfo.xh.Replace("，", ",")
+        banInfo.xh = banInfo.xh.Replace("；", ";")
         Dim allxuhao As String = ""
-        Dim oneCPxuhao() As String = Split(bh.xh, ",")
+        Dim oneCPxuhao() As String = Split(banInfo.xh, ",")
         For i = 0 To oneCPxuhao.Length - 1
             Dim subxuhao(oneCPxuhao(i).Length - 1) As String
             subxuhao = oneCPxuhao(i).Split(";"c)
@@ -93,7 +93,7 @@ Public Class ClsJiJiaJiGong
     ''' process, since 工序(0) is read.
     ''' </summary>
     Public Sub queryJigongData(cmd As SqlClient.SqlCommand, banhao As String, jigongData As 机加记工信息)
-        Dim bans As New ClsBan, bh As struBan = bans.queryBanBasicInfo(banhao, Nothing)
+        Dim bans As New ClsBan, banInfo As struBan = bans.queryBanBasicInfo(banhao, Nothing)
         Try
             Dim gun As GunWei = bans.procGw.querygw(banhao, "", "", cmd, "0")
             Dim chejian As String
@@ -107,9 +107,9 @@ Public Class ClsJiJiaJiGong
                         For k = 0 To jigongData.工序.Length - 1
                             ' Serials with no matching gwcolle entry keep the 允许记工 = True set at
                             ' init.
-                            If 工序是否存在(queryCliaoGx(cmd, bh.banleibie, chejian), jigongData.工序(k).工序名称) Then
+                            If 工序是否存在(queryCliaoGx(cmd, banInfo.banleibie, chejian), jigongData.工序(k).工序名称) Then
                                 If jigongData.工序(k).工序名称 = "01134" Then
-                                    If InStr(bh.jiancao, "无键") > 0 Then
+                                    If InStr(banInfo.jiancao, "无键") > 0 Then
                                         jigongData.工序(k).序号(i).允许记工 = False
                                     Else
                                         jigongData.工序(k).序号(i).允许记工 = True
@@ -135,9 +135,9 @@ Public Class ClsJiJiaJiGong
                 End If
             Next
 
-            Dim xuhao As String, jiancao As String
+            Dim xuhao As String, gongxuCode As String
             Dim 已记工支数 As Double
-            Dim renyuanxinxi As 序号信息
+            Dim xhInfo As 序号信息
 
             Dim 累数 As Double, 额定累数 As Double
             For i = 0 To jigongData.工序(0).序号.Length - 1
@@ -156,16 +156,16 @@ Public Class ClsJiJiaJiGong
                     累数 = 1
                 End If
                 For j = 0 To jigongData.工序.Length - 1
-                    renyuanxinxi = getJigongRenyuan(jigongData.工序(j).工序名称, xuhao, jigongData)
+                    xhInfo = getJigongRenyuan(jigongData.工序(j).工序名称, xuhao, jigongData)
 
-                    renyuanxinxi.允许记工支数 = 额定累数 + 累数
-                    setJigongRenyuan(jigongData.工序(j).工序名称, xuhao, renyuanxinxi, jigongData)
+                    xhInfo.允许记工支数 = 额定累数 + 累数
+                    setJigongRenyuan(jigongData.工序(j).工序名称, xuhao, xhInfo, jigongData)
                 Next
             Next
 
 
             '查找已记工数
-            jiancao = ""
+            gongxuCode = ""
             xuhao = ""
             ' The order by groups rows by serial and then process, so the loop below sums 记工比例 for
             ' each run of equal (记工序号, 工序).
@@ -174,23 +174,23 @@ Public Class ClsJiJiaJiGong
             For i = 0 To dt.Rows.Count - 1
                 If xuhao = "" Then
                     xuhao = GetTxt(dt.Rows(i).Item("记工序号"))
-                    jiancao = GetTxt(dt.Rows(i).Item("工序"))
+                    gongxuCode = GetTxt(dt.Rows(i).Item("工序"))
                     已记工支数 = GetNum(dt.Rows(i).Item("记工比例")) + 已记工支数
                 ElseIf xuhao <> GetTxt(dt.Rows(i).Item("记工序号")) Then
-                    renyuanxinxi = getJigongRenyuan(jiancao, xuhao, jigongData)
-                    renyuanxinxi.已记工支数 = 已记工支数
-                    setJigongRenyuan(jiancao, xuhao, renyuanxinxi, jigongData)
+                    xhInfo = getJigongRenyuan(gongxuCode, xuhao, jigongData)
+                    xhInfo.已记工支数 = 已记工支数
+                    setJigongRenyuan(gongxuCode, xuhao, xhInfo, jigongData)
 
                     xuhao = GetTxt(dt.Rows(i).Item("记工序号"))
-                    jiancao = GetTxt(dt.Rows(i).Item("工序"))
+                    gongxuCode = GetTxt(dt.Rows(i).Item("工序"))
                     已记工支数 = GetNum(dt.Rows(i).Item("记工比例"))
                 Else
-                    If jiancao <> GetTxt(dt.Rows(i).Item("工序")) Then
-                        renyuanxinxi = getJigongRenyuan(jiancao, xuhao, jigongData)
-                        renyuanxinxi.已记工支数 = 已记工支数
-                        setJigongRenyuan(jiancao, xuhao, renyuanxinxi, jigongData)
+                    If gongxuCode <> GetTxt(dt.Rows(i).Item("工序")) Then
+                        xhInfo = getJigongRenyuan(gongxuCode, xuhao, jigongData)
+                        xhInfo.已记工支数 = 已记工支数
+                        setJigongRenyuan(gongxuCode, xuhao, xhInfo, jigongData)
 
-                        jiancao = GetTxt(dt.Rows(i).Item("工序"))
+                        gongxuCode = GetTxt(dt.Rows(i).Item("工序"))
                         已记工支数 = GetNum(dt.Rows(i).Item("记工比例"))
                     Else
                         已记工支数 = GetNum(dt.Rows(i).Item("记工比例")) + 已记工支数
@@ -200,9 +200,9 @@ Public Class ClsJiJiaJiGong
 
             ' The loop writes a group only when the next row differs, so the last group is written
             ' here.
-            renyuanxinxi = getJigongRenyuan(jiancao, xuhao, jigongData)
-            renyuanxinxi.已记工支数 = 已记工支数
-            setJigongRenyuan(jiancao, xuhao, renyuanxinxi, jigongData)
+            xhInfo = getJigongRenyuan(gongxuCode, xuhao, jigongData)
+            xhInfo.已记工支数 = 已记工支数
+            setJigongRenyuan(gongxuCode, xuhao, xhInfo, jigongData)
 
             '判断“序号”是否已记工
             For i = 0 To jigongData.工序.Length - 1

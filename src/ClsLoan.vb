@@ -28,14 +28,14 @@ Public Class ClsLoan
     End Sub
     Public Sub AddHK(ByVal JK As money)
         Dim dt As New DataTable
-        Dim jehk As Double
+        Dim loanAmount As Double
         strSql = "SELECT 金额 FROM 借款表 WHERE ID='" & Replace(JK.ID, "'", "''") & "'"
         dt = g_Data.GetDataTable(strSql)
         ' The ID must exist. An empty result makes Rows(0) throw before anything is updated.
-        jehk = dt.Rows(0)(0)
+        loanAmount = dt.Rows(0)(0)
         ' Only a payment of at least the loan amount marks it repaid. With a 500 loan, paying 300
         ' changes nothing and is not stored, while paying 500 or 600 sets it repaid.
-        If Convert.ToDouble(JK.je) >= jehk Then
+        If Convert.ToDouble(JK.je) >= loanAmount Then
             Call TELLEVAN.DataBase.Tools.InitcomposeStr()
             Call TELLEVAN.DataBase.Tools.SetTxtValue("是否归还", "1")
             Call TELLEVAN.DataBase.Tools.SetTxtValue("还款日期", JK.hkrq)

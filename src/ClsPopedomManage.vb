@@ -389,16 +389,16 @@ Public Class ClsPopedomManage
         sqlString = "select * from 权限_用户表 where 用户名称='" & Replace(username, "'", "''") & "'"
         Dim dt As DataTable
         dt = g_Data.GetDataTable(sqlString)
-        Dim SqlipAddress As String
-        SqlipAddress = ""
+        Dim ftpUrl As String
+        ftpUrl = ""
         If dt.Rows.Count > 0 Then
-            Dim SqlUser As String = dt.Rows(0).Item("ftp地址")
-            Dim SqlPass As String = dt.Rows(0).Item("ftp名称")
-            Dim SqlIp As String = dt.Rows(0).Item("ftp密码")
-            SqlipAddress = "ftp://" & SqlPass & ":" & SqlIp & "@" & SqlUser
+            Dim ftpHost As String = dt.Rows(0).Item("ftp地址")
+            Dim ftpUser As String = dt.Rows(0).Item("ftp名称")
+            Dim ftpPwd As String = dt.Rows(0).Item("ftp密码")
+            ftpUrl = "ftp://" & ftpUser & ":" & ftpPwd & "@" & ftpHost
 
         End If
-        Return SqlipAddress
+        Return ftpUrl
     End Function
 
 End Class

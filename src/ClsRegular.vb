@@ -29,53 +29,53 @@ Public Class ClsRegular
         theRegularTbl = g_Data.GetDataTable(sql)
     End Sub
     Public Function checkValidity(ByVal theRegular As DataRow) As Boolean
-        Dim intvalid As Boolean = True
+        Dim isValid As Boolean = True
         Dim strvalid As Boolean = False
         checkValidity = False
-        intvalid = (Not Trim(Tools.GetTxt(theRegular("首字符"))) = "")
-        If Not intvalid Then Return False
+        isValid = (Not Trim(Tools.GetTxt(theRegular("首字符"))) = "")
+        If Not isValid Then Return False
         If Trim(Tools.GetTxt(theRegular("周长下限"))) <> "" AndAlso Tools.GetTxt(theRegular("比较1")) <> "" Then
-            intvalid = intvalid And IsNumeric(Trim(Tools.GetTxt(theRegular("周长下限"))))
-            If Not intvalid Then Return False
+            isValid = isValid And IsNumeric(Trim(Tools.GetTxt(theRegular("周长下限"))))
+            If Not isValid Then Return False
         End If
         If Trim(Tools.GetTxt(theRegular("周长上限"))) <> "" AndAlso Tools.GetTxt(theRegular("比较2")) <> "" Then
-            intvalid = intvalid And IsNumeric(Trim(Tools.GetTxt(theRegular("周长上限"))))
-            If Not intvalid Then Return False
+            isValid = isValid And IsNumeric(Trim(Tools.GetTxt(theRegular("周长上限"))))
+            If Not isValid Then Return False
         End If
         If Trim(Tools.GetTxt(theRegular("版长下限"))) <> "" AndAlso Tools.GetTxt(theRegular("比较3")) <> "" Then
-            intvalid = intvalid And IsNumeric(Trim(Tools.GetTxt(theRegular("版长下限"))))
-            If Not intvalid Then Return False
+            isValid = isValid And IsNumeric(Trim(Tools.GetTxt(theRegular("版长下限"))))
+            If Not isValid Then Return False
         End If
         If Trim(Tools.GetTxt(theRegular("版长上限"))) <> "" AndAlso Tools.GetTxt(theRegular("比较4")) <> "" Then
-            intvalid = intvalid And IsNumeric(Trim(Tools.GetTxt(theRegular("版长上限"))))
-            If Not intvalid Then Return False
+            isValid = isValid And IsNumeric(Trim(Tools.GetTxt(theRegular("版长上限"))))
+            If Not isValid Then Return False
         End If
         If Trim(Tools.GetTxt(theRegular("多品种下限"))) <> "" AndAlso Tools.GetTxt(theRegular("比较5")) <> "" Then
-            intvalid = intvalid And IsNumeric(Trim(Tools.GetTxt(theRegular("多品种下限"))))
-            If Not intvalid Then Return False
+            isValid = isValid And IsNumeric(Trim(Tools.GetTxt(theRegular("多品种下限"))))
+            If Not isValid Then Return False
         End If
         If Trim(Tools.GetTxt(theRegular("多品种上限"))) <> "" AndAlso Tools.GetTxt(theRegular("比较6")) <> "" Then
-            intvalid = intvalid And IsNumeric(Trim(Tools.GetTxt(theRegular("多品种上限"))))
-            If Not intvalid Then Return False
+            isValid = isValid And IsNumeric(Trim(Tools.GetTxt(theRegular("多品种上限"))))
+            If Not isValid Then Return False
         End If
         If Trim(Tools.GetTxt(theRegular("支数下限"))) <> "" AndAlso Tools.GetTxt(theRegular("比较7")) <> "" Then
-            intvalid = intvalid And IsNumeric(Trim(Tools.GetTxt(theRegular("支数下限"))))
-            If Not intvalid Then Return False
+            isValid = isValid And IsNumeric(Trim(Tools.GetTxt(theRegular("支数下限"))))
+            If Not isValid Then Return False
         End If
         If Trim(Tools.GetTxt(theRegular("支数上限"))) <> "" AndAlso Tools.GetTxt(theRegular("比较8")) <> "" Then
-            intvalid = intvalid And IsNumeric(Trim(Tools.GetTxt(theRegular("支数上限"))))
-            If Not intvalid Then Return False
+            isValid = isValid And IsNumeric(Trim(Tools.GetTxt(theRegular("支数上限"))))
+            If Not isValid Then Return False
         End If
         If Trim(Tools.GetTxt(theRegular("折算表达式"))) <> "" Then
             If IsNumeric(Trim(Tools.GetTxt(theRegular("折算表达式")))) Then
-                intvalid = intvalid And True
+                isValid = isValid And True
             Else
-                intvalid = intvalid And strvalid
+                isValid = isValid And strvalid
             End If
         Else
-            intvalid = intvalid And strvalid
+            isValid = isValid And strvalid
         End If
-        checkValidity = intvalid
+        checkValidity = isValid
     End Function
     Public Function addRegular(ByRef theRow As DataRow, ByRef theTbl As DataTable) As Boolean
         If theRegularTbl Is Nothing Then Return Nothing
@@ -120,8 +120,8 @@ Public Class ClsRegular
         End If
         subRegularArray = New ArrayList
         Dim i As Integer
-        Dim strSql As String = ("首字符='" & Replace(firstStr, "'", "''") & "'")
-        Dim theRows() As DataRow = theRegularTbl.Select(strSql)
+        Dim filter As String = ("首字符='" & Replace(firstStr, "'", "''") & "'")
+        Dim theRows() As DataRow = theRegularTbl.Select(filter)
         For i = 0 To theRows.Length - 1
             subRegularArray.Add(theRows(i))
         Next
@@ -183,14 +183,14 @@ Public Class ClsRegular
             Dim intFirstLen As Integer = Tools.GetTxt(theRow("首字符")).Length
             If theBan.banhao <> "" Then
                 If Left(theBan.banhao, intFirstLen) = theRow("首字符") Then
-                    Dim intValid As Boolean = True
+                    Dim isValid As Boolean = True
                     Dim b1, b2, b3, b4, b5, b6, b7, b8, b9 As Boolean
                     Dim b11, b12, b13 As Boolean
                     Dim b14 As Boolean
-                    intValid = InStr(theBan.banhao, Tools.GetTxt(theRow("包含字符")).ToString.Replace(" ", "")) > 0 _
+                    isValid = InStr(theBan.banhao, Tools.GetTxt(theRow("包含字符")).ToString.Replace(" ", "")) > 0 _
                     And (theBan.khming = "" Or InStr(ClsEmployee.getKehuNameByNum(theBan.khming, Nothing), Tools.GetTxt(theRow("客户名")).ToString.Replace(" ", "")) > 0)
-                    If intValid Then
-                        b1 = intValid
+                    If isValid Then
+                        b1 = isValid
                         b2 = logicCompare(Tools.GetNum(theRow("周长下限")), Tools.GetTxt(theRow("比较1")), theBan.zhchang)
                         b3 = logicCompare(theBan.zhchang, Tools.GetTxt(theRow("比较2")), Tools.GetNum(theRow("周长上限")))
                         b4 = logicCompare(Tools.GetNum(theRow("版长下限")), Tools.GetTxt(theRow("比较3")), theBan.bchang)
@@ -235,8 +235,8 @@ Public Class ClsRegular
                         Else
                             b13 = True
                         End If
-                        intValid = b1 And b2 And b3 And b4 And b5 And b6 And b7 And b8 And b9 And b11 And b12 And b13 And b14
-                        If intValid Then
+                        isValid = b1 And b2 And b3 And b4 And b5 And b6 And b7 And b8 And b9 And b11 And b12 And b13 And b14
+                        If isValid Then
                             If Tools.GetTxt(theRow("折算方式")) = "0" Or Tools.GetTxt(theRow("折算方式")) = "" Then
                                 Return Tools.GetNum(theRow("折算表达式"))
                             ElseIf Tools.GetTxt(theRow("折算方式")) = "1" Then

@@ -228,13 +228,13 @@ Public Class Clsjigong
     '产品是否属于车间
     Public Function valide(ByVal cmd As SqlCommand, ByVal banhao As String, ByVal xuhao As String, ByVal cj As String) As Boolean
         Dim clsbanobj As New ClsBan
-        Dim gwstr As ClsBan.GunWei
-        gwstr = clsbanobj.procGw.querygw(banhao, "", "", cmd, "0")
+        Dim gw As ClsBan.GunWei
+        gw = clsbanobj.procGw.querygw(banhao, "", "", cmd, "0")
         Dim i As Integer = 0
-        If Not gwstr.gwcolle Is Nothing Then
-            For i = 0 To gwstr.gwcolle.Length - 1
-                If xuhao = gwstr.gwcolle(i).xh Then
-                    If cj = gwstr.gwcolle(i).d Then
+        If Not gw.gwcolle Is Nothing Then
+            For i = 0 To gw.gwcolle.Length - 1
+                If xuhao = gw.gwcolle(i).xh Then
+                    If cj = gw.gwcolle(i).d Then
                         valide = True
                     Else
                         valide = False
@@ -247,13 +247,13 @@ Public Class Clsjigong
     Public Function valide(ByVal cmd As SqlCommand, ByVal banhao As String, ByVal xuhao As String, ByVal cj As String, _
 ByVal subcj As String) As Boolean
         Dim clsbanobj As New ClsBan
-        Dim gwstr As ClsBan.GunWei
-        gwstr = clsbanobj.procGw.querygw(banhao, "", "", cmd, "0")
+        Dim gw As ClsBan.GunWei
+        gw = clsbanobj.procGw.querygw(banhao, "", "", cmd, "0")
         Dim i As Integer
-        If Not gwstr.gwcolle Is Nothing Then
-            For i = 0 To gwstr.gwcolle.Length - 1
-                If xuhao = gwstr.gwcolle(i).xh Then
-                    If cj = gwstr.gwcolle(i).d And subcj = gwstr.gwcolle(i).subgw Then
+        If Not gw.gwcolle Is Nothing Then
+            For i = 0 To gw.gwcolle.Length - 1
+                If xuhao = gw.gwcolle(i).xh Then
+                    If cj = gw.gwcolle(i).d And subcj = gw.gwcolle(i).subgw Then
                         valide = True
                     Else
                         valide = False
@@ -454,11 +454,11 @@ ByVal subcj As String) As Boolean
             Tools.SetNumValue("周长", jg.zhchang)
             Tools.SetTxtValueN("备注", jg.bz)
             Tools.SetTxtValueN("误期原因", jg.wqyy)
-            Dim temp As New ClsRegular(jg.gongxu)
+            Dim regular As New ClsRegular(jg.gongxu)
             Dim clsbanobj As New ClsBan
             Dim banInfo As struBan = clsbanobj.queryBan(jg.banhao, cmd)
-            Dim tempSinge As Single = temp.executeSql(banInfo)
-            Tools.SetNumValue("折算支数", tempSinge * jg.jgs)
+            Dim factor As Single = regular.executeSql(banInfo)
+            Tools.SetNumValue("折算支数", factor * jg.jgs)
             Tools.SetNumValue("返工标志", jg.fgbzhi)
             Tools.SetTxtValue("EqCode", jg.EqCode)
             strSql = Tools.ComposetoStr("insert", "记工_机加工")
@@ -607,16 +607,16 @@ ByVal subcj As String) As Boolean
             " group by 画稿 order by 系数合计 desc")
         End If
         Dim i As Integer
-        Dim pjrs As Double
+        Dim count As Double
         Dim pjValue As Double
-        Dim rAl As Double
+        Dim total As Double
         For i = 0 To dt.Rows.Count - 1
-            pjrs += 1
-            rAl += Tools.GetNum(dt.Rows(i).Item("系数合计"))
+            count += 1
+            total += Tools.GetNum(dt.Rows(i).Item("系数合计"))
         Next
-        pjValue = Int(rAl / pjrs * 100) / 100
-        Psum = pjrs
-        xs = rAl
+        pjValue = Int(total / count * 100) / 100
+        Psum = count
+        xs = total
         Pj = pjValue
     End Sub
     '获取图像平均系数
@@ -631,16 +631,16 @@ ByVal subcj As String) As Boolean
              " a.版号=b.版号 where 状态='在制' and b.片位置='片子线' and 图像系数>0 group by 图像 order by 系数合计 desc")
         End If
         Dim i As Integer
-        Dim pjrs As Double
+        Dim count As Double
         Dim pjValue As Double
-        Dim rAl As Double
+        Dim total As Double
         For i = 0 To dt.Rows.Count - 1
-            pjrs += 1
-            rAl += Tools.GetNum(dt.Rows(i).Item("系数合计"))
+            count += 1
+            total += Tools.GetNum(dt.Rows(i).Item("系数合计"))
         Next
-        pjValue = Int(rAl / pjrs * 100) / 100
-        Psum = pjrs
-        xs = rAl
+        pjValue = Int(total / count * 100) / 100
+        Psum = count
+        xs = total
         Pj = pjValue
     End Sub
 

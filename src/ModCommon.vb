@@ -42,17 +42,16 @@ Public Module ModCommon
     ''' <remarks></remarks>
     Public ReadOnly Property FinanceBeginDate() As Date
         Get
-            Dim starString As String = strFinanceBeginDate.Substring(0, 2)
-            Dim intMonth As Integer = CInt(starString)
+            Dim dayString As String = strFinanceBeginDate.Substring(0, 2)
+            Dim intDay As Integer = CInt(dayString)
             Dim currentTime As Date
             currentTime = g_Data.GetDataTable("select getdate()").Rows(0)(0)
             Dim strReturnDate As String
 
 
-            ' intMonth holds the configured begin day, not a month. At or above DayValue the
-            ' period starts in the previous month, and below it in the current month. The month
-            ' comes from server time, not the client clock.
-            If intMonth >= DayValue Then
+            ' A begin day at or above DayValue starts the period in the previous month, and below
+            ' it in the current month. The month comes from server time, not the client clock.
+            If intDay >= DayValue Then
                 strReturnDate = currentTime.AddMonths(-1).ToString("yyyy-M") & "-1"
             Else
                 strReturnDate = currentTime.ToString("yyyy-M") & "-1"
@@ -70,8 +69,8 @@ Public Module ModCommon
     ''' <remarks></remarks>
     Public ReadOnly Property FinanceEndDate() As Date
         Get
-            Dim starString As String = strFinanceEndDate.Substring(0, 2)
-            Dim intMonth As Integer = CInt(starString)
+            Dim dayString As String = strFinanceEndDate.Substring(0, 2)
+            Dim intDay As Integer = CInt(dayString)
             Dim currentTime As Date
             currentTime = g_Data.GetDataTable("select getdate()").Rows(0)(0)
 
@@ -80,7 +79,7 @@ Public Module ModCommon
             ' current month, and below it in the next month. For example, begin 26, end 25 and
             ' DayValue 20 give the 26th of last month to the 25th of this month. Begin 1 and end
             ' 31 give the calendar month.
-            If intMonth >= DayValue Then
+            If intDay >= DayValue Then
                 strReturnDate = currentTime.ToString("yyyy-M") & "-1"
             Else
                 strReturnDate = currentTime.AddMonths(1).ToString("yyyy-M") & "-1"
@@ -157,19 +156,19 @@ Public Module ModCommon
     Public ReadOnly Property SingleMonthFinanceBeginDate(ByVal strYearAndMonth As String) As Date
         Get
             Dim currentTime As Date
-            Dim starString As String
-            Dim intMonth As Integer
+            Dim dayString As String
+            Dim intDay As Integer
             Dim strReturnDate As String
 
 
             ' strYearAndMonth is year-month, as in "2008-6". The begin rule is applied to that
             ' month instead of the current one.
             currentTime = Date.Parse(strYearAndMonth & "-1")
-            starString = strFinanceBeginDate.Substring(0, 2)
-            intMonth = CInt(starString)
+            dayString = strFinanceBeginDate.Substring(0, 2)
+            intDay = CInt(dayString)
 
 
-            If intMonth >= DayValue Then
+            If intDay >= DayValue Then
                 strReturnDate = currentTime.AddMonths(-1).ToString("yyyy-M") & "-1"
             Else
                 strReturnDate = currentTime.ToString("yyyy-M") & "-1"
@@ -190,17 +189,17 @@ Public Module ModCommon
     Public ReadOnly Property SingleMonthFinanceEndDate(ByVal strYearAndMonth As String) As Date
         Get
             Dim currentTime As Date
-            Dim starString As String
-            Dim intMonth As Integer
+            Dim dayString As String
+            Dim intDay As Integer
             Dim strReturnDate As String
 
 
             ' The end rule is applied to the given month instead of the current one.
             currentTime = Date.Parse(strYearAndMonth & "-1")
-            starString = strFinanceEndDate.Substring(0, 2)
-            intMonth = CInt(starString)
+            dayString = strFinanceEndDate.Substring(0, 2)
+            intDay = CInt(dayString)
 
-            If intMonth >= DayValue Then
+            If intDay >= DayValue Then
                 strReturnDate = currentTime.ToString("yyyy-M") & "-1"
             Else
                 strReturnDate = currentTime.AddMonths(1).ToString("yyyy-M") & "-1"
@@ -220,19 +219,19 @@ Public Module ModCommon
     Public ReadOnly Property SingleYearFinanceBeginDate(ByVal strYear As String) As Date
         Get
             Dim currentTime As Date
-            Dim starString As String
-            Dim intMonth As Integer
+            Dim dayString As String
+            Dim intDay As Integer
             Dim strReturnDate As String
 
 
             ' The year starts with January's period, which begins in the previous December when
             ' the begin day is at or above DayValue.
             currentTime = Date.Parse(strYear & "-1-1")
-            starString = strFinanceBeginDate.Substring(0, 2)
-            intMonth = CInt(starString)
+            dayString = strFinanceBeginDate.Substring(0, 2)
+            intDay = CInt(dayString)
 
 
-            If intMonth >= DayValue Then
+            If intDay >= DayValue Then
                 strReturnDate = currentTime.AddMonths(-1).ToString("yyyy-M") & "-1"
             Else
                 strReturnDate = currentTime.ToString("yyyy-M") & "-1"
@@ -253,19 +252,19 @@ Public Module ModCommon
     Public ReadOnly Property SingleYearFinanceEndDate(ByVal strYear As String) As Date
         Get
             Dim currentTime As Date
-            Dim starString As String
-            Dim intMonth As Integer
+            Dim dayString As String
+            Dim intDay As Integer
             Dim strReturnDate As String
 
 
             ' The year ends with December's period, which ends in the next January when the end
             ' day is below DayValue.
             currentTime = Date.Parse(strYear & "-12-1")
-            starString = strFinanceEndDate.Substring(0, 2)
-            intMonth = CInt(starString)
+            dayString = strFinanceEndDate.Substring(0, 2)
+            intDay = CInt(dayString)
 
 
-            If intMonth >= DayValue Then
+            If intDay >= DayValue Then
                 strReturnDate = currentTime.ToString("yyyy-M") & "-1"
             Else
                 strReturnDate = currentTime.AddMonths(1).ToString("yyyy-M") & "-1"
@@ -340,15 +339,15 @@ Public Module ModCommon
         Dim dateTemp As Date
         dateTemp = Date.Parse(strYearMonthDay)
 
-        Dim dateNextNextYearMonthFirstDay As Date
-        Dim dateNextYearMonthFirstDay As Date
+        Dim dateNextMonthFirstDay As Date
+        Dim dateMonthLastDay As Date
         Dim intYearMonthMaxDay As Integer
 
-        dateNextNextYearMonthFirstDay = dateTemp.AddMonths(1)
+        dateNextMonthFirstDay = dateTemp.AddMonths(1)
         ' dateTemp is always the 1st here, so one month on and one day back lands on the last day
         ' of the month. intYearMonthMaxDay is then the month length, for example 30.
-        dateNextYearMonthFirstDay = dateNextNextYearMonthFirstDay.AddDays(-1 * dateTemp.Day)
-        intYearMonthMaxDay = dateNextYearMonthFirstDay.Day
+        dateMonthLastDay = dateNextMonthFirstDay.AddDays(-1 * dateTemp.Day)
+        intYearMonthMaxDay = dateMonthLastDay.Day
 
         ' A configured day past the end of the month is clamped to the last day, keeping the
         ' configured time. For example, day 31 in a 30-day month gives the 30th.
@@ -373,13 +372,13 @@ Public Module ModCommon
         Dim dateTemp As Date
         dateTemp = Date.Parse(strYearMonthDay)
 
-        Dim dateNextNextYearMonthFirstDay As Date
-        Dim dateNextYearMonthFirstDay As Date
+        Dim dateNextMonthFirstDay As Date
+        Dim dateMonthLastDay As Date
         Dim intYearMonthMaxDay As Integer
 
-        dateNextNextYearMonthFirstDay = dateTemp.AddMonths(1)
-        dateNextYearMonthFirstDay = dateNextNextYearMonthFirstDay.AddDays(-1 * dateTemp.Day)
-        intYearMonthMaxDay = dateNextYearMonthFirstDay.Day
+        dateNextMonthFirstDay = dateTemp.AddMonths(1)
+        dateMonthLastDay = dateNextMonthFirstDay.AddDays(-1 * dateTemp.Day)
+        intYearMonthMaxDay = dateMonthLastDay.Day
 
         ' The clamped end keeps FinanceEndTime, the time from the end setting.
         If CDbl(strFinanceEndDate.Trim.Substring(0, 2)) > intYearMonthMaxDay Then
@@ -503,11 +502,11 @@ Public Module ModCommon
     ''' </summary>
     Public Sub ReadConfig()
         Dim dataTableTemp As DataTable
-        Dim sqlCommand As String = ""
+        Dim sqlText As String = ""
 
-        sqlCommand = "select [id],[参数值] from  [系统参数] where [id] in (1,2,8,9,20)"
+        sqlText = "select [id],[参数值] from  [系统参数] where [id] in (1,2,8,9,20)"
 
-        dataTableTemp = g_Data.GetDataTable(sqlCommand)
+        dataTableTemp = g_Data.GetDataTable(sqlText)
 
         If dataTableTemp.Select("id=1").Length > 0 Then
             strFinanceBeginDate = dataTableTemp.Select("id=1")(0)("参数值")

@@ -35,11 +35,11 @@ Public Class ClsQuality
     ''' <remarks></remarks>
     Public Function queryQuality(ByVal strq As Date, ByVal edrq As Date, ByVal banlei As String) As StruQuality()
         Dim chejian As String
-        Dim zhuang As Double
-        Dim liu As Double
-        Dim lun As Double
+        Dim waifan As Double
+        Dim zhongfan As Double
+        Dim neifan As Double
         Dim j As Integer
-        Dim returntype As String
+        Dim fgType As String
         Dim struct() As StruQuality = Nothing
         ' The full outer join keeps departments that have no rework rows, and rework departments
         ' missing from the order table. Only types 1 to 3 with a nonzero error count are summed.
@@ -83,14 +83,14 @@ Public Class ClsQuality
 
         dt = g_Data.GetDataTable(strSql)
         For j = 0 To dt.Rows.Count - 1
-            returntype = Trim(Tools.GetTxt(dt.Rows(j)("返工类别")))
-            Select Case returntype
+            fgType = Trim(Tools.GetTxt(dt.Rows(j)("返工类别")))
+            Select Case fgType
                 Case "3"
-                    zhuang = Tools.GetNum(dt.Rows(j)("zhshuOfSum"))
+                    waifan = Tools.GetNum(dt.Rows(j)("zhshuOfSum"))
                 Case "2"
-                    liu = Tools.GetNum(dt.Rows(j)("zhshuOfSum"))
+                    zhongfan = Tools.GetNum(dt.Rows(j)("zhshuOfSum"))
                 Case "1"
-                    lun = Tools.GetNum(dt.Rows(j)("zhshuOfSum"))
+                    neifan = Tools.GetNum(dt.Rows(j)("zhshuOfSum"))
 
             End Select
         Next
@@ -106,24 +106,24 @@ Public Class ClsQuality
             i = 0
         End If
         struct(i).chejian = "1"
-        struct(i).zs = lun
+        struct(i).zs = neifan
         struct(i + 1).chejian = "2"
-        struct(i + 1).zs = liu
+        struct(i + 1).zs = zhongfan
         struct(i + 2).chejian = "3"
-        struct(i + 2).zs = zhuang
+        struct(i + 2).zs = waifan
         ' Label "5" is the sum of the three types, for example 4 + 2 + 1 gives 7.
         struct(i + 3).chejian = "5"
-        struct(i + 3).zs = zhuang + liu + lun
+        struct(i + 3).zs = waifan + zhongfan + neifan
         queryQuality = struct
     End Function
 
 
     Public Function queryQualityTao(ByVal strq As Date, ByVal edrq As Date, ByVal banlei As String) As StruQuality()
-        Dim zhuang As Double
-        Dim liu As Double
-        Dim lun As Double
+        Dim waifan As Double
+        Dim zhongfan As Double
+        Dim neifan As Double
         Dim j As Integer
-        Dim returntype As String
+        Dim fgType As String
         Dim struct() As StruQuality = Nothing
 
         ' This counts records per rework type rather than summing quantities.
@@ -132,14 +132,14 @@ Public Class ClsQuality
 
         dt = g_Data.GetDataTable(strSql)
         For j = 0 To dt.Rows.Count - 1
-            returntype = Trim(Tools.GetTxt(dt.Rows(j)("返工类别")))
-            Select Case returntype
+            fgType = Trim(Tools.GetTxt(dt.Rows(j)("返工类别")))
+            Select Case fgType
                 Case "3"
-                    zhuang = Tools.GetNum(dt.Rows(j)("zhshuOfSum"))
+                    waifan = Tools.GetNum(dt.Rows(j)("zhshuOfSum"))
                 Case "2"
-                    liu = Tools.GetNum(dt.Rows(j)("zhshuOfSum"))
+                    zhongfan = Tools.GetNum(dt.Rows(j)("zhshuOfSum"))
                 Case "1"
-                    lun = Tools.GetNum(dt.Rows(j)("zhshuOfSum"))
+                    neifan = Tools.GetNum(dt.Rows(j)("zhshuOfSum"))
             End Select
         Next
 
@@ -153,13 +153,13 @@ Public Class ClsQuality
             i = 0
         End If
         struct(i).chejian = "内返"
-        struct(i).zs = lun
+        struct(i).zs = neifan
         struct(i + 1).chejian = "中返"
-        struct(i + 1).zs = liu
+        struct(i + 1).zs = zhongfan
         struct(i + 2).chejian = "外返"
-        struct(i + 2).zs = zhuang
+        struct(i + 2).zs = waifan
         struct(i + 3).chejian = "总返工"
-        struct(i + 3).zs = zhuang + liu + lun
+        struct(i + 3).zs = waifan + zhongfan + neifan
         queryQualityTao = struct
     End Function
 
