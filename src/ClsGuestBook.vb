@@ -48,9 +48,7 @@ Public Class ClsGuestBook
     End Function
     Public Function sumhf() As Integer
         sqlString = "select * from 权限_业务员留言表 where hf is null"
-        Dim tmpTable As New DataTable
-        tmpTable = g_Data.GetDataTable(sqlString)
-        sumhf = tmpTable.Rows.Count()
+        sumhf = g_Data.GetDataTable(sqlString).Rows.Count()
     End Function
     Public Function DeleteFlow(ByVal oid As String) As Boolean
         sqlString = "delete from 权限_业务员留言表 where oid='" & Replace(oid, "'", "''") & "'"

@@ -389,7 +389,7 @@ Public Class ClsKaiTinZhi
 
         ' Machines are freed only when the roller is stopped (code 3 or 9); a piece-only stop (2)
         ' keeps its equipment.
-        If i = "3" Or i = "9" Then
+        If i = 3 Or i = 9 Then
             Dim dtg As New DataTable
             If cmd Is Nothing Then
                 dtg = g_Data.GetDataTable("select ifd03 from prdifd where ifd02='" & SqlLiteral(banhao) & "'")
@@ -418,7 +418,7 @@ Public Class ClsKaiTinZhi
                     ' The dispatched-machine fields are cleared once per sequence, before each
                     ' machine is logged with itype 5.
                     strSql = "update 生产_辊位置表 set 理论下发设备='',实际下发设备='' where 版号='" & SqlLiteral(banhao) & "'" _
-                        & " and 序号='" + SqlLiteral(CStr(dtg.Rows(k).Item(0).ToString)) & "'"
+                        & " and 序号='" + SqlLiteral(dtg.Rows(k).Item(0).ToString) & "'"
                     If cmd Is Nothing Then
                         g_Data.ExecuteNonQuery(strSql)
                     Else

@@ -452,9 +452,9 @@ Public Class ClsLiuCheng
             ' For example, "010,013,014" gives 4 and "014,013" gives 3.
             If Array.IndexOf(lca_t, "014") >= 0 And Array.IndexOf(lca_t, "013") >= 0 Then
                 If Array.IndexOf(lca_t, "014") > Array.IndexOf(lca_t, "013") Then
-                    pt = 4
+                    pt = "4"
                 Else
-                    pt = 3
+                    pt = "3"
                 End If
             ElseIf Array.IndexOf(lca_t, "014") >= 0 Then
                 pt = "2"

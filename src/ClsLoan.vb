@@ -44,7 +44,6 @@ Public Class ClsLoan
         End If
     End Sub
     Public Function SearchJK(ByVal atime As DateTime, ByVal btime As DateTime) As DataTable
-        Dim dt As New DataTable
         Dim sqlUnit As String
         ' The status label is read from cText for zh-CN. Other cultures read the column named
         ' after the culture and fall back to cText when that is null.
@@ -54,7 +53,6 @@ Public Class ClsLoan
             sqlUnit = "isnull([" & g_CurrentCultureName & "],cText) "
         End If
         strSql = "SELECT ID, 日期, 姓名, 金额, 预计还款日期, 借款原因,( select " & sqlUnit & " from sb_NormalType where 是否归还=cCode and cType='sfgh'  ), 还款日期 FROM 借款表 WHERE (日期 BETWEEN '" & atime.ToString("yyyy-MM-dd'T'HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & btime.ToString("yyyy-MM-dd'T'HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "')"
-        dt = g_Data.GetDataTable(strSql)
-        Return dt
+        Return g_Data.GetDataTable(strSql)
     End Function
 End Class

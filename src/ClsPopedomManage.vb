@@ -187,13 +187,11 @@ Public Class ClsPopedomManage
     '按提交时间查询学习心得
     Public Function SearchXD(ByVal xdtime As Date) As DataTable
         sqlString = "SELECT 心得日期, 培训项目, 学习心得 FROM 学习心得 WHERE (心得日期 >= '" & xdtime.Date & "' AND 心得日期 < '" & xdtime.Date.AddDays(1) & "')"
-        Dim ds As DataTable = g_Data.GetDataTable(sqlString)
-        Return ds
+        Return g_Data.GetDataTable(sqlString)
     End Function
     Public Function SearchXD(ByVal axdtime As Date, ByVal bxdtime As Date) As DataTable
         sqlString = "SELECT 心得日期, 培训项目, 学习心得 FROM 学习心得 WHERE (心得日期 > '" & axdtime & "' AND 心得日期 <= '" & bxdtime & "')"
-        Dim ds As DataTable = g_Data.GetDataTable(sqlString)
-        Return ds
+        Return g_Data.GetDataTable(sqlString)
     End Function
     '总结
     '添加总结

@@ -187,8 +187,8 @@ Public Class ClsRegular
                     Dim b1, b2, b3, b4, b5, b6, b7, b8, b9 As Boolean
                     Dim b11, b12, b13 As Boolean
                     Dim b14 As Boolean
-                    isValid = InStr(theBan.banhao, Tools.GetTxt(theRow("包含字符")).ToString.Replace(" ", "")) > 0 _
-                    And (theBan.khming = "" Or InStr(ClsEmployee.getKehuNameByNum(theBan.khming, Nothing), Tools.GetTxt(theRow("客户名")).ToString.Replace(" ", "")) > 0)
+                    isValid = InStr(theBan.banhao, Tools.GetTxt(theRow("包含字符")).Replace(" ", "")) > 0 _
+                    And (theBan.khming = "" Or InStr(ClsEmployee.getKehuNameByNum(theBan.khming, Nothing), Tools.GetTxt(theRow("客户名")).Replace(" ", "")) > 0)
                     If isValid Then
                         b1 = isValid
                         b2 = logicCompare(Tools.GetNum(theRow("周长下限")), Tools.GetTxt(theRow("比较1")), theBan.zhchang)
@@ -240,9 +240,9 @@ Public Class ClsRegular
                             If Tools.GetTxt(theRow("折算方式")) = "0" Or Tools.GetTxt(theRow("折算方式")) = "" Then
                                 Return Tools.GetNum(theRow("折算表达式"))
                             ElseIf Tools.GetTxt(theRow("折算方式")) = "1" Then
-                                Return Math.Round(Tools.GetNum(theBan.bchang) * Tools.GetNum(theBan.zhchang) * Tools.GetNum(theRow("折算表达式")) / 100, 2)
+                                Return Math.Round(theBan.bchang * theBan.zhchang * Tools.GetNum(theRow("折算表达式")) / 100, 2)
                             ElseIf Tools.GetTxt(theRow("折算方式")) = "2" Then
-                                Return Math.Round(Tools.GetNum(theBan.bchang) * Tools.GetNum(theBan.zhchang) * Tools.GetNum(theRow("折算表达式")) / 1000000, 2)
+                                Return Math.Round(theBan.bchang * theBan.zhchang * Tools.GetNum(theRow("折算表达式")) / 1000000, 2)
                             Else
                                 Exit For
                             End If

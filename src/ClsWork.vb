@@ -160,9 +160,7 @@ Public Class ClsWork
         Dim sqlstr As String
         sqlstr = getSql(chejian, startDate, endDate)
         If sqlstr <> "" Then
-            Dim ct As System.Data.DataTable
-            ct = g_Data.GetDataTable(sqlstr)
-            detailTbl = ct
+            detailTbl = g_Data.GetDataTable(sqlstr)
             Return detailTbl
         Else
             Return Nothing
@@ -172,9 +170,7 @@ Public Class ClsWork
         Dim sqlstr As String
         sqlstr = getSql(chejian, banhao)
         If sqlstr <> "" Then
-            Dim ct As System.Data.DataTable
-            ct = g_Data.GetDataTable(sqlstr)
-            detailTbl = ct
+            detailTbl = g_Data.GetDataTable(sqlstr)
             Return detailTbl
         Else
             Return Nothing

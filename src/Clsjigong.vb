@@ -13,13 +13,11 @@ Public Class Clsjigong
     End Function
 
     Function jigxz_queryBan(ByVal cj As String, Optional ByVal leibie As String = "") As DataTable
-        Dim dt As DataTable
         strSql = "select distinct 小组 from 记工人员 where 车间 = N'" & SqlStr(cj) & "' "
         If Not leibie = "" Then
             strSql = "select distinct 小组 from 记工人员 where 车间 = N'" & SqlStr(cj) & "' and (类别='" & SqlStr(leibie) & "' or 类别='' or 类别 is null)"
         End If
-        dt = g_Data.GetDataTable(strSql)
-        Return dt
+        Return g_Data.GetDataTable(strSql)
     End Function
 
     Function jigxz_ZZbQueryBan(ByVal cj As String, ByVal lx As String) As DataTable
@@ -28,51 +26,43 @@ Public Class Clsjigong
     End Function
 
     Function jigry_query(ByVal cj As String, ByVal xiaozu As String) As DataTable
-        Dim dt As DataTable
         Dim str As String
         If xiaozu = "" Then
             str = "select 车间,小组,员工姓名,记工系数,员工编号,ID from 记工人员 where 车间 = N'" & SqlStr(cj) & "' order by 车间,小组"
         Else
             str = "select 车间,小组,员工姓名,记工系数,员工编号,ID from  记工人员 where 车间 = N'" & SqlStr(cj) & "' and 小组 = N'" & SqlStr(xiaozu) & "' order by 车间,小组"
         End If
-        dt = g_Data.GetDataTable(str)
-        Return dt
+        Return g_Data.GetDataTable(str)
     End Function
 
     Function jgry_query(ByVal cj As String, ByVal xiaozu As String) As DataTable
-        Dim dt As DataTable
         Dim str As String
         If xiaozu = "" Then
             str = "select distinct 员工姓名,员工编号 from 记工人员 where 车间 = N'" & SqlStr(cj) & "' order by 员工姓名 "
         Else
             str = "select distinct 员工姓名,员工编号 from  记工人员 where 车间 = N'" & SqlStr(cj) & "' and 小组 = '" & SqlStr(xiaozu) & "'  order by 员工姓名"
         End If
-        dt = g_Data.GetDataTable(str)
-        Return dt
+        Return g_Data.GetDataTable(str)
     End Function
 
     Function jgry_query2(ByVal lb As String, ByVal xiaozu As String) As DataTable
-        Dim dt As DataTable
         Dim str As String
         If xiaozu = "" Then
             str = "select distinct 员工姓名,员工编号 from 记工人员 where 类别 = '" & SqlStr(lb) & "' order by 员工姓名"
         Else
             str = "select distinct 员工姓名,员工编号 from  记工人员 where 类别 = '" & SqlStr(lb) & "' and 小组 = N'" & SqlStr(xiaozu) & "'  order by 员工姓名"
         End If
-        dt = g_Data.GetDataTable(str)
-        Return dt
+        Return g_Data.GetDataTable(str)
     End Function
 
     Function jigry_queryByGx(ByVal gx As String, ByVal xiaozu As String) As DataTable
-        Dim dt As DataTable
         Dim str As String
         If xiaozu = "" Then
             str = "select 车间,小组,员工姓名,记工系数,员工编号,ID from 记工人员 where 工序 = '" & SqlStr(gx) & "' order by 车间,小组"
         Else
             str = "select 车间,小组,员工姓名,记工系数,员工编号,ID from  记工人员 where 工序 = '" & SqlStr(gx) & "' and 小组 = '" & SqlStr(xiaozu) & "'  order by 车间,小组"
         End If
-        dt = g_Data.GetDataTable(str)
-        Return dt
+        Return g_Data.GetDataTable(str)
     End Function
 
     Public Sub ShangfuQuery(ByVal cmd As SqlCommand, ByRef sf As struShangfu, ByVal chejian As String, ByVal time As Date, Optional ByVal cj As String = "")
@@ -384,25 +374,21 @@ ByVal subcj As String) As Boolean
     End Function
 
     Function queryJg(ByVal banhao As String, ByVal xh As String, ByVal cj As String, ByVal gx As String) As Data.DataTable
-        Dim dt2 As DataTable
         If cj = "011" Then
             strSql = "select 版号,记工序号, 姓名 as 操作者 ,记工比例 as 记工系数,折合系数,记工数,公司上浮,车间上浮,特急上浮,记工合计 as  合计 ,计划时间,输入时间 as 完成时间,误期原因 ,备注 from 记工_机加工 where 版号='" & SqlStr(banhao) & "' and 车间 like '" & SqlStr(cj) & "' and 记工序号 like '" & SqlStr(xh) & "' order by 输入时间 "
         Else
             strSql = "select 版号,序号,姓名 as 操作者,记工系数,折合系数,记工数,公司上浮,车间上浮,特急上浮,记工合计,计划时间,时间 as 完成时间,误期原因,备注  from 记工表 where 版号='" & SqlStr(banhao) & "' and 序号 like '%" & SqlStr(xh) & "%' and 车间 like '%" & SqlStr(cj) & "%' order by 时间 "
         End If
-        dt2 = g_Data.GetDataTable(strSql)
-        Return dt2
+        Return g_Data.GetDataTable(strSql)
     End Function
 
     Function queryJg(ByVal starttime As Date, ByVal endtime As Date, ByVal name As String, ByVal chejian As String, ByVal gx As String) As Data.DataTable
-        Dim dt2 As DataTable
         If chejian = "011" Then
             strSql = "select 版号,记工序号, 姓名 as 操作者 ,记工比例 as 记工系数,折合系数,记工数,公司上浮,车间上浮,特急上浮,记工合计 as  合计 ,计划时间,输入时间 as 完成时间,误期原因 ,备注 from 记工_机加工 where 员工编号='" & SqlStr(name) & "' and 输入时间 between '" & CType(starttime, String) & "' and '" & CType(endtime, String) & "' "
         Else
             strSql = "select 版号,序号,姓名 as 操作者,记工系数,折合系数,记工数,公司上浮,车间上浮,特急上浮,记工合计,计划时间,时间 as 完成时间,误期原因,备注  from 记工表 where 员工编号='" & SqlStr(name) & "' and 车间='" & SqlStr(chejian) & "' and 时间 between '" & CType(starttime, String) & "' and '" & CType(endtime, String) & "'"
         End If
-        dt2 = g_Data.GetDataTable(strSql)
-        Return dt2
+        Return g_Data.GetDataTable(strSql)
     End Function
 
     Function getOnduty(ByVal chejian As String) As struRenYuan()

@@ -63,9 +63,7 @@ Public Module ModFormular
     Private Function getBanmianUsing(ByVal banchang As Single, _
                                    ByVal zhouchang As Single, _
                                    ByVal duhou As Single) As Single
-        Dim caigou As Single
-        caigou = banchang * zhouchang * duhou * Bizhong / 1000
-        Return caigou
+        Return banchang * zhouchang * duhou * Bizhong / 1000
     End Function
     ''' <summary>
     ''' 获取端头的镀铬液的用量
@@ -159,8 +157,8 @@ Public Module ModFormular
             Dim dgCXC As Single
             dgCXC = Tools.GetNum(dt.Rows(0)("成活尺寸"))
             theParameter.zhouchang = dgCXC * Pi
-            theParameter.lilun = Tools.GetNum(dgCXC)
-            theParameter.lilunzhijing = Tools.GetNum(dgCXC)
+            theParameter.lilun = dgCXC
+            theParameter.lilunzhijing = dgCXC
             theParameter.dugehoudu = Tools.GetNum(dt.Rows(0)("铬厚度"))
         Else
             theParameter.zhouchang = 0

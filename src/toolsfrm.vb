@@ -525,7 +525,7 @@ Public Class toolsfrm
             ' Remove shifts later columns left, so the index moves on only when a column is kept.
             ' Otherwise the column after a removed one would be skipped.
             Do While i <= dt.Columns.Count - 1
-               If Array.IndexOf(strs, Trim(dt.Columns(i).ColumnName.ToString)) = -1 Then
+               If Array.IndexOf(strs, Trim(dt.Columns(i).ColumnName)) = -1 Then
                   dt.Columns.Remove(dt.Columns(i))
                Else
                   i += 1
