@@ -125,10 +125,6 @@ Public Class ClsLiuCheng
     ''' basic routes.
     ''' </summary>
     Public Sub ResetJijiaGx(ByVal cmd As SqlClient.SqlCommand, ByVal banhao As String, ByVal banleibie As String)
-        '' 函数说明：用于更新机加工序
-        '' 时间: 2010-4-28
-
-        ''(3) 辊流程
         Dim ghclc As String = ""
         Dim ghclca() As String
         Dim jjgxa() As String
