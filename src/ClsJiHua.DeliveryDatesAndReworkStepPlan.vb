@@ -134,7 +134,7 @@ Partial Public Class ClsJiHua
             fhjh = CDate(jgrqi).AddDays(3)
         End If
 
-        dt = g_Data.GetDataTable("select * from 生产_产品资料表 where (dbo.[生产_产品资料表].[State] =0 or dbo.[生产_产品资料表].[State] is null) and  预付日期 between '' and '' order by 预付日期   ")
+        dt = g_Data.GetDataTable("select * from 生产_产品资料表 where (dbo.[生产_产品资料表].[State] =0 or dbo.[生产_产品资料表].[State] is null) and  预付日期 between '" & fhjh.Date & "' and '" & fhjh.Date.AddDays(1) & "' order by 预付日期   ")
 
         Dim tt((dt.Rows.Count - 1)) As Date
         For i As Integer = 0 To dt.Rows.Count - 1

@@ -69,6 +69,8 @@ Partial Public Class ClsJiHua
                                 End If
                             Case "0122"
                                 jgrqi = jh.dljh
+                            Case "017"
+                                jgrqi = jh.bzfbjh
                         End Select
                     Case "013"
                         ' With gdFlag set, both engraving plans are recomputed from now. The loop

@@ -419,13 +419,13 @@ Partial Public Class ClsJiHua
         result(m).xiangmu = "特急套"
         ' The rush rows join through the progress table, so a plate with several progress rows is
         ' counted once per row.
-        strSql = "select count(*) as 套数  from 生产_生产进度表 a inner join 生产_产品资料表 b on a.版号=b.版号  where (a.[State] =0 or a.[State] is null) and  (b.[State] =0 or b.[State] is null) and  (a.特急='1'or a.特急='0') and b.状态='在制'"
+        strSql = "select count(*) as 套数  from 生产_生产进度表 a inner join 生产_产品资料表 b on a.版号=b.版号  where (a.[State] =0 or a.[State] is null) and  (b.[State] =0 or b.[State] is null) and  (a.特急='1'or a.特急='0') and b.状态='在制' and b.分类 = '" & banlei & "'"
         dt = g_Data.GetDataTable(strSql)
         If dt.Rows.Count > 0 Then result(m).hjzs = dt.Rows(0).Item("套数")
 
         m = m + 1
         result(m).xiangmu = "特急"
-        strSql = "select sum(b.版长*b.周长*b.支数/5500) as 折合支数5500,sum(支数) as 支数,版类  from 生产_生产进度表 a inner join 生产_产品资料表 b on a.版号=b.版号  where (a.[State] =0 or a.[State] is null) and  (b.[State] =0 or b.[State] is null) and  (a.特急='1' or a.特急='0')  and b.状态='在制'"
+        strSql = "select sum(b.版长*b.周长*b.支数/5500) as 折合支数5500,sum(支数) as 支数,版类  from 生产_生产进度表 a inner join 生产_产品资料表 b on a.版号=b.版号  where (a.[State] =0 or a.[State] is null) and  (b.[State] =0 or b.[State] is null) and  (a.特急='1' or a.特急='0')  and b.状态='在制' and b.分类 = '" & banlei & "'"
         strSql = strSql & " group by 版类 "
         dt = g_Data.GetDataTable(strSql)
         For i = 0 To dt.Rows.Count - 1

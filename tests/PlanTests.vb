@@ -32,6 +32,9 @@ Public Class PlanTests
         Rule("PZ" & u, 48, 24)
         ' Received 14:20: the 13:00 slot is nearest; new plates take 48 h, revisions 24 h, then 2 h earlier.
         Assert.Equal(#3/3/2024 11:00:00 AM#, TBan2_0.GetYFRQ("0", "PZ" & u, "B_A", "0", "2024-03-01 14:20", slots))
+        ' Shipping three days on, a minute earlier when another plate is due at that time.
+        Exec("insert into 生产_产品资料表(版号,预付日期,State) values('FH" & u & "','2031-05-04 08:00',0)")
+        Assert.Equal(#5/4/2031 7:59:00 AM#, New ClsJiHua().getFhjh("送货", "2031-05-01 08:00", Nothing))
         Assert.Equal(#3/2/2024 11:00:00 AM#, TBan2_0.GetYFRQ("1", "PZ" & u, "B_A", "0", "2024-03-01 14:20", slots))
         ' A kind without a rule takes 72 h; any lb other than "0" is receipt plus three days.
         Assert.Equal(#3/4/2024 11:00:00 AM#, TBan2_0.GetYFRQ("0", "NO" & u, "B_A", "0", "2024-03-01 14:20", slots))
@@ -110,15 +113,19 @@ Public Class PlanTests
     Public Sub J22_ReplanResumesAfterTheFinishedWorkshopAndKeepsLaterBasePlans()
         TestDb.Init()
         Departments()
-        Dim p As New ClsJiHua, jh As New ClsBan.struBanJh, jhBase As New ClsBan.struBanJh, all As New ClsBan.struBanJh
+        Dim p As New ClsJiHua, jh As New ClsBan.struBanJh, jhBase As New ClsBan.struBanJh, all As New ClsBan.struBanJh, packed As New ClsBan.struBanJh
         jh.jjjh = "2024-03-01 20:00"
+        packed.bzfbjh = "2024-03-04 09:00"
         jhBase.dtjh = "2024-03-02 10:00"
         InTx(g_Data, Sub(cmd)
                          ' Machining done: copper from 20:00 (+2 h) but not before its base plan, engraving +3 h, chrome +1 h.
                          p.getJhfg(cmd, "X", "011,0121,013,0122", "", "", "", jhBase, jh, "011", False)
                          ' A workshop off the route: the whole route from the server time.
                          p.getJhfg(cmd, "X", "011,0121,013,0122", "", "", "", New ClsBan.struBanJh, all, "", False)
+                         ' Packing (017) done: the next stage follows its plan.
+                         p.getJhfg(cmd, "X", "017,0122", "", "", "", New ClsBan.struBanJh, packed, "017", False)
                      End Sub)
+        Assert.Equal(#3/4/2024 10:00:00 AM#, CDate(packed.dljh))
         Assert.Equal("2024-03-01 20:00", jh.jjjh)
         Assert.Equal(#3/2/2024 10:00:00 AM#, CDate(jh.dtjh))
         Assert.Equal(#3/2/2024 1:00:00 PM#, CDate(jh.ddjh))
@@ -269,6 +276,10 @@ Public Class PlanTests
         Assert.Equal(6.0, cb.getStruscTj(board, "合计").zhzs)
         Assert.Equal(0.0, cb.getStruscTj(board, "凹样辊").zhzs)
         Assert.Equal("结束", board(Array.FindIndex(board, Function(x) x.xiangmu = "特急") + 1).xiangmu)
+        ' Rush rows count only the category's plates.
+        Exec("update 生产_生产进度表 set 特急='1' where 版号='" & BoardPlate("FR" & Uid(), "0", "BL", 1, due, "009", "011", "", 1) & "'")
+        board = New ClsJiHua().tjQueryChejian(fl)
+        Assert.Equal({0.0, 0.0}, {cb.getStruscTj(board, "特急套").hjzs, cb.getStruscTj(board, "特急").dazs})
 
         ' The rework board (class 2) by second position, workshop and place.
         Dim fw As String = "FW" & Uid()
