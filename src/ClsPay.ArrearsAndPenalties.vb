@@ -159,9 +159,7 @@ Partial Public Class ClsPay
         iniBaoFeiSQL = "SELECT 业务员, SUM(总价) AS 本月版费 FROM 财务表 WHERE (输入日期 > '" & stime & "' AND 输入日期 <= '" & etime & "')" & _
                         " GROUP BY 业务员 HAVING (SUM(总价) <> 0) AND (SUM(总价) IS NOT NULL) AND 业务员 = '" & Replace(ywy, "'", "''") & "' ORDER BY 业务员"
 
-        ' This payment window ends at midnight at the start of etime's day, not at etime
-        ' itself. Payments later on that day are left out, unlike fees and discounts.
-        iniHuiKuanSQL = "SELECT 业务员, SUM(回款金额) AS 回款金额 FROM 回款表 WHERE (回款日期 > '" & stime & "' AND 回款日期 <= '" & etime.Date & "')" & _
+        iniHuiKuanSQL = "SELECT 业务员, SUM(回款金额) AS 回款金额 FROM 回款表 WHERE (回款日期 > '" & stime & "' AND 回款日期 <= '" & etime & "')" & _
                         " AND 回款金额<>0 AND (回款金额 IS NOT NULL) AND (回款金额 <> 0) AND 业务员 = '" & Replace(ywy, "'", "''") & "' GROUP BY 业务员 ORDER BY 业务员"
 
         iniYouHuiSQL = "SELECT 业务员, SUM(优惠金额) as 优惠金额 FROM 优惠表 WHERE (dbo.[优惠表].[State] =0 or dbo.[优惠表].[State] is null) and  (优惠日期 > '" & stime & "' AND 优惠日期 <= '" & etime & "')" & _

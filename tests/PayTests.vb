@@ -263,8 +263,8 @@ Public Class PayTests
         Assert.Equal("1000|10100|50|-9150", CDec(rowLi("本月版费")).ToString("0") & "|" & rowLi("回款金额") & "|" & rowLi("优惠金额") & "|" & rowLi("欠款"))
         Assert.Equal("-200", CStr(all.Select("业务员='" & wang & "'").Single()("欠款")))
         Assert.Empty(all.Select("业务员='赵" & u & "'"))
-        ' for one salesperson collections end at midnight of the last day
-        Assert.Equal("10000", CStr(pay.Searchywy(li, s, e).Rows(0)("回款金额")))
+        ' for one salesperson too, collections run to the end time
+        Assert.Equal("10100", CStr(pay.Searchywy(li, s, e).Rows(0)("回款金额")))
 
         Dim merged As DataTable = ClsPay.mergeTbl(New ArrayList From {li, wang}, pay.getBanFee(New ArrayList From {li}, s, e), pay.getYouHui(New ArrayList From {li}, s, e),
                                                   pay.getFunds(New ArrayList From {li}, s, e), pay.getPenalty(New ArrayList From {wang}, s, e))
