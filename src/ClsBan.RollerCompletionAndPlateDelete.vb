@@ -531,6 +531,7 @@ Partial Public Class ClsBan
                     If k < subLc.Length - 1 Then
                         nextSubCj = subLc(k + 1).e
                         nextCj = chejian
+                        nextSx = lc(j).sx
                     Else
                         nextSubCj = ""
                         If lc(j + 1).subgongxu IsNot Nothing Then
@@ -539,6 +540,7 @@ Partial Public Class ClsBan
                             subLc = Nothing
                         End If
                         nextCj = lc(j + 1).e
+                        nextSx = lc(j + 1).sx
                         If Not subLc Is Nothing Then
                             nextSubCj = subLc(0).e
                         End If

@@ -155,6 +155,17 @@ Public Class ProductionFlowTests
         Assert.StartsWith("015-", b.PushBan("015", 2))
         Assert.Equal("016", RollerAt(bh, "1"))
         Assert.True(b.IsAllowComplete(bh))
+
+        ' The last sub-step of 013 (光刻) done: the roller goes to the second 015 of its route.
+        Dim twice As String = NewPlate("013")
+        Exec("update 生产_辊位置表 set 辊位置2='0130' where 版号='" & twice & "' and 序号='1'")
+        InTx(g_Data, Sub(cmd)
+                         Dim lc As New ClsLiuCheng
+                         lc.liucheng_save(cmd, twice, "", "", "015,013,015,016")
+                         lc.liucheng_save(cmd, twice, "", "", "013:0130")
+                         b.CjgunWc(twice, "1", "013", "0130", cmd)
+                     End Sub)
+        Assert.Equal("015|1", One("select 辊位置+'|'+cast(辊位顺序 as varchar) from 生产_辊位置表 where 版号='" & twice & "' and 序号='1'"))
     End Sub
 
     Private Shared Function RollerAtTx(ByVal cmd As SqlCommand, ByVal bh As String) As String
