@@ -105,8 +105,8 @@ Partial Public Class ClsBan
         ' 重制, 配版, 外返 and 退镀 cycles and the capacity fields unset.
         sql = "insert into 生产_版号规则 (产品品种,版辊类别,首字符,版号长度,备注,生成方式,新制周期,改版周期,分摊比例,是否隐藏) values ('" & _
               SqlText(pinzhong) & "','" & SqlText(leibie) & "','" & SqlText(firstChar) & "'," & theLength & ",N'" & _
-              SqlText(theRemark) & "'," & theState & "," & theZhouqix & "," & theZhouqiG & "," & _
-              fentan & "," & yincang & ")"
+              SqlText(theRemark) & "'," & theState & "," & theZhouqix.ToString(CultureInfo.InvariantCulture) & "," & theZhouqiG.ToString(CultureInfo.InvariantCulture) & "," & _
+              fentan.ToString(CultureInfo.InvariantCulture) & "," & yincang & ")"
 
         addRegular = ModCommonVariable.g_Data.ExecuteNonQuery(sql)
     End Function
@@ -116,8 +116,8 @@ Partial Public Class ClsBan
         ' stores NULL.
         sql = "insert into 生产_版号规则 (产品品种,版辊类别,首字符,版号长度,备注,生成方式,新制周期,改版周期,分摊比例,是否隐藏,生产能力,运输时间,计算方式,重制周期,配版周期,外返周期,退镀周期) values ('" & _
               SqlText(pinzhong) & "','" & SqlText(leibie) & "','" & SqlText(firstChar) & "'," & theLength & ",N'" & _
-              SqlText(theRemark) & "'," & theState & "," & theZhouqix & "," & theZhouqiG & "," & _
-              sharePer & "," & state & "," & ShengChanNL & "," & YunShuTime & "," & FangShi & "," & SqlNum(thezhouqiC) & "," & SqlNum(thezhouqiP) & "," & SqlNum(thezhouqiW) & "," & SqlNum(thezhouqiT) & ")"
+              SqlText(theRemark) & "'," & theState & "," & theZhouqix.ToString(CultureInfo.InvariantCulture) & "," & theZhouqiG.ToString(CultureInfo.InvariantCulture) & "," & _
+              sharePer.ToString(CultureInfo.InvariantCulture) & "," & state & "," & ShengChanNL.ToString(CultureInfo.InvariantCulture) & "," & YunShuTime.ToString(CultureInfo.InvariantCulture) & "," & FangShi & "," & SqlNum(thezhouqiC) & "," & SqlNum(thezhouqiP) & "," & SqlNum(thezhouqiW) & "," & SqlNum(thezhouqiT) & ")"
         addRegular = ModCommonVariable.g_Data.ExecuteNonQuery(sql)
     End Function
 
@@ -126,8 +126,8 @@ Partial Public Class ClsBan
         ' The SAP codes and names are stored as plain text next to the rule.
         sql = "insert into 生产_版号规则 (产品品种,版辊类别,首字符,版号长度,备注,生成方式,新制周期,改版周期,分摊比例,是否隐藏,生产能力,运输时间,计算方式,重制周期,配版周期,外返周期,退镀周期,cPCode_SAP,cPName_SAP,cBCode_SAP,cBName_SAP) values ('" & _
               SqlText(pinzhong) & "','" & SqlText(leibie) & "','" & SqlText(firstChar) & "'," & theLength & ",N'" & _
-              SqlText(theRemark) & "'," & theState & "," & theZhouqix & "," & theZhouqiG & "," & _
-              sharePer & "," & state & "," & ShengChanNL & "," & YunShuTime & "," & FangShi & "," & SqlNum(thezhouqiC) & "," & SqlNum(thezhouqiP) & "," & SqlNum(thezhouqiW) & "," & SqlNum(thezhouqiT) & ",'" & SqlText(SAP_PZBH) & "','" & SqlText(SAP_PZMC) & "','" & SqlText(SAP_BLBH) & "','" & SqlText(SAP_BLMC) & "')"
+              SqlText(theRemark) & "'," & theState & "," & theZhouqix.ToString(CultureInfo.InvariantCulture) & "," & theZhouqiG.ToString(CultureInfo.InvariantCulture) & "," & _
+              sharePer.ToString(CultureInfo.InvariantCulture) & "," & state & "," & ShengChanNL.ToString(CultureInfo.InvariantCulture) & "," & YunShuTime.ToString(CultureInfo.InvariantCulture) & "," & FangShi & "," & SqlNum(thezhouqiC) & "," & SqlNum(thezhouqiP) & "," & SqlNum(thezhouqiW) & "," & SqlNum(thezhouqiT) & ",'" & SqlText(SAP_PZBH) & "','" & SqlText(SAP_PZMC) & "','" & SqlText(SAP_BLBH) & "','" & SqlText(SAP_BLMC) & "')"
         addRegular = ModCommonVariable.g_Data.ExecuteNonQuery(sql)
     End Function
 
@@ -139,8 +139,8 @@ Partial Public Class ClsBan
         ' values.
         sql = "update 生产_版号规则 set 产品品种='" & SqlText(pinzhong) & "',版辊类别='" & SqlText(leibie) & "',首字符='" & SqlText(firstChar) & _
               "',版号长度=" & theLength & ",备注=N'" & SqlText(theRemark) & _
-              "',生成方式=" & theState & ",新制周期=" & theZhouqix & _
-              ",改版周期=" & theZhouqiG & ",分摊比例=" & fentan & ",是否隐藏=" & yincang & " where ID=" & theID & ""
+              "',生成方式=" & theState & ",新制周期=" & theZhouqix.ToString(CultureInfo.InvariantCulture) & _
+              ",改版周期=" & theZhouqiG.ToString(CultureInfo.InvariantCulture) & ",分摊比例=" & fentan.ToString(CultureInfo.InvariantCulture) & ",是否隐藏=" & yincang & " where ID=" & theID & ""
 
         updateRegular = ModCommonVariable.g_Data.ExecuteNonQuery(sql)
     End Function
@@ -148,12 +148,12 @@ Partial Public Class ClsBan
         Dim sql As String
         sql = "update 生产_版号规则 set 产品品种='" & SqlText(pinzhong) & "',版辊类别='" & SqlText(leibie) & "',首字符='" & SqlText(firstChar) & _
                "',版号长度=" & theLength & ",备注=N'" & SqlText(theRemark) & _
-               "',生成方式=" & theState & ",新制周期=" & theZhouqix & _
-               ",改版周期=" & theZhouqiG & ",重制周期=" & SqlNum(thezhouqiC) & _
+               "',生成方式=" & theState & ",新制周期=" & theZhouqix.ToString(CultureInfo.InvariantCulture) & _
+               ",改版周期=" & theZhouqiG.ToString(CultureInfo.InvariantCulture) & ",重制周期=" & SqlNum(thezhouqiC) & _
                ",配版周期=" & SqlNum(thezhouqiP) & ",外返周期=" & SqlNum(thezhouqiW) & _
-               ",退镀周期=" & SqlNum(thezhouqiT) & ",分摊比例=" & sharePer & _
+               ",退镀周期=" & SqlNum(thezhouqiT) & ",分摊比例=" & sharePer.ToString(CultureInfo.InvariantCulture) & _
                " ,是否隐藏=" & state & _
-               ",生产能力=" & ShengChanNL & ",运输时间=" & YunShuTime & _
+               ",生产能力=" & ShengChanNL.ToString(CultureInfo.InvariantCulture) & ",运输时间=" & YunShuTime.ToString(CultureInfo.InvariantCulture) & _
                ",计算方式=" & FangShi & "where ID=" & theID & ""
 
         updateRegular = ModCommonVariable.g_Data.ExecuteNonQuery(sql)
@@ -163,12 +163,12 @@ Partial Public Class ClsBan
         Dim sql As String
         sql = "update 生产_版号规则 set 产品品种='" & SqlText(pinzhong) & "',版辊类别='" & SqlText(leibie) & "',首字符='" & SqlText(firstChar) & _
                "',版号长度=" & theLength & ",备注=N'" & SqlText(theRemark) & _
-               "',生成方式=" & theState & ",新制周期=" & theZhouqix & _
-               ",改版周期=" & theZhouqiG & ",重制周期=" & SqlNum(thezhouqiC) & _
+               "',生成方式=" & theState & ",新制周期=" & theZhouqix.ToString(CultureInfo.InvariantCulture) & _
+               ",改版周期=" & theZhouqiG.ToString(CultureInfo.InvariantCulture) & ",重制周期=" & SqlNum(thezhouqiC) & _
                ",配版周期=" & SqlNum(thezhouqiP) & ",外返周期=" & SqlNum(thezhouqiW) & _
-               ",退镀周期=" & SqlNum(thezhouqiT) & ",分摊比例=" & sharePer & _
+               ",退镀周期=" & SqlNum(thezhouqiT) & ",分摊比例=" & sharePer.ToString(CultureInfo.InvariantCulture) & _
                " ,是否隐藏=" & state & _
-               ",生产能力=" & ShengChanNL & ",运输时间=" & YunShuTime & _
+               ",生产能力=" & ShengChanNL.ToString(CultureInfo.InvariantCulture) & ",运输时间=" & YunShuTime.ToString(CultureInfo.InvariantCulture) & _
                ",计算方式=" & FangShi & ",cPCode_SAP='" & SqlText(SAP_PZBH) & "',cPName_SAP='" & SqlText(SAP_PZMC) & "',cBCode_SAP='" & SqlText(SAP_BLBH) & "',cBName_SAP= '" & SqlText(SAP_BLMC) & "' where ID=" & theID & ""
 
         updateRegular = ModCommonVariable.g_Data.ExecuteNonQuery(sql)

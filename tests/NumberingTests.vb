@@ -24,7 +24,14 @@ Public Class NumberingTests
         Assert.Equal("1", ClsBan.getFangShi(p, b, u))
 
         Dim id As Integer = CInt(row("id"))
-        Assert.True(ClsBan.updateRegular(p, b, u, 10, "改", 1, 48, 96, id, 0, 0, 5, 12.5D, 2, "", "30", "", ""))
+        ' A machine whose culture writes a decimal comma still stores 12.5 hours.
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Assert.True(ClsBan.updateRegular(p, b, u, 10, "改", 1, 48, 96, id, 0, 0, 5, 12.5D, 2, "", "30", "", ""))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
         Assert.Equal(48D, ban.GetZhouqu(p, b, "0"))
         Assert.Equal("2", ClsBan.getFangShi(p, b, u))
         Assert.Equal(12.5D, CDec(ClsBan.getYunShu(p, b, u)))
