@@ -141,17 +141,17 @@ Partial Public Class ClsBan
         s += " values ("
         '设置默认值
         If theBan.banhao <> Nothing Then
-            s += "'" + theBan.banhao + "',"
+            s += "'" + Replace(theBan.banhao, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.hetongbh <> Nothing Then
-            s += "'" + theBan.hetongbh + "',"
+            s += "'" + Replace(theBan.hetongbh, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.yuanbanhao <> Nothing Then
-            s += "'" + theBan.yuanbanhao + "',"
+            s += "'" + Replace(theBan.yuanbanhao, "'", "''") + "',"
         Else
             s += "null,"
         End If
@@ -161,12 +161,12 @@ Partial Public Class ClsBan
             s += "null,"
         End If
         If theBan.xh <> Nothing Then
-            s += "'" + theBan.xh + "',"
+            s += "'" + Replace(theBan.xh, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.yanse <> Nothing Then
-            s += "'" + theBan.yanse + "',"
+            s += "'" + Replace(theBan.yanse, "'", "''") + "',"
         Else
             s += "null,"
         End If
@@ -178,142 +178,142 @@ Partial Public Class ClsBan
             dt = g_Data.GetDataTable(cmd, sql)
         End If
         If dt.Rows.Count > 0 Then
-            s += "'" + TELLEVAN.DataBase.Tools.GetTxt(dt.Rows(0).Item("画稿系数")) + "',"
+            s += "'" + Replace(TELLEVAN.DataBase.Tools.GetTxt(dt.Rows(0).Item("画稿系数")), "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.diaokegongyi <> Nothing Then
-            s += "'" + theBan.diaokegongyi + "',"
+            s += "'" + Replace(theBan.diaokegongyi, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.pming <> Nothing Then
-            s += "'" + theBan.pming + "',"
+            s += "'" + Replace(theBan.pming, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.khming <> Nothing Then
             If cmd Is Nothing Then
-                s += "'" & ClsEmployee.getKehuNameByNum(theBan.khming, Nothing) & "',"
+                s += "'" & Replace(ClsEmployee.getKehuNameByNum(theBan.khming, Nothing), "'", "''") & "',"
             Else
-                s += "'" & ClsEmployee.getKehuNameByNum(theBan.khming, cmd) & "',"
+                s += "'" & Replace(ClsEmployee.getKehuNameByNum(theBan.khming, cmd), "'", "''") & "',"
             End If
         Else
             s += "null,"
         End If
         If theBan.banlei <> Nothing Then
             If cmd Is Nothing Then
-                s += "'" & ClsEmployee.getBanGeWenNameByNum(theBan.banlei, "类别名称", Nothing) & "',"
+                s += "'" & Replace(ClsEmployee.getBanGeWenNameByNum(theBan.banlei, "类别名称", Nothing), "'", "''") & "',"
             Else
-                s += "'" & ClsEmployee.getBanGeWenNameByNum(theBan.banlei, "类别名称", cmd) & "',"
+                s += "'" & Replace(ClsEmployee.getBanGeWenNameByNum(theBan.banlei, "类别名称", cmd), "'", "''") & "',"
             End If
         Else
             s += "null,"
         End If
         If theBan.guilei <> Nothing Then
             If cmd Is Nothing Then
-                s += "'" & ClsEmployee.getOtherName(theBan.guilei, "zhibanMode", "cText", Nothing) & "',"
+                s += "'" & Replace(ClsEmployee.getOtherName(theBan.guilei, "zhibanMode", "cText", Nothing), "'", "''") & "',"
             Else
-                s += "'" & ClsEmployee.getOtherName(theBan.guilei, "zhibanMode", "cText", cmd) & "',"
+                s += "'" & Replace(ClsEmployee.getOtherName(theBan.guilei, "zhibanMode", "cText", cmd), "'", "''") & "',"
             End If
         Else
             s += "null,"
         End If
         If theBan.fenlei <> Nothing Then
             If cmd Is Nothing Then
-                s += "'" & ClsEmployee.getYingBanNameByNum(theBan.fenlei, "类别名称", Nothing) & "',"
+                s += "'" & Replace(ClsEmployee.getYingBanNameByNum(theBan.fenlei, "类别名称", Nothing), "'", "''") & "',"
             Else
-                s += "'" & ClsEmployee.getYingBanNameByNum(theBan.fenlei, "类别名称", cmd) & "',"
+                s += "'" & Replace(ClsEmployee.getYingBanNameByNum(theBan.fenlei, "类别名称", cmd), "'", "''") & "',"
             End If
         Else
             s += "null,"
         End If
         If theBan.scb <> Nothing Then
             If cmd Is Nothing Then
-                s += "'" & ClsEmployee.getBumenNameByNum(theBan.scb, "cDeptName", Nothing) & "',"
+                s += "'" & Replace(ClsEmployee.getBumenNameByNum(theBan.scb, "cDeptName", Nothing), "'", "''") & "',"
             Else
-                s += "'" & ClsEmployee.getBumenNameByNum(theBan.scb, "cDeptName", cmd) & "',"
+                s += "'" & Replace(ClsEmployee.getBumenNameByNum(theBan.scb, "cDeptName", cmd), "'", "''") & "',"
             End If
         Else
             s += "null,"
         End If
         If theBan.bsc <> Nothing Then
             If cmd Is Nothing Then
-                s += "'" & ClsEmployee.getBumenNameByNum(theBan.bsc, "cDeptName", Nothing) & "',"
+                s += "'" & Replace(ClsEmployee.getBumenNameByNum(theBan.bsc, "cDeptName", Nothing), "'", "''") & "',"
             Else
-                s += "'" & ClsEmployee.getBumenNameByNum(theBan.bsc, "cDeptName", cmd) & "',"
+                s += "'" & Replace(ClsEmployee.getBumenNameByNum(theBan.bsc, "cDeptName", cmd), "'", "''") & "',"
             End If
         Else
             s += "null,"
         End If
         If theBan.zhuangtai <> Nothing Then
-            s += "'" + theBan.zhuangtai + "',"
+            s += "'" + Replace(theBan.zhuangtai, "'", "''") + "',"
         Else
             s += "null,"
         End If
         s += "'" & toolsfrm.GetServerTime & "',"
         If theBan.jgrqi <> Nothing Then
-            s += "'" + theBan.jgrqi + "',"
+            s += "'" + Replace(theBan.jgrqi, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.yfrqi <> Nothing Then
-            s += "'" + theBan.yfrqi + "',"
+            s += "'" + Replace(theBan.yfrqi, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.rukurqi <> Nothing Then
-            s += "'" + theBan.rukurqi + "',"
+            s += "'" + Replace(theBan.rukurqi, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.fbrqi <> Nothing Then
-            s += "'" + theBan.fbrqi + "',"
+            s += "'" + Replace(theBan.fbrqi, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.ywtjrqi <> Nothing Then
-            s += "'" + theBan.ywtjrqi + "',"
+            s += "'" + Replace(theBan.ywtjrqi, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.jiaohuofs <> Nothing Then
             If cmd Is Nothing Then
-                s += "'" & ClsEmployee.getOtherName(theBan.jiaohuofs, "JiaoHuoType", "cText", Nothing) & "',"
+                s += "'" & Replace(ClsEmployee.getOtherName(theBan.jiaohuofs, "JiaoHuoType", "cText", Nothing), "'", "''") & "',"
             Else
-                s += "'" & ClsEmployee.getOtherName(theBan.jiaohuofs, "JiaoHuoType", "cText", cmd) & "',"
+                s += "'" & Replace(ClsEmployee.getOtherName(theBan.jiaohuofs, "JiaoHuoType", "cText", cmd), "'", "''") & "',"
             End If
         Else
             s += "null,"
         End If
         If theBan.yinshualb <> Nothing Then
             If cmd Is Nothing Then
-                s += "'" & ClsEmployee.getOtherName(theBan.yinshualb, "YinShuaType", "cText", Nothing) & "',"
+                s += "'" & Replace(ClsEmployee.getOtherName(theBan.yinshualb, "YinShuaType", "cText", Nothing), "'", "''") & "',"
             Else
-                s += "'" & ClsEmployee.getOtherName(theBan.yinshualb, "YinShuaType", "cText", cmd) & "',"
+                s += "'" & Replace(ClsEmployee.getOtherName(theBan.yinshualb, "YinShuaType", "cText", cmd), "'", "''") & "',"
             End If
         Else
             s += "null,"
         End If
         If theBan.ccxtzs <> Nothing Then
-            s += "'" + theBan.ccxtzs + "',"
+            s += "'" + Replace(theBan.ccxtzs, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.daixing <> Nothing Then
             If cmd Is Nothing Then
-                s += "'" & ClsEmployee.getOtherName(theBan.daixing, "DaiType", "cText", Nothing) & "',"
+                s += "'" & Replace(ClsEmployee.getOtherName(theBan.daixing, "DaiType", "cText", Nothing), "'", "''") & "',"
             Else
-                s += "'" & ClsEmployee.getOtherName(theBan.daixing, "DaiType", "cText", cmd) & "',"
+                s += "'" & Replace(ClsEmployee.getOtherName(theBan.daixing, "DaiType", "cText", cmd), "'", "''") & "',"
             End If
         Else
             s += "null,"
         End If
         If theBan.yinshufs <> Nothing Then
             If cmd Is Nothing Then
-                s += "'" & ClsEmployee.getOtherName(theBan.yinshufs, "YinShuaMode", "cText", Nothing) & "',"
+                s += "'" & Replace(ClsEmployee.getOtherName(theBan.yinshufs, "YinShuaMode", "cText", Nothing), "'", "''") & "',"
             Else
-                s += "'" & ClsEmployee.getOtherName(theBan.yinshufs, "YinShuaMode", "cText", cmd) & "',"
+                s += "'" & Replace(ClsEmployee.getOtherName(theBan.yinshufs, "YinShuaMode", "cText", cmd), "'", "''") & "',"
             End If
         Else
             s += "null,"
@@ -330,20 +330,20 @@ Partial Public Class ClsBan
                        ClsEmployee.getOtherName(strs(0), "ChengYinWu", "cText", cmd) & "/" & _
                        strs(1) & ""
             End If
-            s += "'" & zhengyinwu & "',"
+            s += "'" & Replace(zhengyinwu, "'", "''") & "',"
         Else
             s += "null,"
         End If
         If theBan.youme <> Nothing Then
-            s += "'" + theBan.youme + "',"
+            s += "'" + Replace(theBan.youme, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.shejilx <> Nothing Then
             If cmd Is Nothing Then
-                s += "'" & ClsEmployee.getOtherName(theBan.shejilx, "SheJiType", "cText", Nothing) & "',"
+                s += "'" & Replace(ClsEmployee.getOtherName(theBan.shejilx, "SheJiType", "cText", Nothing), "'", "''") & "',"
             Else
-                s += "'" & ClsEmployee.getOtherName(theBan.shejilx, "SheJiType", "cText", cmd) & "',"
+                s += "'" & Replace(ClsEmployee.getOtherName(theBan.shejilx, "SheJiType", "cText", cmd), "'", "''") & "',"
             End If
         Else
             s += "null,"
@@ -354,27 +354,27 @@ Partial Public Class ClsBan
             Else
                 SheJiren = ClsEmployee.getRenByNum(theBan.shejiren, cmd)
             End If
-            s += "'" & SheJiren & "',"
+            s += "'" & Replace(SheJiren, "'", "''") & "',"
         Else
             s += "null,"
         End If
         If theBan.tiaomabh <> Nothing Then
-            s += "'" + theBan.tiaomabh + "',"
+            s += "'" + Replace(theBan.tiaomabh, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.zhenghao <> Nothing Then
-            s += "'" + theBan.zhenghao + "',"
+            s += "'" + Replace(theBan.zhenghao, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.danyuancc <> Nothing Then
-            s += "'" + theBan.danyuancc + "',"
+            s += "'" + Replace(theBan.danyuancc, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.toumingbian <> Nothing Then
-            s += "'" + theBan.toumingbian + "',"
+            s += "'" + Replace(theBan.toumingbian, "'", "''") + "',"
         Else
             s += "null,"
         End If
@@ -391,12 +391,12 @@ Partial Public Class ClsBan
                        ClsEmployee.getOtherName(strs(0), "Mkx", "cText", cmd) & "/" & _
                        ClsEmployee.getOtherName(strs(1), "MkxWz", "cText", cmd) & ""
             End If
-            s += "'" & Makexian & "',"
+            s += "'" & Replace(Makexian, "'", "''") & "',"
         Else
             s += "null,"
         End If
         If theBan.zhibanziliao <> Nothing Then
-            s += "'" + theBan.zhibanziliao + "',"
+            s += "'" + Replace(theBan.zhibanziliao, "'", "''") + "',"
         Else
             s += "null,"
         End If
@@ -422,30 +422,30 @@ Partial Public Class ClsBan
         End If
         If theBan.bangunly <> Nothing Then
             If cmd Is Nothing Then
-                s += "'" & ClsEmployee.getOtherName(theBan.bangunly, "BanGunSource", "cText", Nothing) & "',"
+                s += "'" & Replace(ClsEmployee.getOtherName(theBan.bangunly, "BanGunSource", "cText", Nothing), "'", "''") & "',"
             Else
-                s += "'" & ClsEmployee.getOtherName(theBan.bangunly, "BanGunSource", "cText", cmd) & "',"
+                s += "'" & Replace(ClsEmployee.getOtherName(theBan.bangunly, "BanGunSource", "cText", cmd), "'", "''") & "',"
             End If
         Else
             s += "null,"
         End If
         If theBan.zidailiaozs <> Nothing Then
-            s += "'" + theBan.zidailiaozs + "',"
+            s += "'" + Replace(theBan.zidailiaozs, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.zidailiaoxh <> Nothing Then
-            s += "'" + theBan.zidailiaoxh + "',"
+            s += "'" + Replace(theBan.zidailiaoxh, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.zidailiaowz <> Nothing Then
-            s += "'" + theBan.zidailiaowz + "',"
+            s += "'" + Replace(theBan.zidailiaowz, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.dutou <> Nothing Then
-            s += "'" + theBan.dutou + "',"
+            s += "'" + Replace(theBan.dutou, "'", "''") + "',"
         Else
             s += "null,"
         End If
@@ -464,66 +464,66 @@ Partial Public Class ClsBan
                        ClsEmployee.getOtherName(strs(1), "JianCao", "cText", cmd) & "/" & _
                        ClsEmployee.getOtherName(strs(2), "JianCao", "cText", cmd) & ""
             End If
-            s += "'" & jiancao & "',"
+            s += "'" & Replace(jiancao, "'", "''") & "',"
         Else
             s += "null,"
         End If
         If theBan.bihouyq <> Nothing Then
-            s += "'" + theBan.bihouyq + "',"
+            s += "'" + Replace(theBan.bihouyq, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.dongpinghengqy <> Nothing Then
-            s += "'" + theBan.dongpinghengqy + "',"
+            s += "'" + Replace(theBan.dongpinghengqy, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.banleibie <> Nothing Then
             If cmd Is Nothing Then
-                s += "'" & ClsEmployee.getOtherName(theBan.banleibie, "BanGunType", "cText", Nothing) & "',"
+                s += "'" & Replace(ClsEmployee.getOtherName(theBan.banleibie, "BanGunType", "cText", Nothing), "'", "''") & "',"
             Else
-                s += "'" & ClsEmployee.getOtherName(theBan.banleibie, "BanGunType", "cText", cmd) & "',"
+                s += "'" & Replace(ClsEmployee.getOtherName(theBan.banleibie, "BanGunType", "cText", cmd), "'", "''") & "',"
             End If
         Else
             s += "null,"
         End If
         If theBan.tuzhihao <> Nothing Then
-            s += "'" + theBan.tuzhihao + "',"
+            s += "'" + Replace(theBan.tuzhihao, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.zuogaoqy <> Nothing Then
-            s += "'" + theBan.zuogaoqy + "',"
+            s += "'" + Replace(theBan.zuogaoqy, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.diaokeyq <> Nothing Then
-            s += "'" + theBan.diaokeyq + "',"
+            s += "'" + Replace(theBan.diaokeyq, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.jijiayq <> Nothing Then
-            s += "'" + theBan.jijiayq + "',"
+            s += "'" + Replace(theBan.jijiayq, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.dutongqy <> Nothing Then
-            s += "'" + theBan.dutongqy + "',"
+            s += "'" + Replace(theBan.dutongqy, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.dugeyq <> Nothing Then
-            s += "'" + theBan.dugeyq + "',"
+            s += "'" + Replace(theBan.dugeyq, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.dayangyq <> Nothing Then
-            s += "'" + theBan.dayangyq + "',"
+            s += "'" + Replace(theBan.dayangyq, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.fabanyq <> Nothing Then
-            s += "'" + theBan.fabanyq + "',"
+            s += "'" + Replace(theBan.fabanyq, "'", "''") + "',"
         Else
             s += "null,"
         End If
@@ -543,26 +543,26 @@ Partial Public Class ClsBan
             s += "null,"
         End If
         If theBan.chuxueyanse <> Nothing Then
-            s += "'" + theBan.chuxueyanse + "',"
+            s += "'" + Replace(theBan.chuxueyanse, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.jiancexian <> Nothing Then
-            s += "'" + theBan.jiancexian + "',"
+            s += "'" + Replace(theBan.jiancexian, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.jiancexianwz <> Nothing Then
             If cmd Is Nothing Then
-                s += "'" & ClsEmployee.getOtherName(theBan.jiancexianwz, "JcxWz", "cText", Nothing) & "',"
+                s += "'" & Replace(ClsEmployee.getOtherName(theBan.jiancexianwz, "JcxWz", "cText", Nothing), "'", "''") & "',"
             Else
-                s += "'" & ClsEmployee.getOtherName(theBan.jiancexianwz, "JcxWz", "cText", cmd) & "',"
+                s += "'" & Replace(ClsEmployee.getOtherName(theBan.jiancexianwz, "JcxWz", "cText", cmd), "'", "''") & "',"
             End If
         Else
             s += "null,"
         End If
         If theBan.makexianjl <> Nothing Then
-            s += "'" + theBan.makexianjl + "',"
+            s += "'" + Replace(theBan.makexianjl, "'", "''") + "',"
         Else
             s += "null,"
         End If
@@ -572,18 +572,18 @@ Partial Public Class ClsBan
             If strs(2) = "1" Then
                 If cmd Is Nothing Then
                     s += "'" & _
-                           "" & strs(0) & "/" & _
-                           "" & strs(1) & "/" & _
-                           ClsEmployee.getOtherName(strs(3), "TuoBai", "cText", Nothing) & "/" & _
-                           "" & strs(4) & "/" & _
-                           "" & strs(5) & "',"
+                           "" & Replace(strs(0), "'", "''") & "/" & _
+                           "" & Replace(strs(1), "'", "''") & "/" & _
+                           Replace(ClsEmployee.getOtherName(strs(3), "TuoBai", "cText", Nothing), "'", "''") & "/" & _
+                           "" & Replace(strs(4), "'", "''") & "/" & _
+                           "" & Replace(strs(5), "'", "''") & "',"
                 Else
                     s += "'" & _
-                           "" & strs(0) & "/" & _
-                           "" & strs(1) & "/" & _
-                           ClsEmployee.getOtherName(strs(3), "TuoBai", "cText", cmd) & "/" & _
-                           "" & strs(4) & "/" & _
-                           "" & strs(5) & "',"
+                           "" & Replace(strs(0), "'", "''") & "/" & _
+                           "" & Replace(strs(1), "'", "''") & "/" & _
+                           Replace(ClsEmployee.getOtherName(strs(3), "TuoBai", "cText", cmd), "'", "''") & "/" & _
+                           "" & Replace(strs(4), "'", "''") & "/" & _
+                           "" & Replace(strs(5), "'", "''") & "',"
                 End If
             Else
                 s += "null,"
@@ -596,19 +596,19 @@ Partial Public Class ClsBan
             ReDim Preserve strs(1)
             If cmd Is Nothing Then
                 s += "'" & _
-                           "" & strs(0) & "/" & _
-                           ClsEmployee.getOtherName(strs(1), "XiuDiao", "cText", Nothing) & "',"
+                           "" & Replace(strs(0), "'", "''") & "/" & _
+                           Replace(ClsEmployee.getOtherName(strs(1), "XiuDiao", "cText", Nothing), "'", "''") & "',"
             Else
                 s += "'" & _
-                           "" & strs(0) & "/" & _
-                           ClsEmployee.getOtherName(strs(1), "XiuDiao", "cText", cmd) & "',"
+                           "" & Replace(strs(0), "'", "''") & "/" & _
+                           Replace(ClsEmployee.getOtherName(strs(1), "XiuDiao", "cText", cmd), "'", "''") & "',"
             End If
 
         Else
             s += "null,"
         End If
         If theBan.wufengsm <> Nothing Then
-            s += "'" + theBan.wufengsm + "',"
+            s += "'" + Replace(theBan.wufengsm, "'", "''") + "',"
         Else
             s += "null,"
         End If
@@ -618,7 +618,7 @@ Partial Public Class ClsBan
             s += "null,"
         End If
         If theBan.yblb <> Nothing Then
-            s += "'" + theBan.yblb + "',"
+            s += "'" + Replace(theBan.yblb, "'", "''") + "',"
         Else
             s += "null,"
         End If
@@ -660,123 +660,123 @@ Partial Public Class ClsBan
             s += "null,"
         End If
         If theBan.djbm <> Nothing Then
-            s += "'" + theBan.djbm + "',"
+            s += "'" + Replace(theBan.djbm, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.fgyy <> Nothing Then
-            s += "'" + theBan.fgyy + "',"
+            s += "'" + Replace(theBan.fgyy, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.tdyy <> Nothing Then
-            s += "'" + theBan.tdyy + "',"
+            s += "'" + Replace(theBan.tdyy, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.paibantu <> Nothing Then
-            s += "'" + theBan.paibantu + "',"
+            s += "'" + Replace(theBan.paibantu, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.lianxiren <> Nothing Then
-            s += "'" + theBan.lianxiren + "',"
+            s += "'" + Replace(theBan.lianxiren, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.dianhua <> Nothing Then
-            s += "'" + theBan.dianhua + "',"
+            s += "'" + Replace(theBan.dianhua, "'", "''") + "',"
         Else
             s += "null,"
         End If
         '业务员为解货人
-        s += "'" & jiehuoren & "',"
+        s += "'" & Replace(jiehuoren, "'", "''") & "',"
         If theBan.shgr <> Nothing Then
             If cmd Is Nothing Then
-                s += "'" & ClsEmployee.getRenByNum(theBan.shgr, Nothing) & "',"
+                s += "'" & Replace(ClsEmployee.getRenByNum(theBan.shgr, Nothing), "'", "''") & "',"
             Else
-                s += "'" & ClsEmployee.getRenByNum(theBan.shgr, cmd) & "',"
+                s += "'" & Replace(ClsEmployee.getRenByNum(theBan.shgr, cmd), "'", "''") & "',"
             End If
         Else
             s += "null,"
         End If
         If theBan.jshr <> Nothing Then
-            s += "'" + theBan.jshr + "',"
+            s += "'" + Replace(theBan.jshr, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.hg <> Nothing Then
-            s += "'" + theBan.hg + "',"
+            s += "'" + Replace(theBan.hg, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.tx <> Nothing Then
-            s += "'" + theBan.tx + "',"
+            s += "'" + Replace(theBan.tx, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.bangongyi.tx <> Nothing Then
-            s += "'" + theBan.bangongyi.tx + "',"
+            s += "'" + Replace(theBan.bangongyi.tx, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.bangongyi.hg <> Nothing Then
-            s += "'" + theBan.bangongyi.hg + "',"
+            s += "'" + Replace(theBan.bangongyi.hg, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.bangongyi.pb <> Nothing Then
-            s += "'" + theBan.bangongyi.pb + "',"
+            s += "'" + Replace(theBan.bangongyi.pb, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.bangongyi.jj <> Nothing Then
-            s += "'" + theBan.bangongyi.jj + "',"
+            s += "'" + Replace(theBan.bangongyi.jj, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.bangongyi.dt <> Nothing Then
-            s += "'" + theBan.bangongyi.dt + "',"
+            s += "'" + Replace(theBan.bangongyi.dt, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.bangongyi.ym <> Nothing Then
-            s += "'" + theBan.bangongyi.ym + "',"
+            s += "'" + Replace(theBan.bangongyi.ym, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.bangongyi.tp <> Nothing Then
-            s += "'" + theBan.bangongyi.tp + "',"
+            s += "'" + Replace(theBan.bangongyi.tp, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.bangongyi.dd <> Nothing Then
-            s += "'" + theBan.bangongyi.dd + "',"
+            s += "'" + Replace(theBan.bangongyi.dd, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.bangongyi.dl <> Nothing Then
-            s += "'" + theBan.bangongyi.dl + "',"
+            s += "'" + Replace(theBan.bangongyi.dl, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.bangongyi.lp <> Nothing Then
-            s += "'" + theBan.bangongyi.lp + "',"
+            s += "'" + Replace(theBan.bangongyi.lp, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.bangongyi.wy <> Nothing Then
-            s += "'" + theBan.bangongyi.wy + "',"
+            s += "'" + Replace(theBan.bangongyi.wy, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.bangongyi.zj <> Nothing Then
-            s += "'" + theBan.bangongyi.zj + "',"
+            s += "'" + Replace(theBan.bangongyi.zj, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.diaokeshendu <> Nothing Then
-            s += "'" + theBan.diaokeshendu + "',"
+            s += "'" + Replace(theBan.diaokeshendu, "'", "''") + "',"
         Else
             s += "null,"
         End If
@@ -786,14 +786,14 @@ Partial Public Class ClsBan
         sql2 = "select cDeptName from sb_Department where cDeptCode = '001'"
 
         company1 = g_Data.GetOneResult(sql2)
-        s += "'" & company1 & "',"
+        s += "'" & Replace(company1, "'", "''") & "',"
         If theBan.llcc <> Nothing Then
-            s += "'" + theBan.llcc + "',"
+            s += "'" + Replace(theBan.llcc, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.chcc <> Nothing Then
-            s += "'" + theBan.chcc + "',"
+            s += "'" + Replace(theBan.chcc, "'", "''") + "',"
         Else
             s += "null,"
         End If
@@ -803,17 +803,17 @@ Partial Public Class ClsBan
             s += "null,"
         End If
         If theBan.libian <> Nothing Then
-            s += "'" + theBan.libian + "',"
+            s += "'" + Replace(theBan.libian, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.shidiaokuaiwz <> Nothing Then
-            s += "'" + theBan.shidiaokuaiwz + "',"
+            s += "'" + Replace(theBan.shidiaokuaiwz, "'", "''") + "',"
         Else
             s += "null,"
         End If
         If theBan.beizhu <> Nothing Then
-            s += "'" + theBan.beizhu + "',"
+            s += "'" + Replace(theBan.beizhu, "'", "''") + "',"
         Else
             s += "null,"
         End If
@@ -826,7 +826,7 @@ Partial Public Class ClsBan
             theBan.zidailiaozs = "0"
         End If
         s += "" & theBan.zhshu - theBan.zidailiaozs & ","
-        s += "'" & theBan.jh.zzbjh & "',"
+        s += "'" & Replace(theBan.jh.zzbjh, "'", "''") & "',"
 
         '解货人不为""时,设置解货状态为“已解货”
         If jiehuoren <> "" Then
