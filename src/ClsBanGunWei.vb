@@ -7,10 +7,10 @@ Public Class ClsBanGunWei
     Public procJh As New ClsJiHua
 
     Function queryGwtotable(ByVal banhao As String, ByVal cj As String) As DataTable
-        strSql = "select * from 生产_辊位置表 where (dbo.[生产_辊位置表].[State] =0 or dbo.[生产_辊位置表].[State] is null) and  版号='" & banhao & "' "
+        strSql = "select * from 生产_辊位置表 where (dbo.[生产_辊位置表].[State] =0 or dbo.[生产_辊位置表].[State] is null) and  版号='" & Replace(banhao, "'", "''") & "' "
 
         If cj <> "" Then
-            strSql = strSql & " and 辊位置='" & cj & "' "
+            strSql = strSql & " and 辊位置='" & Replace(cj, "'", "''") & "' "
         End If
         strSql = strSql & " order by 顺序"
         dt = g_Data.GetDataTable(strSql)
@@ -18,10 +18,10 @@ Public Class ClsBanGunWei
     End Function
 
     Function queryGwtotableZZ(ByVal banhao As String, ByVal cj As String) As DataTable
-        strSql = "select * from 生产_辊位置表 where (dbo.[生产_辊位置表].[State] =0 or dbo.[生产_辊位置表].[State] is null) and isnull(辊下工序,'')='' and  版号='" & banhao & "' "
+        strSql = "select * from 生产_辊位置表 where (dbo.[生产_辊位置表].[State] =0 or dbo.[生产_辊位置表].[State] is null) and isnull(辊下工序,'')='' and  版号='" & Replace(banhao, "'", "''") & "' "
 
         If cj <> "" Then
-            strSql = strSql & " and 辊位置='" & cj & "' "
+            strSql = strSql & " and 辊位置='" & Replace(cj, "'", "''") & "' "
         End If
         strSql = strSql & " order by 顺序"
         dt = g_Data.GetDataTable(strSql)
@@ -30,13 +30,13 @@ Public Class ClsBanGunWei
 
     Function queryGwtotable_getname(ByVal banhao As String, ByVal cj As String) As DataTable
         Dim dbname = ClsCommon.getHistoryDBName(banhao)
-        strSql = "SELECT A.版号, A.序号, A.颜色, ( select  cDeptName from sb_Department where cDeptCode= 辊位置 and cFeeType<>'LB0005') as 辊位置 ,( select cDeptName from sb_Department where cDeptCode= 辊位置2 and cFeeType<>'LB0005') as 辊位置2,  A.顺序, A.辊位顺序,  A.电雕工艺, A.创建时间,  A.镍编号, A.雕刻深度,  A.铜厚度, A.铬厚度,  A.理论尺寸, A.成活尺寸,  A.钢辊尺寸, A.返工标志,  A.报返工序,( select  cDeptName from sb_Department where cDeptCode= 辊下工序 and cFeeType<>'LB0005') as 辊下工序 FROM " & dbname & ".dbo.生产_辊位置表 A where (A.[State] =0 or A.[State] is null) and  版号='" & banhao & "' "
+        strSql = "SELECT A.版号, A.序号, A.颜色, ( select  cDeptName from sb_Department where cDeptCode= 辊位置 and cFeeType<>'LB0005') as 辊位置 ,( select cDeptName from sb_Department where cDeptCode= 辊位置2 and cFeeType<>'LB0005') as 辊位置2,  A.顺序, A.辊位顺序,  A.电雕工艺, A.创建时间,  A.镍编号, A.雕刻深度,  A.铜厚度, A.铬厚度,  A.理论尺寸, A.成活尺寸,  A.钢辊尺寸, A.返工标志,  A.报返工序,( select  cDeptName from sb_Department where cDeptCode= 辊下工序 and cFeeType<>'LB0005') as 辊下工序 FROM " & dbname & ".dbo.生产_辊位置表 A where (A.[State] =0 or A.[State] is null) and  版号='" & Replace(banhao, "'", "''") & "' "
         If (g_CurrentCultureName <> "zh-CN") Then
-            strSql = "SELECT A.版号, A.序号, A.颜色, ( select isnull([" & g_CurrentCultureName & "],cDeptName) from sb_Department where cDeptCode= 辊位置 and cFeeType<>'LB0005') as 辊位置 ,( select isnull([" & g_CurrentCultureName & "],cDeptName) from sb_Department where cDeptCode= 辊位置2 and cFeeType<>'LB0005') as 辊位置2,  A.顺序, A.辊位顺序,  A.电雕工艺, A.创建时间,  A.镍编号, A.雕刻深度,  A.铜厚度, A.铬厚度,  A.理论尺寸, A.成活尺寸,  A.钢辊尺寸, A.返工标志,  A.报返工序,( select isnull([" & g_CurrentCultureName & "],cDeptName) from sb_Department where cDeptCode= 辊下工序 and cFeeType<>'LB0005') as 辊下工序 FROM dbo.sb_Department INNER JOIN  " & dbname & ".dbo.生产_辊位置表 A ON dbo.sb_Department.cDeptCode = A.辊位置 where (A.[State] =0 or A.[State] is null) and  版号='" & banhao & "' "
+            strSql = "SELECT A.版号, A.序号, A.颜色, ( select isnull([" & g_CurrentCultureName & "],cDeptName) from sb_Department where cDeptCode= 辊位置 and cFeeType<>'LB0005') as 辊位置 ,( select isnull([" & g_CurrentCultureName & "],cDeptName) from sb_Department where cDeptCode= 辊位置2 and cFeeType<>'LB0005') as 辊位置2,  A.顺序, A.辊位顺序,  A.电雕工艺, A.创建时间,  A.镍编号, A.雕刻深度,  A.铜厚度, A.铬厚度,  A.理论尺寸, A.成活尺寸,  A.钢辊尺寸, A.返工标志,  A.报返工序,( select isnull([" & g_CurrentCultureName & "],cDeptName) from sb_Department where cDeptCode= 辊下工序 and cFeeType<>'LB0005') as 辊下工序 FROM dbo.sb_Department INNER JOIN  " & dbname & ".dbo.生产_辊位置表 A ON dbo.sb_Department.cDeptCode = A.辊位置 where (A.[State] =0 or A.[State] is null) and  版号='" & Replace(banhao, "'", "''") & "' "
         End If
 
         If cj <> "" Then
-            strSql = strSql & " and 辊位置='" & cj & "' "
+            strSql = strSql & " and 辊位置='" & Replace(cj, "'", "''") & "' "
         End If
         strSql = strSql & " order by 顺序"
         dt = g_Data.GetDataTable(strSql)
@@ -45,7 +45,7 @@ Public Class ClsBanGunWei
 
     Sub editGw(ByVal cmd As SqlClient.SqlCommand, ByVal x As ClsBan.GunWei)
         For i As Integer = 0 To x.count - 1
-            strSql = "update 生产_辊位置表 set 辊位置='" & x.gwcolle(i).d & "' where 版号='" & x.banhao & "' and 序号='" & x.gwcolle(i).xh & "' "
+            strSql = "update 生产_辊位置表 set 辊位置='" & Replace(x.gwcolle(i).d, "'", "''") & "' where 版号='" & Replace(x.banhao, "'", "''") & "' and 序号='" & Replace(x.gwcolle(i).xh, "'", "''") & "' "
             g_Data.ExecuteNonQuery(cmd, strSql)
         Next
         updateGunInfo(cmd, x.banhao)
@@ -59,7 +59,7 @@ Public Class ClsBanGunWei
         Tools.SetNumValue("顺序", sx)
         Tools.SetTxtValue("辊位置", gw)
         Tools.SetTxtValue("电雕工艺", ddgy)
-        strSql = Tools.ComposetoStr("update", "生产_辊位置表", "版号='" & banhao & "' and 序号='" & xh & "' ")
+        strSql = Tools.ComposetoStr("update", "生产_辊位置表", "版号='" & Replace(banhao, "'", "''") & "' and 序号='" & Replace(xh, "'", "''") & "' ")
         g_Data.ExecuteNonQuery(cmd, strSql)
 
         updateMainYs(cmd, banhao, xh, newxh, yanse)
@@ -94,8 +94,8 @@ Public Class ClsBanGunWei
             lastyanse = mx.gwcolle(i).yanse
         Next
 
-        g_Data.ExecuteNonQuery(cmd, "update 生产_产品资料表 set 序号='" & sx2 & "' ,颜色='" & yanse2 & "' where 版号='" & banhao & "' ")
-        g_Data.ExecuteNonQuery(cmd, "update 生产_产品资料主表 set 序号='" & sx2 & "' ,颜色='" & yanse2 & "' where 版号='" & banhao & "' ")
+        g_Data.ExecuteNonQuery(cmd, "update 生产_产品资料表 set 序号='" & Replace(sx2, "'", "''") & "' ,颜色='" & Replace(yanse2, "'", "''") & "' where 版号='" & Replace(banhao, "'", "''") & "' ")
+        g_Data.ExecuteNonQuery(cmd, "update 生产_产品资料主表 set 序号='" & Replace(sx2, "'", "''") & "' ,颜色='" & Replace(yanse2, "'", "''") & "' where 版号='" & Replace(banhao, "'", "''") & "' ")
     End Sub
     Private Sub setMainxhYanse(ByVal cmd As SqlClient.SqlCommand, ByVal banhao As String)
 
@@ -126,20 +126,20 @@ Public Class ClsBanGunWei
             lastyanse = mx.gwcolle(i).yanse
         Next
 
-        g_Data.ExecuteNonQuery(cmd, "update 生产_产品资料表 set 序号='" & sx & "' ,颜色='" & yanse2 & "' where 版号='" & banhao & "' ")
-        g_Data.ExecuteNonQuery(cmd, "update 生产_产品资料主表 set 序号='" & sx & "' ,颜色='" & yanse2 & "' where 版号='" & banhao & "' ")
+        g_Data.ExecuteNonQuery(cmd, "update 生产_产品资料表 set 序号='" & Replace(sx, "'", "''") & "' ,颜色='" & Replace(yanse2, "'", "''") & "' where 版号='" & Replace(banhao, "'", "''") & "' ")
+        g_Data.ExecuteNonQuery(cmd, "update 生产_产品资料主表 set 序号='" & Replace(sx, "'", "''") & "' ,颜色='" & Replace(yanse2, "'", "''") & "' where 版号='" & Replace(banhao, "'", "''") & "' ")
     End Sub
 
     Function querygw(ByVal banhao As String, ByVal cj As String, Optional ByVal gx As String = "", Optional ByVal cmd As SqlClient.SqlCommand = Nothing, Optional ByVal zt As String = "0") As ClsBan.GunWei
         Dim mbj As New ClsBan.GunWei
         Dim dbname As String = ClsCommon.getHistoryDBName(banhao)
         Dim dbName2 = ClsCommon.HasDBTable(dbname, "生产_辊位置表")
-        strSql = "select * from " & dbName2 & ".dbo.生产_辊位置表 A where (A.[State] =0 or A.[State] is null) and  版号='" & banhao & "'  "
+        strSql = "select * from " & dbName2 & ".dbo.生产_辊位置表 A where (A.[State] =0 or A.[State] is null) and  版号='" & Replace(banhao, "'", "''") & "'  "
         If (cj <> "") Then
-            strSql = strSql & " and 辊位置='" & cj & "' "
+            strSql = strSql & " and 辊位置='" & Replace(cj, "'", "''") & "' "
         End If
         If (gx <> "") Then
-            strSql = strSql & " and 辊位置2='" & gx & "' "
+            strSql = strSql & " and 辊位置2='" & Replace(gx, "'", "''") & "' "
         End If
         If zt = "1" Then
             strSql = strSql & " and isnull(辊下工序,'')='' "
@@ -185,7 +185,7 @@ Public Class ClsBanGunWei
 
         Dim yanse As String
         Dim diaokeStr As String
-        strSql = "select 序号,颜色,辊流程,雕刻深度 from " & dbname & ".dbo.生产_产品资料主表 A where 版号='" & banhao & "' And (A.[State] =0 or A.[State] is null)"
+        strSql = "select 序号,颜色,辊流程,雕刻深度 from " & dbname & ".dbo.生产_产品资料主表 A where 版号='" & Replace(banhao, "'", "''") & "' And (A.[State] =0 or A.[State] is null)"
         If (Not cmd Is Nothing) Then
             dt = g_Data.GetDataTable(cmd, strSql)
         Else
@@ -210,7 +210,7 @@ Public Class ClsBanGunWei
         Dim diaoke() As String
         Dim liucheng() As String
         Dim lc2() As String
-        strSql = "select 流程 from 生产_流程 where (dbo.[生产_流程].[State] =0 or dbo.[生产_流程].[State] is null) and  版号='" & banhao & "' and 车间='' "
+        strSql = "select 流程 from 生产_流程 where (dbo.[生产_流程].[State] =0 or dbo.[生产_流程].[State] is null) and  版号='" & Replace(banhao, "'", "''") & "' and 车间='' "
         If (Not cmd Is Nothing) Then
             dt = g_Data.GetDataTable(cmd, strSql)
         Else
@@ -249,9 +249,9 @@ Public Class ClsBanGunWei
         Next
 
         If cmd IsNot Nothing Then
-            dt = g_Data.GetDataTable(cmd, "select * from 生产_流程 where (dbo.[生产_流程].[State] =0 or dbo.[生产_流程].[State] is null) and  版号='" & banhao & "' and 车间=''  and 类别='辊流程' order by 序号 ")
+            dt = g_Data.GetDataTable(cmd, "select * from 生产_流程 where (dbo.[生产_流程].[State] =0 or dbo.[生产_流程].[State] is null) and  版号='" & Replace(banhao, "'", "''") & "' and 车间=''  and 类别='辊流程' order by 序号 ")
         Else
-            dt = g_Data.GetDataTable("select * from 生产_流程 where (dbo.[生产_流程].[State] =0 or dbo.[生产_流程].[State] is null) and  版号='" & banhao & "' and 车间=''  and 类别='辊流程' order by 序号 ")
+            dt = g_Data.GetDataTable("select * from 生产_流程 where (dbo.[生产_流程].[State] =0 or dbo.[生产_流程].[State] is null) and  版号='" & Replace(banhao, "'", "''") & "' and 车间=''  and 类别='辊流程' order by 序号 ")
         End If
         Dim zhshu As Integer
         For i = 0 To dt.Rows.Count - 1
@@ -317,10 +317,10 @@ Public Class ClsBanGunWei
         Dim sqlstr As String
         Dim sqlstr2 As String
         If cmd IsNot Nothing Then
-            sqlstr = "select * from 生产_流程 where (dbo.[生产_流程].[State] =0 or dbo.[生产_流程].[State] is null) and  版号='" & banhao & "' and 车间<>'' and 类别='辊流程' order by 序号 "
+            sqlstr = "select * from 生产_流程 where (dbo.[生产_流程].[State] =0 or dbo.[生产_流程].[State] is null) and  版号='" & Replace(banhao, "'", "''") & "' and 车间<>'' and 类别='辊流程' order by 序号 "
             dt = g_Data.GetDataTable(cmd, sqlstr)
         Else
-            sqlstr2 = "select * from 生产_流程 where (dbo.[生产_流程].[State] =0 or dbo.[生产_流程].[State] is null) and  版号='" & banhao & "' and 车间<>'' and 类别='辊流程' order by 序号 "
+            sqlstr2 = "select * from 生产_流程 where (dbo.[生产_流程].[State] =0 or dbo.[生产_流程].[State] is null) and  版号='" & Replace(banhao, "'", "''") & "' and 车间<>'' and 类别='辊流程' order by 序号 "
 
             dt = g_Data.GetDataTable(sqlstr2)
         End If
@@ -374,7 +374,7 @@ Public Class ClsBanGunWei
             End If
         Next
 
-        strSql = "select * from " & dbname & ".dbo.生产_下料表 A where 版号='" & banhao & "' And (A.[State] =0 or A.[State] is null) order by id DESC"
+        strSql = "select * from " & dbname & ".dbo.生产_下料表 A where 版号='" & Replace(banhao, "'", "''") & "' And (A.[State] =0 or A.[State] is null) order by id DESC"
         If (Not cmd Is Nothing) Then
             dt = g_Data.GetDataTable(cmd, strSql)
         Else
@@ -408,12 +408,12 @@ Public Class ClsBanGunWei
         Dim lch As String
         Dim sql As String
         Dim dt As DataTable
-        sql = "select * from " & BBNAME & ".dbo.生产_流程 where 类别='辊流程' and 版号='" & banhao & "' and 车间='" & cj & "' and 序号='" & xh & "'"
+        sql = "select * from " & BBNAME & ".dbo.生产_流程 where 类别='辊流程' and 版号='" & Replace(banhao, "'", "''") & "' and 车间='" & Replace(cj, "'", "''") & "' and 序号='" & Replace(xh, "'", "''") & "'"
         dt = g_Data.GetDataTable(sql)
         If dt.Rows.Count > 0 Then
             lch = Trim(dt.Rows(0)("流程"))
         Else
-            sql = "select * from " & BBNAME & ".dbo.生产_流程 where 类别='辊流程' and 版号='" & banhao & "' and 车间='" & cj & "'"
+            sql = "select * from " & BBNAME & ".dbo.生产_流程 where 类别='辊流程' and 版号='" & Replace(banhao, "'", "''") & "' and 车间='" & Replace(cj, "'", "''") & "'"
             dt = g_Data.GetDataTable(sql)
             If dt.Rows.Count > 0 Then
                 lch = Trim(dt.Rows(0)("流程"))
@@ -431,7 +431,7 @@ Public Class ClsBanGunWei
         Dim gworder As String = ""
         Dim gw As String = ""
         Dim gx As String = ""
-        strSql = "select * from 生产_辊位置表 where (dbo.[生产_辊位置表].[State] =0 or dbo.[生产_辊位置表].[State] is null) and  版号='" & banhao & "' order by 顺序"
+        strSql = "select * from 生产_辊位置表 where (dbo.[生产_辊位置表].[State] =0 or dbo.[生产_辊位置表].[State] is null) and  版号='" & Replace(banhao, "'", "''") & "' order by 顺序"
         If (cmd Is Nothing) Then
             dt = g_Data.GetDataTable(strSql)
         Else
@@ -439,7 +439,7 @@ Public Class ClsBanGunWei
         End If
         getGuninfo(dt, "", gw, gx)
 
-        strSql = "select * from 生产_辊位置表 where (dbo.[生产_辊位置表].[State] =0 or dbo.[生产_辊位置表].[State] is null) and  版号='" & banhao & "' and (返工标志<>1 or 返工标志 is null) order by 顺序"
+        strSql = "select * from 生产_辊位置表 where (dbo.[生产_辊位置表].[State] =0 or dbo.[生产_辊位置表].[State] is null) and  版号='" & Replace(banhao, "'", "''") & "' and (返工标志<>1 or 返工标志 is null) order by 顺序"
         If (cmd Is Nothing) Then
             dt = g_Data.GetDataTable(strSql)
         Else
@@ -448,7 +448,7 @@ Public Class ClsBanGunWei
         getGuninfo(dt, gwxx, "", "")
 
 
-        strSql = "select * from 生产_辊位置表 where (dbo.[生产_辊位置表].[State] =0 or dbo.[生产_辊位置表].[State] is null) and  版号='" & banhao & "' and 返工标志=1 order by 顺序"
+        strSql = "select * from 生产_辊位置表 where (dbo.[生产_辊位置表].[State] =0 or dbo.[生产_辊位置表].[State] is null) and  版号='" & Replace(banhao, "'", "''") & "' and 返工标志=1 order by 顺序"
         If (cmd Is Nothing) Then
             dt = g_Data.GetDataTable(strSql)
         Else
@@ -466,7 +466,7 @@ Public Class ClsBanGunWei
         If (gworder <> "") Then
             gwxx = gwxx & " 返工:" & gworder
         End If
-        strSql = "update 生产_生产进度表 set 辊位信息='" & gwxx & "' ,返工序号='" & gunxh & "' where 版号='" & banhao & "'  "
+        strSql = "update 生产_生产进度表 set 辊位信息='" & Replace(gwxx, "'", "''") & "' ,返工序号='" & Replace(gunxh, "'", "''") & "' where 版号='" & Replace(banhao, "'", "''") & "'  "
         If cmd Is Nothing Then
             g_Data.ExecuteNonQuery(strSql)
         Else
@@ -475,10 +475,10 @@ Public Class ClsBanGunWei
 
         If (gw <> "") Then
             If (gx <> "") Then
-                strSql = "update 生产_生产进度表 set 辊位置='" & gw & "',辊位置2='" & gx & "'  where 版号='" & banhao & "' "
+                strSql = "update 生产_生产进度表 set 辊位置='" & Replace(gw, "'", "''") & "',辊位置2='" & Replace(gx, "'", "''") & "'  where 版号='" & Replace(banhao, "'", "''") & "' "
 
             Else
-                strSql = "update 生产_生产进度表 set 辊位置='" & gw & "',辊位置2='' where 版号='" & banhao & "' "
+                strSql = "update 生产_生产进度表 set 辊位置='" & Replace(gw, "'", "''") & "',辊位置2='' where 版号='" & Replace(banhao, "'", "''") & "' "
 
             End If
             If cmd Is Nothing Then
@@ -629,13 +629,13 @@ Public Class ClsBanGunWei
         sqlWhr = " ( "
         For i As Integer = 0 To xhs.Length - 1
             If (i = 0) Then
-                sqlWhr = sqlWhr & " 序号='" & xhs(i) & "' "
+                sqlWhr = sqlWhr & " 序号='" & Replace(xhs(i), "'", "''") & "' "
             Else
-                sqlWhr = sqlWhr & " or 序号='" & xhs(i) & "' "
+                sqlWhr = sqlWhr & " or 序号='" & Replace(xhs(i), "'", "''") & "' "
             End If
         Next
         sqlWhr = sqlWhr & " ) "
-        strSql = "update 生产_辊位置表 set 铜厚度=" & tongHD & ",铬厚度=" & geHD & " ,理论尺寸=" & Tools.GetNum(llcc) & " ,成活尺寸=" & Tools.GetNum(chcc) & " where 版号='" & banhao & "' and  " & sqlWhr & " "
+        strSql = "update 生产_辊位置表 set 铜厚度=" & tongHD & ",铬厚度=" & geHD & " ,理论尺寸=" & Tools.GetNum(llcc) & " ,成活尺寸=" & Tools.GetNum(chcc) & " where 版号='" & Replace(banhao, "'", "''") & "' and  " & sqlWhr & " "
         g_Data.ExecuteNonQuery(cmd, strSql)
     End Sub
     Sub updateThd(ByVal cmd As SqlClient.SqlCommand, ByVal banhao As String, ByVal tongHD As Double, ByVal geHD As Double, ByVal xh As String)
@@ -645,22 +645,22 @@ Public Class ClsBanGunWei
             sqlWhr = " and ( "
             For i As Integer = 0 To xhs.Length - 1
                 If (i = 0) Then
-                    sqlWhr = sqlWhr & " 序号='" & xhs(i) & "' "
+                    sqlWhr = sqlWhr & " 序号='" & Replace(xhs(i), "'", "''") & "' "
                 Else
-                    sqlWhr = sqlWhr & " or 序号='" & xhs(i) & "' "
+                    sqlWhr = sqlWhr & " or 序号='" & Replace(xhs(i), "'", "''") & "' "
                 End If
             Next
             sqlWhr = sqlWhr & " ) "
         End If
 
-        strSql = "update 生产_辊位置表 set 铜厚度=" & tongHD & ",铬厚度=" & geHD & " where 版号='" & banhao & "' " & sqlWhr & " "
+        strSql = "update 生产_辊位置表 set 铜厚度=" & tongHD & ",铬厚度=" & geHD & " where 版号='" & Replace(banhao, "'", "''") & "' " & sqlWhr & " "
         g_Data.ExecuteNonQuery(cmd, strSql)
     End Sub
     Sub updateThd2(ByVal cmd As SqlClient.SqlCommand, ByVal banhao As String, ByVal tongHD As Double, ByVal geHD As Double)
 
-        strSql = "update 设置_铜厚度 set 铜厚度=" & tongHD & ",铬厚度=" & geHD & " where 版号='" & banhao & "' "
+        strSql = "update 设置_铜厚度 set 铜厚度=" & tongHD & ",铬厚度=" & geHD & " where 版号='" & Replace(banhao, "'", "''") & "' "
         If Not g_Data.ExecuteNonQuery(cmd, strSql) Then
-            strSql = "insert into 设置_铜厚度(铜厚度,铬厚度,版号)values('" & tongHD & "','" & geHD & "','" & banhao & "')"
+            strSql = "insert into 设置_铜厚度(铜厚度,铬厚度,版号)values('" & tongHD & "','" & geHD & "','" & Replace(banhao, "'", "''") & "')"
             g_Data.ExecuteNonQuery(cmd, strSql)
         End If
     End Sub
@@ -670,7 +670,7 @@ Public Class ClsBanGunWei
         Dim i As Integer
 
         Dim guinxinxi As String = ""
-        strSql = "select * from 生产_辊位置表 where (dbo.[生产_辊位置表].[State] =0 or dbo.[生产_辊位置表].[State] is null) and  版号='" & banhao & "' and  电雕工艺 in ('2','3','4') "
+        strSql = "select * from 生产_辊位置表 where (dbo.[生产_辊位置表].[State] =0 or dbo.[生产_辊位置表].[State] is null) and  版号='" & Replace(banhao, "'", "''") & "' and  电雕工艺 in ('2','3','4') "
 
         dt = g_Data.GetDataTable(cmd, strSql)
         For i = 0 To dt.Rows.Count - 1
@@ -682,9 +682,9 @@ Public Class ClsBanGunWei
         Next
         i = dt.Rows.Count
         If i <> 0 Then
-            strSql = "update 生产_产品资料主表 set 是否过光雕=1, 激光序号='" & guinxinxi & "',激光支数=" & i & " where 版号='" & banhao & "' "
+            strSql = "update 生产_产品资料主表 set 是否过光雕=1, 激光序号='" & Replace(guinxinxi, "'", "''") & "',激光支数=" & i & " where 版号='" & Replace(banhao, "'", "''") & "' "
             g_Data.ExecuteNonQuery(cmd, strSql)
-            strSql = "update 生产_产品资料表 set 是否过光雕=1, 激光序号='" & guinxinxi & "',激光支数=" & i & " where 版号='" & banhao & "' "
+            strSql = "update 生产_产品资料表 set 是否过光雕=1, 激光序号='" & Replace(guinxinxi, "'", "''") & "',激光支数=" & i & " where 版号='" & Replace(banhao, "'", "''") & "' "
             g_Data.ExecuteNonQuery(cmd, strSql)
         End If
     End Sub
@@ -971,9 +971,9 @@ Public Class ClsBanGunWei
                 xhList = yscol.yanseColle(i).xh
             End If
         Next
-        strSql = "update 生产_产品资料表 set 支数=" & yscol.count + 1 & ",序号='" & xhList & "' ,颜色='" & yanseList & "' where 版号='" & banhao & "' "
+        strSql = "update 生产_产品资料表 set 支数=" & yscol.count + 1 & ",序号='" & Replace(xhList, "'", "''") & "' ,颜色='" & Replace(yanseList, "'", "''") & "' where 版号='" & Replace(banhao, "'", "''") & "' "
         g_Data.ExecuteNonQuery(cmd, strSql)
-        strSql = "update 生产_产品资料主表 set 支数=" & yscol.count + 1 & ",序号='" & xhList & "' ,颜色='" & yanseList & "' where 版号='" & banhao & "' "
+        strSql = "update 生产_产品资料主表 set 支数=" & yscol.count + 1 & ",序号='" & Replace(xhList, "'", "''") & "' ,颜色='" & Replace(yanseList, "'", "''") & "' where 版号='" & Replace(banhao, "'", "''") & "' "
         g_Data.ExecuteNonQuery(cmd, strSql)
         If Not yscol.gwcolle Is Nothing Then
             For i = 0 To yscol.gwcolle.Length - 1
@@ -998,13 +998,13 @@ Public Class ClsBanGunWei
         Dim i As Integer
         yscolle = querygw(banhao, "", "", cmd)
         For i = 0 To yscolle.yanseColle.Length - 1
-            g_Data.ExecuteNonQuery(cmd, "update 生产_辊位置表 set 顺序=" & i & " where 版号='" & banhao & "' and 颜色='" & yscolle.yanseColle(i).a & "' ")
+            g_Data.ExecuteNonQuery(cmd, "update 生产_辊位置表 set 顺序=" & i & " where 版号='" & Replace(banhao, "'", "''") & "' and 颜色='" & Replace(yscolle.yanseColle(i).a, "'", "''") & "' ")
         Next
 
     End Sub
 
     Sub delGw(ByVal banhao As String, Optional ByVal cmd As SqlClient.SqlCommand = Nothing)
-        strSql = "delete from 生产_辊位置表 where 版号='" & banhao & "' "
+        strSql = "delete from 生产_辊位置表 where 版号='" & Replace(banhao, "'", "''") & "' "
         If cmd Is Nothing Then
             g_Data.ExecuteNonQuery(strSql)
         Else
@@ -1046,11 +1046,11 @@ Public Class ClsBanGunWei
             End If
         Next
 
-        strSql = "update 生产_产品资料表 set 支数=" & yscolle.count - 1 & ", 序号='" & sx & "' ,颜色='" & ys & "' where 版号='" & banhao & "' "
+        strSql = "update 生产_产品资料表 set 支数=" & yscolle.count - 1 & ", 序号='" & Replace(sx, "'", "''") & "' ,颜色='" & Replace(ys, "'", "''") & "' where 版号='" & Replace(banhao, "'", "''") & "' "
         g_Data.ExecuteNonQuery(cmd, strSql)
-        strSql = "update 生产_产品资料主表 set 支数=" & yscolle.count - 1 & ", 序号='" & sx & "' ,颜色='" & ys & "' where 版号='" & banhao & "' "
+        strSql = "update 生产_产品资料主表 set 支数=" & yscolle.count - 1 & ", 序号='" & Replace(sx, "'", "''") & "' ,颜色='" & Replace(ys, "'", "''") & "' where 版号='" & Replace(banhao, "'", "''") & "' "
         g_Data.ExecuteNonQuery(cmd, strSql)
-        strSql = "delete from 生产_辊位置表 where 版号='" & banhao & "' and 序号='" & xh & "' "
+        strSql = "delete from 生产_辊位置表 where 版号='" & Replace(banhao, "'", "''") & "' and 序号='" & Replace(xh, "'", "''") & "' "
         g_Data.ExecuteNonQuery(cmd, strSql)
         reSortGunsx(cmd, banhao)
         updateGunInfo(cmd, banhao)
@@ -1097,8 +1097,8 @@ Public Class ClsBanGunWei
             gunyanse = gunyanse & yanseCol.yanseColle(i).a
 
         Next
-        g_Data.ExecuteNonQuery(cmd, "update 生产_产品资料表 set 序号='" & gunxh & "' ,颜色='" & gunyanse & "' where 版号='" & banhao & "' ")
-        g_Data.ExecuteNonQuery(cmd, "update 生产_产品资料主表 set 序号='" & gunxh & "' ,颜色='" & gunyanse & "' where 版号='" & banhao & "' ")
+        g_Data.ExecuteNonQuery(cmd, "update 生产_产品资料表 set 序号='" & Replace(gunxh, "'", "''") & "' ,颜色='" & Replace(gunyanse, "'", "''") & "' where 版号='" & Replace(banhao, "'", "''") & "' ")
+        g_Data.ExecuteNonQuery(cmd, "update 生产_产品资料主表 set 序号='" & Replace(gunxh, "'", "''") & "' ,颜色='" & Replace(gunyanse, "'", "''") & "' where 版号='" & Replace(banhao, "'", "''") & "' ")
         reSortGunsx(cmd, banhao)
     End Sub
     Sub movedownXh(ByVal cmd As SqlClient.SqlCommand, ByVal banhao As String, ByVal xh As String)
@@ -1144,15 +1144,15 @@ Public Class ClsBanGunWei
             gunyanse = gunyanse & yanseCol.yanseColle(i).a
 
         Next
-        g_Data.ExecuteNonQuery(cmd, "update 生产_产品资料表 set 序号='" & gunxh & "' ,颜色='" & gunyanse & "' where 版号='" & banhao & "' ")
-        g_Data.ExecuteNonQuery(cmd, "update 生产_产品资料主表 set 序号='" & gunxh & "' ,颜色='" & gunyanse & "' where 版号='" & banhao & "' ")
+        g_Data.ExecuteNonQuery(cmd, "update 生产_产品资料表 set 序号='" & Replace(gunxh, "'", "''") & "' ,颜色='" & Replace(gunyanse, "'", "''") & "' where 版号='" & Replace(banhao, "'", "''") & "' ")
+        g_Data.ExecuteNonQuery(cmd, "update 生产_产品资料主表 set 序号='" & Replace(gunxh, "'", "''") & "' ,颜色='" & Replace(gunyanse, "'", "''") & "' where 版号='" & Replace(banhao, "'", "''") & "' ")
         reSortGunsx(cmd, banhao)
     End Sub
 
     Function getPlc(ByVal banlei As String, ByVal guilei As String) As String
         Dim dt As DataTable
         Dim lch As String = ""
-        dt = g_Data.GetDataTable("select * from 生产_流程 where (dbo.[生产_流程].[State] =0 or dbo.[生产_流程].[State] is null) and  类别='片流程' and 版号='基本流程,," & banlei & "'")
+        dt = g_Data.GetDataTable("select * from 生产_流程 where (dbo.[生产_流程].[State] =0 or dbo.[生产_流程].[State] is null) and  类别='片流程' and 版号='基本流程,," & Replace(banlei, "'", "''") & "'")
         If dt.Rows.Count > 0 Then
             lch = dt.Rows(0)("流程")
         Else
@@ -1169,11 +1169,11 @@ Public Class ClsBanGunWei
     Function getGlc(ByVal banlei As String, ByVal guilei As String, ByVal cj As String) As String
         Dim dt As DataTable
         Dim lch As String = ""
-        dt = g_Data.GetDataTable("select * from 生产_流程 where (dbo.[生产_流程].[State] =0 or dbo.[生产_流程].[State] is null) and  车间='" & cj & "' and 类别='辊流程' and 版号='基本流程,," & banlei & "'")
+        dt = g_Data.GetDataTable("select * from 生产_流程 where (dbo.[生产_流程].[State] =0 or dbo.[生产_流程].[State] is null) and  车间='" & Replace(cj, "'", "''") & "' and 类别='辊流程' and 版号='基本流程,," & Replace(banlei, "'", "''") & "'")
         If dt.Rows.Count > 0 Then
             lch = dt.Rows(0)("流程")
         Else
-            dt = g_Data.GetDataTable("select * from 生产_流程 where (dbo.[生产_流程].[State] =0 or dbo.[生产_流程].[State] is null) and  车间='" & cj & "' and 类别='辊流程' and 版号='基本流程'")
+            dt = g_Data.GetDataTable("select * from 生产_流程 where (dbo.[生产_流程].[State] =0 or dbo.[生产_流程].[State] is null) and  车间='" & Replace(cj, "'", "''") & "' and 类别='辊流程' and 版号='基本流程'")
             If dt.Rows.Count > 0 Then
                 lch = dt.Rows(0)("流程")
             End If
@@ -1197,18 +1197,18 @@ Public Class ClsBanGunWei
             Tools.SetTxtValue("辊位置", gunwei)
             Tools.SetTxtValue("辊位置2", Tools.GetTxt(subGunwei))
         End If
-        strSql = Tools.ComposetoStr("update", "生产_生产进度表", "版号='" & banhao & "'")
+        strSql = Tools.ComposetoStr("update", "生产_生产进度表", "版号='" & Replace(banhao, "'", "''") & "'")
         g_Data.ExecuteNonQuery(cmd, strSql)
     End Sub
 
     Sub changeGw(ByVal cmd As SqlClient.SqlCommand, ByVal banhao As String, ByVal gunwei As String, ByVal nextgw As String)
         If (nextgw = "013") Then
-            strSql = "update 生产_辊位置表 set 辊位置='013',辊下工序='',辊难干=0 where 版号='" & banhao & "' and 辊位置='" & gunwei & "' and (电雕工艺='4' or 电雕工艺='' or 电雕工艺 is null or 电雕工艺='1')  "
+            strSql = "update 生产_辊位置表 set 辊位置='013',辊下工序='',辊难干=0 where 版号='" & Replace(banhao, "'", "''") & "' and 辊位置='" & Replace(gunwei, "'", "''") & "' and (电雕工艺='4' or 电雕工艺='' or 电雕工艺 is null or 电雕工艺='1')  "
             g_Data.ExecuteNonQuery(cmd, strSql)
-            strSql = "update 生产_辊位置表 set 辊位置='014',辊下工序='',辊难干=0 where 版号='" & banhao & "' and 辊位置='" & gunwei & "' and ( 电雕工艺='2' or 电雕工艺='3' )   "
+            strSql = "update 生产_辊位置表 set 辊位置='014',辊下工序='',辊难干=0 where 版号='" & Replace(banhao, "'", "''") & "' and 辊位置='" & Replace(gunwei, "'", "''") & "' and ( 电雕工艺='2' or 电雕工艺='3' )   "
             g_Data.ExecuteNonQuery(cmd, strSql)
         Else
-            strSql = "update 生产_辊位置表 set 辊位置='" & nextgw & "',辊下工序='',辊难干=0 where 版号='" & banhao & "' and 辊位置='" & gunwei & "'   "
+            strSql = "update 生产_辊位置表 set 辊位置='" & Replace(nextgw, "'", "''") & "',辊下工序='',辊难干=0 where 版号='" & Replace(banhao, "'", "''") & "' and 辊位置='" & Replace(gunwei, "'", "''") & "'   "
             g_Data.ExecuteNonQuery(cmd, strSql)
         End If
 
@@ -1216,12 +1216,12 @@ Public Class ClsBanGunWei
     End Sub
 
     Sub changeGw(ByVal cmd As SqlClient.SqlCommand, ByVal banhao As String, ByVal xh As String, ByVal gunwei As String, ByVal gongxu As String)
-        strSql = "update 生产_辊位置表 set 辊位置='" & gunwei & "' ,辊位置2='" & Tools.GetTxt(gongxu) & "',辊下工序='',辊难干=0,理论下发设备='',实际下发设备='' where 版号='" & banhao & "' and 序号='" & xh & "'   "
+        strSql = "update 生产_辊位置表 set 辊位置='" & Replace(gunwei, "'", "''") & "' ,辊位置2='" & Replace(Tools.GetTxt(gongxu), "'", "''") & "',辊下工序='',辊难干=0,理论下发设备='',实际下发设备='' where 版号='" & Replace(banhao, "'", "''") & "' and 序号='" & Replace(xh, "'", "''") & "'   "
         g_Data.ExecuteNonQuery(cmd, strSql)
         updateGunInfo(cmd, banhao)
     End Sub
     Sub changeGw2(ByVal cmd As SqlClient.SqlCommand, ByVal banhao As String, ByVal xh As String, ByVal gunwei As String, ByVal gongxu As String)
-        strSql = "update 生产_辊位置表 set 辊位置='" & gunwei & "' ,辊位置2='" & Tools.GetTxt(gongxu) & "',辊下工序='',辊难干=0 where 版号='" & banhao & "' and 序号='" & xh & "'   "
+        strSql = "update 生产_辊位置表 set 辊位置='" & Replace(gunwei, "'", "''") & "' ,辊位置2='" & Replace(Tools.GetTxt(gongxu), "'", "''") & "',辊下工序='',辊难干=0 where 版号='" & Replace(banhao, "'", "''") & "' and 序号='" & Replace(xh, "'", "''") & "'   "
         g_Data.ExecuteNonQuery(cmd, strSql)
     End Sub
     Sub changeGw(ByVal cmd As SqlClient.SqlCommand, ByVal con As SqlClient.SqlConnection, ByVal banhao As String, ByVal xh As String, ByVal gunwei As String, ByVal nextgw As String)
@@ -1230,12 +1230,12 @@ Public Class ClsBanGunWei
         Dim xhs() As String = xh.Split(",")
         For i = 0 To xhs.Length - 1
             If nextgw = "013" Then
-                strSql = "update 生产_辊位置表 set 辊位置='013',辊下工序='',辊难干=0 where 版号='" & banhao & "' and 序号='" & xhs(i) & "' and  (电雕工艺='3' or 电雕工艺='' or 电雕工艺 is null)  "
+                strSql = "update 生产_辊位置表 set 辊位置='013',辊下工序='',辊难干=0 where 版号='" & Replace(banhao, "'", "''") & "' and 序号='" & Replace(xhs(i), "'", "''") & "' and  (电雕工艺='3' or 电雕工艺='' or 电雕工艺 is null)  "
                 g_Data.ExecuteNonQuery(cmd, strSql)
-                strSql = "update 生产_辊位置表 set 辊位置='014',辊下工序='',辊难干=0 where 版号='" & banhao & "' and 序号='" & xhs(i) & "' and ( 电雕工艺='2' )   "
+                strSql = "update 生产_辊位置表 set 辊位置='014',辊下工序='',辊难干=0 where 版号='" & Replace(banhao, "'", "''") & "' and 序号='" & Replace(xhs(i), "'", "''") & "' and ( 电雕工艺='2' )   "
                 g_Data.ExecuteNonQuery(cmd, strSql)
             Else
-                strSql = "update 生产_辊位置表 set 辊位置='" & nextgw & "',辊下工序='',辊难干=0 where 版号='" & banhao & "' and 序号='" & xhs(i) & "'   "
+                strSql = "update 生产_辊位置表 set 辊位置='" & Replace(nextgw, "'", "''") & "',辊下工序='',辊难干=0 where 版号='" & Replace(banhao, "'", "''") & "' and 序号='" & Replace(xhs(i), "'", "''") & "'   "
                 g_Data.ExecuteNonQuery(cmd, strSql)
             End If
 
@@ -1276,7 +1276,7 @@ Public Class ClsBanGunWei
             Case Else
                 Exit Sub
         End Select
-        strSql = Tools.ComposetoStr("update", "生产_生产进度表", "版号='" & banhao & "' ")
+        strSql = Tools.ComposetoStr("update", "生产_生产进度表", "版号='" & Replace(banhao, "'", "''") & "' ")
         g_Data.ExecuteNonQuery(cmd, strSql)
         Addrecord(cmd, banhao, b.zhshu, "", chejian, nextcj(), b.sysTime, "")
     End Sub
@@ -1320,12 +1320,12 @@ Public Class ClsBanGunWei
                 Tools.SetTxtValue("" & getDepCNName(cj) & "完成时间", sysTime)
         End Select
         Tools.SetNumValue("片难干", 0)
-        strSql = Tools.ComposetoStr("update", "生产_生产进度表", "版号='" & banhao & "' ")
+        strSql = Tools.ComposetoStr("update", "生产_生产进度表", "版号='" & Replace(banhao, "'", "''") & "' ")
 
         cmd.CommandText = strSql
         cmd.ExecuteNonQuery()
         If (nextcj = "020") Then
-            strSql = "update PRDIFO set IFO50=null,IFO51=null where IFO02='" & banhao & "' "
+            strSql = "update PRDIFO set IFO50=null,IFO51=null where IFO02='" & Replace(banhao, "'", "''") & "' "
             cmd.CommandText = strSql
             cmd.ExecuteNonQuery()
 
@@ -1350,7 +1350,7 @@ Public Class ClsBanGunWei
         Dim i As Integer
         Dim gongx() As ClsBan.gongxu
         Dim gongxu As String
-        strSql = "select 流程 from 生产_流程 where (dbo.[生产_流程].[State] =0 or dbo.[生产_流程].[State] is null) and  版号='" & banhao & "' and 类别='片流程' and 车间='' "
+        strSql = "select 流程 from 生产_流程 where (dbo.[生产_流程].[State] =0 or dbo.[生产_流程].[State] is null) and  版号='" & Replace(banhao, "'", "''") & "' and 类别='片流程' and 车间='' "
         dt = g_Data.GetDataTable(cmd, strSql)
         If dt.Rows.Count > 0 Then
             liucheng = Tools.GetTxt(dt.Rows(0)("流程"))
@@ -1397,7 +1397,7 @@ Public Class ClsBanGunWei
         gongx = num.Split(",")
         depname = ""
         For i = 0 To gongx.Length - 1
-            getnumstr = "select cDeptCode,cDeptName from sb_department where cdeptcode='" & gongx(i) & "'"
+            getnumstr = "select cDeptCode,cDeptName from sb_department where cdeptcode='" & Replace(gongx(i), "'", "''") & "'"
             depdt = g_Data.GetDataTable(getnumstr)
             If depdt.Rows.Count = 0 Then
                 Continue For
@@ -1420,20 +1420,20 @@ Public Class ClsBanGunWei
         Dim dt As DataTable
 
         Dim liucheng As String
-        Dim sql As String = "select 流程 from 生产_流程 where (dbo.[生产_流程].[State] =0 or dbo.[生产_流程].[State] is null) and  版号='" & banhao & "' and 序号='" & xuhao & "'  AND (类别 = '辊流程') and 车间=''"
+        Dim sql As String = "select 流程 from 生产_流程 where (dbo.[生产_流程].[State] =0 or dbo.[生产_流程].[State] is null) and  版号='" & Replace(banhao, "'", "''") & "' and 序号='" & Replace(xuhao, "'", "''") & "'  AND (类别 = '辊流程') and 车间=''"
         dt = g_Data.GetDataTable(sql)
         liucheng = ""
         If dt.Rows.Count > 0 Then
             liucheng = dt.Rows(0)("流程")
         End If
-        sql = "select A.[SubString],B.[cDeptName] from dbo.TELLEVAN_fn_Split('" & liucheng & "',',') A LEFT JOIN sb_Department B ON A.[SubString]=B.cDeptCode"
+        sql = "select A.[SubString],B.[cDeptName] from dbo.TELLEVAN_fn_Split('" & Replace(liucheng, "'", "''") & "',',') A LEFT JOIN sb_Department B ON A.[SubString]=B.cDeptCode"
         Return g_Data.GetDataTable(sql)
     End Function
 
     Shared Function GetGunLiuChengByBanHao(ByVal banhao As String, ByVal xuhao As String, ByVal cejianNum As String) As DataTable
         Dim dt As DataTable
         Dim liucheng As String
-        Dim sql As String = "select 流程 from 生产_流程 where (dbo.[生产_流程].[State] =0 or dbo.[生产_流程].[State] is null) and  版号='" & banhao & "' and 序号='" & xuhao & "'  AND (类别 = '辊流程') and 车间='" & cejianNum & "'"
+        Dim sql As String = "select 流程 from 生产_流程 where (dbo.[生产_流程].[State] =0 or dbo.[生产_流程].[State] is null) and  版号='" & Replace(banhao, "'", "''") & "' and 序号='" & Replace(xuhao, "'", "''") & "'  AND (类别 = '辊流程') and 车间='" & Replace(cejianNum, "'", "''") & "'"
         dt = g_Data.GetDataTable(sql)
         liucheng = ""
         If dt.Rows.Count > 0 Then
@@ -1447,12 +1447,12 @@ Public Class ClsBanGunWei
             Next
 
         End If
-        sql = "select A.[SubString] as cDeptCode,B.[cDeptName] from dbo.TELLEVAN_fn_Split('" & liucheng & "',',') A LEFT JOIN sb_Department B ON A.[SubString]=B.cDeptCode and B.cFeeType<>'LB0005'"
+        sql = "select A.[SubString] as cDeptCode,B.[cDeptName] from dbo.TELLEVAN_fn_Split('" & Replace(liucheng, "'", "''") & "',',') A LEFT JOIN sb_Department B ON A.[SubString]=B.cDeptCode and B.cFeeType<>'LB0005'"
         Return g_Data.GetDataTable(sql)
     End Function
 
     Sub GetLlcc(ByVal banhao As String, ByVal xh As String, ByRef llcc As Double, ByRef chcc As Double)
-        strSql = "select * from 生产_辊位置表 where (dbo.[生产_辊位置表].[State] =0 or dbo.[生产_辊位置表].[State] is null) and  版号='" & banhao & "' and 序号='" & xh & "' "
+        strSql = "select * from 生产_辊位置表 where (dbo.[生产_辊位置表].[State] =0 or dbo.[生产_辊位置表].[State] is null) and  版号='" & Replace(banhao, "'", "''") & "' and 序号='" & Replace(xh, "'", "''") & "' "
         dt = g_Data.GetDataTable(strSql)
         If dt.Rows.Count > 0 Then
             llcc = Tools.GetNum(dt.Rows(0)("理论尺寸"))
