@@ -25,11 +25,11 @@ Public Class ClsStore
         If tf Then
             SqlStr = "select a.料号,a.物品名称,a.材料类型,a.规格,a.型号,isnull(b.实物数量,isnull(a.实物数量,0)) 实物数量,b.PC 批号,b.HW 库位,b.VPC 供应商批号,convert(varchar(20),b.dLastIn,20) 入库时间  " &
                 "from 库存表 a left join WHSKCC b on a.料号=b.料号" &
-                " where a.物品名称 like '%" & theName & "%' and a.料号 like '%" & theNum & "%' and isnull(a.实物数量,0)>0 and isnull(b.实物数量,0)>0 order by a.料号,b.PC ,b.dLastIn"
+                " where a.物品名称 like '%" & Replace(theName, "'", "''") & "%' and a.料号 like '%" & Replace(theNum, "'", "''") & "%' and isnull(a.实物数量,0)>0 and isnull(b.实物数量,0)>0 order by a.料号,b.PC ,b.dLastIn"
         Else
             SqlStr = "select a.料号,a.物品名称,a.材料类型,a.规格,a.型号,isnull(b.实物数量,isnull(a.实物数量,0)) 实物数量,b.PC 批号,b.HW 库位,b.VPC 供应商批号,convert(varchar(20),b.dLastIn,20) 入库时间  " &
                 "from 库存表 a left join WHSKCC b on a.料号=b.料号 " &
-                "where a.物品名称 like '%" & theName & "%' and a.料号 like '%" & theNum & "%' order by a.料号,b.PC ,b.dLastIn"
+                "where a.物品名称 like '%" & Replace(theName, "'", "''") & "%' and a.料号 like '%" & Replace(theNum, "'", "''") & "%' order by a.料号,b.PC ,b.dLastIn"
         End If
 
         Return g_DataStore.GetDataTable(SqlStr)
@@ -39,9 +39,9 @@ Public Class ClsStore
         Dim SqlStr$ = ""
         If tf Then
             SqlStr = "select a.料号,a.物品名称,a.材料类型,a.规格,a.型号,isnull(b.实物数量,isnull(a.实物数量,0)) 实物数量,b.PC 批号,b.HW 库位,b.VPC 供应商批号 from 库存表 a left join WHSKCC b on a.料号=b.料号" &
-                " where a.物品名称 like '%" & theName & "%' and a.料号 like '%" & theNum & "%' and isnull(a.实物数量,0)>0 and isnull(b.实物数量,0)>0"
+                " where a.物品名称 like '%" & Replace(theName, "'", "''") & "%' and a.料号 like '%" & Replace(theNum, "'", "''") & "%' and isnull(a.实物数量,0)>0 and isnull(b.实物数量,0)>0"
         Else
-            SqlStr = "select a.料号,a.物品名称,a.材料类型,a.规格,a.型号,isnull(b.实物数量,isnull(a.实物数量,0)) 实物数量,b.PC 批号,b.HW 库位,b.VPC 供应商批号 from 库存表 a left join WHSKCC b on a.料号=b.料号 where a.物品名称 like '%" & theName & "%' and a.料号 like '%" & theNum & "%'"
+            SqlStr = "select a.料号,a.物品名称,a.材料类型,a.规格,a.型号,isnull(b.实物数量,isnull(a.实物数量,0)) 实物数量,b.PC 批号,b.HW 库位,b.VPC 供应商批号 from 库存表 a left join WHSKCC b on a.料号=b.料号 where a.物品名称 like '%" & Replace(theName, "'", "''") & "%' and a.料号 like '%" & Replace(theNum, "'", "''") & "%'"
         End If
 
         Return g_DataStore.GetDataTable(SqlStr)
@@ -81,19 +81,19 @@ Public Class ClsStore
         Dim strSql$
         If theClsGoods.getInformationByWHSKCC(cmd, theID, HW, PC, VPC) Then
             Dim decSyHW As Decimal = theClsGoods.physicalQuantity - quantity
-            Dim total# = g_DataStore.GetOneResult("select 实物数量 from 库存表 where 料号='" & theID & "'")
+            Dim total# = g_DataStore.GetOneResult("select 实物数量 from 库存表 where 料号='" & Replace(theID, "'", "''") & "'")
 
             If theLx = "" Then theLx = theClsGoods.theType
 
             '删除数量=0的行
-            strSql = " delete WHSKCC where id='" & theClsGoods.WHSKCC_ID & "' and isnull(实物数量,0)=0"
+            strSql = " delete WHSKCC where id='" & Replace(theClsGoods.WHSKCC_ID, "'", "''") & "' and isnull(实物数量,0)=0"
             g_DataStore.ExecuteNonQuery(cmd, strSql)
 
             '更新原货位
             strSql = " IF EXISTS(select 1 from WHSKCC where ID=" & theClsGoods.WHSKCC_ID & ")"
             strSql += " BEGIN update WHSKCC set 实物数量=实物数量-(cast(" & quantity & " as decimal(18,4))) where ID=" & theClsGoods.WHSKCC_ID & " end "
 
-            strSql += "  else begin insert into WHSKCC(料号,实物数量,HW,PC,VPC,dLastIn) values('" & theClsGoods.theID & "',cast(" & decSyHW & " as decimal(18,4)),'" & HW & "','" & PC & "','" & VPC & "',getdate()) end"
+            strSql += "  else begin insert into WHSKCC(料号,实物数量,HW,PC,VPC,dLastIn) values('" & Replace(theClsGoods.theID, "'", "''") & "',cast(" & decSyHW & " as decimal(18,4)),'" & Replace(HW, "'", "''") & "','" & Replace(PC, "'", "''") & "','" & Replace(VPC, "'", "''") & "',getdate()) end"
 
             g_DataStore.ExecuteNonQuery(cmd, strSql)
 
@@ -106,8 +106,8 @@ Public Class ClsStore
             End If
 
             strSql = "INSERT INTO dbStore.dbo.出库表 (料号,材料类型,出库日期,出库数量,单价,金额,车间,领用人,审批人,版辊类别,版辊品种,版号,备注,公司,dModify,HW,PC,VPC) " &
-                "values ('" & theID & "','" & theLx & "','" & outTime & "',cast(" & quantity & " as decimal(18,4))," & theClsGoods.perPrice &
-                ",cast(" & GetNum(dblMoney) & " as decimal(18,2)),'" & department & "','" & theTaker & "','" & theApprover & "','" & banlei & "','" & banzhong & "','" & banhao & "',N'" & remark & "',N'" & theCompany & "',getdate(),'" & HW & "','" & PC & "','" & VPC & "')"
+                "values ('" & Replace(theID, "'", "''") & "','" & Replace(theLx, "'", "''") & "','" & outTime & "',cast(" & quantity & " as decimal(18,4))," & theClsGoods.perPrice &
+                ",cast(" & GetNum(dblMoney) & " as decimal(18,2)),'" & Replace(department, "'", "''") & "','" & Replace(theTaker, "'", "''") & "','" & Replace(theApprover, "'", "''") & "','" & Replace(banlei, "'", "''") & "','" & Replace(banzhong, "'", "''") & "','" & Replace(banhao, "'", "''") & "',N'" & Replace(remark, "'", "''") & "',N'" & Replace(theCompany, "'", "''") & "',getdate(),'" & Replace(HW, "'", "''") & "','" & Replace(PC, "'", "''") & "','" & Replace(VPC, "'", "''") & "')"
             g_DataStore.ExecuteNonQuery(cmd, strSql)
         Else
             Return False
@@ -148,7 +148,7 @@ Public Class ClsStore
             If theLx = "" Then theLx = theClsGoods.theType
 
             '更新库存表，物品总数量：减去领用数量，如果当前库存数量=0，那么所有的总价也是0（扣除尾差）
-            strSql = "update dbStore.dbo.库存表 set 实物数量=实物数量-(cast(" & quantity & " as decimal(18,4))),总额=(case 实物数量-(cast(" & quantity & " as decimal(18,4))) when 0 then 0 else 总额-(cast(" & dblMoney & " as decimal(18,2))) end),使用频率=isnull(使用频率,0)+1,最后使用时间=getdate() where 料号='" & theID & "'"
+            strSql = "update dbStore.dbo.库存表 set 实物数量=实物数量-(cast(" & quantity & " as decimal(18,4))),总额=(case 实物数量-(cast(" & quantity & " as decimal(18,4))) when 0 then 0 else 总额-(cast(" & dblMoney & " as decimal(18,2))) end),使用频率=isnull(使用频率,0)+1,最后使用时间=getdate() where 料号='" & Replace(theID, "'", "''") & "'"
             g_DataStore.ExecuteNonQuery(cmd, strSql)
 
 
@@ -179,7 +179,7 @@ Public Class ClsStore
         Dim theClsGoods As New ClsGoods
         Dim strSql$
         If theClsGoods.getInformation(theID) Then
-            Dim total# = g_DataStore.GetOneResult("select 实物数量 from 库存表 where 料号='" & theID & "'")
+            Dim total# = g_DataStore.GetOneResult("select 实物数量 from 库存表 where 料号='" & Replace(theID, "'", "''") & "'")
             If total# = quantity Then
                 money = theClsGoods.KCmoney
             End If
@@ -187,12 +187,12 @@ Public Class ClsStore
             If theLx = "" Then theLx = theClsGoods.theType
 
             '更新库存表，物品总数量：减去领用数量，如果当前库存数量=0，那么所有的总价也是0（扣除尾差）
-            strSql = "update dbStore.dbo.库存表 set 实物数量=实物数量-(cast(" & quantity & " as decimal(18,4))),账面数量=账面数量-(cast(" & quantity & " as decimal(18,4))),总额=(case 实物数量-(cast(" & quantity & " as decimal(18,4))) when 0 then 0 else 总额-(cast(" & money & " as decimal(18,2))) end),使用频率=isnull(使用频率,0)+1,最后使用时间=getdate() where 料号='" & theID & "'"
+            strSql = "update dbStore.dbo.库存表 set 实物数量=实物数量-(cast(" & quantity & " as decimal(18,4))),账面数量=账面数量-(cast(" & quantity & " as decimal(18,4))),总额=(case 实物数量-(cast(" & quantity & " as decimal(18,4))) when 0 then 0 else 总额-(cast(" & money & " as decimal(18,2))) end),使用频率=isnull(使用频率,0)+1,最后使用时间=getdate() where 料号='" & Replace(theID, "'", "''") & "'"
             g_DataStore.ExecuteNonQuery(cmd, strSql)
 
             strSql = "INSERT INTO dbStore.dbo.出库表 (料号,材料类型,出库日期,出库数量,单价,金额,出库方式,车间,领用人,审批人,备注,公司,dModify) " &
-                "values ('" & theID & "','" & theLx & "','" & outTime & "',cast(" & quantity & " as decimal(18,4))," & theClsGoods.perPrice &
-                ",cast(" & money & " as decimal(18,2)),'调整','" & department & "','" & theTaker & "','" & theApprover & "',N'" & remark & "',N'" & theCompany & "',getdate())"
+                "values ('" & Replace(theID, "'", "''") & "','" & Replace(theLx, "'", "''") & "','" & outTime & "',cast(" & quantity & " as decimal(18,4))," & theClsGoods.perPrice &
+                ",cast(" & money & " as decimal(18,2)),'调整','" & Replace(department, "'", "''") & "','" & Replace(theTaker, "'", "''") & "','" & Replace(theApprover, "'", "''") & "',N'" & Replace(remark, "'", "''") & "',N'" & Replace(theCompany, "'", "''") & "',getdate())"
             g_DataStore.ExecuteNonQuery(cmd, strSql)
 
         Else
@@ -242,12 +242,12 @@ Public Class ClsStore
             If theLx = "" Then theLx = theClsGoods.theType
 
             '更新库存表，物品总数量：减去领用数量，如果当前库存数量=0，那么所有的总价也是0（扣除尾差）
-            strSql = "update dbStore.dbo.库存表 set 实物数量=实物数量-(cast(" & quantity & " as decimal(18,4))),总额=(case 实物数量-(cast(" & quantity & " as decimal(18,4))) when 0 then 0 else 总额-(cast(" & decTotal & " as decimal(18,2))) end) ,使用频率=isnull(使用频率,0)+1,最后使用时间=getdate() where 料号='" & theID & "'"
+            strSql = "update dbStore.dbo.库存表 set 实物数量=实物数量-(cast(" & quantity & " as decimal(18,4))),总额=(case 实物数量-(cast(" & quantity & " as decimal(18,4))) when 0 then 0 else 总额-(cast(" & decTotal & " as decimal(18,2))) end) ,使用频率=isnull(使用频率,0)+1,最后使用时间=getdate() where 料号='" & Replace(theID, "'", "''") & "'"
             g_DataStore.ExecuteNonQuery(cmd, strSql)
 
             strSql = "INSERT INTO dbStore.dbo.出库表 (料号,材料类型,出库日期,出库数量,单价,金额,车间,领用人,审批人,版辊类别,版辊品种,版号,备注,公司,dModify) " &
-                "values ('" & theID & "','" & theLx & "','" & outTime & "',cast(" & quantity & " as decimal(18,4))," & theClsGoods.perPrice &
-                ",cast(" & decTotal & " as decimal(18,2)),'" & department & "','" & theTaker & "','" & theApprover & "','" & banlei & "','" & banzhong & "','" & banhao & "',N'" & remark & "',N'" & theCompany & "',getdate())"
+                "values ('" & Replace(theID, "'", "''") & "','" & Replace(theLx, "'", "''") & "','" & outTime & "',cast(" & quantity & " as decimal(18,4))," & theClsGoods.perPrice &
+                ",cast(" & decTotal & " as decimal(18,2)),'" & Replace(department, "'", "''") & "','" & Replace(theTaker, "'", "''") & "','" & Replace(theApprover, "'", "''") & "','" & Replace(banlei, "'", "''") & "','" & Replace(banzhong, "'", "''") & "','" & Replace(banhao, "'", "''") & "',N'" & Replace(remark, "'", "''") & "',N'" & Replace(theCompany, "'", "''") & "',getdate())"
 
             g_DataStore.ExecuteNonQuery(cmd, strSql)
 
@@ -302,17 +302,17 @@ Public Class ClsStore
         If theClsGoods.getInformationByWHSKCC(cmd, theID, HW, PC, VPC) Then
             decSyQuantity = theClsGoods.physicalQuantity - quantity
             Dim decTotal As Decimal = GetNum(theClsGoods.perPrice) * quantity
-            Dim total# = g_DataStore.GetOneResult(cmd, "select 实物数量 from 库存表 where 料号='" & theID & "'")
+            Dim total# = g_DataStore.GetOneResult(cmd, "select 实物数量 from 库存表 where 料号='" & Replace(theID, "'", "''") & "'")
 
             '删除数量=0的行
-            strSql = " delete WHSKCC where id='" & theClsGoods.WHSKCC_ID & "' and isnull(实物数量,0)=0"
+            strSql = " delete WHSKCC where id='" & Replace(theClsGoods.WHSKCC_ID, "'", "''") & "' and isnull(实物数量,0)=0"
             g_DataStore.ExecuteNonQuery(cmd, strSql)
 
             '更新原货位
             strSql = " IF EXISTS(select 1 from WHSKCC where ID=" & theClsGoods.WHSKCC_ID & ")"
             strSql += " BEGIN update WHSKCC set 实物数量=实物数量-(cast(" & quantity & " as decimal(18,4))) where ID=" & theClsGoods.WHSKCC_ID & " end "
 
-            strSql += "  else begin insert into WHSKCC(料号,实物数量,HW,PC,VPC,dLastIn) values('" & theClsGoods.theID & "',cast(" & decSyQuantity & " as decimal(18,4)),'" & HW & "','" & PC & "','" & VPC & "',getdate()) end"
+            strSql += "  else begin insert into WHSKCC(料号,实物数量,HW,PC,VPC,dLastIn) values('" & Replace(theClsGoods.theID, "'", "''") & "',cast(" & decSyQuantity & " as decimal(18,4)),'" & Replace(HW, "'", "''") & "','" & Replace(PC, "'", "''") & "','" & Replace(VPC, "'", "''") & "',getdate()) end"
             g_DataStore.ExecuteNonQuery(cmd, strSql)
 
             If total# = quantity Then
@@ -324,8 +324,8 @@ Public Class ClsStore
 
             strSql = "INSERT INTO dbStore.dbo.出库表 "
             strSql += "(料号,材料类型,出库日期,出库数量,单价,金额,车间,领用人,提货人,审批人,版辊类别,版辊品种,版号,备注,公司,dModify,HW,PC,VPC)"
-            strSql += "select top 1 '" & theID & "', case when isnull([材料类型],'')='' then  '" & theClsGoods.theType & "' else [材料类型] end ,'" & outTime & "',cast(" & quantity & " as decimal(18,4))," & theClsGoods.perPrice & ",cast(" & decTotal & " as decimal(18,2))" &
-                ",'" & department & "','" & theTaker & "','" & theTaker & "','" & theApprover & "',[版辊类别],[版辊品种],[版号],N'" & remark & "',N'" & theCompany & "',getdate(),'" & HW & "','" & PC & "','" & VPC & "'" &
+            strSql += "select top 1 '" & Replace(theID, "'", "''") & "', case when isnull([材料类型],'')='' then  '" & Replace(theClsGoods.theType, "'", "''") & "' else [材料类型] end ,'" & outTime & "',cast(" & quantity & " as decimal(18,4))," & theClsGoods.perPrice & ",cast(" & decTotal & " as decimal(18,2))" &
+                ",'" & Replace(department, "'", "''") & "','" & Replace(theTaker, "'", "''") & "','" & Replace(theTaker, "'", "''") & "','" & Replace(theApprover, "'", "''") & "',[版辊类别],[版辊品种],[版号],N'" & Replace(remark, "'", "''") & "',N'" & Replace(theCompany, "'", "''") & "',getdate(),'" & Replace(HW, "'", "''") & "','" & Replace(PC, "'", "''") & "','" & Replace(VPC, "'", "''") & "'" &
                 " from [车间出库表] where ID in (" & RecordIDs & ")"
             g_DataStore.ExecuteNonQuery(cmd, strSql)
         Else
@@ -357,7 +357,7 @@ Public Class ClsStore
         Dim strSql$
         If theClsGoods.getInformation(cmd, theID) Then
             '更新库存表，物品总数量：减去领用数量，如果当前库存数量=0，那么所有的总价也是0（扣除尾差）
-            strSql = "update dbStore.dbo.库存表 set 实物数量=实物数量-(cast(" & quantity & " as decimal(18,4))),总额=(case 实物数量-(cast(" & quantity & " as decimal(18,4))) when 0 then 0 else 总额-(cast(" & dblMoney & " as decimal(18,2))) end),使用频率=isnull(使用频率,0)+1,最后使用时间=getdate() where 料号='" & theID & "'"
+            strSql = "update dbStore.dbo.库存表 set 实物数量=实物数量-(cast(" & quantity & " as decimal(18,4))),总额=(case 实物数量-(cast(" & quantity & " as decimal(18,4))) when 0 then 0 else 总额-(cast(" & dblMoney & " as decimal(18,2))) end),使用频率=isnull(使用频率,0)+1,最后使用时间=getdate() where 料号='" & Replace(theID, "'", "''") & "'"
             g_DataStore.ExecuteNonQuery(cmd, strSql)
 
         Else
@@ -384,18 +384,18 @@ Public Class ClsStore
         Dim strSql$
         If theClsGoods.getInformation(cmd, theID) Then
 
-            Dim total# = g_DataStore.GetOneResult(cmd, "select 实物数量 from 库存表 where 料号='" & theID & "'")
+            Dim total# = g_DataStore.GetOneResult(cmd, "select 实物数量 from 库存表 where 料号='" & Replace(theID, "'", "''") & "'")
             If total# = quantity Then
                 money = theClsGoods.KCmoney
             End If
 
-            strSql = "update dbStore.dbo.库存表 set 实物数量=实物数量-(cast(" & quantity & " as decimal(18,4))),账面数量=账面数量-(cast(" & quantity & " as decimal(18,4))),总额=(case 实物数量-(cast(" & quantity & " as decimal(18,4))) when 0 then 0 else 总额-(cast(" & money & " as decimal(18,2))) end),使用频率=isnull(使用频率,0)+1,最后使用时间=getdate() where 料号='" & theID & "'"
+            strSql = "update dbStore.dbo.库存表 set 实物数量=实物数量-(cast(" & quantity & " as decimal(18,4))),账面数量=账面数量-(cast(" & quantity & " as decimal(18,4))),总额=(case 实物数量-(cast(" & quantity & " as decimal(18,4))) when 0 then 0 else 总额-(cast(" & money & " as decimal(18,2))) end),使用频率=isnull(使用频率,0)+1,最后使用时间=getdate() where 料号='" & Replace(theID, "'", "''") & "'"
             g_DataStore.ExecuteNonQuery(cmd, strSql)
 
             strSql = "INSERT INTO dbStore.dbo.出库表 "
             strSql += "(料号,材料类型,出库日期,出库数量,单价,金额,出库方式,车间,领用人,提货人,审批人,备注,公司,dModify)"
-            strSql += " select '" & theID & "',case when isnull([材料类型],'')='' then  '" & theClsGoods.theType & "' else [材料类型] end ,'" & outTime & "',[数量]," & theClsGoods.perPrice &
-                ",cast(" & money & " as decimal(18,2)),'调整','" & department & "','" & theTaker & "','" & theTaker & "','" & theApprover & "',N'" & remark & "',N'" & theCompany & "',getdate()" &
+            strSql += " select '" & Replace(theID, "'", "''") & "',case when isnull([材料类型],'')='' then  '" & Replace(theClsGoods.theType, "'", "''") & "' else [材料类型] end ,'" & outTime & "',[数量]," & theClsGoods.perPrice &
+                ",cast(" & money & " as decimal(18,2)),'调整','" & Replace(department, "'", "''") & "','" & Replace(theTaker, "'", "''") & "','" & Replace(theTaker, "'", "''") & "','" & Replace(theApprover, "'", "''") & "',N'" & Replace(remark, "'", "''") & "',N'" & Replace(theCompany, "'", "''") & "',getdate()" &
                 " from [车间出库表] where ID in (" & RecordIDs & ")"
             g_DataStore.ExecuteNonQuery(cmd, strSql)
         Else
@@ -423,12 +423,12 @@ Public Class ClsStore
         Dim theClsGoods As New ClsGoods
         Dim strSql$
         If theClsGoods.getInformation(theID) Then
-            strSql = "update dbStore.dbo.库存表 set 实物数量=实物数量-(cast(" & quantity & " as decimal(18,4))),总额=(case 实物数量-(cast(" & quantity & " as decimal(18,4))) when 0 then 0 else 总额-(cast(cast(" & quantity & " as decimal(18,4))*cast(平均单价 as decimal(18,4)) as decimal(18,2))) end),使用频率=isnull(使用频率,0)+1,最后使用时间=getdate() where 料号='" & theID & "'"
+            strSql = "update dbStore.dbo.库存表 set 实物数量=实物数量-(cast(" & quantity & " as decimal(18,4))),总额=(case 实物数量-(cast(" & quantity & " as decimal(18,4))) when 0 then 0 else 总额-(cast(cast(" & quantity & " as decimal(18,4))*cast(平均单价 as decimal(18,4)) as decimal(18,2))) end),使用频率=isnull(使用频率,0)+1,最后使用时间=getdate() where 料号='" & Replace(theID, "'", "''") & "'"
             g_DataStore.ExecuteNonQuery(cmd, strSql)
 
             strSql = "INSERT INTO dbStore.dbo.出库表 "
             strSql += "(料号,材料类型,出库日期,出库数量,单价,金额,车间,领用人,提货人,审批人,版辊类别,版辊品种,版号,备注,公司,dModify)"
-            strSql += " select '" & theID & "',case when isnull([材料类型],'')='' then  '" & theClsGoods.theType & "' else [材料类型] end ,'" & outTime & "',[数量]," & theClsGoods.perPrice & "," & GetNum(theClsGoods.perPrice) & "*[数量],'" & department & "','" & theTaker & "','" & theTaker & "','" & theApprover & "',[版辊类别],[版辊品种],[版号],N'" & remark & "',N'" & theCompany & "',getdate()" &
+            strSql += " select '" & Replace(theID, "'", "''") & "',case when isnull([材料类型],'')='' then  '" & Replace(theClsGoods.theType, "'", "''") & "' else [材料类型] end ,'" & outTime & "',[数量]," & theClsGoods.perPrice & "," & GetNum(theClsGoods.perPrice) & "*[数量],'" & Replace(department, "'", "''") & "','" & Replace(theTaker, "'", "''") & "','" & Replace(theTaker, "'", "''") & "','" & Replace(theApprover, "'", "''") & "',[版辊类别],[版辊品种],[版号],N'" & Replace(remark, "'", "''") & "',N'" & Replace(theCompany, "'", "''") & "',getdate()" &
                 " from [车间出库表] where ID in (" & RecordIDs & ")"
             g_DataStore.ExecuteNonQuery(cmd, strSql)
         Else
@@ -470,7 +470,7 @@ Public Class ClsStore
         If theClsGoods.getInformation(theID) Then
             If lxCode = "" Then lxCode = theClsGoods.theTypeCode
 
-            strSql = "insert into 车间出库表 (公司,车间,料号,物品名称,数量,申请日期,领用人,审批人,是否付货,版辊类别,版辊品种,版号,备注,材料类型,HW,PC,VPC) values (N'" & companyname$ & "','" & thedepartment & "','" & theID & "',N'" & theClsGoods.theName & "'," & quantity & ",'" & ClsCommon.GetServerTime & "','" & theTaker & "','" & theApprover & "',0,'" & banlei & "','" & banzhong & "','" & banHao & "',N'" & remark & "','" & lxCode & "','" & HuoWei & "','" & PiHao & "','" & GYSPiHao & "')"
+            strSql = "insert into 车间出库表 (公司,车间,料号,物品名称,数量,申请日期,领用人,审批人,是否付货,版辊类别,版辊品种,版号,备注,材料类型,HW,PC,VPC) values (N'" & Replace(companyname$, "'", "''") & "','" & Replace(thedepartment, "'", "''") & "','" & Replace(theID, "'", "''") & "',N'" & Replace(theClsGoods.theName, "'", "''") & "'," & quantity & ",'" & ClsCommon.GetServerTime & "','" & Replace(theTaker, "'", "''") & "','" & Replace(theApprover, "'", "''") & "',0,'" & Replace(banlei, "'", "''") & "','" & Replace(banzhong, "'", "''") & "','" & Replace(banHao, "'", "''") & "',N'" & Replace(remark, "'", "''") & "','" & Replace(lxCode, "'", "''") & "','" & Replace(HuoWei, "'", "''") & "','" & Replace(PiHao, "'", "''") & "','" & Replace(GYSPiHao, "'", "''") & "')"
             g_DataStore.ExecuteNonQuery(cmd, strSql)
         End If
     End Sub
@@ -478,7 +478,7 @@ Public Class ClsStore
         Dim theClsGoods As New ClsGoods
         Dim strSql$
         If theClsGoods.getInformation(theID) Then
-            strSql = "insert into 车间出库表 (车间,料号,物品名称,数量,申请日期,领用人,审批人,是否付货,备注) values (N'" & theDepartment & "','" & theID & "',N'" & theClsGoods.theName & "'," & quantity & ",'" & ClsCommon.GetServerTime() & "','" & theTaker & "','" & theApprover & "',0,N'" & remark & "')"
+            strSql = "insert into 车间出库表 (车间,料号,物品名称,数量,申请日期,领用人,审批人,是否付货,备注) values (N'" & Replace(theDepartment, "'", "''") & "','" & Replace(theID, "'", "''") & "',N'" & Replace(theClsGoods.theName, "'", "''") & "'," & quantity & ",'" & ClsCommon.GetServerTime() & "','" & Replace(theTaker, "'", "''") & "','" & Replace(theApprover, "'", "''") & "',0,N'" & Replace(remark, "'", "''") & "')"
             g_DataStore.ExecuteNonQuery(cmd, strSql)
         End If
 
@@ -500,9 +500,9 @@ Public Class ClsStore
     Public Function InStore(ByVal cmd As SqlCommand, ByVal theID As String, ByVal quantity As Decimal, ByVal purchaser As String, ByVal keeper As String, ByVal provider As String, ByVal remark As String, ByVal inTime As Date) As Boolean
         Dim theClsGoods As New ClsGoods
         If theClsGoods.getInformation(theID) Then
-            strsql = "update 库存表 set 实物数量=实物数量+(cast(" & quantity & " as decimal(18,4))) where 料号='" & theID & "'"
+            strsql = "update 库存表 set 实物数量=实物数量+(cast(" & quantity & " as decimal(18,4))) where 料号='" & Replace(theID, "'", "''") & "'"
             g_Data.ExecuteNonQuery(cmd, strsql)
-            strsql = "INSERT INTO 库房入库表 (料号, 入库日期, 入库数量, 经手人, 保管,供应商,库房,备注) VALUES ('" & theID & "','" & inTime & "',cast(" & quantity & " as decimal(18,4)),'" & purchaser & "','" & keeper & "','" & provider & "','" & theClsGoods.theHouse & "','" & remark & "')"
+            strsql = "INSERT INTO 库房入库表 (料号, 入库日期, 入库数量, 经手人, 保管,供应商,库房,备注) VALUES ('" & Replace(theID, "'", "''") & "','" & inTime & "',cast(" & quantity & " as decimal(18,4)),'" & Replace(purchaser, "'", "''") & "','" & Replace(keeper, "'", "''") & "','" & Replace(provider, "'", "''") & "','" & Replace(theClsGoods.theHouse, "'", "''") & "','" & Replace(remark, "'", "''") & "')"
             g_Data.ExecuteNonQuery(cmd, strsql)
             Return True
         Else
@@ -556,24 +556,24 @@ Public Class ClsStore
             If theStyle = "2" Then
                 ' 库房入库
                 strsql = "insert into 库房入库表 (料号,入库数量,公司,产地,供应商,申购部门,申购人,入库日期,采购人,入库单号,发票号,金额,单价,加权均价,经手人,保管, 库房,入库方式,备注,当前库存,当前金额,当前均价,入后库存,入后金额)" & _
-                    " values ('" & theID & "',cast(" & theQuantity & " as decimal(18,4)),'" & theCompany & "','" & produceArea & "','" & theProvider & "','" & theProposerD & "','" & theProposerP & "','" & inTime & "','" & theBuyer & "','" & inNum & "','" & theInvoice & "',cast(" & theMoney & " as decimal(18,2))," & perPrice & "," & newPerPrice & ",'" & byPerson & "','" & theKeeper & "', '" & theHouse & "','暂估入库','" & theRemark & "'," & current_syl & "," & current_money & "," & current_newPrice & "," & in_syl & "," & in_money & ")"
+                    " values ('" & Replace(theID, "'", "''") & "',cast(" & theQuantity & " as decimal(18,4)),'" & Replace(theCompany, "'", "''") & "','" & Replace(produceArea, "'", "''") & "','" & Replace(theProvider, "'", "''") & "','" & Replace(theProposerD, "'", "''") & "','" & Replace(theProposerP, "'", "''") & "','" & inTime & "','" & Replace(theBuyer, "'", "''") & "','" & Replace(inNum, "'", "''") & "','" & Replace(theInvoice, "'", "''") & "',cast(" & theMoney & " as decimal(18,2))," & perPrice & "," & newPerPrice & ",'" & Replace(byPerson, "'", "''") & "','" & Replace(theKeeper, "'", "''") & "', '" & Replace(theHouse, "'", "''") & "','暂估入库','" & Replace(theRemark, "'", "''") & "'," & current_syl & "," & current_money & "," & current_newPrice & "," & in_syl & "," & in_money & ")"
                 g_DataStore.ExecuteNonQuery(strsql)
 
                 '更新数量和总金额
-                strsql = "update 库存表 set 实物数量=实物数量+(cast(" & theQuantity & " as decimal(18,4))), 总额=总额+(cast(" & theMoney & " as decimal(18,2))),平均单价=(case 实物数量+(cast(" & theQuantity & " as decimal(18,4))) when 0 then 0 else cast( (总额+(cast(" & theMoney & " as decimal(18,2))))/(实物数量+(cast(" & theQuantity & " as decimal(18,4)))) as decimal(18,4)) end) where 料号='" & theID & "'"
+                strsql = "update 库存表 set 实物数量=实物数量+(cast(" & theQuantity & " as decimal(18,4))), 总额=总额+(cast(" & theMoney & " as decimal(18,2))),平均单价=(case 实物数量+(cast(" & theQuantity & " as decimal(18,4))) when 0 then 0 else cast( (总额+(cast(" & theMoney & " as decimal(18,2))))/(实物数量+(cast(" & theQuantity & " as decimal(18,4)))) as decimal(18,4)) end) where 料号='" & Replace(theID, "'", "''") & "'"
                 g_DataStore.ExecuteNonQuery(strsql)
                 Return True
             ElseIf theStyle = "冲账" Then
                 ' 库房入库
                 strsql = "insert into 库房入库表 (料号,入库数量,公司,产地,供应商,申购部门,申购人,入库日期,采购人,入库单号,发票号,金额,单价,加权均价,经手人,保管, 库房,入库方式,备注,当前库存,当前金额,当前均价,入后库存,入后金额)" & _
-                    " values ('" & theID & "',cast(" & theQuantity & " as decimal(18,4)),'" & theCompany & "','" & produceArea & "','" & theProvider & "','" & theProposerD & "','" & theProposerP & "','" & inTime & "','" & theBuyer & "','" & inNum & "','" & theInvoice & "',cast(" & theMoney & " as decimal(18,2))," & perPrice & "," & newPerPrice & ",'" & byPerson & "','" & theKeeper & "', '" & theHouse & "','冲账','" & theRemark & "'," & current_syl & "," & current_money & "," & current_newPrice & "," & in_syl & "," & in_money & ")"
+                    " values ('" & Replace(theID, "'", "''") & "',cast(" & theQuantity & " as decimal(18,4)),'" & Replace(theCompany, "'", "''") & "','" & Replace(produceArea, "'", "''") & "','" & Replace(theProvider, "'", "''") & "','" & Replace(theProposerD, "'", "''") & "','" & Replace(theProposerP, "'", "''") & "','" & inTime & "','" & Replace(theBuyer, "'", "''") & "','" & Replace(inNum, "'", "''") & "','" & Replace(theInvoice, "'", "''") & "',cast(" & theMoney & " as decimal(18,2))," & perPrice & "," & newPerPrice & ",'" & Replace(byPerson, "'", "''") & "','" & Replace(theKeeper, "'", "''") & "', '" & Replace(theHouse, "'", "''") & "','冲账','" & Replace(theRemark, "'", "''") & "'," & current_syl & "," & current_money & "," & current_newPrice & "," & in_syl & "," & in_money & ")"
                 g_DataStore.ExecuteNonQuery(strsql)
 
                 If recordID <> 0 Then
                     strsql = "update 库房入库表 set 入库方式='已处理' where id=" & recordID & ""
                     g_DataStore.ExecuteNonQuery(strsql)
                     '更新数量和总金额
-                    strsql = "update 库存表 set 实物数量=实物数量+(cast(" & theQuantity & " as decimal(18,4))), 总额=总额+(cast(" & theMoney & " as decimal(18,2))),平均单价=(case 实物数量+(cast(" & theQuantity & " as decimal(18,4))) when 0 then 0 else cast( (总额+(cast(" & theMoney & " as decimal(18,2))))/(实物数量+(cast(" & theQuantity & " as decimal(18,4)))) as decimal(18,4)) end) where 料号='" & theID & "'"
+                    strsql = "update 库存表 set 实物数量=实物数量+(cast(" & theQuantity & " as decimal(18,4))), 总额=总额+(cast(" & theMoney & " as decimal(18,2))),平均单价=(case 实物数量+(cast(" & theQuantity & " as decimal(18,4))) when 0 then 0 else cast( (总额+(cast(" & theMoney & " as decimal(18,2))))/(实物数量+(cast(" & theQuantity & " as decimal(18,4)))) as decimal(18,4)) end) where 料号='" & Replace(theID, "'", "''") & "'"
                     g_DataStore.ExecuteNonQuery(strsql)
                     Return True
                 Else
@@ -583,10 +583,10 @@ Public Class ClsStore
             ElseIf theStyle = "1" Then
                 ' 库房入库
                 strsql = "insert into 库房入库表 (料号,入库数量,公司,产地,供应商,申购部门,申购人,入库日期,采购人,入库单号,发票号,金额,单价,加权均价,经手人,保管, 库房,入库方式,备注,当前库存,当前金额,当前均价,入后库存,入后金额)" & _
-                    " values ('" & theID & "',cast(" & theQuantity & " as decimal(18,4)),'" & theCompany & "','" & produceArea & "','" & theProvider & "','" & theProposerD & "','" & theProposerP & "','" & inTime & "','" & theBuyer & "','" & inNum & "','" & theInvoice & "',cast(" & theMoney & " as decimal(18,2))," & perPrice & "," & newPerPrice & ",'" & byPerson & "','" & theKeeper & "', '" & theHouse & "','正式入库','" & theRemark & "'," & current_syl & "," & current_money & "," & current_newPrice & "," & in_syl & "," & in_money & ")"
+                    " values ('" & Replace(theID, "'", "''") & "',cast(" & theQuantity & " as decimal(18,4)),'" & Replace(theCompany, "'", "''") & "','" & Replace(produceArea, "'", "''") & "','" & Replace(theProvider, "'", "''") & "','" & Replace(theProposerD, "'", "''") & "','" & Replace(theProposerP, "'", "''") & "','" & inTime & "','" & Replace(theBuyer, "'", "''") & "','" & Replace(inNum, "'", "''") & "','" & Replace(theInvoice, "'", "''") & "',cast(" & theMoney & " as decimal(18,2))," & perPrice & "," & newPerPrice & ",'" & Replace(byPerson, "'", "''") & "','" & Replace(theKeeper, "'", "''") & "', '" & Replace(theHouse, "'", "''") & "','正式入库','" & Replace(theRemark, "'", "''") & "'," & current_syl & "," & current_money & "," & current_newPrice & "," & in_syl & "," & in_money & ")"
                 g_DataStore.ExecuteNonQuery(strsql)
                 '更新数量和总金额
-                strsql = "update 库存表 set 实物数量=实物数量+(cast(" & theQuantity & " as decimal(18,4))), 总额=总额+(cast(" & theMoney & " as decimal(18,2))),平均单价=(case 实物数量+(cast(" & theQuantity & " as decimal(18,4))) when 0 then 0 else cast( (总额+(cast(" & theMoney & " as decimal(18,2))))/(实物数量+(cast(" & theQuantity & " as decimal(18,4)))) as decimal(18,4)) end) where 料号='" & theID & "'"
+                strsql = "update 库存表 set 实物数量=实物数量+(cast(" & theQuantity & " as decimal(18,4))), 总额=总额+(cast(" & theMoney & " as decimal(18,2))),平均单价=(case 实物数量+(cast(" & theQuantity & " as decimal(18,4))) when 0 then 0 else cast( (总额+(cast(" & theMoney & " as decimal(18,2))))/(实物数量+(cast(" & theQuantity & " as decimal(18,4)))) as decimal(18,4)) end) where 料号='" & Replace(theID, "'", "''") & "'"
                 g_DataStore.ExecuteNonQuery(strsql)
                 Return True
             End If
@@ -657,19 +657,19 @@ Public Class ClsStore
                     strsql = "select a.公司,(select top 1 " & IIf(g_CurrentCultureName = "zh-CN", "cDeptName", "isnull([" & g_CurrentCultureName & "],cDeptName)") & " from dbZhiBan.dbo.sb_Department where cDeptCode=a.车间)  as 车间,a.料号,b.物品名称,b.当地语言名称,b.规格,b.型号," &
                    "(SELECT " & IIf(g_CurrentCultureName = "zh-CN", "dbZhiBan.dbo.费用名称表.费用名称", "isnull(dbZhiBan.dbo.费用名称表.[" & g_CurrentCultureName & "],dbZhiBan.dbo.费用名称表.费用名称)") & " as 费用名称 FROM dbZhiBan.dbo.费用名称表 WHERE 当前节点编号 = b.材料类型 and 费用类别编号='LB0005') as 材料类型,b.单位,b.库房,a.出库数量,a.金额," &
                    " (select cPerFeature2 from dbZhiBan.dbo.sb_Person where cPerFeature1=a.领用人) as 领用人 from HD_StoreServer.dbstore.dbo.出库表 a left join HD_StoreServer.dbstore.dbo.库存表 b on a.料号=b.料号 " &
-                   " where a.公司=N'" & companyname & "' and a.出库日期 between '" & time1 & "' and '" & time2 & "' order by a.公司,a.车间"
+                   " where a.公司=N'" & Replace(companyname, "'", "''") & "' and a.出库日期 between '" & time1 & "' and '" & time2 & "' order by a.公司,a.车间"
                 End If
             Else
                 If companyname = "" Then
                     strsql = "select a.公司,(select top 1 " & IIf(g_CurrentCultureName = "zh-CN", "cDeptName", "isnull([" & g_CurrentCultureName & "],cDeptName)") & " from dbZhiBan.dbo.sb_Department where cDeptCode=a.车间)  as 车间 ,a.料号,b.物品名称,b.当地语言名称,b.规格,b.型号," &
                   "(SELECT " & IIf(g_CurrentCultureName = "zh-CN", "dbZhiBan.dbo.费用名称表.费用名称", "isnull(dbZhiBan.dbo.费用名称表.[" & g_CurrentCultureName & "],dbZhiBan.dbo.费用名称表.费用名称)") & " as 费用名称 FROM dbZhiBan.dbo.费用名称表 WHERE 当前节点编号 = b.材料类型 and 费用类别编号='LB0005') as 材料类型,b.单位,b.库房,a.出库数量,a.金额," &
                   " (select cPerFeature2 from dbZhiBan.dbo.sb_Person where cPerFeature1=a.领用人) as 领用人 from HD_StoreServer.dbstore.dbo.出库表 a left join HD_StoreServer.dbstore.dbo.库存表 b on a.料号=b.料号 " &
-                  " where a.车间='" & chejian & "' and  a.出库日期 between '" & time1 & "' and '" & time2 & "' order by a.公司,a.车间"
+                  " where a.车间='" & Replace(chejian, "'", "''") & "' and  a.出库日期 between '" & time1 & "' and '" & time2 & "' order by a.公司,a.车间"
                 Else
                     strsql = "select a.公司,(select top 1 " & IIf(g_CurrentCultureName = "zh-CN", "cDeptName", "isnull([" & g_CurrentCultureName & "],cDeptName)") & " from dbZhiBan.dbo.sb_Department where cDeptCode=a.车间)  as 车间,a.料号,b.物品名称,b.当地语言名称,b.规格,b.型号," &
                   "(SELECT " & IIf(g_CurrentCultureName = "zh-CN", "dbZhiBan.dbo.费用名称表.费用名称", "isnull(dbZhiBan.dbo.费用名称表.[" & g_CurrentCultureName & "],dbZhiBan.dbo.费用名称表.费用名称)") & " as 费用名称 FROM dbZhiBan.dbo.费用名称表 WHERE 当前节点编号 = b.材料类型 and 费用类别编号='LB0005') as 材料类型,b.单位,b.库房,a.出库数量,a.金额," &
                   "(select cPerFeature2 from dbZhiBan.dbo.sb_Person where cPerFeature1=a.领用人) as 领用人 from HD_StoreServer.dbstore.dbo.出库表 a left join HD_StoreServer.dbstore.dbo.库存表 b on a.料号=b.料号 " &
-                  " where a.公司=N'" & companyname & "' and a.车间='" & chejian & "' and  a.出库日期 between '" & time1 & "' and '" & time2 & "' order by a.公司,a.车间"
+                  " where a.公司=N'" & Replace(companyname, "'", "''") & "' and a.车间='" & Replace(chejian, "'", "''") & "' and  a.出库日期 between '" & time1 & "' and '" & time2 & "' order by a.公司,a.车间"
                 End If
 
             End If
@@ -685,7 +685,7 @@ Public Class ClsStore
             Else
                 strsql = "select a.公司,b.库房, (SELECT " & IIf(g_CurrentCultureName = "zh-CN", "dbZhiBan.dbo.费用名称表.费用名称", "isnull(dbZhiBan.dbo.费用名称表.[" & g_CurrentCultureName & "],dbZhiBan.dbo.费用名称表.费用名称)") & " as 费用名称 FROM dbZhiBan.dbo.费用名称表 WHERE 当前节点编号 = b.材料类型 and 费用类别编号='LB0005') as 材料类型,sum(a.金额) as 出库总金额" &
                " from HD_StoreServer.dbStore.dbo.出库表 a left join HD_StoreServer.dbStore.dbo.库存表 b on a.料号=b.料号" &
-               " where a.公司=N'" & companyname & "' and a.出库日期 between '" & time1 & "' and '" & time2 & "'" & " group by a.公司,b.库房,b.材料类型 "
+               " where a.公司=N'" & Replace(companyname, "'", "''") & "' and a.出库日期 between '" & time1 & "' and '" & time2 & "'" & " group by a.公司,b.库房,b.材料类型 "
             End If
 
             Return g_DataStore.GetDataTable(strsql)
@@ -701,7 +701,7 @@ Public Class ClsStore
                     strsql = "select a.公司,(select top 1 " & IIf(g_CurrentCultureName = "zh-CN", "cDeptName", "isnull([" & g_CurrentCultureName & "],cDeptName)") & " from dbZhiBan.dbo.sb_Department where cDeptCode=a.车间)  as 车间,a.料号,b.物品名称,b.当地语言名称,b.规格,b.型号," &
                    "(SELECT " & IIf(g_CurrentCultureName = "zh-CN", "dbZhiBan.dbo.费用名称表.费用名称", "isnull(dbZhiBan.dbo.费用名称表.[" & g_CurrentCultureName & "],dbZhiBan.dbo.费用名称表.费用名称)") & " as 费用名称 FROM dbZhiBan.dbo.费用名称表 WHERE 当前节点编号 = b.材料类型 and 费用类别编号='LB0005') as 材料类型,b.单位,b.库房,sum(a.出库数量) as 出库数量,sum(a.金额) as 金额" &
                    " from HD_StoreServer.dbStore.dbo.出库表 a left join HD_StoreServer.dbStore.dbo.库存表 b on a.料号=b.料号 " &
-                   " where a.公司=N'" & companyname & "' and a.出库日期 between '" & time1 & "' and '" & time2 & "'" &
+                   " where a.公司=N'" & Replace(companyname, "'", "''") & "' and a.出库日期 between '" & time1 & "' and '" & time2 & "'" &
                    " group by a.公司,a.车间,a.料号,b.物品名称,b.当地语言名称,b.规格,b.型号,b.材料类型,b.单位,b.库房 order by a.公司,a.车间"
                 End If
             Else
@@ -709,13 +709,13 @@ Public Class ClsStore
                     strsql = "select a.公司,(select top 1 " & IIf(g_CurrentCultureName = "zh-CN", "cDeptName", "isnull([" & g_CurrentCultureName & "],cDeptName)") & " from dbZhiBan.dbo.sb_Department where cDeptCode=a.车间)  as 车间,a.料号,b.物品名称,b.当地语言名称,b.规格,b.型号," &
                      "(SELECT " & IIf(g_CurrentCultureName = "zh-CN", "dbZhiBan.dbo.费用名称表.费用名称", "isnull(dbZhiBan.dbo.费用名称表.[" & g_CurrentCultureName & "],dbZhiBan.dbo.费用名称表.费用名称)") & " as 费用名称 FROM dbZhiBan.dbo.费用名称表 WHERE 当前节点编号 = b.材料类型 and 费用类别编号='LB0005') as 材料类型,b.单位,b.库房,sum(a.出库数量) as 出库数量,sum(a.金额) as 金额" &
                       " from HD_StoreServer.dbStore.dbo.出库表 a left join HD_StoreServer.dbStore.dbo.库存表 b on a.料号=b.料号 " &
-                      " where a.出库日期 between '" & time1 & "' and '" & time2 & "' and a.车间='" & chejian & "'" &
+                      " where a.出库日期 between '" & time1 & "' and '" & time2 & "' and a.车间='" & Replace(chejian, "'", "''") & "'" &
                       " group by a.公司,a.车间,a.料号,b.物品名称,b.当地语言名称,b.规格,b.型号,b.材料类型,b.单位,b.库房 order by a.公司,a.车间"
                 Else
                     strsql = "select a.公司,(select top 1 " & IIf(g_CurrentCultureName = "zh-CN", "cDeptName", "isnull([" & g_CurrentCultureName & "],cDeptName)") & " from dbZhiBan.dbo.sb_Department where cDeptCode=a.车间)  as 车间,a.料号,b.物品名称,b.当地语言名称,b.规格,b.型号," &
                     "(SELECT " & IIf(g_CurrentCultureName = "zh-CN", "dbZhiBan.dbo.费用名称表.费用名称", "isnull(dbZhiBan.dbo.费用名称表.[" & g_CurrentCultureName & "],dbZhiBan.dbo.费用名称表.费用名称)") & " as 费用名称 FROM dbZhiBan.dbo.费用名称表 WHERE 当前节点编号 = b.材料类型 and 费用类别编号='LB0005') as 材料类型,b.单位,b.库房,sum(a.出库数量) as 出库数量,sum(a.金额) as 金额" &
                     " from HD_StoreServer.dbStore.dbo.出库表 a left join HD_StoreServer.dbStore.dbo.库存表 b on a.料号=b.料号 " &
-                    " where a.公司=N'" & companyname & "' and a.出库日期 between '" & time1 & "' and '" & time2 & "' and a.车间='" & chejian & "'" &
+                    " where a.公司=N'" & Replace(companyname, "'", "''") & "' and a.出库日期 between '" & time1 & "' and '" & time2 & "' and a.车间='" & Replace(chejian, "'", "''") & "'" &
                     " group by a.公司,a.车间,a.料号,b.物品名称,b.当地语言名称,b.规格,b.型号,b.材料类型,b.单位,b.库房 order by a.公司,a.车间"
                 End If
             End If
@@ -751,33 +751,33 @@ Public Class ClsStore
                       " where a.出库日期 between '" & startDate & "' and '" & endDate & "' group by a.公司,a.车间,b.材料类型"
                 Else
                     strsql = "select a.公司,(select top 1 " & IIf(g_CurrentCultureName = "zh-CN", "cDeptName", "isnull([" & g_CurrentCultureName & "],cDeptName)") & " from dbZhiBan.dbo.sb_Department where cDeptCode=a.车间)  as 车间,(select top 1 " & IIf(g_CurrentCultureName = "zh-CN", "cText", "isnull([" & g_CurrentCultureName & "],cText)") & " from dbZhiBan.dbo.sb_NormalType where cCode=b.材料类型 and cType='CaiLiao')  as 材料类型,sum(金额) as 金额 from HD_StoreServer.dbStore.dbo.出库表 a left join HD_StoreServer.dbStore.dbo.库存表 b on a.料号=b.料号" &
-                    " where a.公司='" & companyname & "' and a.出库日期 between '" & startDate & "' and '" & endDate & "' group by a.公司,a.车间,b.材料类型"
+                    " where a.公司='" & Replace(companyname, "'", "''") & "' and a.出库日期 between '" & startDate & "' and '" & endDate & "' group by a.公司,a.车间,b.材料类型"
                 End If
             Else
                 If companyname = "" Then
                     strsql = "select a.公司,(select top 1 " & IIf(g_CurrentCultureName = "zh-CN", "cDeptName", "isnull([" & g_CurrentCultureName & "],cDeptName)") & " from dbZhiBan.dbo.sb_Department where cDeptCode=a.车间)  as 车间,(select top 1 " & IIf(g_CurrentCultureName = "zh-CN", "cText", "isnull([" & g_CurrentCultureName & "],cText)") & " from dbZhiBan.dbo.sb_NormalType where cCode=b.材料类型 and cType='CaiLiao')  as 材料类型,sum(金额) as 金额 from HD_StoreServer.dbStore.dbo.出库表 a left join HD_StoreServer.dbStore.dbo.库存表 b on a.料号=b.料号" &
-                    " where a.车间='" & chejian & "' and a.出库日期 between '" & startDate & "' and '" & endDate & "' group by a.公司,a.车间,b.材料类型"
+                    " where a.车间='" & Replace(chejian, "'", "''") & "' and a.出库日期 between '" & startDate & "' and '" & endDate & "' group by a.公司,a.车间,b.材料类型"
                 Else
                     strsql = "select a.公司,(select top 1 " & IIf(g_CurrentCultureName = "zh-CN", "cDeptName", "isnull([" & g_CurrentCultureName & "],cDeptName)") & " from dbZhiBan.dbo.sb_Department where cDeptCode=a.车间)  as 车间,(select top 1 " & IIf(g_CurrentCultureName = "zh-CN", "cText", "isnull([" & g_CurrentCultureName & "],cText)") & " from dbZhiBan.dbo.sb_NormalType where cCode=b.材料类型 and cType='CaiLiao')  as 材料类型,sum(金额) as 金额 from HD_StoreServer.dbStore.dbo.出库表 a left join HD_StoreServer.dbStore.dbo.库存表 b on a.料号=b.料号" &
-                   " where a.公司='" & companyname & "' and a.车间='" & chejian & "' and a.出库日期 between '" & startDate & "' and '" & endDate & "' group by a.公司,a.车间,b.材料类型"
+                   " where a.公司='" & Replace(companyname, "'", "''") & "' and a.车间='" & Replace(chejian, "'", "''") & "' and a.出库日期 between '" & startDate & "' and '" & endDate & "' group by a.公司,a.车间,b.材料类型"
                 End If
             End If
         Else
             If chejian = "" Then
                 If companyname = "" Then
                     strsql = "select a.公司,(select top 1 " & IIf(g_CurrentCultureName = "zh-CN", "cDeptName", "isnull([" & g_CurrentCultureName & "],cDeptName)") & " from dbZhiBan.dbo.sb_Department where cDeptCode=a.车间)  as 车间,(select top 1 " & IIf(g_CurrentCultureName = "zh-CN", "cText", "isnull([" & g_CurrentCultureName & "],cText)") & " from dbZhiBan.dbo.sb_NormalType where cCode=b.材料类型 and cType='CaiLiao')  as 材料类型,sum(金额) as 金额 from HD_StoreServer.dbStore.dbo.出库表 a left join HD_StoreServer.dbStore.dbo.库存表 b on a.料号=b.料号" &
-                    "  where  a.出库日期 between '" & startDate & "' and '" & endDate & "' and  b.库房='" & theStore & "'group by a.公司,a.车间,b.材料类型"
+                    "  where  a.出库日期 between '" & startDate & "' and '" & endDate & "' and  b.库房='" & Replace(theStore, "'", "''") & "'group by a.公司,a.车间,b.材料类型"
                 Else
                     strsql = "select a.公司,(select top 1 " & IIf(g_CurrentCultureName = "zh-CN", "cDeptName", "isnull([" & g_CurrentCultureName & "],cDeptName)") & " from dbZhiBan.dbo.sb_Department where cDeptCode=a.车间)  as 车间,(select top 1 " & IIf(g_CurrentCultureName = "zh-CN", "cText", "isnull([" & g_CurrentCultureName & "],cText)") & " from dbZhiBan.dbo.sb_NormalType where cCode=b.材料类型 and cType='CaiLiao')  as 材料类型,sum(金额) as 金额 from HD_StoreServer.dbStore.dbo.出库表 a left join HD_StoreServer.dbStore.dbo.库存表 b on a.料号=b.料号" &
-                    "  where  a.公司='" & companyname & "' and a.出库日期 between '" & startDate & "' and '" & endDate & "' and  b.库房='" & theStore & "'group by a.公司,a.车间,b.材料类型"
+                    "  where  a.公司='" & Replace(companyname, "'", "''") & "' and a.出库日期 between '" & startDate & "' and '" & endDate & "' and  b.库房='" & Replace(theStore, "'", "''") & "'group by a.公司,a.车间,b.材料类型"
                 End If
             Else
                 If companyname = "" Then
                     strsql = "select a.公司,(select top 1 " & IIf(g_CurrentCultureName = "zh-CN", "cDeptName", "isnull([" & g_CurrentCultureName & "],cDeptName)") & " from dbZhiBan.dbo.sb_Department where cDeptCode=a.车间)  as 车间,(select top 1 " & IIf(g_CurrentCultureName = "zh-CN", "cText", "isnull([" & g_CurrentCultureName & "],cText)") & " from dbZhiBan.dbo.sb_NormalType where cCode=b.材料类型 and cType='CaiLiao')  as 材料类型,sum(金额) as 金额 from HD_StoreServer.dbStore.dbo.出库表 a left join HD_StoreServer.dbStore.dbo.库存表 b on a.料号=b.料号" &
-                    "  where  a.车间='" & chejian & "' and a.出库日期 between '" & startDate & "' and '" & endDate & "' and  b.库房='" & theStore & "'group by a.公司,a.车间,b.材料类型"
+                    "  where  a.车间='" & Replace(chejian, "'", "''") & "' and a.出库日期 between '" & startDate & "' and '" & endDate & "' and  b.库房='" & Replace(theStore, "'", "''") & "'group by a.公司,a.车间,b.材料类型"
                 Else
                     strsql = "select a.公司,(select top 1 " & IIf(g_CurrentCultureName = "zh-CN", "cDeptName", "isnull([" & g_CurrentCultureName & "],cDeptName)") & " from dbZhiBan.dbo.sb_Department where cDeptCode=a.车间)  as 车间,(select top 1 " & IIf(g_CurrentCultureName = "zh-CN", "cText", "isnull([" & g_CurrentCultureName & "],cText)") & " from dbZhiBan.dbo.sb_NormalType where cCode=b.材料类型 and cType='CaiLiao')  as 材料类型,sum(金额) as 金额 from HD_StoreServer.dbStore.dbo.出库表 a left join HD_StoreServer.dbStore.dbo.库存表 b on a.料号=b.料号" &
-                    "  where  a.公司='" & companyname & "' and a.车间='" & chejian & "' and a.出库日期 between '" & startDate & "' and '" & endDate & "' and  b.库房='" & theStore & "'group by a.公司,a.车间,b.材料类型"
+                    "  where  a.公司='" & Replace(companyname, "'", "''") & "' and a.车间='" & Replace(chejian, "'", "''") & "' and a.出库日期 between '" & startDate & "' and '" & endDate & "' and  b.库房='" & Replace(theStore, "'", "''") & "'group by a.公司,a.车间,b.材料类型"
                 End If
             End If
         End If
@@ -875,19 +875,19 @@ Public Class ClsStore
                     strsql = "select a.公司,(select top 1 " & IIf(g_CurrentCultureName = "zh-CN", "cDeptName", "isnull([" & g_CurrentCultureName & "],cDeptName)") & " from dbZhiBan.dbo.sb_Department where cDeptCode=a.车间)  as 车间,a.料号,b.物品名称,b.当地语言名称,b.规格,b.型号," &
                    "(SELECT " & IIf(g_CurrentCultureName = "zh-CN", "dbZhiBan.dbo.费用名称表.费用名称", "isnull(dbZhiBan.dbo.费用名称表.[" & g_CurrentCultureName & "],dbZhiBan.dbo.费用名称表.费用名称)") & " as 费用名称 FROM dbZhiBan.dbo.费用名称表 WHERE 当前节点编号 = a.材料类型 and 费用类别编号='LB0010') as 材料用途,b.单位,b.库房,a.出库数量,a.金额," &
                    " (select cPerFeature2 from dbZhiBan.dbo.sb_Person where cPerFeature1=a.领用人) as 领用人 from HD_StoreServer.dbStore.dbo.出库表 a left join HD_StoreServer.dbStore.dbo.库存表 b on a.料号=b.料号 " &
-                   " where a.公司=N'" & companyname & "' and a.出库日期 between '" & time1 & "' and '" & time2 & "' order by a.公司,a.车间"
+                   " where a.公司=N'" & Replace(companyname, "'", "''") & "' and a.出库日期 between '" & time1 & "' and '" & time2 & "' order by a.公司,a.车间"
                 End If
             Else
                 If companyname = "" Then
                     strsql = "select a.公司,(select top 1 " & IIf(g_CurrentCultureName = "zh-CN", "cDeptName", "isnull([" & g_CurrentCultureName & "],cDeptName)") & " from dbZhiBan.dbo.sb_Department where cDeptCode=a.车间)  as 车间 ,a.料号,b.物品名称,b.当地语言名称,b.规格,b.型号," &
                     "(SELECT " & IIf(g_CurrentCultureName = "zh-CN", "dbZhiBan.dbo.费用名称表.费用名称", "isnull(dbZhiBan.dbo.费用名称表.[" & g_CurrentCultureName & "],dbZhiBan.dbo.费用名称表.费用名称)") & " as 费用名称 FROM dbZhiBan.dbo.费用名称表 WHERE 当前节点编号 = a.材料类型 and 费用类别编号='LB0010') as 材料用途,b.单位,b.库房,a.出库数量,a.金额," &
                     " (select cPerFeature2 from dbZhiBan.dbo.sb_Person where cPerFeature1=a.领用人) as 领用人 from HD_StoreServer.dbStore.dbo.出库表 a left join HD_StoreServer.dbStore.dbo.库存表 b on a.料号=b.料号 " &
-                    " where a.车间 in('" & chejian.Replace(",", "','") & "') and  a.出库日期 between '" & time1 & "' and '" & time2 & "' order by a.公司,a.车间"
+                    " where a.车间 in('" & Replace(chejian, "'", "''").Replace(",", "','") & "') and  a.出库日期 between '" & time1 & "' and '" & time2 & "' order by a.公司,a.车间"
                 Else
                     strsql = "select a.公司,(select top 1 " & IIf(g_CurrentCultureName = "zh-CN", "cDeptName", "isnull([" & g_CurrentCultureName & "],cDeptName)") & " from dbZhiBan.dbo.sb_Department where cDeptCode=a.车间)  as 车间,a.料号,b.物品名称,b.当地语言名称,b.规格,b.型号," &
                   "(SELECT " & IIf(g_CurrentCultureName = "zh-CN", "dbZhiBan.dbo.费用名称表.费用名称", "isnull(dbZhiBan.dbo.费用名称表.[" & g_CurrentCultureName & "],dbZhiBan.dbo.费用名称表.费用名称)") & " as 费用名称 FROM dbZhiBan.dbo.费用名称表 WHERE 当前节点编号 = a.材料类型 and 费用类别编号='LB0010') as 材料用途,b.单位,b.库房,a.出库数量,a.金额," &
                   "(select cPerFeature2 from dbZhiBan.dbo.sb_Person where cPerFeature1=a.领用人) as 领用人 from HD_StoreServer.dbStore.dbo.出库表 a left join HD_StoreServer.dbStore.dbo.库存表 b on a.料号=b.料号 " &
-                  " where a.公司=N'" & companyname & "' and a.车间 in('" & chejian.Replace(",", "','") & "') and  a.出库日期 between '" & time1 & "' and '" & time2 & "' order by a.公司,a.车间"
+                  " where a.公司=N'" & Replace(companyname, "'", "''") & "' and a.车间 in('" & Replace(chejian, "'", "''").Replace(",", "','") & "') and  a.出库日期 between '" & time1 & "' and '" & time2 & "' order by a.公司,a.车间"
                 End If
 
             End If
@@ -903,7 +903,7 @@ Public Class ClsStore
             Else
                 strsql = "select a.公司,b.库房, (SELECT " & IIf(g_CurrentCultureName = "zh-CN", "dbZhiBan.dbo.费用名称表.费用名称", "isnull(dbZhiBan.dbo.费用名称表.[" & g_CurrentCultureName & "],dbZhiBan.dbo.费用名称表.费用名称)") & " as 费用名称 FROM dbZhiBan.dbo.费用名称表 WHERE 当前节点编号 = a.材料类型 and 费用类别编号='LB0010') as 材料用途,sum(a.金额) as 出库总金额" &
                " from HD_StoreServer.dbStore.dbo.出库表 a left join HD_StoreServer.dbStore.dbo.库存表 b on a.料号=b.料号" &
-               " where a.公司=N'" & companyname & "' and a.出库日期 between '" & time1 & "' and '" & time2 & "'" & " group by a.公司,b.库房,a.材料类型 "
+               " where a.公司=N'" & Replace(companyname, "'", "''") & "' and a.出库日期 between '" & time1 & "' and '" & time2 & "'" & " group by a.公司,b.库房,a.材料类型 "
             End If
 
             Return g_Data.GetDataTable(strsql)
@@ -919,7 +919,7 @@ Public Class ClsStore
                     strsql = "select a.公司,(select top 1 " & IIf(g_CurrentCultureName = "zh-CN", "cDeptName", "isnull([" & g_CurrentCultureName & "],cDeptName)") & " from dbZhiBan.dbo.sb_Department where cDeptCode=a.车间)  as 车间,a.料号,b.物品名称,b.当地语言名称,b.规格,b.型号," &
                    "(SELECT " & IIf(g_CurrentCultureName = "zh-CN", "dbZhiBan.dbo.费用名称表.费用名称", "isnull(dbZhiBan.dbo.费用名称表.[" & g_CurrentCultureName & "],dbZhiBan.dbo.费用名称表.费用名称)") & " as 费用名称 FROM dbZhiBan.dbo.费用名称表 WHERE 当前节点编号 = a.材料类型 and 费用类别编号='LB0010') as 材料用途,b.单位,b.库房,sum(a.出库数量) as 出库数量,sum(a.金额) as 金额" &
                    " from HD_StoreServer.dbStore.dbo.出库表 a left join HD_StoreServer.dbStore.dbo.库存表 b on a.料号=b.料号 " &
-                   " where a.公司=N'" & companyname & "' and a.出库日期 between '" & time1 & "' and '" & time2 & "'" &
+                   " where a.公司=N'" & Replace(companyname, "'", "''") & "' and a.出库日期 between '" & time1 & "' and '" & time2 & "'" &
                    " group by a.公司,a.车间,a.料号,b.物品名称,b.当地语言名称,b.规格,b.型号,a.材料类型,b.单位,b.库房 order by a.公司,a.车间"
                 End If
             Else
@@ -927,13 +927,13 @@ Public Class ClsStore
                     strsql = "select a.公司,(select top 1 " & IIf(g_CurrentCultureName = "zh-CN", "cDeptName", "isnull([" & g_CurrentCultureName & "],cDeptName)") & " from dbZhiBan.dbo.sb_Department where cDeptCode=a.车间)  as 车间,a.料号,b.物品名称,b.当地语言名称,b.规格,b.型号," &
                   "(SELECT " & IIf(g_CurrentCultureName = "zh-CN", "dbZhiBan.dbo.费用名称表.费用名称", "isnull(dbZhiBan.dbo.费用名称表.[" & g_CurrentCultureName & "],dbZhiBan.dbo.费用名称表.费用名称)") & " as 费用名称 FROM dbZhiBan.dbo.费用名称表 WHERE 当前节点编号 = a.材料类型 and 费用类别编号='LB0010') as 材料用途,b.单位,b.库房,sum(a.出库数量) as 出库数量,sum(a.金额) as 金额" &
                       " from HD_StoreServer.dbStore.dbo.出库表 a left join HD_StoreServer.dbStore.dbo.库存表 b on a.料号=b.料号 " &
-                      " where a.出库日期 between '" & time1 & "' and '" & time2 & "' and a.车间 in('" & chejian.Replace(",", "','") & "')" &
+                      " where a.出库日期 between '" & time1 & "' and '" & time2 & "' and a.车间 in('" & Replace(chejian, "'", "''").Replace(",", "','") & "')" &
                       " group by a.公司,a.车间,a.料号,b.物品名称,b.当地语言名称,b.规格,b.型号,a.材料类型,b.单位,b.库房 order by a.公司,a.车间"
                 Else
                     strsql = "select a.公司,(select top 1 " & IIf(g_CurrentCultureName = "zh-CN", "cDeptName", "isnull([" & g_CurrentCultureName & "],cDeptName)") & " from dbZhiBan.dbo.sb_Department where cDeptCode=a.车间)  as 车间,a.料号,b.物品名称,b.当地语言名称,b.规格,b.型号," &
                  "(SELECT " & IIf(g_CurrentCultureName = "zh-CN", "dbZhiBan.dbo.费用名称表.费用名称", "isnull(dbZhiBan.dbo.费用名称表.[" & g_CurrentCultureName & "],dbZhiBan.dbo.费用名称表.费用名称)") & " as 费用名称 FROM dbZhiBan.dbo.费用名称表 WHERE 当前节点编号 = a.材料类型 and 费用类别编号='LB0010') as 材料用途,b.单位,b.库房,sum(a.出库数量) as 出库数量,sum(a.金额) as 金额" &
                   " from HD_StoreServer.dbStore.dbo.出库表 a left join HD_StoreServer.dbStore.dbo.库存表 b on a.料号=b.料号 " &
-                  " where a.公司=N'" & companyname & "' and a.出库日期 between '" & time1 & "' and '" & time2 & "' and a.车间 in('" & chejian.Replace(",", "','") & "')" &
+                  " where a.公司=N'" & Replace(companyname, "'", "''") & "' and a.出库日期 between '" & time1 & "' and '" & time2 & "' and a.车间 in('" & Replace(chejian, "'", "''").Replace(",", "','") & "')" &
                   " group by a.公司,a.车间,a.料号,b.物品名称,b.当地语言名称,b.规格,b.型号,a.材料类型,b.单位,b.库房 order by a.公司,a.车间"
                 End If
             End If
@@ -953,7 +953,7 @@ Public Class ClsStore
             Else
                 strsql = "select a.公司,b.库房, (SELECT " & IIf(g_CurrentCultureName = "zh-CN", "dbZhiBan.dbo.费用名称表.费用名称", "isnull(dbZhiBan.dbo.费用名称表.[" & g_CurrentCultureName & "],dbZhiBan.dbo.费用名称表.费用名称)") & " as 费用名称 FROM dbZhiBan.dbo.费用名称表 WHERE 当前节点编号 = b.材料类型 and 费用类别编号='LB0005') as 材料类型,sum(a.金额) as 出库总金额" &
                " from HD_StoreServer.dbStore.dbo.出库表 a left join HD_StoreServer.dbStore.dbo.库存表 b on a.料号=b.料号" &
-               " where a.公司=N'" & companyname & "' and a.出库日期 between '" & time1 & "' and '" & time2 & "'" & " group by a.公司,b.库房,b.材料类型 "
+               " where a.公司=N'" & Replace(companyname, "'", "''") & "' and a.出库日期 between '" & time1 & "' and '" & time2 & "'" & " group by a.公司,b.库房,b.材料类型 "
             End If
 
             Return g_Data.GetDataTable(strsql)
@@ -973,33 +973,33 @@ Public Class ClsStore
                       " where a.出库日期 between '" & startDate & "' and '" & endDate & "' group by a.公司,a.车间,a.材料类型"
                 Else
                     strsql = "select a.公司,(select top 1 " & IIf(g_CurrentCultureName = "zh-CN", "cDeptName", "isnull([" & g_CurrentCultureName & "],cDeptName)") & " from dbZhiBan.dbo.sb_Department where cDeptCode=a.车间)  as 车间,(SELECT " & IIf(g_CurrentCultureName = "zh-CN", "dbZhiBan.dbo.费用名称表.费用名称", "isnull(dbZhiBan.dbo.费用名称表.[" & g_CurrentCultureName & "],dbZhiBan.dbo.费用名称表.费用名称)") & " as 费用名称 FROM dbZhiBan.dbo.费用名称表 WHERE 当前节点编号 = a.材料类型 and 费用类别编号='LB0010') as 材料用途,sum(金额) as 金额 from HD_StoreServer.dbStore.dbo.出库表 a left join HD_StoreServer.dbStore.dbo.库存表 b on a.料号=b.料号" &
-                    " where a.公司='" & companyname & "' and a.出库日期 between '" & startDate & "' and '" & endDate & "' group by a.公司,a.车间,a.材料类型"
+                    " where a.公司='" & Replace(companyname, "'", "''") & "' and a.出库日期 between '" & startDate & "' and '" & endDate & "' group by a.公司,a.车间,a.材料类型"
                 End If
             Else
                 If companyname = "" Then
                     strsql = "select a.公司,(select top 1 " & IIf(g_CurrentCultureName = "zh-CN", "cDeptName", "isnull([" & g_CurrentCultureName & "],cDeptName)") & " from dbZhiBan.dbo.sb_Department where cDeptCode=a.车间)  as 车间,(SELECT " & IIf(g_CurrentCultureName = "zh-CN", "dbZhiBan.dbo.费用名称表.费用名称", "isnull(dbZhiBan.dbo.费用名称表.[" & g_CurrentCultureName & "],dbZhiBan.dbo.费用名称表.费用名称)") & " as 费用名称 FROM dbZhiBan.dbo.费用名称表 WHERE 当前节点编号 = a.材料类型 and 费用类别编号='LB0010') as 材料用途,sum(金额) as 金额 from HD_StoreServer.dbStore.dbo.出库表 a left join HD_StoreServer.dbStore.dbo.库存表 b on a.料号=b.料号" &
-                    " where a.车间 in('" & chejian.Replace(",", "','") & "') and a.出库日期 between '" & startDate & "' and '" & endDate & "' group by a.公司,a.车间,a.材料类型"
+                    " where a.车间 in('" & Replace(chejian, "'", "''").Replace(",", "','") & "') and a.出库日期 between '" & startDate & "' and '" & endDate & "' group by a.公司,a.车间,a.材料类型"
                 Else
                     strsql = "select a.公司,(select top 1 " & IIf(g_CurrentCultureName = "zh-CN", "cDeptName", "isnull([" & g_CurrentCultureName & "],cDeptName)") & " from dbZhiBan.dbo.sb_Department where cDeptCode=a.车间)  as 车间,(SELECT " & IIf(g_CurrentCultureName = "zh-CN", "dbZhiBan.dbo.费用名称表.费用名称", "isnull(dbZhiBan.dbo.费用名称表.[" & g_CurrentCultureName & "],dbZhiBan.dbo.费用名称表.费用名称)") & " as 费用名称 FROM dbZhiBan.dbo.费用名称表 WHERE 当前节点编号 = a.材料类型 and 费用类别编号='LB0010') as 材料用途,sum(金额) as 金额 from HD_StoreServer.dbStore.dbo.出库表 a left join HD_StoreServer.dbStore.dbo.库存表 b on a.料号=b.料号" &
-                   " where a.公司='" & companyname & "' and a.车间 in('" & chejian.Replace(",", "','") & "') and a.出库日期 between '" & startDate & "' and '" & endDate & "' group by a.公司,a.车间,a.材料类型"
+                   " where a.公司='" & Replace(companyname, "'", "''") & "' and a.车间 in('" & Replace(chejian, "'", "''").Replace(",", "','") & "') and a.出库日期 between '" & startDate & "' and '" & endDate & "' group by a.公司,a.车间,a.材料类型"
                 End If
             End If
         Else
             If chejian = "" Then
                 If companyname = "" Then
                     strsql = "select a.公司,(select top 1 " & IIf(g_CurrentCultureName = "zh-CN", "cDeptName", "isnull([" & g_CurrentCultureName & "],cDeptName)") & " from dbZhiBan.dbo.sb_Department where cDeptCode=a.车间)  as 车间,(SELECT " & IIf(g_CurrentCultureName = "zh-CN", "dbZhiBan.dbo.费用名称表.费用名称", "isnull(dbZhiBan.dbo.费用名称表.[" & g_CurrentCultureName & "],dbZhiBan.dbo.费用名称表.费用名称)") & " as 费用名称 FROM dbZhiBan.dbo.费用名称表 WHERE 当前节点编号 = a.材料类型 and 费用类别编号='LB0010') as 材料用途,sum(金额) as 金额 from HD_StoreServer.dbStore.dbo.出库表 a left join HD_StoreServer.dbStore.dbo.库存表 b on a.料号=b.料号" &
-                    "  where  a.出库日期 between '" & startDate & "' and '" & endDate & "' and  b.库房='" & theStore & "'group by a.公司,a.车间,a.材料类型"
+                    "  where  a.出库日期 between '" & startDate & "' and '" & endDate & "' and  b.库房='" & Replace(theStore, "'", "''") & "'group by a.公司,a.车间,a.材料类型"
                 Else
                     strsql = "select a.公司,(select top 1 " & IIf(g_CurrentCultureName = "zh-CN", "cDeptName", "isnull([" & g_CurrentCultureName & "],cDeptName)") & " from dbZhiBan.dbo.sb_Department where cDeptCode=a.车间)  as 车间,(SELECT " & IIf(g_CurrentCultureName = "zh-CN", "dbZhiBan.dbo.费用名称表.费用名称", "isnull(dbZhiBan.dbo.费用名称表.[" & g_CurrentCultureName & "],dbZhiBan.dbo.费用名称表.费用名称)") & " as 费用名称 FROM dbZhiBan.dbo.费用名称表 WHERE 当前节点编号 = a.材料类型 and 费用类别编号='LB0010') as 材料用途,sum(金额) as 金额 from HD_StoreServer.dbStore.dbo.出库表 a left join HD_StoreServer.dbStore.dbo.库存表 b on a.料号=b.料号" &
-                    "  where  a.公司='" & companyname & "' and a.出库日期 between '" & startDate & "' and '" & endDate & "' and  b.库房='" & theStore & "'group by a.公司,a.车间,a.材料类型"
+                    "  where  a.公司='" & Replace(companyname, "'", "''") & "' and a.出库日期 between '" & startDate & "' and '" & endDate & "' and  b.库房='" & Replace(theStore, "'", "''") & "'group by a.公司,a.车间,a.材料类型"
                 End If
             Else
                 If companyname = "" Then
                     strsql = "select a.公司,(select top 1 " & IIf(g_CurrentCultureName = "zh-CN", "cDeptName", "isnull([" & g_CurrentCultureName & "],cDeptName)") & " from dbZhiBan.dbo.sb_Department where cDeptCode=a.车间)  as 车间,(SELECT " & IIf(g_CurrentCultureName = "zh-CN", "dbZhiBan.dbo.费用名称表.费用名称", "isnull(dbZhiBan.dbo.费用名称表.[" & g_CurrentCultureName & "],dbZhiBan.dbo.费用名称表.费用名称)") & " as 费用名称 FROM dbZhiBan.dbo.费用名称表 WHERE 当前节点编号 = a.材料类型 and 费用类别编号='LB0010') as 材料用途,sum(金额) as 金额 from HD_StoreServer.dbStore.dbo.出库表 a left join HD_StoreServer.dbStore.dbo.库存表 b on a.料号=b.料号" &
-                    "  where  a.车间 in('" & chejian.Replace(",", "','") & "') and a.出库日期 between '" & startDate & "' and '" & endDate & "' and  b.库房='" & theStore & "'group by a.公司,a.车间,a.材料类型"
+                    "  where  a.车间 in('" & Replace(chejian, "'", "''").Replace(",", "','") & "') and a.出库日期 between '" & startDate & "' and '" & endDate & "' and  b.库房='" & Replace(theStore, "'", "''") & "'group by a.公司,a.车间,a.材料类型"
                 Else
                     strsql = "select a.公司,(select top 1 " & IIf(g_CurrentCultureName = "zh-CN", "cDeptName", "isnull([" & g_CurrentCultureName & "],cDeptName)") & " from dbZhiBan.dbo.sb_Department where cDeptCode=a.车间)  as 车间,(SELECT " & IIf(g_CurrentCultureName = "zh-CN", "dbZhiBan.dbo.费用名称表.费用名称", "isnull(dbZhiBan.dbo.费用名称表.[" & g_CurrentCultureName & "],dbZhiBan.dbo.费用名称表.费用名称)") & " as 费用名称 FROM dbZhiBan.dbo.费用名称表 WHERE 当前节点编号 = a.材料类型 and 费用类别编号='LB0010') as 材料用途,sum(金额) as 金额 from HD_StoreServer.dbStore.dbo.出库表 a left join HD_StoreServer.dbStore.dbo.库存表 b on a.料号=b.料号" &
-                   "  where  a.公司='" & companyname & "' and a.车间 in('" & chejian.Replace(",", "','") & "') and a.出库日期 between '" & startDate & "' and '" & endDate & "' and  b.库房='" & theStore & "'group by a.公司,a.车间,a.材料类型"
+                   "  where  a.公司='" & Replace(companyname, "'", "''") & "' and a.车间 in('" & Replace(chejian, "'", "''").Replace(",", "','") & "') and a.出库日期 between '" & startDate & "' and '" & endDate & "' and  b.库房='" & Replace(theStore, "'", "''") & "'group by a.公司,a.车间,a.材料类型"
                 End If
             End If
         End If
@@ -1102,7 +1102,7 @@ Public Class ClsStore
             Else
                 strsql = "select a.料号,b.物品名称,b.规格,b.型号,(SELECT " & IIf(g_CurrentCultureName = "zh-CN", "dbZhiBan.dbo.费用名称表.费用名称", "isnull(dbZhiBan.dbo.费用名称表.[" & g_CurrentCultureName & "],dbZhiBan.dbo.费用名称表.费用名称)") & " as 费用名称 FROM dbZhiBan.dbo.费用名称表 WHERE 当前节点编号 = b.材料类型) as 材料类型,b.库房,sum(a.入库数量) as 入库总数量,sum(a.金额) as 入库总金额" &
                        " from HD_StoreServer.dbStore.dbo.财务入库表 a left join HD_StoreServer.dbStore.dbo.库存表 b on a.料号=b.料号" &
-                       "  where a.入库日期 between '" & time1 & "' and '" & time2 & "' and b.库房 like N'%" & thehouse & "%' and b.材料类型 like '%" & thetype & "%' group by a.料号,b.物品名称,b.规格,b.型号,b.材料类型,b.库房"
+                       "  where a.入库日期 between '" & time1 & "' and '" & time2 & "' and b.库房 like N'%" & Replace(thehouse, "'", "''") & "%' and b.材料类型 like '%" & Replace(thetype, "'", "''") & "%' group by a.料号,b.物品名称,b.规格,b.型号,b.材料类型,b.库房"
             End If
         ElseIf theSign = 2 Then
             If thehouse = "" Then
@@ -1110,7 +1110,7 @@ Public Class ClsStore
                         " where a.入库日期 between '" & time1 & "' and '" & time2 & "' group by b.库房,b.材料类型 "
             Else
                 strsql = "select b.库房,(SELECT " & IIf(g_CurrentCultureName = "zh-CN", "dbZhiBan.dbo.费用名称表.费用名称", "isnull(dbZhiBan.dbo.费用名称表.[" & g_CurrentCultureName & "],dbZhiBan.dbo.费用名称表.费用名称)") & " as 费用名称 FROM dbZhiBan.dbo.费用名称表 WHERE 当前节点编号 = b.材料类型) as 材料类型,sum(a.金额) as 入库总金额 from HD_StoreServer.dbStore.dbo.财务入库表 a left join HD_StoreServer.dbStore.dbo.库存表 b on a.料号=b.料号 " &
-                       " where a.入库日期 between '" & time1 & "' and '" & time2 & "'and b.库房 like N'%" & thehouse & "%' and b.材料类型 like '%" & thetype & "%' group by b.库房, b.材料类型 "
+                       " where a.入库日期 between '" & time1 & "' and '" & time2 & "'and b.库房 like N'%" & Replace(thehouse, "'", "''") & "%' and b.材料类型 like '%" & Replace(thetype, "'", "''") & "%' group by b.库房, b.材料类型 "
             End If
         ElseIf theSign = 3 Then '显示金额明细
             If thehouse = "" Then
@@ -1120,7 +1120,7 @@ Public Class ClsStore
             Else
                 strsql = "select a.料号,b.物品名称,b.规格,b.型号,(SELECT " & IIf(g_CurrentCultureName = "zh-CN", "dbZhiBan.dbo.费用名称表.费用名称", "isnull(dbZhiBan.dbo.费用名称表.[" & g_CurrentCultureName & "],dbZhiBan.dbo.费用名称表.费用名称)") & " as 费用名称 FROM dbZhiBan.dbo.费用名称表 WHERE 当前节点编号 = b.材料类型) as 材料类型,b.库房,a.入库日期,a.发票编号,a.入库单号,a.入库数量,a.金额,a.单价,a.财会,a.采购,a.供应商,a.备注" &
                        " from HD_StoreServer.dbStore.dbo.财务入库表 a left join HD_StoreServer.dbStore.dbo.库存表 b on a.料号=b.料号" &
-                       "  where a.入库日期 between '" & time1 & "' and '" & time2 & "' and b.库房 like N'%" & thehouse & "%' and b.材料类型 like '%" & thetype & "%'"
+                       "  where a.入库日期 between '" & time1 & "' and '" & time2 & "' and b.库房 like N'%" & Replace(thehouse, "'", "''") & "%' and b.材料类型 like '%" & Replace(thetype, "'", "''") & "%'"
             End If
         End If
 
@@ -1137,13 +1137,13 @@ Public Class ClsStore
     Private Function getBanMon1(ByVal thehouse As String, ByVal thetype As String, ByVal time1 As Date, ByVal time2 As Date) As DataTable
         strsql = "select a.料号,b.物品名称,b.规格,b.型号,(SELECT " & IIf(g_CurrentCultureName = "zh-CN", "dbZhiBan.dbo.费用名称表.费用名称", "isnull(dbZhiBan.dbo.费用名称表.[" & g_CurrentCultureName & "],dbZhiBan.dbo.费用名称表.费用名称)") & " as 费用名称 FROM dbZhiBan.dbo.费用名称表 WHERE 当前节点编号 = b.材料类型) as 材料类型,b.库房,sum(a.入库数量) as 入库总数量,sum(a.金额) as 入库总金额" &
             " from HD_StoreServer.dbStore.dbo.财务入库表 a left join HD_StoreServer.dbStore.dbo.库存表 b on a.料号=b.料号" &
-            " where a.入库日期 between '" & time1 & "' and '" & time2 & "' and b.库房 like N'%" & thehouse & "%' and b.材料类型 like '%" & thetype & "%'" &
+            " where a.入库日期 between '" & time1 & "' and '" & time2 & "' and b.库房 like N'%" & Replace(thehouse, "'", "''") & "%' and b.材料类型 like '%" & Replace(thetype, "'", "''") & "%'" &
             "group by a.料号,b.物品名称,b.规格,b.型号,b.材料类型,b.库房"
         Dim inTbl As DataTable = g_Data.GetDataTable(strsql)
         '查询库存中在一段时间出库的数量、金额等信息
         strsql = "select a.料号,b.物品名称,b.规格,b.型号,(SELECT " & IIf(g_CurrentCultureName = "zh-CN", "dbZhiBan.dbo.费用名称表.费用名称", "isnull(dbZhiBan.dbo.费用名称表.[" & g_CurrentCultureName & "],dbZhiBan.dbo.费用名称表.费用名称)") & " as 费用名称 FROM dbZhiBan.dbo.费用名称表 WHERE 当前节点编号 = b.材料类型) as 材料类型,b.库房,sum(a.出库数量) as 出库总数量,sum(a.金额) as 出库总金额" &
            " from HD_StoreServer.dbStore.dbo.出库表 a left join HD_StoreServer.dbStore.dbo.库存表 b on a.料号=b.料号" &
-           " where a.出库日期 between '" & time1 & "' and '" & time2 & "' and b.库房 like N'%" & thehouse & "%' and b.材料类型 like '%" & thetype & "%' group by a.料号,b.物品名称,b.规格,b.型号,b.材料类型,b.库房"
+           " where a.出库日期 between '" & time1 & "' and '" & time2 & "' and b.库房 like N'%" & Replace(thehouse, "'", "''") & "%' and b.材料类型 like '%" & Replace(thetype, "'", "''") & "%' group by a.料号,b.物品名称,b.规格,b.型号,b.材料类型,b.库房"
         Dim outTbl As DataTable = g_Data.GetDataTable(strsql)
         '用一个实际用到的库存数据表格来填充 ，另加一列“数量差值”和“金额差值”
         inTbl.Columns.Add("出库总数量", System.Type.GetType("System.Single"))
@@ -1201,13 +1201,13 @@ Public Class ClsStore
     Private Function getBanMon2(ByVal thehouse As String, ByVal thetype As String, ByVal time1 As Date, ByVal time2 As Date) As DataTable
         ' 时段数量、金额总计
         strsql = "select b.材料类型,b.库房,sum(a.入库数量) as 入库总数量,sum(a.金额) as 入库总金额 from 财务入库表 a left join 库存表  b on a.料号=b.料号" &
-        " where a.入库日期 between '" & time1 & "' and '" & time2 & "' and b.库房 like N'%" & thehouse & "%' and b.材料类型 like '%" & thetype &
+        " where a.入库日期 between '" & time1 & "' and '" & time2 & "' and b.库房 like N'%" & Replace(thehouse, "'", "''") & "%' and b.材料类型 like '%" & Replace(thetype, "'", "''") &
         "%' group by b.材料类型,b.库房"
         '查询库存中在一段时间入库的数量、金额等信息
         Dim inTbl As DataTable = g_DataStore.GetDataTable(strsql)
         '查询库存中在一段时间出库的数量、金额等信息
         strsql = "select b.材料类型,b.库房,sum(出库数量) as 出库总数量,sum(金额) as 出库总金额 from 出库表 a left join 库存表 b on a.料号=b.料号" &
-       " where a.出库日期 between '" & time1 & "' and '" & time2 & "' and b.库房 like N'%" & thehouse & "%' and b.材料类型 like '%" & thetype & "%' group by b.材料类型,b.库房"
+       " where a.出库日期 between '" & time1 & "' and '" & time2 & "' and b.库房 like N'%" & Replace(thehouse, "'", "''") & "%' and b.材料类型 like '%" & Replace(thetype, "'", "''") & "%' group by b.材料类型,b.库房"
         Dim outTbl As DataTable = g_DataStore.GetDataTable(strsql)
         '用一个实际用到的库存数据表格来填充 ，另加一列“数量差值”和“金额差值”
         inTbl.Columns.Add("出库总数量", System.Type.GetType("System.Single"))
