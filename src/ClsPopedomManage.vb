@@ -332,7 +332,7 @@ Public Class ClsPopedomManage
         Tools.SetTxtValueN("单位", type.dw)
         Tools.SetTxtValueN("方式", type.fs)
         Tools.SetTxtValueN("说明", type.sm)
-        sqlString = Tools.ComposetoStr("update", "成本_材料定额", "id=" & type.id)
+        sqlString = Tools.ComposetoStr("update", "成本_材料定额", "id='" & Replace(type.id, "'", "''") & "'")
         Try
             g_Data.ExecuteNonQuery(sqlString)
             Return True
