@@ -155,11 +155,14 @@ Public Class PlateOrderTests
         InTx(g_Data, Sub(cmd)
                          Dim b As struBan = NewOrder(bh, "")
                          ClsBan.getDefInstance().save(cmd, b)
+                         b.pming = "Kid's 饼干"
                          sql = ClsBan.getDefInstance().getInsertSql(cmd, b, "张三")
                          g_Data.ExecuteNonQuery(cmd, sql)
+                         b.pming = "Tom's 饼干"
+                         g_Data.ExecuteNonQuery(cmd, ClsBan.getDefInstance().getUpdateSql(cmd, b, "张三"))
                      End Sub)
         Assert.StartsWith("insert into WorkSystem(", sql)
-        Assert.Equal("测试品", One("select pming from WorkSystem where banhao='" & bh & "'"))
+        Assert.Equal("Tom's 饼干", One("select pming from WorkSystem where banhao='" & bh & "'"))
 
         Dim wb As String = Key("PW")
         Dim w As CBan2_0 = NewWebOrder(wb)

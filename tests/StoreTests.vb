@@ -59,6 +59,7 @@ Public Class StoreTests
         Dim inStock As DataTable = New ClsStore().Query_Produce(k, "铜球", True)
         Assert.Equal("6|H1,4|H2", String.Join(",", inStock.Select("", "库位").Select(Function(r) Tools.GetNum(r("实物数量")) & "|" & r("库位"))))
         Assert.Equal(3, New ClsStore().Query_Produce(k, "铜球", False).Rows.Count)
+        Assert.Empty(New ClsStore().Query_Produce(k, "Kid's", False).Rows)
 
         Dim goods As New ClsGoods
         Assert.True(goods.getInformation(id))
@@ -95,7 +96,7 @@ Public Class StoreTests
         Dim id As String = Item(10, 100)
         Dim l1 As String = Lot(id, 6, "H1")
         Dim ok As Boolean
-        InTx(g_DataStore, Sub(cmd) ok = ClsStore.OutStoreByKHPC(cmd, id, 2, 20, "013", "", "P1", "P2", "", "", "", #3/6/2035#, "公司A", 0, "", "H1", "PH1", "VH1"))
+        InTx(g_DataStore, Sub(cmd) ok = ClsStore.OutStoreByKHPC(cmd, id, 2, 20, "013", "O'Neil 领", "P1", "P2", "", "", "", #3/6/2035#, "公司A", 0, "", "H1", "PH1", "VH1"))
         Assert.True(ok)
         Assert.Equal("4", N(One(g_DataStore, "select 实物数量 from WHSKCC where ID=" & l1)))
         Assert.Equal("1|2|20|10|", Issued(id))
