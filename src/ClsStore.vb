@@ -150,6 +150,10 @@ Public Class ClsStore
             '更新库存表，物品总数量：减去领用数量，如果当前库存数量=0，那么所有的总价也是0（扣除尾差）
             strSql = "update dbStore.dbo.库存表 set 实物数量=实物数量-(cast(" & quantity & " as decimal(18,4))),总额=(case 实物数量-(cast(" & quantity & " as decimal(18,4))) when 0 then 0 else 总额-(cast(" & dblMoney & " as decimal(18,2))) end),使用频率=isnull(使用频率,0)+1,最后使用时间=getdate() where 料号='" & Replace(theID, "'", "''") & "'"
             g_DataStore.ExecuteNonQuery(cmd, strSql)
+            strSql = "INSERT INTO dbStore.dbo.出库表 (料号,材料类型,出库日期,出库数量,单价,金额,车间,领用人,审批人,版辊类别,版辊品种,版号,备注,公司,dModify) " &
+                "values ('" & Replace(theID, "'", "''") & "','" & Replace(theLx, "'", "''") & "','" & outTime & "',cast(" & quantity & " as decimal(18,4))," & theClsGoods.perPrice &
+                ",cast(" & dblMoney & " as decimal(18,2)),'" & Replace(department, "'", "''") & "','" & Replace(theTaker, "'", "''") & "','" & Replace(theApprover, "'", "''") & "','" & Replace(banlei, "'", "''") & "','" & Replace(banzhong, "'", "''") & "','" & Replace(banhao, "'", "''") & "',N'" & Replace(remark, "'", "''") & "',N'" & Replace(theCompany, "'", "''") & "',getdate())"
+            g_DataStore.ExecuteNonQuery(cmd, strSql)
 
 
         Else
@@ -360,6 +364,11 @@ Public Class ClsStore
             strSql = "update dbStore.dbo.库存表 set 实物数量=实物数量-(cast(" & quantity & " as decimal(18,4))),总额=(case 实物数量-(cast(" & quantity & " as decimal(18,4))) when 0 then 0 else 总额-(cast(" & dblMoney & " as decimal(18,2))) end),使用频率=isnull(使用频率,0)+1,最后使用时间=getdate() where 料号='" & Replace(theID, "'", "''") & "'"
             g_DataStore.ExecuteNonQuery(cmd, strSql)
 
+            strSql = "INSERT INTO dbStore.dbo.出库表 (料号,材料类型,出库日期,出库数量,单价,金额,车间,领用人,审批人,版辊类别,版辊品种,版号,备注,公司,dModify) " &
+                "values ('" & Replace(theID, "'", "''") & "','" & Replace(theClsGoods.theType, "'", "''") & "','" & outTime & "',cast(" & quantity & " as decimal(18,4))," & theClsGoods.perPrice &
+                ",cast(" & dblMoney & " as decimal(18,2)),'" & Replace(department, "'", "''") & "','" & Replace(theTaker, "'", "''") & "','" & Replace(theApprover, "'", "''") & "','" & Replace(banlei, "'", "''") & "','" & Replace(banzhong, "'", "''") & "','" & Replace(banhao, "'", "''") & "',N'" & Replace(remark, "'", "''") & "',N'" & Replace(theCompany, "'", "''") & "',getdate())"
+            g_DataStore.ExecuteNonQuery(cmd, strSql)
+
         Else
             Return False
         End If
@@ -382,6 +391,7 @@ Public Class ClsStore
                                                ByVal outTime As Date, ByVal theCompany$, Optional ByVal RecordIDs$ = "") As Boolean
         Dim theClsGoods As New ClsGoods
         Dim strSql$
+        If GetTxt(RecordIDs) = "" Then Return OutStore(cmd, theID, quantity, money, department, remark, theTaker, theApprover, outTime, theCompany)
         If theClsGoods.getInformation(cmd, theID) Then
 
             Dim total# = g_DataStore.GetOneResult(cmd, "select 实物数量 from 库存表 where 料号='" & Replace(theID, "'", "''") & "'")
@@ -422,6 +432,7 @@ Public Class ClsStore
                                                ByVal outTime As Date, ByVal theCompany$, Optional ByVal RecordIDs$ = "") As Boolean
         Dim theClsGoods As New ClsGoods
         Dim strSql$
+        If GetTxt(RecordIDs) = "" Then Return OutStore(cmd, theID, quantity, department, remark, theTaker, theApprover, banlei, banzhong, banhao, outTime, theCompany)
         If theClsGoods.getInformation(theID) Then
             strSql = "update dbStore.dbo.库存表 set 实物数量=实物数量-(cast(" & quantity & " as decimal(18,4))),总额=(case 实物数量-(cast(" & quantity & " as decimal(18,4))) when 0 then 0 else 总额-(cast(cast(" & quantity & " as decimal(18,4))*cast(平均单价 as decimal(18,4)) as decimal(18,2))) end),使用频率=isnull(使用频率,0)+1,最后使用时间=getdate() where 料号='" & Replace(theID, "'", "''") & "'"
             g_DataStore.ExecuteNonQuery(cmd, strSql)
@@ -499,7 +510,7 @@ Public Class ClsStore
     ''''' <remarks></remarks>
     Public Function InStore(ByVal cmd As SqlCommand, ByVal theID As String, ByVal quantity As Decimal, ByVal purchaser As String, ByVal keeper As String, ByVal provider As String, ByVal remark As String, ByVal inTime As Date) As Boolean
         Dim theClsGoods As New ClsGoods
-        If theClsGoods.getInformation(theID) Then
+        If theClsGoods.getInformation(cmd, theID) Then
             strsql = "update 库存表 set 实物数量=实物数量+(cast(" & quantity & " as decimal(18,4))) where 料号='" & Replace(theID, "'", "''") & "'"
             g_Data.ExecuteNonQuery(cmd, strsql)
             strsql = "INSERT INTO 库房入库表 (料号, 入库日期, 入库数量, 经手人, 保管,供应商,库房,备注) VALUES ('" & Replace(theID, "'", "''") & "','" & inTime & "',cast(" & quantity & " as decimal(18,4)),'" & Replace(purchaser, "'", "''") & "','" & Replace(keeper, "'", "''") & "','" & Replace(provider, "'", "''") & "','" & Replace(theClsGoods.theHouse, "'", "''") & "','" & Replace(remark, "'", "''") & "')"
@@ -546,7 +557,7 @@ Public Class ClsStore
         ' 定义实例对象
         Dim theClsGoods As New ClsGoods
         ' 获取该物品信息
-        If theClsGoods.getInformation(theID) Then
+        If theClsGoods.getInformation(cmd, theID) Then
             Dim current_syl As Decimal = Decimal.Round(theClsGoods.physicalQuantity, 4)		'当前数量
             Dim current_money As Decimal = theClsGoods.totalMoney		'当前金额
             Dim current_newPrice As Decimal = theClsGoods.perPrice '当前新单价
@@ -557,24 +568,24 @@ Public Class ClsStore
                 ' 库房入库
                 strsql = "insert into 库房入库表 (料号,入库数量,公司,产地,供应商,申购部门,申购人,入库日期,采购人,入库单号,发票号,金额,单价,加权均价,经手人,保管, 库房,入库方式,备注,当前库存,当前金额,当前均价,入后库存,入后金额)" & _
                     " values ('" & Replace(theID, "'", "''") & "',cast(" & theQuantity & " as decimal(18,4)),'" & Replace(theCompany, "'", "''") & "','" & Replace(produceArea, "'", "''") & "','" & Replace(theProvider, "'", "''") & "','" & Replace(theProposerD, "'", "''") & "','" & Replace(theProposerP, "'", "''") & "','" & inTime & "','" & Replace(theBuyer, "'", "''") & "','" & Replace(inNum, "'", "''") & "','" & Replace(theInvoice, "'", "''") & "',cast(" & theMoney & " as decimal(18,2))," & perPrice & "," & newPerPrice & ",'" & Replace(byPerson, "'", "''") & "','" & Replace(theKeeper, "'", "''") & "', '" & Replace(theHouse, "'", "''") & "','暂估入库','" & Replace(theRemark, "'", "''") & "'," & current_syl & "," & current_money & "," & current_newPrice & "," & in_syl & "," & in_money & ")"
-                g_DataStore.ExecuteNonQuery(strsql)
+                g_DataStore.ExecuteNonQuery(cmd, strsql)
 
                 '更新数量和总金额
                 strsql = "update 库存表 set 实物数量=实物数量+(cast(" & theQuantity & " as decimal(18,4))), 总额=总额+(cast(" & theMoney & " as decimal(18,2))),平均单价=(case 实物数量+(cast(" & theQuantity & " as decimal(18,4))) when 0 then 0 else cast( (总额+(cast(" & theMoney & " as decimal(18,2))))/(实物数量+(cast(" & theQuantity & " as decimal(18,4)))) as decimal(18,4)) end) where 料号='" & Replace(theID, "'", "''") & "'"
-                g_DataStore.ExecuteNonQuery(strsql)
+                g_DataStore.ExecuteNonQuery(cmd, strsql)
                 Return True
             ElseIf theStyle = "冲账" Then
-                ' 库房入库
-                strsql = "insert into 库房入库表 (料号,入库数量,公司,产地,供应商,申购部门,申购人,入库日期,采购人,入库单号,发票号,金额,单价,加权均价,经手人,保管, 库房,入库方式,备注,当前库存,当前金额,当前均价,入后库存,入后金额)" & _
-                    " values ('" & Replace(theID, "'", "''") & "',cast(" & theQuantity & " as decimal(18,4)),'" & Replace(theCompany, "'", "''") & "','" & Replace(produceArea, "'", "''") & "','" & Replace(theProvider, "'", "''") & "','" & Replace(theProposerD, "'", "''") & "','" & Replace(theProposerP, "'", "''") & "','" & inTime & "','" & Replace(theBuyer, "'", "''") & "','" & Replace(inNum, "'", "''") & "','" & Replace(theInvoice, "'", "''") & "',cast(" & theMoney & " as decimal(18,2))," & perPrice & "," & newPerPrice & ",'" & Replace(byPerson, "'", "''") & "','" & Replace(theKeeper, "'", "''") & "', '" & Replace(theHouse, "'", "''") & "','冲账','" & Replace(theRemark, "'", "''") & "'," & current_syl & "," & current_money & "," & current_newPrice & "," & in_syl & "," & in_money & ")"
-                g_DataStore.ExecuteNonQuery(strsql)
-
                 If recordID <> 0 Then
+                    ' 库房入库
+                    strsql = "insert into 库房入库表 (料号,入库数量,公司,产地,供应商,申购部门,申购人,入库日期,采购人,入库单号,发票号,金额,单价,加权均价,经手人,保管, 库房,入库方式,备注,当前库存,当前金额,当前均价,入后库存,入后金额)" & _
+                        " values ('" & Replace(theID, "'", "''") & "',cast(" & theQuantity & " as decimal(18,4)),'" & Replace(theCompany, "'", "''") & "','" & Replace(produceArea, "'", "''") & "','" & Replace(theProvider, "'", "''") & "','" & Replace(theProposerD, "'", "''") & "','" & Replace(theProposerP, "'", "''") & "','" & inTime & "','" & Replace(theBuyer, "'", "''") & "','" & Replace(inNum, "'", "''") & "','" & Replace(theInvoice, "'", "''") & "',cast(" & theMoney & " as decimal(18,2))," & perPrice & "," & newPerPrice & ",'" & Replace(byPerson, "'", "''") & "','" & Replace(theKeeper, "'", "''") & "', '" & Replace(theHouse, "'", "''") & "','冲账','" & Replace(theRemark, "'", "''") & "'," & current_syl & "," & current_money & "," & current_newPrice & "," & in_syl & "," & in_money & ")"
+                    g_DataStore.ExecuteNonQuery(cmd, strsql)
+
                     strsql = "update 库房入库表 set 入库方式='已处理' where id=" & recordID & ""
-                    g_DataStore.ExecuteNonQuery(strsql)
+                    g_DataStore.ExecuteNonQuery(cmd, strsql)
                     '更新数量和总金额
                     strsql = "update 库存表 set 实物数量=实物数量+(cast(" & theQuantity & " as decimal(18,4))), 总额=总额+(cast(" & theMoney & " as decimal(18,2))),平均单价=(case 实物数量+(cast(" & theQuantity & " as decimal(18,4))) when 0 then 0 else cast( (总额+(cast(" & theMoney & " as decimal(18,2))))/(实物数量+(cast(" & theQuantity & " as decimal(18,4)))) as decimal(18,4)) end) where 料号='" & Replace(theID, "'", "''") & "'"
-                    g_DataStore.ExecuteNonQuery(strsql)
+                    g_DataStore.ExecuteNonQuery(cmd, strsql)
                     Return True
                 Else
                     Return False
@@ -584,10 +595,10 @@ Public Class ClsStore
                 ' 库房入库
                 strsql = "insert into 库房入库表 (料号,入库数量,公司,产地,供应商,申购部门,申购人,入库日期,采购人,入库单号,发票号,金额,单价,加权均价,经手人,保管, 库房,入库方式,备注,当前库存,当前金额,当前均价,入后库存,入后金额)" & _
                     " values ('" & Replace(theID, "'", "''") & "',cast(" & theQuantity & " as decimal(18,4)),'" & Replace(theCompany, "'", "''") & "','" & Replace(produceArea, "'", "''") & "','" & Replace(theProvider, "'", "''") & "','" & Replace(theProposerD, "'", "''") & "','" & Replace(theProposerP, "'", "''") & "','" & inTime & "','" & Replace(theBuyer, "'", "''") & "','" & Replace(inNum, "'", "''") & "','" & Replace(theInvoice, "'", "''") & "',cast(" & theMoney & " as decimal(18,2))," & perPrice & "," & newPerPrice & ",'" & Replace(byPerson, "'", "''") & "','" & Replace(theKeeper, "'", "''") & "', '" & Replace(theHouse, "'", "''") & "','正式入库','" & Replace(theRemark, "'", "''") & "'," & current_syl & "," & current_money & "," & current_newPrice & "," & in_syl & "," & in_money & ")"
-                g_DataStore.ExecuteNonQuery(strsql)
+                g_DataStore.ExecuteNonQuery(cmd, strsql)
                 '更新数量和总金额
                 strsql = "update 库存表 set 实物数量=实物数量+(cast(" & theQuantity & " as decimal(18,4))), 总额=总额+(cast(" & theMoney & " as decimal(18,2))),平均单价=(case 实物数量+(cast(" & theQuantity & " as decimal(18,4))) when 0 then 0 else cast( (总额+(cast(" & theMoney & " as decimal(18,2))))/(实物数量+(cast(" & theQuantity & " as decimal(18,4)))) as decimal(18,4)) end) where 料号='" & Replace(theID, "'", "''") & "'"
-                g_DataStore.ExecuteNonQuery(strsql)
+                g_DataStore.ExecuteNonQuery(cmd, strsql)
                 Return True
             End If
         End If

@@ -88,6 +88,14 @@ Public Class StoreTests
         Assert.Equal("6|10|60|10|1", Stock(id))
         Assert.Equal("True", One(g_DataStore, "select 是否付货 from 车间出库表 where ID=" & rec))
         Assert.Equal("4|40|10|B01|" & type & "|P1", Row("select 出库数量,金额,单价,版号,材料类型,提货人 from 出库表 where 料号='" & id & "'"))
+
+        ' with no request the issue line takes the quantity (and plate data) given
+        InTx(g_DataStore, Sub(cmd) ok = ClsStore.OutStoreWithCheJian(cmd, id, 1, "013", "", "P1", "P2", "凹版", "品种", "B02", #3/6/2035#, "公司A"))
+        Assert.True(ok)
+        Assert.Equal("1|10|凹版", Row("select 出库数量,金额,版辊类别 from 出库表 where 料号='" & id & "' and 版号='B02'"))
+        InTx(g_DataStore, Sub(cmd) ok = ClsStore.OutStoreWithCheJian(cmd, id, 2, 20, "013", "", "P1", "P2", #3/6/2035#, "公司A"))
+        Assert.True(ok)
+        Assert.Equal("2|20", Row("select 出库数量,金额 from 出库表 where 料号='" & id & "' and 出库方式='调整'"))
     End Sub
 
     <Fact>
@@ -140,13 +148,14 @@ Public Class StoreTests
     Public Sub RealQuantityAgainstBookQuantity()
         TestDb.Init()
         Dim id As String = Item(10, 100)
-        ' the workshop issue with plate data lowers only the real quantity and writes no issue line
+        ' the issues with plate data and money lower only the real quantity, each with its issue line
         InTx(g_DataStore, Sub(cmd) ClsStore.OutStore(cmd, id, 2, 20, "013", "", "P1", "P2", "凹版", "品种", "B01", #3/6/2035#, "公司A"))
-        Assert.Equal("8|10|80|10|1", Stock(id))
-        Assert.Equal("0||||", Issued(id))
+        InTx(g_DataStore, Sub(cmd) ClsStore.OutStoreWithCheJian(cmd, id, 1, 10, "013", "", "P1", "P2", "凹版", "品种", "B01", #3/6/2035#, "公司A"))
+        Assert.Equal("7|10|70|10|2", Stock(id))
+        Assert.Equal("2|3|30|10|", Issued(id))
         ' the direct issue lowers both
         InTx(g_DataStore, Sub(cmd) ClsStore.OutStore(cmd, id, 2, 20, "013", "", "P1", "P2", #3/6/2035#, "公司A"))
-        Assert.Equal("6|8|60|10|2", Stock(id))
+        Assert.Equal("5|8|50|10|3", Stock(id))
     End Sub
 
     <Fact>
@@ -176,6 +185,16 @@ Public Class StoreTests
         Assert.True(ok)
         Assert.Equal("18|10|180|12|0", Stock(id))
         Assert.Equal("3|二库", Row("select 入库数量,库房 from 库房入库表 where 料号='" & id & "' and 入库方式 is null"))
+
+        ' a receipt goes back with the caller's transaction
+        Using cn As New SqlConnection(g_DataStore.ConnectionString)
+            cn.Open()
+            Using tx As SqlTransaction = cn.BeginTransaction(), cmd As New SqlCommand("", cn, tx)
+                Assert.True(New ClsStore().InStore(cmd, id, 5, "", "", "", "", #3/7/2035#, "", "", "", 50, 10, 10, "", "", "二库", "1", "", "公司A"))
+                tx.Rollback()
+            End Using
+        End Using
+        Assert.Equal("18|10|180|12|0", Stock(id))
     End Sub
 
     <Fact>
@@ -183,7 +202,11 @@ Public Class StoreTests
         TestDb.Init()
         Dim id As String = Item(10, 100)
         Dim store As New ClsStore
-        Dim Receive = Function(qty As Decimal, money As Decimal, style As String, rec As Integer) store.InStore(Nothing, id, qty, "", "", "", "", #3/5/2035#, "", "", "", money, 10, 10, "", "", "一库", style, "", "公司A", rec)
+        Dim Receive = Function(qty As Decimal, money As Decimal, style As String, rec As Integer)
+                          Dim ok As Boolean
+                          InTx(g_DataStore, Sub(cmd) ok = store.InStore(cmd, id, qty, "", "", "", "", #3/5/2035#, "", "", "", money, 10, 10, "", "", "一库", style, "", "公司A", rec))
+                          Return ok
+                      End Function
         Assert.True(Receive(5, 50, "2", 0))
         Assert.Equal("15|10|150|10|0", Stock(id))
         Dim est As Integer = CInt(One(g_DataStore, "select id from 库房入库表 where 料号='" & id & "' and 入库方式='暂估入库'"))
@@ -195,8 +218,10 @@ Public Class StoreTests
         Assert.Equal("已处理", One(g_DataStore, "select 入库方式 from 库房入库表 where id=" & est))
 
         Assert.False(Receive(1, 10, "9", 0))
-        Assert.Equal("3", One(g_DataStore, "select count(*) from 库房入库表 where 料号='" & id & "'"))
-        Assert.False(store.InStore(Nothing, Key("M"), 1, "", "", "", "", #3/5/2035#, "", "", "", 10, 10, 10, "", "", "一库", "1", "", "公司A"))
+        Assert.Equal("2", One(g_DataStore, "select count(*) from 库房入库表 where 料号='" & id & "'"))   ' the refused reversal wrote nothing
+        Dim known As Boolean = True
+        InTx(g_DataStore, Sub(cmd) known = store.InStore(cmd, Key("M"), 1, "", "", "", "", #3/5/2035#, "", "", "", 10, 10, 10, "", "", "一库", "1", "", "公司A"))
+        Assert.False(known)
     End Sub
 
     <Fact>
