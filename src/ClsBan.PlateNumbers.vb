@@ -170,9 +170,9 @@ Partial Public Class ClsBan
                 Me.banhao = drow("版号")
                 Me.banhao = Me.banhao.ToUpper
                 If part(0) = "" Then
-                    suffix = Me.banhao.Replace(yuanbanhao, "")
+                    suffix = Me.banhao.Replace(yuanbanhao.ToUpper, "")
                 Else
-                    suffix = Me.banhao.Replace(yuanbanhao, "").Replace(part(0).ToUpper, "")
+                    suffix = Me.banhao.Replace(yuanbanhao.ToUpper, "").Replace(part(0).ToUpper, "")
                 End If
 
                 '判断如果part(2)==1则按照数字来变动

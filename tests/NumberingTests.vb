@@ -114,6 +114,7 @@ Public Class NumberingTests
             Exec("insert into 版号表 (版号) values (@p0),(@p1)", n, n & "G1")
             Assert.Equal(n & "G2", TBan2_0.BuildBanHao(bl, "1", n, p))
             Assert.Equal(n & "G2", ban.getbanhao(bl, "1", n, p))
+            Assert.Equal(n.ToLower() & "G2", ban.getbanhao(bl, "1", n.ToLower(), p))   ' the original typed in lower case
             ' Mode 0 counts with letters.
             Exec("update 参数表 set 参数='G|0|0' where 参数名称='改版' and 参数='G|0|1'")
             Assert.Equal(n & "GA", TBan2_0.BuildBanHao(bl, "2", n, p))
