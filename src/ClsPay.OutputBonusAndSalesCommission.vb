@@ -18,6 +18,7 @@ Partial Public Class ClsPay
         theTbl.Columns.Add("当日生产工资", GetType(System.Double))
         Dim theRow As System.Data.DataRow
         Dim theArr(31) As Integer
+        Dim theArrDate(31) As Date
         For KK As Integer = 0 To theTbl.Rows.Count - 1
             theRow = theTbl.Rows(KK)
             ' Every row starts at 0, so a workshop matched by none of the branches below gets no
@@ -56,17 +57,17 @@ Partial Public Class ClsPay
 
             Dim theDate As Date = CDate(theRow("日期"))
             Dim theDay As Integer = theDate.Day
-            ' This stores 当日完成 by day of month (index 1 to 31) for 电镀 rows only. The 电镀
-            ' branch below reads the previous day's entry, so its result depends
-            ' on that day's row having been visited earlier in this loop.
-            If theRow("车间") = "电镀" Then theArr(theDay) = theRow("当日完成")
+            ' This stores 当日完成 by day of month (index 1 to 31) for 电镀 rows only, with the date
+            ' it was read for. The 电镀 branch below reads the previous day's entry.
+            If theRow("车间") = "电镀" Then theArr(theDay) = theRow("当日完成") : theArrDate(theDay) = theDate.Date
             If theRow("车间") = "电镀" Then
 
-                ' On the 26th of the start month, the comparison value comes from a separate query
-                ' for the day before startDate, not from theArr.
-                If theDate.Day = 26 And (theDate.Month = CDate(startDate).Month) Then
+                ' When theArr holds no value for the previous day (the first date of the range, the
+                ' 26th against the 25th, or a day not read yet or without a row), the comparison value
+                ' comes from a separate query for that day; with no row for it there is no bonus.
+                If theArrDate(theDate.AddDays(-1).Day) <> theDate.AddDays(-1).Date Then
                     '每月26日，与上月25日对比 
-                    Dim sqlStr As String = "select 日期,车间,存活数 as 当日存活,目标*目标完成率 as 当日完成 from 生产_车间存活表  where 车间='电镀' and 日期='" & CDate(startDate).AddDays(-1) & "'"
+                    Dim sqlStr As String = "select 日期,车间,存活数 as 当日存活,目标*目标完成率 as 当日完成 from 生产_车间存活表  where 车间='电镀' and 日期='" & theDate.AddDays(-1) & "'"
                     Dim frTbl As DataTable = g_Data.GetDataTable(sqlStr)
                     If frTbl.Rows.Count > 0 Then
                         If theRow("当日完成") >= frTbl.Rows(0)("当日完成") Then

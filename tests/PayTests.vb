@@ -179,6 +179,13 @@ Public Class PayTests
         Dim t As DataTable = New ClsPay().queryGZ_GLSC(d0.ToString("yyyy-MM-dd HH:mm:ss"), d0.AddMinutes(1).ToString("yyyy-MM-dd HH:mm:ss"))
         Dim got As String = String.Join(",", t.Select("", "日期").Select(Function(r) CStr(r("当日生产工资"))))
         Assert.Equal("60,0,60,50,70,70,60,0,0", got)
+
+        ' 电镀 compares with the day before: the first date with the day before the range, and a day after a day without a row gets nothing
+        For Each k As Integer() In {New Integer() {1, 100}, New Integer() {2, 130}, New Integer() {4, 120}}
+            Exec("insert into 生产_车间存活表 (日期,车间,存活数,目标,目标完成率) values (@p0,'电镀',100,@p1,1)", d0.AddDays(k(0)), k(1))
+        Next
+        t = New ClsPay().queryGZ_GLSC(d0.AddDays(2).ToString("yyyy-MM-dd HH:mm:ss"), d0.AddDays(4).ToString("yyyy-MM-dd HH:mm:ss"))
+        Assert.Equal("100,0", String.Join(",", t.Select("", "日期").Select(Function(r) CStr(r("当日生产工资")))))
     End Sub
 
     <Fact>
