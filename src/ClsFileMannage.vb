@@ -450,7 +450,7 @@ Public Class ClsFileMannage
     End Function
     '查询考核人员工资搜索
     Public Function khR(ByVal rol As String) As DataTable
-        Dim str As String = ""
+        Dim str As String = " is null and 1=0 " ' a role that assesses no one lists no one
         If rol = "总经理" Then
             str = " like '%%' "
         ElseIf rol = "生产经理" Then

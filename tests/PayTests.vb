@@ -330,6 +330,7 @@ Public Class PayTests
         Assert.Equal("奖" & u & "/乙" & u & "/10|奖" & u & "/甲" & u & "/20|罚" & u & "/甲" & u & "/-50",
                      String.Join("|", perf.Select().OrderBy(Function(r) r("考核类型") & "/" & r("被考核人"), StringComparer.Ordinal).Select(Function(r) r("考核类型") & "/" & r("被考核人") & "/" & r("奖罚汇总"))))
         Assert.Equal(w, perf.Rows(0)("被考核人部门"))
+        Assert.Empty(f.khR("员工").Rows.Cast(Of DataRow))   ' a role that appraises no one is offered no one
 
         ' A supervisor sees the appraisals of the workshops set for him in 工资车间设定表.
         Dim keep As String = ModCommonVariable.g_CurrentPersonID
