@@ -81,7 +81,7 @@ Public Class ClsStore
         Dim strSql$
         If theClsGoods.getInformationByWHSKCC(cmd, theID, HW, PC, VPC) Then
             Dim decSyHW As Decimal = theClsGoods.physicalQuantity - quantity
-            Dim total# = g_DataStore.GetOneResult("select 实物数量 from 库存表 where 料号='" & Replace(theID, "'", "''") & "'")
+            Dim total# = g_DataStore.GetOneResult(cmd, "select 实物数量 from 库存表 where 料号='" & Replace(theID, "'", "''") & "'")
 
             If theLx = "" Then theLx = theClsGoods.theType
 
@@ -144,7 +144,7 @@ Public Class ClsStore
                                     Optional ByVal theLx$ = "") As Boolean
         Dim theClsGoods As New ClsGoods
         Dim strSql$
-        If theClsGoods.getInformation(theID) Then
+        If theClsGoods.getInformation(cmd, theID) Then
             If theLx = "" Then theLx = theClsGoods.theType
 
             '更新库存表，物品总数量：减去领用数量，如果当前库存数量=0，那么所有的总价也是0（扣除尾差）
@@ -182,8 +182,8 @@ Public Class ClsStore
     Public Shared Function OutStore(ByVal cmd As SqlCommand, ByVal theID As String, ByVal quantity As Decimal, ByVal money As Decimal, ByVal department As String, ByVal remark As String, ByVal theTaker As String, ByVal theApprover As String, ByVal outTime As Date, ByVal theCompany$, Optional ByVal theRecord As Integer = 0, Optional ByVal theLx$ = "") As Boolean
         Dim theClsGoods As New ClsGoods
         Dim strSql$
-        If theClsGoods.getInformation(theID) Then
-            Dim total# = g_DataStore.GetOneResult("select 实物数量 from 库存表 where 料号='" & Replace(theID, "'", "''") & "'")
+        If theClsGoods.getInformation(cmd, theID) Then
+            Dim total# = g_DataStore.GetOneResult(cmd, "select 实物数量 from 库存表 where 料号='" & Replace(theID, "'", "''") & "'")
             If total# = quantity Then
                 money = theClsGoods.KCmoney
             End If
@@ -240,7 +240,7 @@ Public Class ClsStore
         Dim theClsGoods As New ClsGoods
         Dim strSql$
         Dim decTotal As Decimal  '金额余额
-        If theClsGoods.getInformation(theID) Then
+        If theClsGoods.getInformation(cmd, theID) Then
             decTotal = GetNum(quantity) * GetNum(theClsGoods.perPrice)
 
             If theLx = "" Then theLx = theClsGoods.theType
@@ -433,7 +433,7 @@ Public Class ClsStore
         Dim theClsGoods As New ClsGoods
         Dim strSql$
         If GetTxt(RecordIDs) = "" Then Return OutStore(cmd, theID, quantity, department, remark, theTaker, theApprover, banlei, banzhong, banhao, outTime, theCompany)
-        If theClsGoods.getInformation(theID) Then
+        If theClsGoods.getInformation(cmd, theID) Then
             strSql = "update dbStore.dbo.库存表 set 实物数量=实物数量-(cast(" & quantity & " as decimal(18,4))),总额=(case 实物数量-(cast(" & quantity & " as decimal(18,4))) when 0 then 0 else 总额-(cast(cast(" & quantity & " as decimal(18,4))*cast(平均单价 as decimal(18,4)) as decimal(18,2))) end),使用频率=isnull(使用频率,0)+1,最后使用时间=getdate() where 料号='" & Replace(theID, "'", "''") & "'"
             g_DataStore.ExecuteNonQuery(cmd, strSql)
 
@@ -478,7 +478,7 @@ Public Class ClsStore
         Dim strSql$
         Dim lxCode$ = clType
 
-        If theClsGoods.getInformation(theID) Then
+        If theClsGoods.getInformation(cmd, theID) Then
             If lxCode = "" Then lxCode = theClsGoods.theTypeCode
 
             strSql = "insert into 车间出库表 (公司,车间,料号,物品名称,数量,申请日期,领用人,审批人,是否付货,版辊类别,版辊品种,版号,备注,材料类型,HW,PC,VPC) values (N'" & Replace(companyname$, "'", "''") & "','" & Replace(thedepartment, "'", "''") & "','" & Replace(theID, "'", "''") & "',N'" & Replace(theClsGoods.theName, "'", "''") & "'," & quantity & ",'" & ClsCommon.GetServerTime & "','" & Replace(theTaker, "'", "''") & "','" & Replace(theApprover, "'", "''") & "',0,'" & Replace(banlei, "'", "''") & "','" & Replace(banzhong, "'", "''") & "','" & Replace(banHao, "'", "''") & "',N'" & Replace(remark, "'", "''") & "','" & Replace(lxCode, "'", "''") & "','" & Replace(HuoWei, "'", "''") & "','" & Replace(PiHao, "'", "''") & "','" & Replace(GYSPiHao, "'", "''") & "')"
@@ -488,7 +488,7 @@ Public Class ClsStore
     Public Sub OutStore1(ByVal cmd As SqlCommand, ByVal theID As String, ByVal quantity As Single, ByVal theDepartment As String, ByVal theTaker As String, ByVal theApprover As String, ByVal remark As String)
         Dim theClsGoods As New ClsGoods
         Dim strSql$
-        If theClsGoods.getInformation(theID) Then
+        If theClsGoods.getInformation(cmd, theID) Then
             strSql = "insert into 车间出库表 (车间,料号,物品名称,数量,申请日期,领用人,审批人,是否付货,备注) values (N'" & Replace(theDepartment, "'", "''") & "','" & Replace(theID, "'", "''") & "',N'" & Replace(theClsGoods.theName, "'", "''") & "'," & quantity & ",'" & ClsCommon.GetServerTime() & "','" & Replace(theTaker, "'", "''") & "','" & Replace(theApprover, "'", "''") & "',0,N'" & Replace(remark, "'", "''") & "')"
             g_DataStore.ExecuteNonQuery(cmd, strSql)
         End If

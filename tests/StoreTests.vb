@@ -130,8 +130,10 @@ Public Class StoreTests
     Public Sub IssuingAllTakesTheRemainingMoney_IssuingMoreThanInStockIsNotRefused()
         TestDb.Init()
         Dim id As String = Item(10, 100)
-        InTx(g_DataStore, Sub(cmd) ClsStore.OutStore(cmd, id, 4, 40, "013", "", "P1", "P2", #3/6/2035#, "公司A"))
-        InTx(g_DataStore, Sub(cmd) ClsStore.OutStore(cmd, id, 6, 59, "013", "", "P1", "P2", #3/6/2035#, "公司A"))
+        InTx(g_DataStore, Sub(cmd)
+                              ClsStore.OutStore(cmd, id, 4, 40, "013", "", "P1", "P2", #3/6/2035#, "公司A")
+                              ClsStore.OutStore(cmd, id, 6, 59, "013", "", "P1", "P2", #3/6/2035#, "公司A")   ' the rest, in the same transaction
+                          End Sub)
         Assert.Equal("0|0|0|10|2", Stock(id))
         Assert.Equal("2|10|100|10|调整", Issued(id))
 
@@ -141,7 +143,8 @@ Public Class StoreTests
         Assert.True(ok)
         Assert.Equal("-2|10|-20|10|1", Stock(over))
         Assert.Equal("1|12|120|10|", Issued(over))
-        Assert.False(ClsStore.OutStore(Nothing, Key("M"), 1, 10, "013", "", "P1", "P2", #3/6/2035#, "公司A"))
+        InTx(g_DataStore, Sub(cmd) ok = ClsStore.OutStore(cmd, Key("M"), 1, 10, "013", "", "P1", "P2", #3/6/2035#, "公司A"))
+        Assert.False(ok)
     End Sub
 
     <Fact>
